@@ -1,0 +1,6 @@
+Namespace Enumeraciones
+Friend Enum EnumTiposFicheros
+    COMIDAS
+    DIETAS_MENSUALES
+End Enum
+End Namespace

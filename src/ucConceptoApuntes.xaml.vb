@@ -1,0 +1,3 @@
+Partial Class ucConceptoApuntes
+
+End Class

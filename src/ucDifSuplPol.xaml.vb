@@ -1,0 +1,249 @@
+Imports System.Windows
+Imports System.Windows.Controls
+Imports System.Windows.Documents
+
+Imports DevExpress.Xpf
+Imports DevExpress.Xpf.Core
+Imports DevExpress.Xpf.Bars
+Imports DevExpress.Xpf.Grid
+Imports DevExpress.Xpf.Docking
+Imports DevExpress.Data.Filtering
+Imports DevExpress.Xpf.Printing
+
+Imports System.Linq.Dynamic.Public
+
+Imports tsWPF
+Imports tsWPF.Comun
+Imports tsWPF.PrintDialog
+Imports bdGestionSeltefen
+
+Imports System.ComponentModel
+Imports System.Data.Objects.SqlClient
+
+Public Class ucDifSuplPol
+	Inherits tsUserControl
+
+	Dim bd As gestionseltefenEntities
+
+	Public Overrides ReadOnly Property idRegistroAplicacionActual As String
+		Get
+			Return "Diferencia Suplemento "
+		End Get
+	End Property
+	Public Overrides ReadOnly Property DescripcionRegistro As String
+		Get
+			Return "Diferencia Suplemento "
+		End Get
+	End Property
+	Public Overrides ReadOnly Property NombreTablaBase As String
+		Get
+			Return ""
+		End Get
+	End Property
+	Public Overrides Sub EstableceDataContextSecundarios(Optional ByVal Background As Boolean = False)
+
+	End Sub
+
+	Public Overrides Sub EstableceTitulo()
+		CType(Me.docpanel, BaseLayoutItem).Caption = "Diferencia Suplemento "
+
+	End Sub
+
+	Public Overrides Sub Cargado()
+
+	End Sub
+
+	Private Sub ucDifSuplPol_EjecutarAccion(sender As Object, e As ItemClickEventArgs, idAccion As Integer) Handles Me.EjecutarAccion
+		Select Case idAccion
+			Case 1
+
+				Try
+					If Not DXSplashScreen.IsActive Then DXSplashScreen.Show(Of tsWPF.SplashScreenJalberen)(WindowStartupLocation.CenterScreen)
+					DXSplashScreen.SetState("Generando Informe ...")
+					Dim Work As New DevExpress.Spreadsheet.Workbook
+					Dim idPlantilla As Integer = bd.plantillas.First(Function(x) x.Codigo = "DIFSUPLPOL").idPlantilla
+
+					' OtrosParametros must hold at least three values separated by ";". The second
+					' and third are converted to Integer. Too few parts or a non-numeric value
+					' throws, and the Catch below shows the message.
+					Dim arrAux() As String = OtrosParametros.Split(";")
+					Dim cut As String = arrAux(0)
+					Dim cuu As Integer = arrAux(1)
+					Dim cus As Integer = arrAux(2)
+
+					Dim cuv As vf_polizasextendidas = bd.vf_polizasextendidas.First(Function(x) x.idPoliza = cus)
+					' The comparison base is the same NumeroPoliza with a supplement number one
+					' lower. If no such row exists, First throws and the report is not produced.
+					Dim cuw As vf_polizasextendidas = bd.vf_polizasextendidas.First(Function(x) x.NumeroPoliza = cut And x.NumeroSuplemento = (cuu - 1))
+
+					' The report takes a list, which here always has exactly one element.
+					Dim lis As New List(Of DifPolSup)
+					Dim dif As New DifPolSup
+
+					' The lists are attached to dif before they are filled. GenLinMod adds to
+					' these same instances, so the report sees every line.
+					lis.Add(dif)
+					Dim cuDifPol As List(Of Modificacion) = New List(Of Modificacion)
+					dif.ModEnPoliza = cuDifPol
+					Dim cuDifSeg As List(Of Modificacion) = New List(Of Modificacion)
+					dif.ModEnAsegurados = cuDifSeg
+
+					dif.TomadorActual = cuv.Tomador
+					dif.Compania = cuv.Compania
+					dif.NumPoliza = cuv.NumeroPoliza
+					dif.NumPropuesta = cuv.idPoliza.ToString
+					dif.Ramo = cuv.Ramo
+					dif.Matricula = cuv.Matricula
+					' This pads to two digits, so 3 becomes "03" and 12 stays "12".
+					dif.NumSuplemento = cuv.NumeroSuplemento.ToString.PadLeft(2, "0")
+
+					' Both notes are joined with one space into a single field, so empty boxes
+					' still leave a space.
+					dif.Aclaracion1 = teAcla1.Text & " " & teAcla2.Text
+
+					' Substring(0, 10) keeps the first ten characters of the culture-dependent
+					' ToString, meant to be the date part without the time.
+					If cuv.FechaEfecto <> cuw.FechaEfecto Then GenLinMod(cuDifPol, "FECHA EFECTO:", cuv.FechaEfecto.ToString.Substring(0, 10))
+
+					If cuv.FechaVencimiento <> cuw.FechaVencimiento Then GenLinMod(cuDifPol, "FECHA VENCIMIENTO:", cuv.FechaVencimiento.ToString.Substring(0, 10))
+					If cuv.idDuracion <> cuw.idDuracion Then
+						Dim cuDur As String = bd.enumeraciones.First(Function(x) x.idEnumeracion = cuv.idDuracion).Descripcion
+						GenLinMod(cuDifPol, "DURACIÓN:", cuDur)
+					End If
+
+					If cuv.idTipoCobro <> cuw.idTipoCobro Then
+						Dim cuTipCob As String = bd.enumeraciones.First(Function(x) x.idEnumeracion = cuv.idTipoCobro).Descripcion
+						GenLinMod(cuDifPol, "TIPO COBRO:", cuTipCob)
+					End If
+
+					If cuv.Matricula <> cuw.Matricula Then GenLinMod(cuDifPol, "MATRICULA:", cuv.Matricula)
+
+					If cuv.BienesAsegurados <> cuw.BienesAsegurados Then GenLinMod(cuDifPol, "BIENES ASEGURADOS:", cuv.BienesAsegurados)
+
+					' tomador
+					Dim cuIdEsTom As Integer = bd.entidadespolizas.First(Function(x) x.idPoliza = cuw.idPoliza And x.EsTomador).idEntidad
+					Dim cuIdEsTomNuevo As Integer = bd.entidadespolizas.First(Function(x) x.idPoliza = cuv.idPoliza And x.EsTomador).idEntidad
+					Dim cuEnt As entidades = bd.entidades.First(Function(x) x.idEntidad = cuIdEsTom)
+					Dim cuEntNuv As entidades = bd.entidades.First(Function(x) x.idEntidad = cuIdEsTomNuevo)
+
+
+					' Tomador details are compared only when the tomador entity itself differs
+					' between the two supplements. Edits to the same entity's data produce no
+					' lines here.
+					If cuEntNuv.idEntidad <> cuEnt.idEntidad Then
+						If cuv.Tomador <> cuw.Tomador Then GenLinMod(cuDifPol, "NOMBRE TOMADOR:", cuv.Tomador)
+						If cuEntNuv.Sexo <> cuEnt.Sexo Then GenLinMod(cuDifPol, "SEXO TOMADOR:", cuEntNuv.Sexo)
+						If cuv.CIFTomador <> cuw.CIFTomador Then GenLinMod(cuDifPol, "CIF TOMADOR:", cuv.CIFTomador)
+						If cuv.FechaNacimientoTomador <> cuw.FechaNacimientoTomador Then GenLinMod(cuDifPol, "FECHA NACIMIENTO TOMADOR:", cuv.FechaNacimientoTomador.ToString.Substring(0, 10))
+						If cuv.DireccionTomador <> cuw.DireccionTomador Then GenLinMod(cuDifPol, "DOMICILIO TOMADOR:", cuv.DireccionTomador)
+						If cuv.Telefono1Tomador <> cuw.Telefono1Tomador Then GenLinMod(cuDifPol, "TELEFONO 1 TOMADOR:", cuv.Telefono1Tomador.ToString)
+						If cuv.Telefono2Tomador <> cuw.Telefono2Tomador Then GenLinMod(cuDifPol, "TELEFONO 2 TOMADOR:", cuv.Telefono2Tomador.ToString)
+						If cuv.CodigoPostalTomador <> cuw.CodigoPostalTomador Then GenLinMod(cuDifPol, "CODIGO POSTAL TOMADOR:", cuv.CodigoPostalTomador)
+						If cuv.PoblacionTomador <> cuw.PoblacionTomador Then GenLinMod(cuDifPol, "POBLACIÓN TOMADOR:", cuv.PoblacionTomador)
+						If cuv.ProvinciaTomador <> cuw.ProvinciaTomador Then GenLinMod(cuDifPol, "PROVINCIA TOMADOR:", cuv.ProvinciaTomador)
+						If cuEntNuv.FechaExpCarnetSinHora <> cuEnt.FechaExpCarnetSinHora Then GenLinMod(cuDifPol, "FECHA CARNET TOMADOR:", cuEntNuv.FechaExpCarnetSinHora.ToString)
+
+					End If
+
+					If cuv.IBAN <> cuw.IBAN Then GenLinMod(cuDifPol, "IBAN:", cuv.IBAN)
+
+					' Only persons whose Observaciones do not contain "TOMADOR" are compared as
+					' insured persons.
+					Dim cuenANT As List(Of entidadespolizas) = bd.entidadespolizas.Where(Function(x) x.idPoliza = cuw.idPoliza And x.idEntidadPoliza <> cuIdEsTom And Not x.Observaciones.ToUpper.Contains("TOMADOR")).ToList
+					Dim cuenNUE As List(Of entidadespolizas) = bd.entidadespolizas.Where(Function(x) x.idPoliza = cuv.idPoliza And x.idEntidadPoliza <> cuIdEsTom And Not x.Observaciones.ToUpper.Contains("TOMADOR")).ToList
+
+					' An insured person counts as removed when its idEntidad is in the previous
+					' supplement but not in the current one. Matching is by entity, not by
+					' entidadespolizas row.
+					For Each cuPercAntes In cuenANT
+						If Not cuenNUE.Any(Function(x) x.idEntidad = cuPercAntes.idEntidad) Then
+							Dim cuEntBaj As entidades = bd.entidades.First(Function(x) x.idEntidad = cuPercAntes.idEntidad)
+
+							GenLinMod(cuDifSeg, "NOMBRE ASEGURADO DADO DE BAJA:", cuEntBaj.RazonSocial)
+							GenLinMod(cuDifSeg, "CIF ASEGURADO DADO DE BAJA:", cuEntBaj.CIF)
+							GenLinMod(cuDifSeg, "OBSERVACIONES CIF ASEGURADO DADO DE BAJA:", cuPercAntes.Observaciones)
+						End If
+					Next
+
+					' The reverse check lists added persons, with their full details taken from
+					' the entity record.
+					For Each cuPercAntes In cuenNUE
+						If Not cuenANT.Any(Function(x) x.idEntidad = cuPercAntes.idEntidad) Then
+							Dim cuEntAlta As entidades = bd.entidades.First(Function(x) x.idEntidad = cuPercAntes.idEntidad)
+							GenLinMod(cuDifSeg, "NOMBRE ASEGURADO NUEVO:", cuEntAlta.RazonSocial)
+							GenLinMod(cuDifSeg, "SEXO ASEGURADO NUEVO:", cuEntAlta.Sexo)
+							GenLinMod(cuDifSeg, "CIF ASEGURADO NUEVO:", cuEntAlta.CIF)
+							GenLinMod(cuDifSeg, "FECHA NACIMIENTO ASEGURADO NUEVO:", cuEntAlta.FechaNacimientoSinHora.ToString)
+							GenLinMod(cuDifSeg, "DOMICILIO ASEGURADO NUEVO:", cuEntAlta.DireccionPrincipal.Direccion)
+							GenLinMod(cuDifSeg, "TELEFONO 1 ASEGURADO NUEVO:", cuEntAlta.Telefono1.ToString)
+							GenLinMod(cuDifSeg, "TELEFONO 2 ASEGURADO NUEVO:", cuEntAlta.Telefono2.ToString)
+							GenLinMod(cuDifSeg, "CODIGO POSTAL ASEGURADO NUEVO:", cuEntAlta.DireccionPrincipal.CodigoPostal)
+							GenLinMod(cuDifSeg, "POBLACIÓN ASEGURADO NUEVO:", cuEntAlta.DireccionPrincipal.municipios.Nombre)
+							GenLinMod(cuDifSeg, "PROVINCIA ASEGURADO NUEVO:", cuEntAlta.DireccionPrincipal.ProvinciaTmp)
+							GenLinMod(cuDifSeg, "FECHA CARNET ASEGURADO NUEVO:", cuEntAlta.FechaExpCarnetSinHora.ToString)
+							GenLinMod(cuDifSeg, "OBSERVACIONES ASEGURADO NUEVO:", cuPercAntes.Observaciones)
+
+						End If
+					Next
+
+
+					' The splash screen is closed on both the success and the error path, so it
+					' never stays open after a failure.
+					Informes.MuestraImpresos(bd, idPlantilla, lis, GrupoDocumentos, CType(dm.DockController, DockController))
+					If DXSplashScreen.IsActive Then DXSplashScreen.Close()
+				Catch ex As Exception
+					If DXSplashScreen.IsActive Then DXSplashScreen.Close()
+					DXMessageBox.Show(ex.Message, "Atención")
+				End Try
+
+
+		End Select
+
+
+	End Sub
+
+	''' <summary>
+	''' This appends a concept/value pair. The order of calls is the order the lines appear in the
+	''' report.
+	''' </summary>
+	Private Sub GenLinMod(lisModPol As List(Of Modificacion), Concepto As String, ValorNuevo As String)
+		Try
+			Dim mod1 As Modificacion = New Modificacion
+
+			lisModPol.Add(mod1)
+			mod1.Concepto = Concepto
+			mod1.ValorNuevo = ValorNuevo
+		Catch ex As Exception
+			If DXSplashScreen.IsActive Then DXSplashScreen.Close()
+			DXMessageBox.Show(ex.Message, "Atención")
+		End Try
+
+	End Sub
+
+
+	Public Overrides Function EstableceDCPrincipal(Optional ByVal Background As Boolean = False, Optional ByVal FuerzaNuevo As Boolean = False, Optional ByVal Refrescar As Boolean = False) As EstadosAplicacion
+		Dim lis As New List(Of Accion)
+		' This is the only action offered, and its idAccion 1 matches the single Case handled in
+		' EjecutarAccion.
+		lis.Add(New Accion With {.idAccion = 1, .Descripcion = "GENERAR DIFERENCIAS"})
+
+		ContenedorAplicacion.cbAcciones.ItemsSource = lis
+		ContenedorAplicacion.beAcciones.EditValue = lis.First.idAccion
+
+		Return EstadosAplicacion.Inicio
+	End Function
+
+	Public Overrides Function ObtieneBD() As Object
+		' bd is assigned only here, and both EjecutarAccion and ObtienePermisos read it.
+		bd = gestionseltefenEntities.NuevoContexto(False, False, True, Nothing, True, Nothing)
+
+		Return bd
+	End Function
+	Public Overrides Function ObtienePermisos() As Permisos
+		ObtienePermisos = Utilidades.ObtienePermisos(bd, "AP.SEG-GENERALES", Utilidades.dsc.idUsuario)
+		' The screen only produces a report, so deleting and creating records are disabled
+		' whatever the user's permissions allow.
+		ObtienePermisos.Eliminar = False
+		ObtienePermisos.Nuevos = False
+	End Function
+End Class

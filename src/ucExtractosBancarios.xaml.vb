@@ -1,0 +1,4 @@
+Imports tsWPF
+
+Partial Public Class ucExtractosBancarios
+End Class

@@ -1,0 +1,22 @@
+Imports System.Windows
+Imports tsWPF.Comun
+Imports DevExpress.Xpf.Spreadsheet
+Imports bd = bdGestionSeltefen
+Imports bdGestionSeltefen
+Partial Public Class ucPolizaSG
+    Inherits tsWPF.tsUserControl
+
+    Private _contentLoaded As Boolean
+
+#Region "Métodos observadores de eventos"
+    ''' <summary>
+    ''' Handles Me.EstadoCambiado subscribes this control to its own event, so every raise of
+    ''' EstadoCambiado on this instance is forwarded to apCL_EstadoCambiado. Both states are passed
+    ''' through unchanged and in the same order, previous state first.
+    ''' </summary>
+    Private Sub ucPolizaSG_EstadoCambiado(estadoAnterior As EstadosAplicacion, estadoNuevo As EstadosAplicacion) Handles Me.EstadoCambiado
+        apCL_EstadoCambiado(estadoAnterior, estadoNuevo)
+    End Sub
+#End Region
+
+End Class

@@ -1,0 +1,170 @@
+Imports bdGestionSeltefen
+Imports tsWPF
+Imports DevExpress.Xpf.Core
+Imports DevExpress.Xpf.Editors
+Imports DevExpress.Xpf.Bars
+Imports DevExpress.Xpf.Grid
+Imports System.Windows.Media.Animation
+Partial Public Class ucRecibo
+    Inherits tsWPF.tsUserControl
+
+    Friend WithEvents contenido As System.Windows.Controls.Grid
+    Friend WithEvents LayoutControl1 As DevExpress.Xpf.LayoutControl.LayoutControl
+    Friend WithEvents lgDetalle As DevExpress.Xpf.LayoutControl.LayoutGroup
+    Friend WithEvents liNumeroRecibo As tsWPF.tsLayoutItem
+    Friend WithEvents liTipo As tsWPF.tsLayoutItem
+    Friend WithEvents liTipoPago As tsWPF.tsLayoutItem
+    Friend WithEvents liFechaDevolucionBanco As tsWPF.tsLayoutItem
+    Friend WithEvents liFechaBaja As tsWPF.tsLayoutItem
+    Friend WithEvents liFechaEfecto As tsWPF.tsLayoutItem
+    Friend WithEvents liFechaPago As tsWPF.tsLayoutItem
+    Friend WithEvents liCausaDevolucion As tsWPF.tsLayoutItem
+    Friend WithEvents liCausaBaja As tsWPF.tsLayoutItem
+    Friend WithEvents liAgente As tsWPF.tsLayoutItem
+    Friend WithEvents btBuscarAgente As DevExpress.Xpf.Editors.ButtonInfo
+    Friend WithEvents hlRemesa As System.Windows.Documents.Hyperlink
+    Friend WithEvents btSubagente As DevExpress.Xpf.Editors.ButtonEdit
+    Friend WithEvents btQuitarSubAgente As DevExpress.Xpf.Editors.ButtonInfo
+    Friend WithEvents btBuscarSubAgente As DevExpress.Xpf.Editors.ButtonInfo
+    Friend WithEvents liBloqueoFacturacion As tsWPF.tsLayoutItem
+    Friend WithEvents lgDatosPoliza As DevExpress.Xpf.LayoutControl.LayoutGroup
+    Friend WithEvents hlPropuesta As System.Windows.Documents.Hyperlink
+    Friend WithEvents liPrimaNeta As tsWPF.tsLayoutItem
+    Friend WithEvents liRecargoExterno As tsWPF.tsLayoutItem
+    Friend WithEvents liBonusMalus As tsWPF.tsLayoutItem
+    Friend WithEvents liSobrecomision As tsWPF.tsLayoutItem
+    Friend WithEvents liConsorcio As tsWPF.tsLayoutItem
+    Friend WithEvents liTotalComision As tsWPF.tsLayoutItem
+    Friend WithEvents liImpuesto As tsWPF.tsLayoutItem
+    Friend WithEvents gcComisiones As tsWPF.tsGridControl
+    Friend WithEvents tvComisiones As tsWPF.tsTableView
+    Friend WithEvents tvGestiones As tsWPF.tsTableView
+    Friend WithEvents btFichero As DevExpress.Xpf.Editors.Settings.ButtonEditSettings
+    Friend WithEvents tiTomador As DevExpress.Xpf.Core.DXTabItem
+    Friend WithEvents teCifTomador As DevExpress.Xpf.Editors.TextEdit
+    Friend WithEvents ceConductorHabitual As tsWPF.tsLayoutItem
+    Friend WithEvents cePropietario As tsWPF.tsLayoutItem
+    Friend WithEvents teRazonSocial As DevExpress.Xpf.Editors.TextEdit
+    Friend WithEvents ceEsPagador As tsWPF.tsLayoutItem
+    Friend WithEvents tbTelefonoTomador As DevExpress.Xpf.Editors.TextEdit
+    Friend WithEvents ceConductorOcasional As tsWPF.tsLayoutItem
+    Friend WithEvents gcAsegurados As tsWPF.tsGridControl
+    Friend WithEvents tvAsegurados As tsWPF.tsTableView
+    Friend WithEvents tvmensajes As tsWPF.tsTableView
+
+
+    Private Sub tvGestiones_ShowingEditor(sender As Object, e As DevExpress.Xpf.Grid.ShowingEditorEventArgs) Handles tvGestiones.ShowingEditor
+        Dim fila As gestionesrecibos = CType(gcGestiones.GetRow(e.RowHandle), gestionesrecibos)
+
+        ' A note is locked unless it is a Comentario or Alta, or the row is not yet a
+        ' gestionesrecibos (fila Is Nothing). The ficheros.NombreFichero column is never blocked,
+        ' so a file can still be attached to a locked note.
+        If If(fila Is Nothing,
+                      False,
+                      fila.Tipo <> TipoGestionEnum.Comentario AndAlso fila.Tipo <> TipoGestionEnum.Alta
+                      ) AndAlso e.Column.FieldName <> "ficheros.NombreFichero" Then
+            e.Cancel = True : e.Handled = True
+        End If
+    End Sub
+
+
+    Private Sub tvGestiones_InitNewRow(sender As Object, e As DevExpress.Xpf.Grid.InitNewRowEventArgs) Handles tvGestiones.InitNewRow
+        gcGestiones.SetCellValue(e.RowHandle, "Fecha", Utilidades.AhoraMysql(bd))
+
+        ' New notes start as Comentario, which keeps them editable under the ShowingEditor rule
+        ' above.
+        gcGestiones.SetCellValue(e.RowHandle, "Tipo", TipoGestionEnum.Comentario)
+    End Sub
+
+    Private Sub ucRecibo_AntesEliminar(sender As Object, e As ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, ByRef OmitirPreguntaContinuar As Boolean) Handles Me.AntesEliminar
+        Dim m As New Hashtable
+
+        ' Once FechaFacturacion has a value, the receipt cannot be deleted.
+        If ra.FechaFacturacion.HasValue Then m.Add("Almacenar-RECIBOFACTURADO", "No se puede eliminar un Recibo Facturado")
+
+        ' MensajesError and Cancelar are written only when there is an error, so on success the
+        ' caller's values stay as they were.
+        If m.Count > 0 Then
+            MensajesError = m
+            Cancelar = True
+        End If
+
+    End Sub
+
+    Private Sub btBuscarAgente_Click(sender As Object, e As Windows.RoutedEventArgs)
+        ' This guard also applies to the F6 path, so a disabled or read-only agent combo never
+        ' opens the search dialog.
+        If cbAgente.IsEnabled And Not cbAgente.IsReadOnly Then
+            Dim dx As New dxwAgentes(bd)
+            If dx.ShowDialog Then
+                ' First throws if the chosen idAgente is not in bd.agentes.
+                ra.agentes = bd.agentes.First(Function(x) x.idAgente = dx.idAgente)
+                ra.idAgente_Nulable = dx.idAgente
+                ' A change of agent always clears the subagent before its displayed name is
+                ' refreshed.
+                ra.idSubagente = Nothing
+                ra.subagentes = Nothing
+                ra.RefrescaNombreSubAgente()
+                FuerzaValidarControl(cbAgente)
+                ' The economic figures are recalculated after the new agent is set, because they
+                ' may depend on it.
+                RecalculaDatosEconomicos(True)
+            End If
+        End If
+    End Sub
+
+    Private Sub btBuscarAgente_PreviewKeyDown(sender As Object, e As Windows.Input.KeyEventArgs) Handles cbAgente.PreviewKeyDown
+        ' F6 passes Nothing for sender and args, and btBuscarAgente_Click never reads either one.
+        If e.Key = Windows.Input.Key.F6 Then btBuscarAgente_Click(Nothing, Nothing)
+    End Sub
+
+    Private Sub btSubagente_PreviewKeyDown(sender As Object, e As Windows.Input.KeyEventArgs) Handles btSubagente.PreviewKeyDown
+        If e.Key = Windows.Input.Key.F6 Then btBuscarSubAgente_Click(Nothing, Nothing)
+    End Sub
+
+    Private Sub ucRecibo_DespuesCancelarGuardar(sender As Object, e As ItemClickEventArgs, OpcionGuardado As Integer) Handles Me.DespuesCancelarGuardar
+        ' Closes any splash screen still showing once a save is cancelled.
+        If DXSplashScreen.IsActive Then DXSplashScreen.Close()
+    End Sub
+
+    Private Sub TbAlerta_Loaded(sender As Object, e As Windows.RoutedEventArgs)
+        Try
+            ' Only the first Loaded event captures the TextBlock and sets the alert. Later Loaded
+            ' events on the same control do nothing.
+            If tbAlerta Is Nothing Then
+                tbAlerta = sender
+                Me.EstableceAlerta()
+            End If
+        Catch ex As Exception
+            ErrorNoControladoAp(Me, ex)
+            DXMessageBox.Show(ex.Message, "Error")
+        End Try
+    End Sub
+    Private Sub EstableceAlerta()
+        Try
+            ' Until the TextBlock has loaded, this method does nothing.
+            If tbAlerta IsNot Nothing Then
+                ' In VB, a Nothing string compares equal to "", so a null AvisosEntidades hides
+                ' the warning.
+                If ra.polizassg IsNot Nothing AndAlso ra.polizassg.AvisosEntidades <> "" Then
+                    tbAlerta.Visibility = Windows.Visibility.Visible
+                    Dim t As String = ra.polizassg.AvisosEntidades
+                    tbAlerta.Text = "Atención: " & ra.polizassg.AvisosEntidades
+
+                    ' FindResource throws if sbBlink is missing, and that error is reported by the
+                    ' Catch below.
+                    Dim sbBlink As Storyboard = CType(FindResource("sbBlink"), Storyboard)
+                    Storyboard.SetTarget(sbBlink, tbAlerta)
+                    BeginStoryboard(sbBlink)
+                Else
+                    ' Hidden keeps the warning's layout space, so the form does not shift when an
+                    ' alert appears.
+                    tbAlerta.Visibility = Windows.Visibility.Hidden
+                End If
+            End If
+        Catch ex As Exception
+            ErrorNoControladoAp(Me, ex)
+            DXMessageBox.Show(ex.Message, "Error")
+        End Try
+    End Sub
+End Class
