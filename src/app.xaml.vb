@@ -1,6 +1,5 @@
 Imports System.Math
-Public Class App
-    Inherits Application
+Partial Public Class Application
 
     Private Sub OnAppStartup_UpdateThemeName(ByVal sender As Object, ByVal e As StartupEventArgs)
         DevExpress.Xpf.Core.ApplicationThemeHelper.UpdateApplicationThemeName()
