@@ -4,7 +4,7 @@ Imports bdGestionSeltefen
 Imports tsWPF
 
 
-Public Class FuncionesDinamicas
+Partial Public Class FuncionesDinamicas
     Friend Shared UltimaVersionPrograma As String
 
     Public Shared Sub Salir(VentanaContenedor As System.Windows.Window, dcfg As tsl5.Datos.DatosConfiguracionCliente, dcn As tsl5.Datos.DatosConexionCliente, dsc As tsl5.Datos.DatosSesionCliente, OtrosParametros As String)

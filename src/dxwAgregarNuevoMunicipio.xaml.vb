@@ -14,7 +14,7 @@ Public Class dxwAgregarNuevoMunicipio
         teCodigoPostal.Focus()
     End Sub
 
-    Public Sub New(CodigoPostal As String)
+    Public Sub New(Optional CodigoPostal As String = "")
 
         ' Llamada necesaria al diseñador.
         InitializeComponent()

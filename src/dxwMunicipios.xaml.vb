@@ -52,7 +52,7 @@ Public Class dxwMunicipios
         End Try
     End Sub
 
-    Public Sub New(bd As gestionseltefenEntities, CodigoPostal As String)
+    Public Sub New(bd As gestionseltefenEntities, Optional CodigoPostal As String = "")
 
         ' Llamada necesaria para el diseñador.
         InitializeComponent()

@@ -74,7 +74,7 @@ Public Class ucActAseguradosDesdeExcel
         Return bd
 
     End Function
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
 
         Dim Permisos As Permisos = Utilidades.ObtienePermisos(bd, "AP.SEG-GENERALES", Utilidades.dsc.idUsuario)
         ' This screen only updates existing clients, so delete and new permissions are withdrawn.

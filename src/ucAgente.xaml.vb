@@ -136,7 +136,7 @@ Public Class ucAgente
         Return bd
     End Function
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         Return Utilidades.ObtienePermisos(bd, "AP.AGENTES", Utilidades.dsc.idUsuario)
     End Function
 

@@ -62,7 +62,7 @@ Public Class ucBalanceSumasYSaldos
         Return bd
     End Function
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         Dim p = Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", Utilidades.dsc.idUsuario)
         ' Deletion is always disabled here, whatever the user's permissions allow.
         p.Eliminar = False

@@ -112,7 +112,7 @@ Public Class ucCaja
         End If
     End Sub
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         Return Utilidades.ObtienePermisos(bd, "AP.ADMINISTRATIVOS", dsc.idUsuario)
     End Function
 

@@ -93,7 +93,7 @@ Public Class ucCambioContrasenna
         Return bd
     End Function
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         Dim permUsuario As New Permisos
         permUsuario.Consultar = True
         permUsuario.Nuevos = False

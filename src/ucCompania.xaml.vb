@@ -23,7 +23,7 @@ Public Class ucCompania
     Private bd As gestionseltefenEntities
     Friend _idCompania As Integer?
     Private ra As companias
-    Private per As Permisos
+    Private per As tsWPF.Permisos
 
     Public Sub New(Optional idCompania As Integer? = Nothing)
         InitializeComponent()
@@ -136,7 +136,7 @@ Public Class ucCompania
         Return bd
     End Function
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         per = Utilidades.ObtienePermisos(bd, "AP.COMPANIAS", Utilidades.dsc.idUsuario)
         Return per
     End Function

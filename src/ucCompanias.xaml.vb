@@ -108,7 +108,7 @@ nuevo:
     End Function
 
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         Return bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.COMPANIAS", bdGestionSeltefen.Utilidades.dsc.idUsuario)
     End Function
 

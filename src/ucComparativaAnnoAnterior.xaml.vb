@@ -97,7 +97,7 @@ Public Class ucComparativaAnnoAnterior
     End Function
 
     'Vuelta a exceptuar el permiso de modificar que se justificó siendo responsable en la anterior versión
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
 
         Dim P As Permisos = Utilidades.ObtienePermisos(bd, "AP.SEG-GENERALES", dsc.idUsuario)
         ' This screen is a read-only listing, so modify and delete are turned off whatever the

@@ -56,7 +56,7 @@ Public Class ucComprobacionPolPagCIA
         Return bd
     End Function
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         ' Permissions come from the AP.CONTABILIDAD entry; the edit, delete and new flags are then
         ' cleared so the list stays read-only whatever the user holds.
         Dim ps As Permisos = Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", Utilidades.dsc.idUsuario)

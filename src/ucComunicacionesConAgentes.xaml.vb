@@ -297,7 +297,7 @@ Public Class ucComunicacionesConAgentes
         Return bd
     End Function
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         ' This screen only selects rows and sends mail, so modify, delete and new are always
         ' switched off, whatever the role grants.
         Dim p As Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.ADMINISTRATIVOS", dsc.idUsuario)

@@ -76,7 +76,7 @@ Partial Class ucConceptoApuntes
         End If
 
     End Sub
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         Dim p = Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", Utilidades.dsc.idUsuario)
         ' Deletion stays off whatever AP.CONTABILIDAD grants the user.
         p.Eliminar = False

@@ -89,7 +89,7 @@ Public Class ucDepartamentos
         Return bd
     End Function
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         ' Access is governed by the AP.CALIDAD permission for the current user.
         Return bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.CALIDAD", bdGestionSeltefen.Utilidades.dsc.idUsuario)
     End Function

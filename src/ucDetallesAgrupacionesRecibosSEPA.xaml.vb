@@ -75,7 +75,7 @@ Public Class ucDetallesAgrupacionesRecibosSEPA
         Return bd
     End Function
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         ' Also needs bd from ObtieneBD.
         Return Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", Utilidades.dsc.idUsuario)
     End Function

@@ -78,7 +78,7 @@ Partial Public Class ucDevolucionesACias
         Return bd
     End Function
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         Dim p As Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", dsc.idUsuario)
         ' This screen never creates or deletes records, whatever the general accounting
         ' permissions allow.

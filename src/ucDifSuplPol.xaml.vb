@@ -239,7 +239,7 @@ Public Class ucDifSuplPol
 
 		Return bd
 	End Function
-	Public Overrides Function ObtienePermisos() As Permisos
+	Public Overrides Function ObtienePermisos() As tsWPF.Permisos
 		ObtienePermisos = Utilidades.ObtienePermisos(bd, "AP.SEG-GENERALES", Utilidades.dsc.idUsuario)
 		' The screen only produces a report, so deleting and creating records are disabled
 		' whatever the user's permissions allow.

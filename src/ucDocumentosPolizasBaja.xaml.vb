@@ -74,7 +74,7 @@ Public Class ucDocumentosPolizasBaja
         Return bd
     End Function
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         Dim p As Permisos
 
         ' Permissions come from the "AP.SEG-GENERALES" key. Deleting and creating are always

@@ -229,7 +229,7 @@ Public Class ucDocumentosPolizasSG
 
     End Function
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
 
         Dim p As Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.SEG-GENERALES", bdGestionSeltefen.Utilidades.dsc.idUsuario)
         ' Deleting and creating are turned off here whatever the user's permissions allow.

@@ -301,7 +301,7 @@ Public Class ucEntidad
     ''' Nuevos is kept only when the connected database id is one of the three listed names,
     ''' compared in lower case. Otherwise new entities are refused whatever the user's permission.
     ''' </summary>
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         ObtienePermisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.ENTIDADES", bdGestionSeltefen.Utilidades.dsc.idUsuario)
         ObtienePermisos.Nuevos = (gestionseltefenEntities.bdga.id.ToLower = "sabado" Or gestionseltefenEntities.bdga.id.ToLower = "desarrollo" Or gestionseltefenEntities.bdga.id.ToLower = "producción") And ObtienePermisos.Nuevos
     End Function

@@ -17,10 +17,6 @@ Partial Public Class ucEstadisticasDGS
 
     Private RamosVida As List(Of Integer)
 
-    Friend WithEvents grid As Global.System.Windows.Controls.Grid
-    Friend WithEvents lgFiltros As Global.DevExpress.Xpf.LayoutControl.LayoutGroup
-    Friend WithEvents liAño As Global.tsWPF.tsLayoutItem
-    Friend WithEvents teAño As Global.DevExpress.Xpf.Editors.TextEdit
 
 #End Region
 

@@ -59,7 +59,7 @@ Partial Public Class ucExcelConAgente
         Return bd
     End Function
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         Dim pp As Permisos
         pp = Utilidades.ObtienePermisos(bd, "AP.SEG-GENERALES", Utilidades.dsc.idUsuario)
         ' This screen only generates files, so delete and new are switched off.

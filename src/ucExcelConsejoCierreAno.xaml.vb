@@ -9,13 +9,8 @@ Imports System.ComponentModel
 Imports tsWPF.Comun
 
 Partial Public Class ucExcelConsejoCierreAno
-    Inherits tsUserControl
+    Inherits tsWPF.tsUserControl
     Private bd As bdGestionSeltefen.gestionseltefenEntities
-
-    Friend WithEvents grid As Global.System.Windows.Controls.Grid
-    Friend WithEvents lgFiltros As Global.DevExpress.Xpf.LayoutControl.LayoutGroup
-    Friend WithEvents liAño As Global.tsWPF.tsLayoutItem
-    Friend WithEvents teAño As TextEdit
 
     Sub New()
         InitializeComponent()

@@ -59,7 +59,7 @@ Public Class ucExtractosBancarios
         bd = gestionseltefenEntities.NuevoContexto(False, False, True, Nothing, True, Nothing)
         Return bd
     End Function
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         Dim per = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", bdGestionSeltefen.Utilidades.dsc.idUsuario)
         ' Creating statements by hand is disabled; they come only from importing a file.
         per.Nuevos = False

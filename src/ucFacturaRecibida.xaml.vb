@@ -140,7 +140,7 @@ Public Class ucFacturaRecibida
         End If
     End Sub
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         Dim p = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.ADMINISTRATIVOS", dsc.idUsuario)
         ' Deletion is turned off whatever the user's permissions allow.
         p.Eliminar = False

@@ -64,7 +64,7 @@ Public Class ucFacturacionRecibos
         bd = gestionseltefenEntities.NuevoContexto(False, False, True, Nothing, True, Nothing)
         Return bd
     End Function
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         Dim p As Permisos = Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", Utilidades.dsc.idUsuario)
         ' This screen only bills receipts. Deleting and creating records are disabled whatever the
         ' user's permissions.

@@ -90,7 +90,7 @@ Public Class ucFacturasRecibidas: Inherits tsWPF.tsUserControl
         Return bd
     End Function
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
 
         Dim p = bdg.ObtienePermisos(bd, "AP.ADMINISTRATIVOS", bdg.dsc.idUsuario)
         ' Permissions come from the administrative group, but deleting is always turned off on

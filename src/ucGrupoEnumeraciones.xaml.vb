@@ -73,7 +73,7 @@ Public Class ucGrupoEnumeraciones
         Return bd
     End Function
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         Return Utilidades.ObtienePermisos(bd, "AP.GRUPOSENUMERACIONES", Utilidades.dsc.idUsuario)
     End Function
 

@@ -85,7 +85,7 @@ Public Class ucGrupoUsuarios
 		Return bd
 	End Function
 
-	Public Overrides Function ObtienePermisos() As Permisos
+	Public Overrides Function ObtienePermisos() As tsWPF.Permisos
 		' Access to this screen is checked against the "AP.ADMINISTRADORES" key.
 		Return Utilidades.ObtienePermisos(bd, "AP.ADMINISTRADORES", Utilidades.dsc.idUsuario)
 	End Function

@@ -67,7 +67,7 @@ Public Class ucGruposEnumeraciones
 		Return bd
 	End Function
 
-	Public Overrides Function ObtienePermisos() As Permisos
+	Public Overrides Function ObtienePermisos() As tsWPF.Permisos
 		' Permissions are looked up for the current user under the key "AP.GRUPOSENUMERACIONES".
 		Return Utilidades.ObtienePermisos(bd, "AP.GRUPOSENUMERACIONES", Utilidades.dsc.idUsuario)
 	End Function

@@ -69,7 +69,7 @@ Public Class ucGruposUsuarios
 		Return bd
 	End Function
 
-	Public Overrides Function ObtienePermisos() As Permisos
+	Public Overrides Function ObtienePermisos() As tsWPF.Permisos
 		' Permissions are looked up for the current user under the key "AP.GRUPOSUSUARIOS".
 		Return Utilidades.ObtienePermisos(bd, "AP.GRUPOSUSUARIOS", Utilidades.dsc.idUsuario)
 	End Function

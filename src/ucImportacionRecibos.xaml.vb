@@ -120,7 +120,7 @@ Public Class ucImportacionRecibos
         Return bdap
     End Function
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         Dim Pers As Permisos = Utilidades.ObtienePermisos(bdap, "AP.IMPORTACIONES", Utilidades.dsc.idUsuario)
         ' The screen is read-only for the base editing actions; receipts are incorporated through
         ' AntesGuardar instead.

@@ -78,7 +78,7 @@ Public Class ucLinea
     End Function
 
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         'Este codigo debe ir en cada contenedor al incio Modulo.Nuevo()
         Dim p = Utilidades.ObtienePermisos(bd, "AP.SEG-AGRARIOS", Utilidades.dsc.idUsuario)
         'cambiar si se requiere

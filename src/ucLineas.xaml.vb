@@ -82,7 +82,7 @@ Public Class ucLineas
     ''' <summary>
     ''' Unlike the detail screen, Eliminar is left as the permissions return it.
     ''' </summary>
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         'Este codigo debe ir en cada contenedor al incio Modulo.Nuevo()
         Return Utilidades.ObtienePermisos(bd, "AP.SEG-AGRARIOS", Utilidades.dsc.idUsuario)
     End Function

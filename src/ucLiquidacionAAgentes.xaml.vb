@@ -68,7 +68,7 @@ Public Class ucLiquidacionAAgentes
     End Function
 
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         Dim psz As Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", bdGestionSeltefen.Utilidades.dsc.idUsuario)
         ' This screen neither deletes nor creates records directly; saving runs the settlement
         ' instead.

@@ -73,7 +73,7 @@ Public Class ucLiquidacionAAgentesAgrario
     ''' <summary>
     ''' Deletion and new records are always disabled here, whatever the user's permissions allow.
     ''' </summary>
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         Dim p = Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", Utilidades.dsc.idUsuario)
         p.Eliminar = False
         p.Nuevos = False

@@ -97,7 +97,7 @@ Public Class ucLiquidacionAgentes
         Return bd
     End Function
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         Dim _p = Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", Utilidades.dsc.idUsuario)
         ' Whatever the user's grants, editing and deleting are always switched off here, so
         ' existing settlements are read-only on this screen.

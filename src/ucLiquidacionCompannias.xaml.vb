@@ -106,7 +106,7 @@ Public Class ucLiquidacionCompannias
 
     End Function
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
 
         Dim permisosComputados As Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", bdGestionSeltefen.Utilidades.dsc.idUsuario)
         ' These are cleared after the role lookup, so no user can edit or delete here.

@@ -59,7 +59,7 @@ Public Class ucLiquidacionesAAgentesAgrario
         Return bd
     End Function
 
-    Public Overloads Overrides Function ObtienePermisos() As Permisos
+    Public Overloads Overrides Function ObtienePermisos() As tsWPF.Permisos
         Return bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", bdGestionSeltefen.Utilidades.dsc.idUsuario)
     End Function
 

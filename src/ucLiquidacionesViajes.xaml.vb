@@ -87,7 +87,7 @@ Public Class ucLiquidacionesViajes
         Return bd
 
     End Function
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         ObtienePermisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.ADMINISTRATIVOS", bdGestionSeltefen.Utilidades.dsc.idUsuario)
     End Function
     Function ObtieneLiquidacionesViajes(BackGround As Boolean, TextoBusqueda As String) As List(Of bdGestionSeltefen.liquidacionesviajes)

@@ -105,7 +105,7 @@ Public Class ucMovimientoCaja
             docpanel.Tag = "MovimientoCaja.Nuevo"
         End If
     End Sub
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         ObtienePermisos = Utilidades.ObtienePermisos(bd, "AP.ADMINISTRATIVOS", Utilidades.dsc.idUsuario)
         ' Deleting is always disabled here, whatever the stored permissions say.
         ObtienePermisos.Eliminar = False

@@ -98,7 +98,7 @@ Public Class ucPagoLiquidacionesCia
         End If
     End Sub
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         Return Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", Utilidades.dsc.idUsuario)
     End Function
 

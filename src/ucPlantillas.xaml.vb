@@ -121,7 +121,7 @@ Public Class ucPlantillas
         Return bd
     End Function
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         Return Utilidades.ObtienePermisos(bd, "AP.PLANTILLAS", Utilidades.dsc.idUsuario)
     End Function
 

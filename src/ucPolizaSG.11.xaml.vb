@@ -6,8 +6,6 @@ Imports bdGestionSeltefen
 Partial Public Class ucPolizaSG
     Inherits tsWPF.tsUserControl
 
-    Private _contentLoaded As Boolean
-
 #Region "Métodos observadores de eventos"
     ''' <summary>
     ''' Handles Me.EstadoCambiado subscribes this control to its own event, so every raise of

@@ -55,7 +55,7 @@ Partial Public Class ucPolizaSG
         Return bd
     End Function
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         ' Uses the context assigned in ObtieneBD, so that must have run first.
         Dim permisosUsuario As Permisos = Utilidades.ObtienePermisos(bd, "AP.SEG-GENERALES", Utilidades.dsc.idUsuario)
         ' Deletion is always denied, whatever the user's permissions say.

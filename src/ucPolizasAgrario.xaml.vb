@@ -12,15 +12,6 @@ Partial Public Class ucPolizasAgrario
     Private _CamposBusquedaAlfabeticos() As String = {"referenciaHP", "poliza", "PlanLineaDescripcion", "PlanLinea", "Agente", "Compania", "Tomador", "CIFTomador", "Asegurado", "CIFAsegurado", "CodigoAgente"}
     Private _CamposBusquedaNumericos() As String = {"anoContable", "idPolizaAgrario"}
 
-    Friend WithEvents FiltrosAvanzados As DevExpress.Xpf.LayoutControl.LayoutGroup
-    Friend WithEvents teFechaInicio As DevExpress.Xpf.Editors.DateEdit
-    Friend WithEvents teFechaFin As DevExpress.Xpf.Editors.DateEdit
-    Friend WithEvents teBusqueda As DevExpress.Xpf.Editors.TextEdit
-    Friend WithEvents tbCamposBusqueda As System.Windows.Controls.TextBlock
-    Friend WithEvents btBuscar As System.Windows.Controls.Button
-    Friend WithEvents gcPolizasAgrario As tsWPF.tsGridControl
-    Friend WithEvents tvPolizasAgrario As tsWPF.tsTableView
-
     Public Sub New()
         InitializeComponent()
     End Sub
@@ -138,7 +129,7 @@ Partial Public Class ucPolizasAgrario
         Return bd
     End Function
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         Dim per As Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.SEG-AGRARIOS", bdGestionSeltefen.Utilidades.dsc.idUsuario)
         ' Deleting and creating are always disabled here, whatever AP.SEG-AGRARIOS grants.
         per.Eliminar = False

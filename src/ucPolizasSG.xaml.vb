@@ -181,7 +181,7 @@ Public Class ucPolizasSG
 		Return bd
 	End Function
 
-	Public Overrides Function ObtienePermisos() As Permisos
+	Public Overrides Function ObtienePermisos() As tsWPF.Permisos
 		Dim permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.SEG-GENERALES", bdGestionSeltefen.Utilidades.dsc.idUsuario)
 		' Deletion is always disabled, whatever the stored permissions say.
 		permisos.Eliminar = False
@@ -436,7 +436,7 @@ reseguir:
 
 			Select Case idAccion
 				Case 1
-					AbrirAp(New ucExcelConsejo, "")
+					AbrirAp(New ucExcelConsejoCierreAno, "")
 				Case 2
 					AbrirAp(New ucPolizasSGSinRecibos, "")
 				Case 3

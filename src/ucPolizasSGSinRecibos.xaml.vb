@@ -83,7 +83,7 @@ Public Class ucPolizasSGSinRecibos
         Return bd
     End Function
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         Dim vPermisos = Utilidades.ObtienePermisos(bd, "AP.SEG-GENERALES", Utilidades.dsc.idUsuario)
         ' The screen is read-only whatever the user's permissions, so deleting and creating are
         ' disabled.

@@ -64,7 +64,7 @@ Public Class ucProcesos
         Return bd
     End Function
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         Return Utilidades.ObtienePermisos(bd, "AP.PROCESOS", Utilidades.dsc.idUsuario)
     End Function
 

@@ -75,7 +75,7 @@ Public Class ucRamoDGS
 		Return bd
 	End Function
 
-	Public Overrides Function ObtienePermisos() As Permisos
+	Public Overrides Function ObtienePermisos() As tsWPF.Permisos
 		Dim p As Permisos
 
 		p = Utilidades.ObtienePermisos(bd, "AP.RAMOS", Utilidades.dsc.idUsuario)

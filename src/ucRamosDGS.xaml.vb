@@ -95,7 +95,7 @@ Public Class ucRamosDGS
         bd = gestionseltefenEntities.NuevoContexto(False, False, True, Nothing, True, Nothing)
         Return bd
     End Function
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         Dim ResPermisos = Utilidades.ObtienePermisos(bd, "AP.RAMOS", Utilidades.dsc.idUsuario)
         ' Creating and deleting are turned off whatever the stored permissions allow.
         ResPermisos.Nuevos = False

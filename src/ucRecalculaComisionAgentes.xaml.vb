@@ -72,7 +72,7 @@ Public Class ucRecalculaComisionAgentes
         Return bd
     End Function 'Retorna la base de datos (DataContext) de los datos a cargar
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         ' Rows here are never created or deleted, only corrected or turned into adjustments.
         Dim p As Permisos = Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", dsc.idUsuario)
         p.Eliminar = False

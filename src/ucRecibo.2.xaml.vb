@@ -12,14 +12,6 @@ Imports tsWPF.Comun
 Partial Public Class ucRecibo
     Inherits tsWPF.tsUserControl
 
-    Friend WithEvents cbTipoRecibo As DevExpress.Xpf.Editors.ComboBoxEdit
-    Friend WithEvents cbTipoPago As DevExpress.Xpf.Editors.ComboBoxEdit
-    Friend WithEvents cbCausaDevolucion As DevExpress.Xpf.Editors.ComboBoxEdit
-    Friend WithEvents cbCausaBaja As DevExpress.Xpf.Editors.ComboBoxEdit
-    Friend WithEvents cbAgente As DevExpress.Xpf.Editors.ComboBoxEdit
-    Friend WithEvents cbSexo As DevExpress.Xpf.Editors.ComboBoxEdit
-    Friend WithEvents gcMensajes As tsWPF.tsGridControl
-
     Public Overrides Sub EstableceDataContextSecundarios(Optional Background As Boolean = False)
         ' Only active agents are listed, plus the receipt's own agent even if it has been
         ' deactivated, so the combo can still show the stored value.

@@ -20,8 +20,6 @@ Imports tsWPF
 Partial Public Class ucRecibo
     Inherits tsWPF.tsUserControl
 
-    Friend WithEvents gcGestiones As tsWPF.tsGridControl
-
     Private Sub Examinar(sender As Object, e As RoutedEventArgs) Handles btFichero.DefaultButtonClick
         Try
             ' A pending new-item row is read before committing, because committing adds it to the

@@ -39,7 +39,7 @@ Imports DevExpress.Xpf.Core.DXBinding
 
 Partial Public Class ucRecibo
     Inherits tsWPF.tsUserControl
-    Implements IComponentConnector, IStyleConnector
+    Implements IComponentConnector
 
 #Region "Almacenar"
     ''' <summary>

@@ -8,50 +8,6 @@ Imports System.Windows.Media.Animation
 Partial Public Class ucRecibo
     Inherits tsWPF.tsUserControl
 
-    Friend WithEvents contenido As System.Windows.Controls.Grid
-    Friend WithEvents LayoutControl1 As DevExpress.Xpf.LayoutControl.LayoutControl
-    Friend WithEvents lgDetalle As DevExpress.Xpf.LayoutControl.LayoutGroup
-    Friend WithEvents liNumeroRecibo As tsWPF.tsLayoutItem
-    Friend WithEvents liTipo As tsWPF.tsLayoutItem
-    Friend WithEvents liTipoPago As tsWPF.tsLayoutItem
-    Friend WithEvents liFechaDevolucionBanco As tsWPF.tsLayoutItem
-    Friend WithEvents liFechaBaja As tsWPF.tsLayoutItem
-    Friend WithEvents liFechaEfecto As tsWPF.tsLayoutItem
-    Friend WithEvents liFechaPago As tsWPF.tsLayoutItem
-    Friend WithEvents liCausaDevolucion As tsWPF.tsLayoutItem
-    Friend WithEvents liCausaBaja As tsWPF.tsLayoutItem
-    Friend WithEvents liAgente As tsWPF.tsLayoutItem
-    Friend WithEvents btBuscarAgente As DevExpress.Xpf.Editors.ButtonInfo
-    Friend WithEvents hlRemesa As System.Windows.Documents.Hyperlink
-    Friend WithEvents btSubagente As DevExpress.Xpf.Editors.ButtonEdit
-    Friend WithEvents btQuitarSubAgente As DevExpress.Xpf.Editors.ButtonInfo
-    Friend WithEvents btBuscarSubAgente As DevExpress.Xpf.Editors.ButtonInfo
-    Friend WithEvents liBloqueoFacturacion As tsWPF.tsLayoutItem
-    Friend WithEvents lgDatosPoliza As DevExpress.Xpf.LayoutControl.LayoutGroup
-    Friend WithEvents hlPropuesta As System.Windows.Documents.Hyperlink
-    Friend WithEvents liPrimaNeta As tsWPF.tsLayoutItem
-    Friend WithEvents liRecargoExterno As tsWPF.tsLayoutItem
-    Friend WithEvents liBonusMalus As tsWPF.tsLayoutItem
-    Friend WithEvents liSobrecomision As tsWPF.tsLayoutItem
-    Friend WithEvents liConsorcio As tsWPF.tsLayoutItem
-    Friend WithEvents liTotalComision As tsWPF.tsLayoutItem
-    Friend WithEvents liImpuesto As tsWPF.tsLayoutItem
-    Friend WithEvents gcComisiones As tsWPF.tsGridControl
-    Friend WithEvents tvComisiones As tsWPF.tsTableView
-    Friend WithEvents tvGestiones As tsWPF.tsTableView
-    Friend WithEvents btFichero As DevExpress.Xpf.Editors.Settings.ButtonEditSettings
-    Friend WithEvents tiTomador As DevExpress.Xpf.Core.DXTabItem
-    Friend WithEvents teCifTomador As DevExpress.Xpf.Editors.TextEdit
-    Friend WithEvents ceConductorHabitual As tsWPF.tsLayoutItem
-    Friend WithEvents cePropietario As tsWPF.tsLayoutItem
-    Friend WithEvents teRazonSocial As DevExpress.Xpf.Editors.TextEdit
-    Friend WithEvents ceEsPagador As tsWPF.tsLayoutItem
-    Friend WithEvents tbTelefonoTomador As DevExpress.Xpf.Editors.TextEdit
-    Friend WithEvents ceConductorOcasional As tsWPF.tsLayoutItem
-    Friend WithEvents gcAsegurados As tsWPF.tsGridControl
-    Friend WithEvents tvAsegurados As tsWPF.tsTableView
-    Friend WithEvents tvmensajes As tsWPF.tsTableView
-
 
     Private Sub tvGestiones_ShowingEditor(sender As Object, e As DevExpress.Xpf.Grid.ShowingEditorEventArgs) Handles tvGestiones.ShowingEditor
         Dim fila As gestionesrecibos = CType(gcGestiones.GetRow(e.RowHandle), gestionesrecibos)

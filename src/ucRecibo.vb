@@ -15,7 +15,7 @@ Partial Public Class ucRecibo
 
     End Function
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
 
         Dim Permisos As Permisos
         Permisos = Utilidades.ObtienePermisos(bd, "AP.SEG-GENERALES", Utilidades.dsc.idUsuario)
@@ -83,6 +83,17 @@ Partial Public Class ucRecibo
 
         FuncionesDinamicas.AbrirAp(New ucPolizaSG(ra.idPoliza, Nothing, Nothing), "")
 
+    End Sub
+
+    Private Sub AbrirEscritorioPoliza(sender As Object, e As RoutedEventArgs)
+        FuncionesDinamicas.AbrirAp(New ucPolizaSG(ra.idPoliza, Nothing, Nothing), "")
+    End Sub
+
+    Private Sub tbValidarSoloNumerosRetornos(sender As Object, e As DevExpress.Xpf.Editors.ValidationEventArgs)
+        If e.Value IsNot Nothing AndAlso Not e.Value.ToString.All(Function(c) Char.IsDigit(c) OrElse c = ControlChars.Cr OrElse c = ControlChars.Lf) Then
+            e.IsValid = False
+            e.ErrorContent = "Sólo se admiten números"
+        End If
     End Sub
 
 

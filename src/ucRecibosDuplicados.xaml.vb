@@ -81,7 +81,7 @@ Public Class ucRecibosDuplicados
         Return Me.bd
     End Function
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         Dim p = bdGestionSeltefen.Utilidades.ObtienePermisos(Me.bd, "AP.SEG-GENERALES", bdGestionSeltefen.Utilidades.dsc.idUsuario)
         ' The listing is read-only whatever the user's permissions allow.
         p.Modificar = False

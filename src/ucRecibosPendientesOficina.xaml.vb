@@ -70,7 +70,7 @@ Public Class ucRecibosPendientesOficina
         Return bd
     End Function
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         Dim p = Utilidades.ObtienePermisos(bd, "AP.SEG-GENERALES", Utilidades.dsc.idUsuario)
         ' This listing is read-only: editing and deleting are denied whatever the stored
         ' permissions allow.

@@ -85,7 +85,7 @@ Public Class ucRemesa
         Return bd
     End Function
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         Dim pr As Permisos = Utilidades.ObtienePermisos(bd, "AP.ADMINISTRATIVOS", Utilidades.dsc.idUsuario)
         ' Deleting and creating are switched off here whatever the AP.ADMINISTRATIVOS
         ' permissions allow.

@@ -66,7 +66,7 @@ Partial Public Class ucRemesaRecibos
         bd = gestionseltefenEntities.NuevoContexto(False, False, True, Nothing, True, Nothing)
         Return bd
     End Function
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         Dim p As Permisos
         p = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", bdGestionSeltefen.Utilidades.dsc.idUsuario)
         ' Accounting permissions apply, with deleting and creating disabled, because the only

@@ -104,7 +104,7 @@ Public Class ucRemesas
     End Function
 
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         Dim p As Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.ADMINISTRATIVOS", bdGestionSeltefen.Utilidades.dsc.idUsuario)
         ' The permission set is forced to read-only to match SoloLectura.
         p.Eliminar = False

@@ -81,7 +81,7 @@ Public Class ucResumenAmortizacionesEF
         Return bd
     End Function
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         Dim p As Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", bdGestionSeltefen.Utilidades.dsc.idUsuario)
         ' Deleting and creating are turned off whatever the user's permissions allow.
         p.Eliminar = False

@@ -13,58 +13,6 @@ Imports tsWPF
 Partial Public Class ucSiniestro
     Inherits tsUserControl
 
-    Friend WithEvents bePoliza As DevExpress.Xpf.Editors.ButtonEdit
-
-    Friend WithEvents cbCulpa As DevExpress.Xpf.Editors.ComboBoxEdit
-
-    Friend WithEvents teCIFContrario As DevExpress.Xpf.Editors.TextEdit
-
-    Friend WithEvents tbDomicilioContrario As DevExpress.Xpf.Editors.TextEdit
-
-    Friend WithEvents tbTelefonoContrario1 As DevExpress.Xpf.Editors.TextEdit
-
-    Friend WithEvents tbTelefonoContrario2 As DevExpress.Xpf.Editors.TextEdit
-
-    Friend WithEvents tbRazonSocialContrario As DevExpress.Xpf.Editors.TextEdit
-
-    Friend WithEvents tbPoblacionContrario As DevExpress.Xpf.Editors.TextEdit
-
-    Friend WithEvents tbEmailContrario As DevExpress.Xpf.Editors.TextEdit
-
-    Friend WithEvents beCodigoPostalContrario As DevExpress.Xpf.Editors.ButtonEdit
-
-    Friend WithEvents tbProvinciaContrario As DevExpress.Xpf.Editors.TextEdit
-
-    Friend WithEvents beCIFTaller As DevExpress.Xpf.Editors.ButtonEdit
-
-    Friend WithEvents tbDomicilioTaller As DevExpress.Xpf.Editors.TextEdit
-
-    Friend WithEvents tbTelefonoTaller As DevExpress.Xpf.Editors.TextEdit
-
-    Friend WithEvents tbRazonSocialTaller As DevExpress.Xpf.Editors.TextEdit
-
-    Friend WithEvents tbPoblacionTaller As DevExpress.Xpf.Editors.TextEdit
-
-    Friend WithEvents tbEmailTaller As DevExpress.Xpf.Editors.TextEdit
-
-    Friend WithEvents beCodigoPostalTaller As DevExpress.Xpf.Editors.ButtonEdit
-
-    Friend WithEvents tbProvinciaTaller As DevExpress.Xpf.Editors.TextEdit
-
-    Friend WithEvents tiTomador As DevExpress.Xpf.Core.DXTabItem
-
-    Friend WithEvents gcAsegurados As tsWPF.tsGridControl
-
-    Friend WithEvents gcDocumentos As tsWPF.tsGridControl
-
-    Friend WithEvents tvDocumentos As tsWPF.tsTableView
-
-    Friend WithEvents gcRecibos As tsWPF.tsGridControl
-
-    Friend WithEvents gcGestiones As tsWPF.tsGridControl
-
-    Friend WithEvents tvGestiones As tsWPF.tsTableView
-
 #Region "DataContext"
 
     Public Overrides Sub Cargado()
@@ -321,7 +269,7 @@ Partial Public Class ucSiniestro
     End Function
 
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
 
         Dim PermisosObtenidos As Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.SINIESTROS-SG", bdGestionSeltefen.Utilidades.dsc.idUsuario)
         Return PermisosObtenidos

@@ -6,8 +6,6 @@ Imports DevExpress.Xpf.Core
 Partial Public Class ucSiniestro
     Inherits tsWPF.tsUserControl
 
-    Friend WithEvents gcDescripcionDocumento As DevExpress.Xpf.Grid.GridColumn
-
     Private Sub ucSiniestro_AntesGuardar(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, OpcionGuardado As Integer) Handles Me.AntesGuardar
 
         Dim hError As New Hashtable

@@ -139,6 +139,9 @@ Partial Public Class ucSiniestro
 
     End Sub
 
+    Private Sub tvDocumentos_FocusedRowChanged(sender As Object, e As FocusedRowChangedEventArgs)
+        doc = gcDocumentos.GetFocusedRow
+    End Sub
 
     Private Sub Examinar(sender As Object, e As Windows.RoutedEventArgs) Handles btFichero.DefaultButtonClick
         Try

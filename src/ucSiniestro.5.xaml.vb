@@ -166,29 +166,4 @@ Partial Public Class ucSiniestro
         End Try
     End Sub
 
-    Friend WithEvents biVerPoliza As DevExpress.Xpf.Editors.ButtonInfo
-    Friend WithEvents cbTramitacion As DevExpress.Xpf.Editors.ComboBoxEdit
-    Friend WithEvents teMatricula As DevExpress.Xpf.Editors.TextEdit
-    Friend WithEvents teBienAsegurado As DevExpress.Xpf.Editors.TextEdit
-    Friend WithEvents teCoberturas As DevExpress.Xpf.Editors.TextEdit
-    Friend WithEvents beDescripcion As DevExpress.Xpf.Editors.ButtonEdit
-    Friend WithEvents beCIAContrario As DevExpress.Xpf.Editors.ButtonEdit
-    Friend WithEvents btCancelarCodigoPostalContrario As DevExpress.Xpf.Editors.ButtonInfo
-    Friend WithEvents tbMatriculaContrario As DevExpress.Xpf.Editors.TextEdit
-    Friend WithEvents tbBienAseguradoContrario As DevExpress.Xpf.Editors.TextEdit
-    Friend WithEvents btCancelarTaller As DevExpress.Xpf.Editors.ButtonInfo
-    Friend WithEvents btCancelarCodigoPostalTaller As DevExpress.Xpf.Editors.ButtonInfo
-    Friend WithEvents teCifTomador As DevExpress.Xpf.Editors.TextEdit
-    Friend WithEvents ceConductorHabitual As tsWPF.tsLayoutItem
-    Friend WithEvents cePropietario As tsWPF.tsLayoutItem
-    Friend WithEvents teRazonSocial As DevExpress.Xpf.Editors.TextEdit
-    Friend WithEvents ceEsPagador As tsWPF.tsLayoutItem
-    Friend WithEvents cbSexo As DevExpress.Xpf.Editors.ComboBoxEdit
-    Friend WithEvents tbTelefonoTomador As DevExpress.Xpf.Editors.TextEdit
-    Friend WithEvents ceConductorOcasional As tsWPF.tsLayoutItem
-    Friend WithEvents tvAsegurados As tsWPF.tsTableView
-    Friend WithEvents tiDocumentos As DevExpress.Xpf.Core.DXTabItem
-    Friend WithEvents btFichero As DevExpress.Xpf.Editors.Settings.ButtonEditSettings
-    Friend WithEvents tvRecibos As tsWPF.tsTableView
-
 End Class

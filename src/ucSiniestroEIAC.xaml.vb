@@ -81,7 +81,7 @@ Public Class ucSiniestroEIAC
         bd = gestionseltefenEntities.NuevoContexto(False, False, True, Nothing, True, Nothing)
         Return bd
     End Function
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         Dim permisos = Utilidades.ObtienePermisos(bd, "AP.SINIESTROS-SG", Utilidades.dsc.idUsuario)
         Return permisos
     End Function

@@ -91,7 +91,7 @@ Public Class ucSiniestros
         bd = gestionseltefenEntities.NuevoContexto(False, False, True, Nothing, True, Nothing)
         Return bd
     End Function
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         Dim _Permisos As Permisos = Utilidades.ObtienePermisos(bd, "AP.SINIESTROS-SG", Utilidades.dsc.idUsuario)
         ' Deleting is disabled on this screen whatever the stored permissions grant.
         _Permisos.Eliminar = False

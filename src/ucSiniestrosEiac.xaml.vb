@@ -102,7 +102,7 @@ Public Class ucSiniestrosEiac
     End Function
 
     'Obtiene los permisos para esta opción del menú
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         Dim p As Permisos
 
 

@@ -161,7 +161,7 @@ Public Class ucVentaCruzada
         Return bd
     End Function
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         ' Delete, modify and new are forced off, so the screen never edits records through the
         ' standard buttons.
         Dim p = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.SEG-GENERALES", dsc.idUsuario)

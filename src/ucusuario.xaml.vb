@@ -124,7 +124,7 @@ Partial Public Class ucUsuario
         Return bd
     End Function
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
 
         Return Utilidades.ObtienePermisos(bd, "AP.PERMISOS", Utilidades.dsc.idUsuario)
 

@@ -69,7 +69,7 @@ Partial Public Class ucUsuarios
         Return bd
     End Function
 
-    Public Overrides Function ObtienePermisos() As Permisos
+    Public Overrides Function ObtienePermisos() As tsWPF.Permisos
 
         Return Utilidades.ObtienePermisos(bd, "AP.USUARIOS", Utilidades.dsc.idUsuario)
 

@@ -1,0 +1,4 @@
+Partial Public Class aplicacionesasientos
+    <Key> Public Property idAplicacion As Integer
+    Public Property Tipo As Integer
+End Class

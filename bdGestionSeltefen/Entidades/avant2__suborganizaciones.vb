@@ -1,0 +1,3 @@
+Partial Public Class avant2__suborganizaciones
+    <Key> Public Property idSuborganizacion As Integer
+End Class

@@ -1,0 +1,5 @@
+Partial Public Class certificados
+    <Key> Public Property idCertificado As Integer
+    Public Property Codigo As String
+    Public Property FechaCaducidad As Date?
+End Class

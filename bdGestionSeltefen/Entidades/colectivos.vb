@@ -1,0 +1,3 @@
+Partial Public Class colectivos
+    <Key> Public Property idColectivo As Integer
+End Class

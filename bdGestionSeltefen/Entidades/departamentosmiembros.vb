@@ -1,0 +1,3 @@
+Partial Public Class departamentosmiembros
+    <Key> Public Property idDepartamentoMiembro As Integer
+End Class

@@ -1,0 +1,14 @@
+Partial Public Class direcciones
+    <Key> Public Property idDireccion As Integer
+    <StringLength(10)> Public Property CodigoMunicipio As String
+    Public Property CodigoPostal As String
+    Public Property Direccion As String
+    Public Property idEntidad As Integer
+    Public Property idTipo As Integer
+    <NotMapped> Public Property ProvinciaTmp As String
+    <NotMapped> Public Property CodigoPostalTmp As String
+    Public Property Domicilio As String
+    <ForeignKey("CodigoMunicipio")> Public Overridable Property municipios As municipios
+    <StringLength(10)> Public Property CodigoProvincia As String
+    <ForeignKey("CodigoProvincia")> Public Overridable Property provincias2 As provincias
+End Class

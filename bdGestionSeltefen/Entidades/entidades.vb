@@ -1,0 +1,40 @@
+Partial Public Class entidades
+    <Key> Public Property idEntidad As Integer
+    Public Property Apellidos As String
+    Public Property Avisos As String
+    Public Property CIF As String
+    <NotMapped> Public Property CodigoPoblacionTmp As String
+    <NotMapped> Public Property CodigoPostalTmp As String
+    Public Property CuentaContable As String
+    Public Property Email As String
+    Public Property EsClienteSA As Boolean
+    Public Property EsClienteSG As Boolean
+    Public Property EsContrarioSiniestro As Boolean
+    Public Property EsProveedor As Boolean
+    Public Property EsTaller As Boolean
+    Public Property FechaExpCarnetSinHora As Date
+    Public Property FechaExpedicionCarnet As Date?
+    Public Property FechaNacimiento As Date?
+    Public Property FechaNacimientoSinHora As Date
+    Public Property IBAN As String
+    Public Property idDireccionPrincipal As Integer
+    Public Property idSexo As Integer
+    Public Property idTipoPago As Integer?
+    Public Property Nombre As String
+    Public Property RazonSocial As String
+    Public Property Sexo As String
+    Public Property Telefono1 As String
+    Public Property Telefono2 As String
+    Public Property VIP As Boolean
+    Public Property Direccion As String
+    <ForeignKey("idDireccionPrincipal")> Public Overridable Property direcciones1 As direcciones
+    Public Overridable Property direcciones As ICollection(Of direcciones) = New HashSet(Of direcciones)
+    <InverseProperty("entidades")> Public Overridable Property entidadespolizas As ICollection(Of entidadespolizas) = New HashSet(Of entidadespolizas)
+    <InverseProperty("entidades")> Public Overridable Property entidadesrelacionadas As ICollection(Of entidadesrelacionadas) = New HashSet(Of entidadesrelacionadas)
+    <InverseProperty("entidades1")> Public Overridable Property entidadesrelacionadas1 As ICollection(Of entidadesrelacionadas) = New HashSet(Of entidadesrelacionadas)
+    Public Overridable Property personasdecontactoentidades As ICollection(Of personasdecontactoentidades) = New HashSet(Of personasdecontactoentidades)
+    <InverseProperty("entidades")> Public Overridable Property polizasagrario As ICollection(Of polizasagrario) = New HashSet(Of polizasagrario)
+    <InverseProperty("entidades1")> Public Overridable Property polizasagrario1 As ICollection(Of polizasagrario) = New HashSet(Of polizasagrario)
+    <InverseProperty("entidades")> Public Overridable Property siniestros As ICollection(Of siniestros) = New HashSet(Of siniestros)
+    <InverseProperty("entidades1")> Public Overridable Property siniestros1 As ICollection(Of siniestros) = New HashSet(Of siniestros)
+End Class

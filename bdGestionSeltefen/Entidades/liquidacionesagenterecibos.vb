@@ -1,0 +1,9 @@
+Partial Public Class liquidacionesagenterecibos
+    <Key> Public Property idliquidacionesagenterecibo As Integer
+    Public Property idRecibo As Integer
+    Public Property idRegularizacion As Integer?
+    Public Property Importe As Decimal
+    Public Property idLiquidacionAgente As Integer?
+    <ForeignKey("idLiquidacionAgente")> Public Overridable Property liquidacionesagentes As liquidacionesagentes
+    <ForeignKey("idRecibo")> Public Overridable Property recibos As recibos
+End Class

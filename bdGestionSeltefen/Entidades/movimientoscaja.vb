@@ -1,0 +1,22 @@
+Partial Public Class movimientoscaja
+    <Key> Public Property idMovimiento As Integer
+    Public Property Fecha As Date?
+    Public Property FechaCreacion As Date
+    Public Property FechaSupervision As Date?
+    Public Property idCaja As Integer
+    Public Property idFacturaRecibida As Integer?
+    Public Property idMovimientoCierre As Integer?
+    Public Property idUsuario As Integer?
+    Public Property Importe As Decimal
+    Public Property ImporteNegativo As Decimal
+    Public Property Observaciones As String
+    Public Property Tipo As Integer
+    Public Property idAlbaranEntrega As Integer?
+    Public Property idFacturaEmitida As Integer?
+    Public Property ReferenciaDocumento As String
+    Public Property tb As String
+    <ForeignKey("idCaja")> Public Overridable Property cajas As cajas
+    <ForeignKey("idFacturaEmitida")> Public Overridable Property facturas As facturas
+    <ForeignKey("idFacturaRecibida")> Public Overridable Property facturasrecibidas As facturasrecibidas
+    <ForeignKey("idUsuario")> Public Overridable Property usuarios As usuarios
+End Class

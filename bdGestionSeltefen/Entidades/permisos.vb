@@ -1,0 +1,9 @@
+Partial Public Class permisos
+    <Key> Public Property idPermiso As Integer
+    Public Property Codigo As String
+    Public Property permiso As String
+    Public Property Descripcion As String
+    Public Property activo As Boolean = True
+    Public Overridable Property autorizacionesgrupos As ICollection(Of autorizacionesgrupos) = New HashSet(Of autorizacionesgrupos)
+    Public Overridable Property autorizacionesusuarios As ICollection(Of autorizacionesusuarios) = New HashSet(Of autorizacionesusuarios)
+End Class

@@ -1,0 +1,10 @@
+Partial Public Class procesos
+    <Key> Public Property idProceso As Integer
+    Public Property Accion As String
+    Public Property Orden As Integer
+    Public Property idFichero As Integer?
+    Public Property idGrupo As Integer?
+    Public Property Descripcion As String
+    <ForeignKey("idGrupo")> Public Overridable Property enumeraciones As enumeraciones
+    <ForeignKey("idFichero")> Public Overridable Property ficheros As ficheros
+End Class

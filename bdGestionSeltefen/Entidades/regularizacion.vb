@@ -1,0 +1,3 @@
+Partial Public Class regularizacion
+    <Key> Public Property idRegularizacion As Integer
+End Class

@@ -1,0 +1,14 @@
+Partial Public Class tiposgestionsiniestros
+    <Key> Public Property idTipoGestionSiniestro As Integer
+    Public Property Codigo As String
+    Public Property Descripcion As String
+    Public Property DescripcionDetallada As String
+    Public Property idFichero As Integer?
+    Public Property TienePlantilla As Boolean
+    Public Property idClase As Integer?
+    Public Property idDestinatario As Integer?
+    Public Property idTipoGestion As Integer?
+    <ForeignKey("idDestinatario")> Public Overridable Property enumeraciones As enumeraciones
+    <ForeignKey("idFichero")> Public Overridable Property ficheros As ficheros
+    <ForeignKey("idClase")> Public Overridable Property enumeraciones1 As enumeraciones
+End Class

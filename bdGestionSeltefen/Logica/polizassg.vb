@@ -1,0 +1,126 @@
+Partial Public Class polizassg
+    <NotMapped> Public Property idCompania_Nulable As Integer?
+        Get
+            Return If(idCompania = 0, CType(Nothing, Integer?), idCompania)
+        End Get
+        Set(value As Integer?)
+            idCompania = value.GetValueOrDefault()
+        End Set
+    End Property
+
+    <NotMapped> Public Property idAgente_Nulable As Integer?
+        Get
+            Return If(idAgente = 0, CType(Nothing, Integer?), idAgente)
+        End Get
+        Set(value As Integer?)
+            idAgente = value.GetValueOrDefault()
+        End Set
+    End Property
+
+    ' The policy's people by role (entidadespolizas rows of the policy).
+    <NotMapped> Public ReadOnly Property EntidadPolizaTomador As entidadespolizas
+        Get
+            Return entidadespolizas.FirstOrDefault(Function(x) x.EsTomador)
+        End Get
+    End Property
+    <NotMapped> Public ReadOnly Property EntidadPolizaConductor As entidadespolizas
+        Get
+            Return entidadespolizas.FirstOrDefault(Function(x) x.EsConductorHabitual)
+        End Get
+    End Property
+    <NotMapped> Public ReadOnly Property EntidadPolizaConductorOcasional As entidadespolizas
+        Get
+            Return entidadespolizas.FirstOrDefault(Function(x) x.EsConductorOcasional)
+        End Get
+    End Property
+    <NotMapped> Public ReadOnly Property EntidadPolizaPropietario As entidadespolizas
+        Get
+            Return entidadespolizas.FirstOrDefault(Function(x) x.EsPropietario)
+        End Get
+    End Property
+    <NotMapped> Public ReadOnly Property Tomador As entidades
+        Get
+            Return EntidadPolizaTomador?.entidades
+        End Get
+    End Property
+    <NotMapped> Public ReadOnly Property Conductor As entidades
+        Get
+            Return EntidadPolizaConductor?.entidades
+        End Get
+    End Property
+
+    ' Copies the policyholder's data into the screen's temporary fields.
+    Public Sub RellenaDatosTmpTomador(e As entidades)
+        If e Is Nothing Then
+            VaciaDatosTmpTomador()
+            Return
+        End If
+        CifTomadorTmp = e.CIF
+        RazonSocialTomadorTmp = e.RazonSocial
+        EmailTomadorTmp = e.Email
+        TelefonoTomador1Tmp = e.Telefono1
+        TelefonoTomador2Tmp = e.Telefono2
+        FechaNacimientoTomadorTmp = e.FechaNacimiento
+        FechaCarnetTomadorTmp = e.FechaExpedicionCarnet
+        idSexoTomadorTmp = e.idSexo
+        Dim d = e.direcciones1
+        DomicilioTomadorTmp = d?.Direccion
+        CodigoPostalTomadorTmp = d?.CodigoPostal
+        CodigoPoblacionTomadorTmp = d?.CodigoMunicipio
+        PoblacionTomadorTmp = d?.municipios?.Nombre
+        ProvinciaTomadorTmp = d?.municipios?.provincias?.Nombre
+    End Sub
+
+    Public Sub VaciaDatosTmpTomador()
+        CifTomadorTmp = Nothing
+        RazonSocialTomadorTmp = Nothing
+        EmailTomadorTmp = Nothing
+        TelefonoTomador1Tmp = Nothing
+        TelefonoTomador2Tmp = Nothing
+        FechaNacimientoTomadorTmp = Nothing
+        FechaCarnetTomadorTmp = Nothing
+        idSexoTomadorTmp = Nothing
+        DomicilioTomadorTmp = Nothing
+        CodigoPostalTomadorTmp = Nothing
+        CodigoPoblacionTomadorTmp = Nothing
+        PoblacionTomadorTmp = Nothing
+        ProvinciaTomadorTmp = Nothing
+    End Sub
+
+    Public Function AListadoGenerico() As ListadoGenerico
+        Dim t = Tomador
+        Return New ListadoGenerico With {.NumeroPoliza = NumeroPoliza, .Compania = companias?.Nombre, .Ramo = ramos?.Descripcion, .Tomador = t?.RazonSocial,
+            .CIFTomador = t?.CIF, .Telefono1 = t?.Telefono1, .Telefono2 = t?.Telefono2, .Email = t?.Email, .BienesAsegurados = BienesAsegurados,
+            .Matricula = Matricula, .Agente = agentes?.Nombre, .FechaEfecto = FechaEfecto, .FechaVencimiento = FechaVencimiento, .FechaBaja = FechaBaja}
+    End Function
+
+    ' Mails the user (usuarios.email) the list of the user's live policies whose SEPA mandate has not been received
+    ' (no FechaMandato) and whose payment is by bank; returns the text of the list ("" when there is none).
+    Public Shared Function GeneraEmailsMandatosSinRecibir(idUsuario As Integer) As String
+        Using bd = gestionseltefenEntities.NuevoContexto()
+            Dim pols = bd.polizassg.Where(Function(p) p.idUsuario = idUsuario AndAlso p.FechaBaja Is Nothing AndAlso p.FechaMandato Is Nothing AndAlso p.IBAN IsNot Nothing AndAlso p.IBAN <> "" AndAlso Not p.TieneSuplementoPosterior).OrderBy(Function(p) p.FechaEfecto).ToList()
+            If pols.Count = 0 Then Return ""
+            Dim texto = String.Join(vbCrLf, pols.Select(Function(p) $"{p.NumeroPoliza} ({p.FechaEfecto:dd/MM/yyyy}) {p.Tomador?.RazonSocial}"))
+            Dim email = bd.usuarios.Where(Function(u) u.idUsuario = idUsuario).Select(Function(u) u.email).FirstOrDefault()
+            If Not String.IsNullOrEmpty(email) Then
+                Dim cta = bd.cuentascorreo.FirstOrDefault(Function(x) x.Codigo = Utilidades.CuentaCorreoErrores)
+                correos.GeneraRegistroCorreo(bd, "Pólizas con mandato SEPA sin recibir", texto, cta, email, "", "", Nothing, False, "", "")
+            End If
+            Return texto
+        End Using
+    End Function
+
+    ' Live policies whose dates cannot be right: expiry not after the start, or start after the cancellation.
+    Public Shared Function ListadoPolizasCIAsFechasInexistentes(bd As gestionseltefenEntities) As IEnumerable
+        Return bd.polizassg.Where(Function(p) p.FechaVencimiento <= p.FechaEfecto OrElse (p.FechaBaja.HasValue AndAlso p.FechaBaja.Value < p.FechaEfecto)).
+            OrderBy(Function(p) p.NumeroPoliza).ToList()
+    End Function
+End Class
+
+Partial Public Class entidadespolizas
+    <NotMapped> Public ReadOnly Property CIF As String
+        Get
+            Return entidades?.CIF
+        End Get
+    End Property
+End Class

@@ -1,0 +1,51 @@
+' Row of the receipts screen and exports (gestionseltefenEntities.Obtiene_ve_recibos): the receipt with its policy,
+' policyholder, insurer, branch, agent and settlement dates.
+Public Class ve_recibos
+    Public Property idRecibo As Integer
+    Public Property idPoliza As Integer
+    Public Property idAgente As Integer?
+    Public Property idSituacion As Integer?
+    Public Property CodigoRecibo As String
+    Public Property NumeroRecibo As String
+    Public Property NumeroPoliza As String
+    Public Property CIFTomador As String
+    Public Property CIFTomador2 As String
+    Public Property Tomador As String
+    Public Property Telefono1Tomador As String
+    Public Property Telefono2Tomador As String
+    Public Property TelefonoMovilValido As String
+    Public Property Matricula As String
+    Public Property BienesAsegurados As String
+    Public Property Compania As String
+    Public Property Agente As String
+    Public Property SubAgente As String
+    Public Property Ramo As String
+    Public Property TipoRecibo As String
+    Public Property TipoPago As String
+    Public Property CausaBaja As String
+    Public Property Observaciones As String
+    Public Property ObservacionesPoliza As String
+    Public Property BloquearFacturacion As Boolean
+    Public Property FechaEfecto As Date
+    Public Property FechaVencimiento As Date
+    Public Property FechaFacturacion As Date?
+    Public Property FechaPago As Date?
+    Public Property FechaBaja As Date?
+    Public Property FechaRecepcionCia As Date?
+    Public Property FechaExpedicion As Date?
+    Public Property FechaLiquidacionAgente As Date?
+    Public Property FechaLiquidacionCia As Date?
+    Public Property Año As Integer
+    Public Property Mes As Integer
+    Public Property PrimaNeta As Double?
+    Public Property BonificacionORecargo As Decimal?
+    Public Property Consorcio As Decimal?
+    Public Property Impuesto As Decimal?
+    Public Property TotalRecibo As Double?
+    Public Property TotalComision As Double?
+    Public Property ComisionReciboPrimaNeta As Double?
+    Public Property PorcentajeReciboPrimaNeta As Double?
+    Public Property PorcentajeComisionAgente As Double?
+    Public Property ComisionAgente As Double?
+    Public Property ComisionSeltefenPrimaNeta As Double?
+End Class

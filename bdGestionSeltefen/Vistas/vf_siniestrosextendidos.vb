@@ -1,0 +1,17 @@
+' View vf_siniestrosextendidos: claims with policy, insurer and policyholder.
+Partial Public Class vf_siniestrosextendidos
+    <Key> Public Property idSiniestro As Integer
+    Public Property idPoliza As Integer
+    Public Property idUsuarioCreador As Integer
+    Public Property NumeroPoliza As String
+    Public Property Compania As String
+    Public Property Ramo As String
+    Public Property Tomador As String
+    Public Property Matricula As String
+    Public Property ReferenciaCompania As String
+    Public Property DescripcionSiniestro As String
+    Public Property FechaAccidente As Date?
+    Public Property FechaAlta As Date
+    Public Property FechaCierre As Date?
+    Public Property FechaProximoRecordatorio As Date?
+End Class

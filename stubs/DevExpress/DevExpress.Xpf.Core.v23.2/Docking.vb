@@ -1,0 +1,103 @@
+' Stand-in for DevExpress WPF docking (DevExpress.Xpf.Docking.v23.2): only the members GestionSeltefen uses.
+Imports System.Collections.ObjectModel
+Imports System.Windows.Controls
+Imports System.Windows.Markup
+
+Namespace DevExpress.Xpf.Docking
+
+    Public Enum ClosingBehavior
+        [Default]
+        HideToClosedPanelsCollection
+        ImmediatelyRemove
+    End Enum
+    Public Enum FloatingMode
+        Window
+        Desktop
+        Adorner
+    End Enum
+    Public Enum FloatingContainer
+        [Default]
+        DocumentHost
+        FloatingWindow
+    End Enum
+
+    Public Class BaseLayoutItem
+        Inherits ContentControl
+        Public Shared ReadOnly CaptionProperty As DependencyProperty = R("Caption", GetType(Object), GetType(BaseLayoutItem))
+        Public Property Caption As Object
+            Get
+                Return GetValue(CaptionProperty)
+            End Get
+            Set(value As Object)
+                SetValue(CaptionProperty, value)
+            End Set
+        End Property
+        Public Property ItemWidth As GridLength
+        Public Property ItemHeight As GridLength
+        Public Property AllowClose As Boolean = True
+        Public Property AllowDock As Boolean = True
+        Public Property AllowFloat As Boolean = True
+        Public Property AllowHide As Boolean = True
+        Public Property ShowCaption As Boolean = True
+        Public Property ShowPinButton As Boolean = True
+        Public Property ShowMaximizeButton As Boolean = True
+        Public Property ShowDockMenuButton As Boolean = True
+        Public Property ClosingBehavior As ClosingBehavior
+    End Class
+
+    Public Class LayoutPanel
+        Inherits BaseLayoutItem
+        Public Property ShowBorder As Boolean = True
+    End Class
+
+    Public Class DocumentPanel
+        Inherits LayoutPanel
+    End Class
+
+    <ContentProperty("Items")>
+    Public Class LayoutGroup
+        Inherits BaseLayoutItem
+        Public ReadOnly Property Items As New ObservableCollection(Of BaseLayoutItem)
+        Public Property Orientation As Orientation
+        Public Property DestroyOnClosingChildren As Boolean = True
+        Public Sub Add(item As BaseLayoutItem)
+            Items.Add(item)
+        End Sub
+        Public Sub Clear()
+            Items.Clear()
+        End Sub
+    End Class
+
+    Public Class DocumentGroup
+        Inherits LayoutGroup
+    End Class
+
+    Public Class DockController
+        Public Sub New(manager As DockLayoutManager)
+            Me.Manager = manager
+        End Sub
+        Public ReadOnly Property Manager As DockLayoutManager
+    End Class
+
+    <ContentProperty("LayoutRoot")>
+    Public Class DockLayoutManager
+        Inherits ContentControl
+        Public Sub New()
+            DockController = New DockController(Me)
+        End Sub
+        Public Property LayoutRoot As LayoutGroup
+            Get
+                Return Content
+            End Get
+            Set(value As LayoutGroup)
+                Content = value
+            End Set
+        End Property
+        Public ReadOnly Property DockController As DockController
+        Public Property FloatingMode As FloatingMode
+        Public Property FloatingContainer As FloatingContainer
+        Public Property AllowFloatingDocumentsToMDIChildren As Boolean
+        Public Property ClosingBehavior As ClosingBehavior
+    End Class
+
+End Namespace

@@ -1,0 +1,587 @@
+' Stand-in for DevExpress WPF editors (DevExpress.Xpf.Editors namespaces of DevExpress.Xpf.Core.v23.2): only the members GestionSeltefen uses.
+Imports System.Collections
+Imports System.Collections.ObjectModel
+Imports System.Windows.Controls
+Imports System.Windows.Controls.Primitives
+Imports System.Windows.Input
+Imports System.Windows.Markup
+Imports System.Windows.Media
+
+Namespace DevExpress.Xpf.Editors.Validation
+    Public Enum InvalidValueBehavior
+        AllowLeaveEditor
+        WaitForValidValue
+    End Enum
+End Namespace
+
+Namespace DevExpress.Xpf.Editors
+    Public Enum EditMode
+        Standalone
+        InplaceActive
+        InplaceInactive
+    End Enum
+    Public Enum MaskType
+        None
+        DateTime
+        DateTimeAdvancingCaret
+        Numeric
+        RegEx
+        Regular
+        Simple
+        TimeSpan
+        TimeSpanAdvancingCaret
+        DateOnly
+        TimeOnly
+    End Enum
+    Public Enum ClipboardMode
+        [Default]
+        Never
+        Always
+    End Enum
+    Public Enum GlyphKind
+        None
+        User
+        DropDown
+        Regular
+        Right
+        Left
+        Up
+        Down
+        Cancel
+        Apply
+        Plus
+        Minus
+        Redo
+        Undo
+        Refresh
+        Search
+        NextPage
+        PrevPage
+        Last
+        First
+        Edit
+        Info
+        OpenFile
+    End Enum
+    Public Enum NullValueButtonPlacement
+        None
+        EditBox
+        Popup
+    End Enum
+    Public Enum ErrorType
+        None
+        Critical
+        Warning
+        Information
+        [Default]
+        User1
+        User2
+        User3
+        User4
+        User5
+        User6
+        User7
+        User8
+        User9
+    End Enum
+    Public Enum FilterCondition
+        [Default]
+        Contains
+        StartsWith
+        [Equals]
+        [Like]
+    End Enum
+    Public Enum ShowEditorMode
+        [Default]
+    End Enum
+
+    Public Class EditValueChangedEventArgs
+        Inherits RoutedEventArgs
+        Public Sub New(oldValue As Object, newValue As Object)
+            Me.OldValue = oldValue : Me.NewValue = newValue
+        End Sub
+        Public ReadOnly Property OldValue As Object
+        Public ReadOnly Property NewValue As Object
+    End Class
+    Public Delegate Sub EditValueChangedEventHandler(sender As Object, e As EditValueChangedEventArgs)
+
+    Public Class EditValueChangingEventArgs
+        Inherits EditValueChangedEventArgs
+        Public Sub New(oldValue As Object, newValue As Object)
+            MyBase.New(oldValue, newValue)
+        End Sub
+        Public Property IsCancel As Boolean
+    End Class
+    Public Delegate Sub EditValueChangingEventHandler(sender As Object, e As EditValueChangingEventArgs)
+
+    Public Class ValidationEventArgs
+        Inherits RoutedEventArgs
+        Public Sub New(value As Object)
+            Me.Value = value
+        End Sub
+        Public ReadOnly Property Value As Object
+        Public Property IsValid As Boolean = True
+        Public Property ErrorContent As Object
+        Public Property ErrorType As ErrorType = ErrorType.Default
+        Public Sub SetError(errorContent As Object, Optional errorType As ErrorType = ErrorType.Default)
+            IsValid = False : Me.ErrorContent = errorContent : Me.ErrorType = errorType
+        End Sub
+    End Class
+    Public Delegate Sub ValidationEventHandler(sender As Object, e As ValidationEventArgs)
+
+    Public Class BaseEdit
+        Inherits Control
+        Public Shared ReadOnly EditValueProperty As DependencyProperty = R("EditValue", GetType(Object), GetType(BaseEdit), twoWay:=True, changed:=Sub(d, e) CType(d, BaseEdit).OnEditValueChanged(e.OldValue, e.NewValue))
+        Public Shared ReadOnly IsReadOnlyProperty As DependencyProperty = R("IsReadOnly", GetType(Boolean), GetType(BaseEdit))
+        Public Shared ReadOnly ReadOnlyProperty As DependencyProperty = R("ReadOnly", GetType(Boolean), GetType(BaseEdit), changed:=Sub(d, e) d.SetValue(IsReadOnlyProperty, e.NewValue))
+        Public Shared ReadOnly ShowEditorProperty As DependencyProperty = A("ShowEditor", GetType(Boolean), GetType(BaseEdit), True)
+        Public Shared Function GetShowEditor(o As DependencyObject) As Boolean
+            Return o.GetValue(ShowEditorProperty)
+        End Function
+        Public Shared Sub SetShowEditor(o As DependencyObject, v As Boolean)
+            o.SetValue(ShowEditorProperty, v)
+        End Sub
+        Public Event EditValueChanged As EditValueChangedEventHandler
+        Public Event EditValueChanging As EditValueChangingEventHandler
+        Public Event Validate As ValidationEventHandler
+        Private changing As Boolean
+        Public Property EditValue As Object
+            Get
+                Return GetValue(EditValueProperty)
+            End Get
+            Set(value As Object)
+                Dim old = EditValue
+                If Not changing AndAlso Not Equals(old, value) Then
+                    Dim ca As New EditValueChangingEventArgs(old, value)
+                    RaiseEvent EditValueChanging(Me, ca)
+                    If ca.IsCancel Then Return
+                End If
+                SetValue(EditValueProperty, value)
+            End Set
+        End Property
+        Protected Overridable Sub OnEditValueChanged(oldValue As Object, newValue As Object)
+            RaiseEvent EditValueChanged(Me, New EditValueChangedEventArgs(oldValue, newValue))
+        End Sub
+        Public Property IsReadOnly As Boolean
+            Get
+                Return GetValue(IsReadOnlyProperty)
+            End Get
+            Set(value As Boolean)
+                SetValue(IsReadOnlyProperty, value)
+            End Set
+        End Property
+        Public Property [ReadOnly] As Boolean
+            Get
+                Return GetValue(ReadOnlyProperty)
+            End Get
+            Set(value As Boolean)
+                SetValue(ReadOnlyProperty, value)
+            End Set
+        End Property
+        Public Property EditMode As EditMode
+        Public Property ShowBorder As Boolean = True
+        Public Property ShowEditorButtons As Boolean = True
+        Public Property ValidateOnEnterKeyPressed As Boolean
+        Public Property ValidateOnTextInput As Boolean = True
+        Public Property InvalidValueBehavior As Validation.InvalidValueBehavior
+        Public Property DisplayFormatString As String
+        Public Property IsFloatingRootItem As Boolean
+        Public Property UpdateSourceTrigger As System.Windows.Data.UpdateSourceTrigger
+        Public Property StyleSettings As Object
+        Public Function DoValidate() As Boolean
+            Dim e As New ValidationEventArgs(EditValue)
+            RaiseEvent Validate(Me, e)
+            Return e.IsValid
+        End Function
+    End Class
+
+    Public Class TextEditBase
+        Inherits BaseEdit
+        Public Shared ReadOnly TextProperty As DependencyProperty = R("Text", GetType(String), GetType(TextEditBase), twoWay:=True, changed:=Sub(d, e) CType(d, TextEditBase).SyncFromText())
+        Private sync As Boolean
+        Public Property Text As String
+            Get
+                Return GetValue(TextProperty)
+            End Get
+            Set(value As String)
+                SetValue(TextProperty, value)
+            End Set
+        End Property
+        Private Sub SyncFromText()
+            If sync Then Return
+            sync = True
+            Try
+                EditValue = Text
+            Finally
+                sync = False
+            End Try
+        End Sub
+        Protected Overrides Sub OnEditValueChanged(oldValue As Object, newValue As Object)
+            If Not sync Then
+                sync = True
+                Try
+                    Text = If(newValue Is Nothing, "", Convert.ToString(newValue))
+                Finally
+                    sync = False
+                End Try
+            End If
+            MyBase.OnEditValueChanged(oldValue, newValue)
+        End Sub
+        Public ReadOnly Property EditText As String
+            Get
+                Return Text
+            End Get
+        End Property
+        Public Property MaxLength As Integer
+        Public Property TextWrapping As TextWrapping
+        Public Property AcceptsReturn As Boolean
+        Public Property Mask As String
+        Public Property MaskType As MaskType
+        Public Property MaskUseAsDisplayFormat As Boolean
+        Public Property IsTextEditable As Boolean = True
+        Public Sub SelectAll()
+        End Sub
+    End Class
+
+    Public Class TextEdit
+        Inherits TextEditBase
+    End Class
+
+    <ContentProperty("Buttons")>
+    Public Class ButtonEdit
+        Inherits TextEdit
+        Public Event DefaultButtonClick As RoutedEventHandler
+        Public ReadOnly Property Buttons As New ButtonInfoCollection
+        Public Property AllowDefaultButton As Boolean = True
+        Public Property ClipboardCopyMode As ClipboardMode
+        Public Property IsEditable As Boolean = True
+        Public Property ShowSizeGrip As Boolean
+        Public Property PopupContentTemplate As ControlTemplate
+        Protected Sub RaiseDefaultButtonClick()
+            RaiseEvent DefaultButtonClick(Me, New RoutedEventArgs())
+        End Sub
+    End Class
+
+    Public Class PopupBaseEdit
+        Inherits ButtonEdit
+    End Class
+
+    Public Class LookUpEditBase
+        Inherits PopupBaseEdit
+        Public Shared ReadOnly ItemsSourceProperty As DependencyProperty = R("ItemsSource", GetType(Object), GetType(LookUpEditBase))
+        Public Shared ReadOnly SelectedItemProperty As DependencyProperty = R("SelectedItem", GetType(Object), GetType(LookUpEditBase), twoWay:=True)
+        Public Shared ReadOnly SelectedIndexProperty As DependencyProperty = R("SelectedIndex", GetType(Integer), GetType(LookUpEditBase), -1, True)
+        Public Property ItemsSource As Object
+            Get
+                Return GetValue(ItemsSourceProperty)
+            End Get
+            Set(value As Object)
+                SetValue(ItemsSourceProperty, value)
+            End Set
+        End Property
+        Public Property SelectedItem As Object
+            Get
+                Return GetValue(SelectedItemProperty)
+            End Get
+            Set(value As Object)
+                SetValue(SelectedItemProperty, value)
+            End Set
+        End Property
+        Public Property SelectedIndex As Integer
+            Get
+                Return GetValue(SelectedIndexProperty)
+            End Get
+            Set(value As Integer)
+                SetValue(SelectedIndexProperty, value)
+            End Set
+        End Property
+        Public Property SelectedValue As Object
+            Get
+                Return EditValue
+            End Get
+            Set(value As Object)
+                EditValue = value
+            End Set
+        End Property
+        Public ReadOnly Property Items As New ObservableCollection(Of Object)
+        Public Property DisplayMember As String
+        Public Property ValueMember As String
+        Public Property AutoComplete As Boolean
+        Public Property ImmediatePopup As Boolean
+        Public Property IncrementalFiltering As Boolean?
+        Public Property ShowCustomItems As Boolean?
+        Public Property ItemTemplate As DataTemplate
+        Public Property FilterCondition As FilterCondition
+    End Class
+
+    Public Class ComboBoxEdit
+        Inherits LookUpEditBase
+    End Class
+
+    Public Class ComboBoxEditItem
+        Inherits ContentControl
+    End Class
+
+    Public Class DateEdit
+        Inherits PopupBaseEdit
+        Public Shared ReadOnly DateTimeProperty As DependencyProperty = R("DateTime", GetType(DateTime), GetType(DateEdit), twoWay:=True, changed:=Sub(d, e) CType(d, DateEdit).EditValue = e.NewValue)
+        Public Property DateTime As DateTime
+            Get
+                Return If(TypeOf EditValue Is DateTime, CType(EditValue, DateTime), GetValue(DateTimeProperty))
+            End Get
+            Set(value As DateTime)
+                SetValue(DateTimeProperty, value)
+            End Set
+        End Property
+        Public Property MinValue As DateTime
+        Public Property MaxValue As DateTime
+        Public Property AllowNullInput As Boolean = True
+        Public Property ClipValue As Boolean
+        Public Property NullValueButtonPlacement As NullValueButtonPlacement?
+    End Class
+
+    Public Class SpinEdit
+        Inherits ButtonEdit
+        Public Property Value As Decimal
+            Get
+                Return If(EditValue Is Nothing, 0D, Convert.ToDecimal(EditValue))
+            End Get
+            Set(v As Decimal)
+                EditValue = v
+            End Set
+        End Property
+        Public Property MinValue As Decimal?
+        Public Property MaxValue As Decimal?
+        Public Property IsFloatValue As Boolean
+    End Class
+
+    Public Class PasswordBoxEdit
+        Inherits TextEditBase
+        Public Property SelectAllOnGotFocus As Boolean
+    End Class
+
+    Public Class CheckEdit
+        Inherits BaseEdit
+        Public Shared ReadOnly IsCheckedProperty As DependencyProperty = R("IsChecked", GetType(Boolean?), GetType(CheckEdit), False, True, Sub(d, e) CType(d, CheckEdit).EditValue = e.NewValue)
+        Public Shared ReadOnly CheckedEvent As RoutedEvent = EventManager.RegisterRoutedEvent("Checked", RoutingStrategy.Bubble, GetType(RoutedEventHandler), GetType(CheckEdit))
+        Public Shared ReadOnly UncheckedEvent As RoutedEvent = EventManager.RegisterRoutedEvent("Unchecked", RoutingStrategy.Bubble, GetType(RoutedEventHandler), GetType(CheckEdit))
+        Public Custom Event Checked As RoutedEventHandler
+            AddHandler(value As RoutedEventHandler)
+                [AddHandler](CheckedEvent, value)
+            End AddHandler
+            RemoveHandler(value As RoutedEventHandler)
+                [RemoveHandler](CheckedEvent, value)
+            End RemoveHandler
+            RaiseEvent(sender As Object, e As RoutedEventArgs)
+            End RaiseEvent
+        End Event
+        Public Custom Event Unchecked As RoutedEventHandler
+            AddHandler(value As RoutedEventHandler)
+                [AddHandler](UncheckedEvent, value)
+            End AddHandler
+            RemoveHandler(value As RoutedEventHandler)
+                [RemoveHandler](UncheckedEvent, value)
+            End RemoveHandler
+            RaiseEvent(sender As Object, e As RoutedEventArgs)
+            End RaiseEvent
+        End Event
+        Public Property IsChecked As Boolean?
+            Get
+                Return GetValue(IsCheckedProperty)
+            End Get
+            Set(value As Boolean?)
+                SetValue(IsCheckedProperty, value)
+            End Set
+        End Property
+        Protected Overrides Sub OnEditValueChanged(oldValue As Object, newValue As Object)
+            Dim b As Boolean? = If(newValue Is Nothing, CType(Nothing, Boolean?), CBool(newValue))
+            If Not Equals(IsChecked, b) Then IsChecked = b
+            MyBase.OnEditValueChanged(oldValue, newValue)
+            If b.HasValue Then [RaiseEvent](New RoutedEventArgs(If(b.Value, CheckedEvent, UncheckedEvent), Me))
+        End Sub
+        Public Property Content As Object
+        Public Property IsThreeState As Boolean
+        Public Property AllowGrayed As Boolean
+        Public Property ShowSizeGrip As Boolean
+    End Class
+
+    Public Class ListBoxEdit
+        Inherits LookUpEditBase
+    End Class
+
+    Public Class ButtonInfoCollection
+        Inherits ObservableCollection(Of ButtonInfoBase)
+    End Class
+
+    Public Class ButtonInfoBase
+        Inherits FrameworkContentElement
+        Public Property Margin As Thickness
+        Public Property IsLeft As Boolean
+        Public Property IsDefaultButton As Boolean
+        Public Property GlyphKind As GlyphKind
+    End Class
+
+    Public Class ButtonInfo
+        Inherits ButtonInfoBase
+        Public Shared ReadOnly ClearCommand As ICommand = New RoutedCommand("Clear", GetType(ButtonInfo))
+        Public Shared ReadOnly CommandProperty As DependencyProperty = R("Command", GetType(ICommand), GetType(ButtonInfo))
+        Public Shared ReadOnly ContentProperty As DependencyProperty = R("Content", GetType(Object), GetType(ButtonInfo))
+        Public Event Click As RoutedEventHandler
+        Public Property Command As ICommand
+            Get
+                Return GetValue(CommandProperty)
+            End Get
+            Set(value As ICommand)
+                SetValue(CommandProperty, value)
+            End Set
+        End Property
+        Public Property Content As Object
+            Get
+                Return GetValue(ContentProperty)
+            End Get
+            Set(value As Object)
+                SetValue(ContentProperty, value)
+            End Set
+        End Property
+        Public Property Image As ImageSource
+        Public Property IsTabStop As Boolean = True
+    End Class
+
+    Public Class CommandButtonInfo
+        Inherits ButtonInfo
+    End Class
+
+    Public Class BaseEditStyleSettings
+        Inherits DependencyObject
+    End Class
+    Public Class SearchComboBoxStyleSettings
+        Inherits BaseEditStyleSettings
+    End Class
+    Public Class CheckedComboBoxStyleSettings
+        Inherits BaseEditStyleSettings
+    End Class
+    Public Class RadioListComboBoxEditStyleSettings
+        Inherits BaseEditStyleSettings
+    End Class
+    Public Class RadioListBoxEditStyleSettings
+        Inherits BaseEditStyleSettings
+    End Class
+
+    Public Class FormatInfo
+        Inherits DependencyObject
+        Public Shared ReadOnly ForegroundProperty As DependencyProperty = R("Foreground", GetType(Brush), GetType(FormatInfo))
+        Public Property Foreground As Brush
+            Get
+                Return GetValue(ForegroundProperty)
+            End Get
+            Set(value As Brush)
+                SetValue(ForegroundProperty, value)
+            End Set
+        End Property
+    End Class
+End Namespace
+
+Namespace DevExpress.Xpf.Editors.Settings
+    Public Class BaseEditSettings
+        Inherits FrameworkContentElement
+        Public Shared ReadOnly DisplayTextConverterProperty As DependencyProperty = R("DisplayTextConverter", GetType(System.Windows.Data.IValueConverter), GetType(BaseEditSettings))
+        Public Property DisplayTextConverter As System.Windows.Data.IValueConverter
+            Get
+                Return GetValue(DisplayTextConverterProperty)
+            End Get
+            Set(value As System.Windows.Data.IValueConverter)
+                SetValue(DisplayTextConverterProperty, value)
+            End Set
+        End Property
+        Public Property DisplayFormat As String
+        Public Property IsEnabled As Boolean = True
+        Public Property ValidateOnEnterKeyPressed As Boolean
+        Public Property ValidateOnTextInput As Boolean = True
+        Public Property HorizontalContentAlignment As HorizontalAlignment
+    End Class
+
+    Public Class TextEditSettings
+        Inherits BaseEditSettings
+        Public Property TextWrapping As TextWrapping
+        Public Property Mask As String
+        Public Property MaskType As MaskType
+        Public Property MaskUseAsDisplayFormat As Boolean
+        Public Property MaskCaseSensitive As Boolean = True
+        Public Property MaskIgnoreBlank As Boolean = True
+        Public Property MaskSaveLiteral As Boolean = True
+        Public Property MaskShowPlaceHolders As Boolean = True
+        Public Property MaxLength As Integer
+    End Class
+
+    Public Class MemoEditSettings
+        Inherits TextEditSettings
+        Public Property Height As Double
+    End Class
+
+    Public Class HyperlinkEditSettings
+        Inherits TextEditSettings
+        Public Property OpenHyperlinkOnClick As Boolean = True
+    End Class
+
+    <ContentProperty("Buttons")>
+    Public Class ButtonEditSettings
+        Inherits TextEditSettings
+        Public Event DefaultButtonClick As RoutedEventHandler
+        Public ReadOnly Property Buttons As New ButtonInfoCollection
+        Public Property AllowDefaultButton As Boolean = True
+        Public Property IsTextEditable As Boolean = True
+        Public Property ForceValidate As Boolean
+        Public Property ValidateOnTextInputChanged As Boolean
+        Public Property NullValueButtonPlacement As NullValueButtonPlacement?
+    End Class
+
+    Public Class PopupBaseEditSettings
+        Inherits ButtonEditSettings
+        Public Property PopupMinWidth As Double
+        Public Property ShowPopupShadow As Boolean = True
+        Public Property ClosePopupOnLostFocus As Boolean = True
+    End Class
+
+    Public Class LookUpEditSettingsBase
+        Inherits PopupBaseEditSettings
+        Public Shared ReadOnly ItemsSourceProperty As DependencyProperty = R("ItemsSource", GetType(Object), GetType(LookUpEditSettingsBase))
+        Public Property ItemsSource As Object
+            Get
+                Return GetValue(ItemsSourceProperty)
+            End Get
+            Set(value As Object)
+                SetValue(ItemsSourceProperty, value)
+            End Set
+        End Property
+        Public Property DisplayMember As String
+        Public Property ValueMember As String
+        Public Property AutoComplete As Boolean
+        Public Property ImmediatePopup As Boolean
+        Public Property AllowNullInput As Boolean
+        Public Property FilterCondition As FilterCondition?
+    End Class
+
+    Public Class ComboBoxEditSettings
+        Inherits LookUpEditSettingsBase
+        Public Property StyleSettings As Object
+    End Class
+
+    Public Class DateEditSettings
+        Inherits PopupBaseEditSettings
+        Public Property FirstDayOfWeek As DayOfWeek
+        Public Property ShowClearButton As Boolean = True
+        Public Property ShowToday As Boolean = True
+        Public Property EditMask As String
+    End Class
+
+    Public Class SpinEditSettings
+        Inherits ButtonEditSettings
+        Public Property IsFloatValue As Boolean
+        Public Property MinValue As Decimal?
+        Public Property MaxValue As Decimal?
+    End Class
+
+    Public Class CheckEditSettings
+        Inherits BaseEditSettings
+    End Class
+End Namespace

@@ -1,0 +1,626 @@
+' Stand-in for DevExpress WPF grid (DevExpress.Xpf.Grid.v23.2): only the members GestionSeltefen uses. Rows are the items of ItemsSource; row handle = list index.
+Imports System.Collections
+Imports System.Collections.ObjectModel
+Imports System.Collections.Specialized
+Imports System.Windows.Controls
+Imports System.Windows.Markup
+Imports System.Windows.Media
+Imports DevExpress.Xpf.Editors
+Imports DevExpress.Xpf.Editors.Settings
+
+<Assembly: XmlnsDefinition("http://schemas.devexpress.com/winfx/2008/xaml/grid", "DevExpress.Xpf.Grid")>
+<Assembly: XmlnsDefinition("http://schemas.devexpress.com/winfx/2008/xaml/grid", "DevExpress.Xpf.Grid.LookUp")>
+
+Friend Module DPs
+    Function R(name As String, t As Type, owner As Type, Optional def As Object = Nothing, Optional twoWay As Boolean = False, Optional changed As PropertyChangedCallback = Nothing) As DependencyProperty
+        If def Is Nothing AndAlso t.IsValueType Then def = Activator.CreateInstance(t)
+        Return DependencyProperty.Register(name, t, owner, New FrameworkPropertyMetadata(def, If(twoWay, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, FrameworkPropertyMetadataOptions.None), changed))
+    End Function
+End Module
+
+Namespace DevExpress.Xpf.Grid
+
+    Public Enum NewItemRowPosition
+        None
+        Top
+        Bottom
+    End Enum
+    Public Enum GridViewNavigationStyle
+        None
+        Row
+        Cell
+    End Enum
+    Public Enum MultiSelectMode
+        None
+        Row
+        Cell
+        MultipleRow
+    End Enum
+    Public Enum AutoGenerateColumnsMode
+        None
+        AddNew
+        KeepOld
+        RemoveOld
+    End Enum
+    Public Enum ShowFilterPanelMode
+        [Default]
+        ShowAlways
+        Never
+    End Enum
+    Public Enum ShowSearchPanelMode
+        [Default]
+        Always
+        Never
+    End Enum
+    Public Enum FixedStyle
+        None
+        Left
+        Right
+    End Enum
+    Public Enum ColumnSortOrder
+        None
+        Ascending
+        Descending
+    End Enum
+    Public Enum ColumnFilterMode
+        Value
+        DisplayText
+    End Enum
+    Public Enum FilterPopupMode
+        [Default]
+        List
+        CheckedList
+        Custom
+        DateSmart
+        Excel
+    End Enum
+    Public Enum UnboundColumnType
+        Bound
+        [Integer]
+        [Decimal]
+        [DateTime]
+        [String]
+        [Boolean]
+        [Object]
+    End Enum
+    Public Enum SummaryItemType
+        Sum
+        Min
+        Max
+        Count
+        Average
+        Custom
+        None
+    End Enum
+
+    Public Class RowEventArgs
+        Inherits RoutedEventArgs
+        Public Sub New(rowHandle As Integer, row As Object)
+            Me.RowHandle = rowHandle : Me.Row = row
+        End Sub
+        Public ReadOnly Property RowHandle As Integer
+        Public ReadOnly Property Row As Object
+    End Class
+    Public Delegate Sub RowEventHandler(sender As Object, e As RowEventArgs)
+
+    Public Class CellValueChangedEventArgs
+        Inherits RowEventArgs
+        Public Sub New(rowHandle As Integer, row As Object, column As GridColumn, value As Object, oldValue As Object)
+            MyBase.New(rowHandle, row)
+            Me.Column = column : Me.Value = value : Me.OldValue = oldValue
+        End Sub
+        Public ReadOnly Property Column As GridColumn
+        Public ReadOnly Property Value As Object
+        Public ReadOnly Property OldValue As Object
+    End Class
+    Public Delegate Sub CellValueChangedEventHandler(sender As Object, e As CellValueChangedEventArgs)
+
+    Public Class InitNewRowEventArgs
+        Inherits RoutedEventArgs
+        Public Sub New(rowHandle As Integer)
+            Me.RowHandle = rowHandle
+        End Sub
+        Public ReadOnly Property RowHandle As Integer
+    End Class
+    Public Delegate Sub InitNewRowEventHandler(sender As Object, e As InitNewRowEventArgs)
+
+    Public Class ShowingEditorEventArgs
+        Inherits RoutedEventArgs
+        Public Sub New(rowHandle As Integer, column As GridColumn, value As Object)
+            Me.RowHandle = rowHandle : Me.Column = column : Me.Value = value
+        End Sub
+        Public ReadOnly Property RowHandle As Integer
+        Public ReadOnly Property Column As GridColumn
+        Public ReadOnly Property Value As Object
+        Public Property Cancel As Boolean
+    End Class
+    Public Delegate Sub ShowingEditorEventHandler(sender As Object, e As ShowingEditorEventArgs)
+
+    Public Class GridRowValidationEventArgs
+        Inherits ValidationEventArgs
+        Public Sub New(value As Object, rowHandle As Integer, row As Object)
+            MyBase.New(value)
+            Me.RowHandle = rowHandle : Me.Row = row
+        End Sub
+        Public ReadOnly Property RowHandle As Integer
+        Public ReadOnly Property Row As Object
+    End Class
+    Public Delegate Sub GridRowValidationEventHandler(sender As Object, e As GridRowValidationEventArgs)
+
+    Public Class GridCellValidationEventArgs
+        Inherits GridRowValidationEventArgs
+        Public Sub New(value As Object, rowHandle As Integer, row As Object, column As GridColumn, cellValue As Object)
+            MyBase.New(value, rowHandle, row)
+            Me.Column = column : Me.CellValue = cellValue
+        End Sub
+        Public ReadOnly Property Column As GridColumn
+        Public ReadOnly Property CellValue As Object
+    End Class
+    Public Delegate Sub GridCellValidationEventHandler(sender As Object, e As GridCellValidationEventArgs)
+
+    Public Class CustomColumnDisplayTextEventArgs
+        Inherits EventArgs
+        Public Sub New(column As GridColumn, value As Object, displayText As String)
+            Me.Column = column : Me.Value = value : Me.DisplayText = displayText
+        End Sub
+        Public ReadOnly Property Column As GridColumn
+        Public ReadOnly Property Value As Object
+        Public Property DisplayText As String
+    End Class
+    Public Delegate Sub CustomColumnDisplayTextEventHandler(sender As Object, e As CustomColumnDisplayTextEventArgs)
+
+    Public Class FocusedRowChangedEventArgs
+        Inherits RoutedEventArgs
+        Public Sub New(oldRow As Object, newRow As Object)
+            Me.OldRow = oldRow : Me.NewRow = newRow
+        End Sub
+        Public ReadOnly Property OldRow As Object
+        Public ReadOnly Property NewRow As Object
+    End Class
+    Public Delegate Sub FocusedRowChangedEventHandler(sender As Object, e As FocusedRowChangedEventArgs)
+
+    Public Class GridColumnData
+        Inherits DependencyObject
+        Public Property Column As GridColumn
+        Public Property Value As Object
+        Public Property Row As Object
+    End Class
+
+    Public Class GridCellData
+        Inherits GridColumnData
+        Public Property RowHandle As Integer
+    End Class
+
+    Public Class EditGridCellData
+        Inherits GridCellData
+        Public Sub New(Optional view As DataViewBase = Nothing)
+            Me.View = view
+        End Sub
+        Public Property View As DataViewBase
+    End Class
+
+    Public Class GridSummaryItem
+        Inherits DependencyObject
+        Public Property FieldName As String
+        Public Property SummaryType As SummaryItemType
+        Public Property DisplayFormat As String
+        Public Property ShowInGroupColumnFooter As String
+    End Class
+
+    Public Class ColumnSortInfo
+        Inherits DependencyObject
+        Public Property FieldName As String
+        Public Property SortOrder As ColumnSortOrder
+    End Class
+
+    <ContentProperty("Format")>
+    Public Class FormatCondition
+        Inherits DependencyObject
+        Public Property Expression As String
+        Public Property FieldName As String
+        Public Property ApplyToRow As Boolean
+        Public Property PredefinedFormatName As String
+        Public Property Format As FormatInfo
+    End Class
+
+    Public Class GridColumnBase
+        Inherits FrameworkContentElement
+        Public Shared ReadOnly EditSettingsProperty As DependencyProperty = R("EditSettings", GetType(BaseEditSettings), GetType(GridColumnBase))
+        Public Shared ReadOnly VisibleProperty As DependencyProperty = R("Visible", GetType(Boolean), GetType(GridColumnBase), True)
+        Public Shared ReadOnly ReadOnlyProperty As DependencyProperty = R("ReadOnly", GetType(Boolean), GetType(GridColumnBase))
+        Public Shared ReadOnly HeaderProperty As DependencyProperty = R("Header", GetType(Object), GetType(GridColumnBase))
+        Public Shared ReadOnly ActualHorizontalHeaderContentAlignmentProperty As DependencyProperty = R("ActualHorizontalHeaderContentAlignment", GetType(HorizontalAlignment), GetType(GridColumnBase))
+        Public Event Validate As GridCellValidationEventHandler
+        Public Property EditSettings As BaseEditSettings
+            Get
+                Return GetValue(EditSettingsProperty)
+            End Get
+            Set(value As BaseEditSettings)
+                SetValue(EditSettingsProperty, value)
+            End Set
+        End Property
+        Public Property Visible As Boolean
+            Get
+                Return GetValue(VisibleProperty)
+            End Get
+            Set(value As Boolean)
+                SetValue(VisibleProperty, value)
+            End Set
+        End Property
+        Public Property [ReadOnly] As Boolean
+            Get
+                Return GetValue(ReadOnlyProperty)
+            End Get
+            Set(value As Boolean)
+                SetValue(ReadOnlyProperty, value)
+            End Set
+        End Property
+        Public Property Header As Object
+            Get
+                Return GetValue(HeaderProperty)
+            End Get
+            Set(value As Object)
+                SetValue(HeaderProperty, value)
+            End Set
+        End Property
+        Public ReadOnly Property ActualHorizontalHeaderContentAlignment As HorizontalAlignment
+            Get
+                Return HorizontalHeaderContentAlignment
+            End Get
+        End Property
+        Public Property FieldName As String
+        Public Property VisibleIndex As Integer = -1
+        Public Property Width As Double = Double.NaN
+        Public Property MinWidth As Double
+        Public Property MaxWidth As Double = Double.PositiveInfinity
+        Public Property AllowEditing As Boolean? = Nothing
+        Public Property AllowFocus As Boolean = True
+        Public Property AllowMoving As Boolean? = Nothing
+        Public Property AllowResizing As Boolean? = Nothing
+        Public Property AllowSorting As Boolean? = Nothing
+        Public Property AllowColumnFiltering As Boolean? = Nothing
+        Public Property ColumnFilterMode As ColumnFilterMode
+        Public Property FilterPopupMode As FilterPopupMode
+        Public Property Fixed As FixedStyle
+        Public Property GroupIndex As Integer = -1
+        Public Property SortIndex As Integer = -1
+        Public Property SortOrder As ColumnSortOrder
+        Public Property HeaderToolTip As Object
+        Public Property HorizontalHeaderContentAlignment As HorizontalAlignment
+        Public Property ShowInColumnChooser As Boolean = True
+        Public Property IsSmart As Boolean
+        Public Property UnboundType As UnboundColumnType
+        Public Property CellTemplate As DataTemplate
+        Public Property ColumnHeaderTemplate As DataTemplate
+        Public Property SummaryItem As GridSummaryItem
+        Friend Function OnValidate(e As GridCellValidationEventArgs) As Boolean
+            RaiseEvent Validate(Me, e)
+            Return e.IsValid
+        End Function
+    End Class
+
+    Public Class GridColumn
+        Inherits GridColumnBase
+    End Class
+
+    Public Class GridColumnCollection
+        Inherits ObservableCollection(Of GridColumn)
+        Default Public Overloads ReadOnly Property Item(fieldName As String) As GridColumn
+            Get
+                Return Me.FirstOrDefault(Function(c) c.FieldName = fieldName)
+            End Get
+        End Property
+    End Class
+
+    Public Class DataControlDetailDescriptor
+        Inherits DependencyObject
+        Public Property DataControl As DataControlBase
+    End Class
+
+    Public Class DataControlBase
+        Inherits Control
+        Public Const NewItemRowHandle As Integer = -2147483647
+        Public Const InvalidRowHandle As Integer = -2147483648
+        Public Const AutoFilterRowHandle As Integer = -2147483646
+        Public Shared ReadOnly ItemsSourceProperty As DependencyProperty = R("ItemsSource", GetType(Object), GetType(DataControlBase))
+        Public Shared ReadOnly CurrentItemProperty As DependencyProperty = R("CurrentItem", GetType(Object), GetType(DataControlBase), twoWay:=True)
+        Public Shared ReadOnly SelectedItemProperty As DependencyProperty = R("SelectedItem", GetType(Object), GetType(DataControlBase), twoWay:=True)
+        Public Shared ReadOnly CurrentColumnProperty As DependencyProperty = R("CurrentColumn", GetType(GridColumn), GetType(DataControlBase), twoWay:=True)
+        Public Shared ReadOnly FilterStringProperty As DependencyProperty = R("FilterString", GetType(String), GetType(DataControlBase), twoWay:=True)
+        Public Property ItemsSource As Object
+            Get
+                Return GetValue(ItemsSourceProperty)
+            End Get
+            Set(value As Object)
+                SetValue(ItemsSourceProperty, value)
+            End Set
+        End Property
+        Public Property CurrentItem As Object
+            Get
+                Return GetValue(CurrentItemProperty)
+            End Get
+            Set(value As Object)
+                SetValue(CurrentItemProperty, value)
+            End Set
+        End Property
+        Public Property SelectedItem As Object
+            Get
+                Return GetValue(SelectedItemProperty)
+            End Get
+            Set(value As Object)
+                SetValue(SelectedItemProperty, value)
+            End Set
+        End Property
+        Public Property CurrentColumn As GridColumn
+            Get
+                Return GetValue(CurrentColumnProperty)
+            End Get
+            Set(value As GridColumn)
+                SetValue(CurrentColumnProperty, value)
+            End Set
+        End Property
+        Public Property FilterString As String
+            Get
+                Return GetValue(FilterStringProperty)
+            End Get
+            Set(value As String)
+                SetValue(FilterStringProperty, value)
+            End Set
+        End Property
+        Public Property SelectedItems As IList = New ObservableCollection(Of Object)
+        Public Property SelectionMode As MultiSelectMode
+        Public Property ShowBorder As Boolean = True
+        Public Property ShowLoadingPanel As Boolean
+        Public Property AutoGenerateColumns As AutoGenerateColumnsMode
+        Public Property AutoPopulateColumns As Boolean
+        Public Property EnableSmartColumnsGeneration As Boolean
+        Public Property AllowLiveDataShaping As Boolean?
+        Public Property AutoExpandAllGroups As Boolean
+        Public Property FilterBuilderPopupWidth As Double
+        Public Property ShowRowDetailsOnShift As Boolean
+        Protected Friend Function Rows() As IList
+            Dim s = ItemsSource
+            If TypeOf s Is ComponentModel.IListSource Then s = CType(s, ComponentModel.IListSource).GetList()
+            If TypeOf s Is IList Then Return s
+            If TypeOf s Is IEnumerable Then Return CType(s, IEnumerable).Cast(Of Object)().ToList()
+            Return New List(Of Object)
+        End Function
+        Public Function GetRow(rowHandle As Integer) As Object
+            Dim l = Rows()
+            Return If(rowHandle >= 0 AndAlso rowHandle < l.Count, l(rowHandle), Nothing)
+        End Function
+        Public Function GetRowHandleByListIndex(listIndex As Integer) As Integer
+            Return listIndex
+        End Function
+        Public Overridable Sub RefreshData()
+        End Sub
+        Public Sub RefreshRow(rowHandle As Integer)
+        End Sub
+        Public Sub SelectAll()
+            SelectedItems.Clear()
+            For Each o In Rows()
+                SelectedItems.Add(o)
+            Next
+        End Sub
+        Public Sub UnselectAll()
+            SelectedItems.Clear()
+        End Sub
+    End Class
+
+    Public Class GridDataControlBase
+        Inherits DataControlBase
+    End Class
+
+    Public Class GridControl
+        Inherits GridDataControlBase
+        Public Shared ReadOnly ViewProperty As DependencyProperty = R("View", GetType(GridViewBase), GetType(GridControl), changed:=Sub(d, e) CType(d, GridControl).Attach(e.OldValue, e.NewValue))
+        Public Event CustomColumnDisplayText As CustomColumnDisplayTextEventHandler
+        Public Sub New()
+            AddHandler Columns.CollectionChanged, AddressOf ColumnsChanged
+            View = New TableView()
+        End Sub
+        Private Sub Attach(oldView As GridViewBase, newView As GridViewBase)
+            If oldView IsNot Nothing Then RemoveLogicalChild(oldView) : oldView.DataControl = Nothing
+            If newView IsNot Nothing Then
+                AddLogicalChild(newView)
+                newView.DataControl = Me
+                For Each c In newView.PendingColumns.ToList()
+                    Columns.Add(c)
+                Next
+                newView.PendingColumns.Clear()
+            End If
+        End Sub
+        Private Sub ColumnsChanged(sender As Object, e As NotifyCollectionChangedEventArgs)
+            If e.NewItems IsNot Nothing Then
+                For Each c As GridColumn In e.NewItems
+                    AddLogicalChild(c)
+                Next
+            End If
+        End Sub
+        Public Property View As GridViewBase
+            Get
+                Return GetValue(ViewProperty)
+            End Get
+            Set(value As GridViewBase)
+                SetValue(ViewProperty, value)
+            End Set
+        End Property
+        Public ReadOnly Property Columns As New GridColumnCollection
+        Public ReadOnly Property TotalSummary As New ObservableCollection(Of GridSummaryItem)
+        Public ReadOnly Property GroupSummary As New ObservableCollection(Of GridSummaryItem)
+        Public ReadOnly Property SortInfo As New ObservableCollection(Of ColumnSortInfo)
+        Public Property AutoCommitRowEdit As Boolean
+        Public Function GetFocusedRow() As Object
+            Return If(View Is Nothing, CurrentItem, GetRow(View.FocusedRowHandle))
+        End Function
+        Public Function GetCellValue(rowHandle As Integer, fieldName As String) As Object
+            Dim r = GetRow(rowHandle)
+            Return If(r Is Nothing, Nothing, GetPath(r, fieldName))
+        End Function
+        Public Sub SetCellValue(rowHandle As Integer, fieldName As String, value As Object)
+            Dim r = GetRow(rowHandle)
+            If r Is Nothing OrElse String.IsNullOrEmpty(fieldName) Then Return
+            Dim parts = fieldName.Split("."c)
+            For i = 0 To parts.Length - 2
+                r = r.GetType().GetProperty(parts(i)).GetValue(r)
+                If r Is Nothing Then Return
+            Next
+            Dim p = r.GetType().GetProperty(parts.Last())
+            Dim t = If(Nullable.GetUnderlyingType(p.PropertyType), p.PropertyType)
+            p.SetValue(r, If(value Is Nothing OrElse t.IsInstanceOfType(value), value, Convert.ChangeType(value, t)))
+        End Sub
+        Public Sub SetCellValue(rowHandle As Integer, column As GridColumn, value As Object)
+            SetCellValue(rowHandle, column.FieldName, value)
+        End Sub
+        Private Shared Function GetPath(o As Object, path As String) As Object
+            For Each p In path.Split("."c)
+                If o Is Nothing Then Return Nothing
+                o = o.GetType().GetProperty(p)?.GetValue(o)
+            Next
+            Return o
+        End Function
+        Public Sub ExpandAllGroups()
+        End Sub
+        Public Sub CollapseAllGroups()
+        End Sub
+    End Class
+
+    Public Class DataViewBase
+        Inherits Control
+        Public Shared ReadOnly FocusedRowHandleProperty As DependencyProperty = R("FocusedRowHandle", GetType(Integer), GetType(DataViewBase), DataControlBase.InvalidRowHandle, True)
+        Public Shared ReadOnly AllowEditingProperty As DependencyProperty = R("AllowEditing", GetType(Boolean), GetType(DataViewBase), True)
+        Public Shared ReadOnly SearchStringProperty As DependencyProperty = R("SearchString", GetType(String), GetType(DataViewBase), twoWay:=True)
+        Public Event FocusedRowChanged As FocusedRowChangedEventHandler
+        Public Event ShowingEditor As ShowingEditorEventHandler
+        Friend ReadOnly PendingColumns As New GridColumnCollection
+        Public Property DataControl As DataControlBase
+        Public Property FocusedRowHandle As Integer
+            Get
+                Return GetValue(FocusedRowHandleProperty)
+            End Get
+            Set(value As Integer)
+                SetValue(FocusedRowHandleProperty, value)
+            End Set
+        End Property
+        Public Property AllowEditing As Boolean
+            Get
+                Return GetValue(AllowEditingProperty)
+            End Get
+            Set(value As Boolean)
+                SetValue(AllowEditingProperty, value)
+            End Set
+        End Property
+        Public Property SearchString As String
+            Get
+                Return GetValue(SearchStringProperty)
+            End Get
+            Set(value As String)
+                SetValue(SearchStringProperty, value)
+            End Set
+        End Property
+        Public ReadOnly Property Columns As GridColumnCollection
+            Get
+                Dim g = TryCast(DataControl, GridControl)
+                Return If(g Is Nothing, PendingColumns, g.Columns)
+            End Get
+        End Property
+        Public Property ActiveEditor As BaseEdit
+        Public ReadOnly Property HasValidationError As Boolean
+        Public ReadOnly Property SearchControl As New Control
+        Public Property NavigationStyle As GridViewNavigationStyle = GridViewNavigationStyle.Cell
+        Public Property ShowSearchPanelMode As ShowSearchPanelMode
+        Public Property ShowSearchPanelFindButton As Boolean
+        Public Property ShowFilterPanelMode As ShowFilterPanelMode
+        Public Property ShowTotalSummary As Boolean
+        Public Property ShowFixedTotalSummary As Boolean
+        Public Property ShowGroupPanel As Boolean = True
+        Public Property DetailDescriptor As DataControlDetailDescriptor
+        Public Property AllowConditionalFormattingMenu As Boolean
+        Public Function CommitEditing(Optional forceCommit As Boolean = False, Optional cleanHasValidationErrors As Boolean = False) As Boolean
+            Return True
+        End Function
+        Public Sub PostEditor()
+        End Sub
+        Public Sub CloseEditor()
+        End Sub
+        Public Sub ShowEditor(Optional selectAll As Boolean = False)
+        End Sub
+        Public Sub MoveNextCell()
+        End Sub
+        Public Sub CancelRowEdit()
+        End Sub
+        Public Sub ShowSearchPanel(moveFocusToSearchPanel As Boolean)
+        End Sub
+        Public Sub ExportToXlsx(path As String)
+            Throw New NotSupportedException("Grid export renderer not available in this stand-in.")
+        End Sub
+        Public Sub ExportToXls(path As String)
+            Throw New NotSupportedException("Grid export renderer not available in this stand-in.")
+        End Sub
+        Public Sub ExportToCsv(path As String)
+            Throw New NotSupportedException("Grid export renderer not available in this stand-in.")
+        End Sub
+        Protected Sub OnFocusedRowChanged(oldRow As Object, newRow As Object)
+            RaiseEvent FocusedRowChanged(Me, New FocusedRowChangedEventArgs(oldRow, newRow))
+        End Sub
+        Protected Function OnShowingEditor(e As ShowingEditorEventArgs) As Boolean
+            RaiseEvent ShowingEditor(Me, e)
+            Return Not e.Cancel
+        End Function
+    End Class
+
+    Public Class GridViewBase
+        Inherits DataViewBase
+        Public Event InitNewRow As InitNewRowEventHandler
+        Public Event CellValueChanged As CellValueChangedEventHandler
+        Public Event CellValueChanging As CellValueChangedEventHandler
+        Public Event ValidateRow As GridRowValidationEventHandler
+        Public Event RowUpdated As RowEventHandler
+        Public Property ShowGroupFooters As Boolean
+        Public Property GroupValueTemplate As DataTemplate
+        Public Property RowStyle As Style
+        Public Sub AddNewRow(Optional focusNewRow As Boolean = True)
+            Dim g = TryCast(DataControl, DataControlBase)
+            Dim l = If(g Is Nothing, Nothing, g.Rows())
+            If l IsNot Nothing AndAlso Not l.IsFixedSize Then
+                Dim t = l.GetType().GetInterfaces().FirstOrDefault(Function(i) i.IsGenericType AndAlso i.GetGenericTypeDefinition() Is GetType(IList(Of )))
+                If t IsNot Nothing Then
+                    l.Add(Activator.CreateInstance(t.GetGenericArguments()(0)))
+                    FocusedRowHandle = DataControlBase.NewItemRowHandle
+                    RaiseEvent InitNewRow(Me, New InitNewRowEventArgs(DataControlBase.NewItemRowHandle))
+                End If
+            End If
+        End Sub
+    End Class
+
+    Public Class TableView
+        Inherits GridViewBase
+        Public ReadOnly Property FormatConditions As New ObservableCollection(Of FormatCondition)
+        Public Property AutoWidth As Boolean
+        Public Property AllowPerPixelScrolling As Boolean
+        Public Property BestFitMaxRowCount As Integer = -1
+        Public Property NewItemRowPosition As NewItemRowPosition
+        Public Property ShowAutoFilterRow As Boolean
+        Public Property FixedLineWidth As Double
+        Public Property ShowVerticalContentSplitter As Boolean
+        Public Property ShowHorizontalContentSplitter As Boolean
+        Public Property ShowTotalSummaryInFixedColumns As Boolean
+    End Class
+
+    Public Class GridCellContentPresenter
+        Inherits ContentControl
+    End Class
+    Public Class GridRowContent
+        Inherits ContentControl
+    End Class
+    Public Class RowControl
+        Inherits ContentControl
+    End Class
+
+End Namespace
+
+Namespace DevExpress.Xpf.Grid.LookUp
+    Public Class LookUpEdit
+        Inherits LookUpEditBase
+    End Class
+End Namespace

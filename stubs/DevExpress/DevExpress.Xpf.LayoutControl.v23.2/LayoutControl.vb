@@ -1,0 +1,104 @@
+' Stand-in for DevExpress WPF layout control (DevExpress.Xpf.LayoutControl.v23.2): only the members GestionSeltefen uses. Groups stack their children; no DevExpress renderer.
+Imports System.Windows.Controls
+Imports System.Windows.Markup
+
+<Assembly: XmlnsDefinition("http://schemas.devexpress.com/winfx/2008/xaml/layoutcontrol", "DevExpress.Xpf.LayoutControl")>
+
+Namespace DevExpress.Xpf.LayoutControl
+
+    Public Enum LayoutGroupView
+        Group
+        GroupBox
+        Tabs
+    End Enum
+    Public Enum LayoutItemLabelPosition
+        Left
+        Top
+    End Enum
+    Public Enum LayoutItemLabelsAlignment
+        [Default]
+        Local
+    End Enum
+    Public Enum GroupBoxDisplayMode
+        Normal
+        Light
+    End Enum
+
+    Public Class LayoutGroup
+        Inherits StackPanel
+        Public Property Header As Object
+        Public Property HeaderTemplate As DataTemplate
+        Public Property GroupBoxStyle As Style
+        Public Property GroupBoxHeaderTemplate As DataTemplate
+        Public Property View As LayoutGroupView
+        Public Property ItemSpace As Double
+        Public Property ItemLabelsAlignment As LayoutItemLabelsAlignment
+        Public Property ShowBorder As Boolean = True
+        Public Property ScrollBars As ScrollBars
+        Public Property TabHeaderPosition As Dock = Dock.Top
+        Public Property GroupBoxDisplayMode As GroupBoxDisplayMode
+        Public Property Padding As Thickness
+    End Class
+
+    Public Enum ScrollBars
+        None
+        Horizontal
+        Vertical
+        Both
+    End Enum
+
+    Public Class LayoutControl
+        Inherits LayoutGroup
+        Public Shared ReadOnly AllowHorizontalSizingProperty As DependencyProperty = DependencyProperty.RegisterAttached("AllowHorizontalSizing", GetType(Boolean), GetType(LayoutControl), New PropertyMetadata(False))
+        Public Shared ReadOnly AllowVerticalSizingProperty As DependencyProperty = DependencyProperty.RegisterAttached("AllowVerticalSizing", GetType(Boolean), GetType(LayoutControl), New PropertyMetadata(False))
+        Public Shared ReadOnly IsCollapsibleProperty As DependencyProperty = DependencyProperty.RegisterAttached("IsCollapsible", GetType(Boolean), GetType(LayoutControl), New PropertyMetadata(False))
+        Public Shared Function GetAllowHorizontalSizing(o As DependencyObject) As Boolean
+            Return o.GetValue(AllowHorizontalSizingProperty)
+        End Function
+        Public Shared Sub SetAllowHorizontalSizing(o As DependencyObject, v As Boolean)
+            o.SetValue(AllowHorizontalSizingProperty, v)
+        End Sub
+        Public Shared Function GetAllowVerticalSizing(o As DependencyObject) As Boolean
+            Return o.GetValue(AllowVerticalSizingProperty)
+        End Function
+        Public Shared Sub SetAllowVerticalSizing(o As DependencyObject, v As Boolean)
+            o.SetValue(AllowVerticalSizingProperty, v)
+        End Sub
+        Public Shared Function GetIsCollapsible(o As DependencyObject) As Boolean
+            Return o.GetValue(IsCollapsibleProperty)
+        End Function
+        Public Shared Sub SetIsCollapsible(o As DependencyObject, v As Boolean)
+            o.SetValue(IsCollapsibleProperty, v)
+        End Sub
+    End Class
+
+    Public Class LayoutItem
+        Inherits ContentControl
+        Public Shared ReadOnly LabelProperty As DependencyProperty = DependencyProperty.Register("Label", GetType(Object), GetType(LayoutItem))
+        Public Property Label As Object
+            Get
+                Return GetValue(LabelProperty)
+            End Get
+            Set(value As Object)
+                SetValue(LabelProperty, value)
+            End Set
+        End Property
+        Public Property LabelPosition As LayoutItemLabelPosition
+        Public Property ShowLabel As Boolean = True
+        Public Property ElementSpace As Double
+        Public Property IsRequired As Boolean
+    End Class
+
+    Public Class LayoutItemLabel
+        Inherits ContentControl
+    End Class
+
+    Public Class EmptySpaceItem
+        Inherits Control
+    End Class
+
+    Public Class GroupBox
+        Inherits HeaderedContentControl
+    End Class
+
+End Namespace
