@@ -135,7 +135,8 @@ Public Class DatosTests
             Dim a1 As New agentes With {.Codigo = "A1" & sufijo, .Nombre = "Agente uno"}
             Dim a2 As New agentes With {.Codigo = "A2" & sufijo, .Nombre = "Agente dos"}
             Dim cia As New companias With {.Codigo = "C" & sufijo, .Nombre = "Compañía", .FechaAlta = Today}
-            Dim s1 As New subagentes With {.Codigo = "S" & sufijo, .agentes = a1}
+            Dim s1 As New subagentes With {.Codigo = "S" & sufijo}
+            a1.subagentes.Add(s1)
             Dim p As New polizassg With {.NumeroPoliza = "P" & sufijo, .ramos = r1, .agentes = a1, .subagentes = s1, .companias = cia, .FechaEfecto = Today, .FechaVencimiento = Today.AddYears(1)}
             bd.polizassg.AddObject(p)
             bd.ramos.AddObject(r2)

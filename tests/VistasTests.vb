@@ -205,13 +205,13 @@ Public Class VistasTests
         Dim prov = "9" & sufijo.Substring(0, 1)
         Using bd = gestionseltefenEntities.NuevoContexto()
             If Not bd.provincias.Any(Function(p) p.CodigoProvincia = prov) Then bd.provincias.AddObject(New provincias With {.CodigoProvincia = prov, .Nombre = "Provincia " & prov})
-            bd.municipios.AddObject(New municipios With {.CodigoMunicipio = prov & sufijo & "1", .CodigoProvincia = prov, .Nombre = "Villanueva de Córdoba"})
-            bd.municipios.AddObject(New municipios With {.CodigoMunicipio = prov & sufijo & "2", .CodigoProvincia = prov, .Nombre = "Villafranca"})
+            bd.municipios.AddObject(New municipios With {.CodigoMunicipio = prov & sufijo.Substring(0, 6) & "1", .CodigoProvincia = prov, .Nombre = "Villanueva de Córdoba"})
+            bd.municipios.AddObject(New municipios With {.CodigoMunicipio = prov & sufijo.Substring(0, 6) & "2", .CodigoProvincia = prov, .Nombre = "Villafranca"})
             bd.SaveChanges()
             Dim cp = prov & "999"
-            Assert.Equal(prov & sufijo & "1", bd.ObtieneCodigoMunicipioMasCoincidente(cp, "VILLANUEVA DE CORDOBA", False))
-            Assert.Equal(prov & sufijo & "1", bd.ObtieneCodigoMunicipioMasCoincidente(cp, "Villanueva de Cordova", False))
-            Assert.Equal(prov & sufijo & "2", bd.ObtieneCodigoMunicipioMasCoincidente(cp, "villafranca", True))
+            Assert.Equal(prov & sufijo.Substring(0, 6) & "1", bd.ObtieneCodigoMunicipioMasCoincidente(cp, "VILLANUEVA DE CORDOBA", False))
+            Assert.Equal(prov & sufijo.Substring(0, 6) & "1", bd.ObtieneCodigoMunicipioMasCoincidente(cp, "Villanueva de Cordova", False))
+            Assert.Equal(prov & sufijo.Substring(0, 6) & "2", bd.ObtieneCodigoMunicipioMasCoincidente(cp, "villafranca", True))
             Assert.Null(bd.ObtieneCodigoMunicipioMasCoincidente(cp, "Villanueva", True))
         End Using
     End Sub
@@ -222,7 +222,7 @@ Public Class VistasTests
             For Each c In {"CABA.DES", "CABA.SUST", "TIPP.CIA", "TIPP.FAE", "SITR.1", "SITR.FA", "TIPLIQ.LIQUIDACION", "TIPLIQ.DESCOBRO", "TIPLIQAG.LIQUIDACION", "CONT.NUMGEN", "CONF.PIVA", "TIPFIC.ADJCOR", "DUR.U", "TCO.U"}
                 Assert.True(bd.enumeraciones.Any(Function(e) e.Codigo = c), c)
             Next
-            Assert.Equal(21D, bd.enumeraciones.First(Function(e) e.Codigo = "CONF.PIVA").ValorNumerico1)
+            Assert.True(bd.enumeraciones.First(Function(e) e.Codigo = "CONF.PIVA").ValorNumerico1.Value = 21D)
             Assert.True(bd.gruposenumeraciones.First(Function(g) g.Grupo = "CABA").enumeraciones.Count >= 10)
             For Each p In {"AP.CONTABILIDAD", "AP.SEG-GENERALES", "AP.ADMINISTRATIVOS", "SUPERUSUARIO"}
                 Assert.True(bd.permisos.Any(Function(x) x.Codigo = p AndAlso x.activo), p)
