@@ -110,38 +110,6 @@ Public Class SiniestroGeneral
     Public Property RefCompania As String
 End Class
 
-Public Class ComparativaRecibo
-    Public Property CodigoRecibo As String
-    Public Property NumeroPoliza As String
-    Public Property CodigoReciboAnterior As String
-    Public Property NumeroPolizaAnterior As String
-    Public Property Tipo As String
-    Public Property Tomador As String
-    Public Property CIFTomador As String
-    Public Property Matricula As String
-    Public Property FechaEfecto As Date
-    Public Property Compania As String
-    Public Property Agente As String
-    Public Property SubAgente As String
-    Public Property Ramo As String
-    Public Property BienesAsegurados As String
-    Public Property Oficina As String
-    Public Property TotalComision As Double
-    Public Property TotalRecibo As Double
-    Public Property TotalComisionAnterior As Double
-    Public Property TotalReciboAnterior As Double
-    Public ReadOnly Property DiferenciaComision As Double
-        Get
-            Return TotalComision - TotalComisionAnterior
-        End Get
-    End Property
-    Public ReadOnly Property DiferenciaRecibo As Double
-        Get
-            Return TotalRecibo - TotalReciboAnterior
-        End Get
-    End Property
-End Class
-
 ' A receipt read from an insurer's file, checked before it is incorporated.
 Public Class ReciboAIncorporar
     Public Property Correcto As Boolean

@@ -1,10 +1,10 @@
 Imports System.Data.Entity.Core.EntityClient
 
 ' Cross-cutting helpers of the data layer: the session, permissions, the server clock, error mails.
-Public Class Utilidades
-    Public Shared Property dsc As tsl5.Datos.DatosSesionCliente
-    Public Shared Property Usuario As String
-    Public Shared Property NombreUsuario As String
+Public Module Utilidades
+    Public Property dsc As tsl5.Datos.DatosSesionCliente
+    Public Property Usuario As String
+    Public Property NombreUsuario As String
     ' Mail account (cuentascorreo.Codigo) and address that receive the program's unhandled errors (enumeraciones CONF.EMAILERR).
     Public Const CuentaCorreoErrores As String = "SEG.GENERALES"
     Public Const CodigoEmailErrores As String = "CONF.EMAILERR"
@@ -12,7 +12,7 @@ Public Class Utilidades
     ' Rights of a user on a permission, given by its Codigo (e.g. "AP.CONTABILIDAD") or by its idPermiso as text
     ' (menus.idPermiso). The user's own authorization row and the one of the user's group (usuarios.idGrupobd)
     ' add up: a right holds if either row grants it. A missing or inactive permission grants nothing.
-    Public Shared Function ObtienePermisos(bd As gestionseltefenEntities, CodigoPermiso As String, idUsuario As Integer) As tsWPF.Permisos
+    Public Function ObtienePermisos(bd As gestionseltefenEntities, CodigoPermiso As String, idUsuario As Integer) As tsWPF.Permisos
         Dim r As New tsWPF.Permisos
         If bd Is Nothing OrElse String.IsNullOrEmpty(CodigoPermiso) Then Return r
         Dim id As Integer
@@ -32,7 +32,7 @@ Public Class Utilidades
         Return r
     End Function
 
-    Private Shared Sub Suma(r As tsWPF.Permisos, c As Boolean, n As Boolean, m As Boolean, e As Boolean, i As Boolean, o As Boolean)
+    Private Sub Suma(r As tsWPF.Permisos, c As Boolean, n As Boolean, m As Boolean, e As Boolean, i As Boolean, o As Boolean)
         r.Consultar = r.Consultar Or c
         r.Nuevos = r.Nuevos Or n
         r.Modificar = r.Modificar Or m
@@ -41,13 +41,13 @@ Public Class Utilidades
         r.Otros = r.Otros Or o
     End Sub
 
-    Public Shared Function AhoraMysql(bd As gestionseltefenEntities) As Date
+    Public Function AhoraMysql(bd As gestionseltefenEntities) As Date
         Return bd.ExecuteStoreQuery(Of Date)("SELECT NOW()").First()
     End Function
 
     ' Queues a mail with the exception (and the screenshot, if any) to the address in enumeraciones CONF.EMAILERR.
     ' It never throws: an error while reporting an error is lost.
-    Public Shared Sub GeneraRegistroCorreoExcepcion(ex As Exception, Origen As String, Optional EnviarAlUsuario As Boolean = False, Optional Captura As Byte() = Nothing)
+    Public Sub GeneraRegistroCorreoExcepcion(ex As Exception, Origen As String, Optional EnviarAlUsuario As Boolean = False, Optional Captura As Byte() = Nothing)
         Try
             Using bd = gestionseltefenEntities.NuevoContexto()
                 Dim destino = bd.enumeraciones.Where(Function(x) x.Codigo = CodigoEmailErrores).Select(Function(x) x.ValorAlfabetico1).FirstOrDefault()
@@ -71,4 +71,4 @@ Public Class Utilidades
         Catch
         End Try
     End Sub
-End Class
+End Module

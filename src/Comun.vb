@@ -9,6 +9,7 @@ Imports System.IO
 ''' for receipts.
 ''' </summary>
 Public Class Comun
+    Inherits tsWPF.Comun
     Friend Shared dcfg As New tsl5.Datos.DatosConfiguracionCliente
     Friend Shared dcn As New tsl5.Datos.DatosConexionCliente
     Friend Shared OtrosParametros As String = ""

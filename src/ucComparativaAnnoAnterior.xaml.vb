@@ -118,9 +118,9 @@ Public Class ucComparativaAnnoAnterior
 
     End Sub
 
-    Public Function ObtieneRecibos(ByRef Background As Boolean, Fecha As DateTime) As List(Of bdGestionSeltefen.ComparativaRecibo)
+    Public Function ObtieneRecibos(ByRef Background As Boolean, Fecha As DateTime) As List(Of ComparativaRecibo)
 
-        Dim ListaResultados As New List(Of bdGestionSeltefen.ComparativaRecibo)
+        Dim ListaResultados As New List(Of ComparativaRecibo)
 
         Try
 

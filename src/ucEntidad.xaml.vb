@@ -420,15 +420,15 @@ Public Class ucEntidad
                             Dim cp As String = e.Value
                             If cp <> "" Then
                                 If cp.Length = 20 AndAlso "0123456789".Contains(cp.Substring(0, 1)) Then
-                                    Dim dc As String = Bancos.Genericas.CalcularDigitoControlBancario(cp.Substring(0, 4), cp.Substring(4, 4), cp.Substring(10, 10))
+                                    Dim dc As String = tsl5.Bancos.Genericas.CalcularDigitoControlBancario(cp.Substring(0, 4), cp.Substring(4, 4), cp.Substring(10, 10))
                                     If dc <> cp.Substring(8, 2) Then
                                         Throw New Exception("El dígito de control bancario es erroneo.")
                                     End If
-                                    Dim iban As String = Bancos.Genericas.CalcularIBAN("ES", cp.Substring(0, 4), cp.Substring(4, 4), cp.Substring(8, 2), cp.Substring(10, 10))
+                                    Dim iban As String = tsl5.Bancos.Genericas.CalcularIBAN("ES", cp.Substring(0, 4), cp.Substring(4, 4), cp.Substring(8, 2), cp.Substring(10, 10))
                                     ra.IBAN = iban
                                     ValorOriginalCambiado = True
                                 Else
-                                    If Not Bancos.Genericas.IBANCorrecto(cp) Then
+                                    If Not tsl5.Bancos.Genericas.IBANCorrecto(cp) Then
                                         Throw New Exception("IBAN incorrecto.")
                                     End If
                                 End If

@@ -576,7 +576,7 @@ Public Class ucPagosLiquidacionesCias
                                                       Where x.Codigo = "LIQ.CIAS"
                                                       Select x).First.idPlantilla
 
-                        Dim Ficheropdf As Byte() = Informes.GeneraPDF(Me.bd, idPlantilla, Pagos).ToArray
+                        Dim Ficheropdf As Byte() = bdGestionSeltefen.Informes.GeneraPDF(Me.bd, idPlantilla, Pagos).ToArray
                         IO.File.WriteAllBytes(ncf, Ficheropdf)
 
                         ' Process.Start with a file path opens the PDF in the program associated

@@ -64,7 +64,7 @@ Public Class VistasTests
             Dim vistas As New List(Of String)
             Using cn As New MySqlConnection(BaseDatosPrueba.Cadena)
                 cn.Open()
-                Using cmd As New MySqlCommand("SELECT TABLE_NAME FROM information_schema.TABLES WHERE TABLE_SCHEMA = DATABASE() AND TABLE_TYPE = 'VIEW'", cn)
+                Using cmd As New MySqlCommand("SELECT CONVERT(TABLE_NAME USING utf8mb4) FROM information_schema.TABLES WHERE TABLE_SCHEMA = DATABASE() AND TABLE_TYPE = 'VIEW'", cn)
                     Using rd = cmd.ExecuteReader()
                         While rd.Read() : vistas.Add(rd.GetString(0).ToLowerInvariant) : End While
                     End Using
@@ -145,7 +145,8 @@ Public Class VistasTests
             Assert.Equal(ids("liquidado"), retorno.idRecibo)
             Assert.Equal(idReg, retorno.idRegularizacion_TMP)
             Assert.Equal(-10.0, retorno.ImporteALiquidarAgente, 6)
-            Assert.NotNull(bd.vf_recibosextendidos.Single(Function(x) x.idRecibo = ids("liquidado")).FechaLiquidacionAgente)
+            Dim idLiquidado = ids("liquidado")
+            Assert.NotNull(bd.vf_recibosextendidos.Single(Function(x) x.idRecibo = idLiquidado).FechaLiquidacionAgente)
             Dim reg = bd.regularizacionespagosagentes.First(Function(x) x.idRegularizacion = idReg)
             reg.idLiquidacionAgente = bd.liquidacionesagenterecibos.First(Function(x) x.idRecibo = reg.idRecibo).idLiquidacionAgente
             bd.SaveChanges()
@@ -171,7 +172,8 @@ Public Class VistasTests
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim l = bd.ObtieneRecibosPendientesDescobro.Where(Function(x) x.CodigoAgente = "A" & sufijo).Select(Function(x) x.idRecibo).ToList
             Assert.Equal({ids("pendiente")}, l)
-            Dim lc = bd.vf_recibosextendidos_lc.Single(Function(x) x.idRecibo = ids("yadescobrado"))
+            Dim idYaDescobrado = ids("yadescobrado")
+            Dim lc = bd.vf_recibosextendidos_lc.Single(Function(x) x.idRecibo = idYaDescobrado)
             Assert.NotNull(lc.FechaLiquidacionCia)
             Assert.NotNull(lc.FechaDescobroCia)
         End Using

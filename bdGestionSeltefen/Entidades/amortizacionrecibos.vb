@@ -5,4 +5,5 @@ Partial Public Class amortizacionrecibos
     Public Property idRecibo As Integer?
     <ForeignKey("idRecibo")> Public Overridable Property recibos As recibos
     Public Overridable Property detallesamortizacionrecibos As ICollection(Of detallesamortizacionrecibos) = New HashSet(Of detallesamortizacionrecibos)
+    Public Property FechaInicioAmortizacion As Date
 End Class

@@ -16,4 +16,5 @@ Partial Public Class apuntes
     Public Property TipoDocumento As Integer?
     <ForeignKey("idAsiento")> Public Overridable Property asientos As asientos
     <ForeignKey("idCuenta")> Public Overridable Property cuentas As cuentas
+    <ForeignKey("idConciliacion")> Public Overridable Property conciliacionesbancarias As conciliacionesbancarias
 End Class

@@ -12,9 +12,9 @@ Partial Public Class enumeraciones
     Public Property ValorAlfabetico3 As String
     Public Property ValorAlfabetico4 As String
     Public Property ValorAlfabeticoLargo As String
-    Public Property ValorNumerico1 As Decimal?
-    Public Property ValorNumerico2 As Decimal?
-    Public Property ValorNumerico3 As Decimal?
-    Public Property ValorNumerico4 As Decimal?
+    Public Property ValorNumerico1 As Double?
+    Public Property ValorNumerico2 As Double?
+    Public Property ValorNumerico3 As Double?
+    Public Property ValorNumerico4 As Double?
     <ForeignKey("idGrupoEnumeracion")> Public Overridable Property gruposenumeraciones As gruposenumeraciones
 End Class

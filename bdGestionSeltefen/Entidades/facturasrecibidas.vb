@@ -1,8 +1,8 @@
 Partial Public Class facturasrecibidas
     <Key> Public Property idFactura As Integer
-    Public Property BaseImponible1 As Integer
-    Public Property BaseImponible2 As Integer
-    Public Property BaseImponible3 As Integer
+    Public Property BaseImponible1 As Decimal
+    Public Property BaseImponible2 As Decimal
+    Public Property BaseImponible3 As Decimal
     Public Property CuotaIVA1 As Decimal?
     Public Property CuotaIVA2 As Decimal?
     Public Property CuotaIVA3 As Decimal?
@@ -19,7 +19,6 @@ Partial Public Class facturasrecibidas
     Public Property PorcentajeIVA1 As Double?
     Public Property PorcentajeIVA2 As Double?
     Public Property PorcentajeIVA3 As Double?
-    Public Property RefrescaExtensiones As String
     Public Property TotalBaseImponible As Decimal
     Public Property TotalFactura As Decimal
     Public Property TotalIVA As Decimal

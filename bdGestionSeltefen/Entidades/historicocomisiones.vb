@@ -21,4 +21,5 @@ Partial Public Class historicocomisiones
     Public Property ReferenciaHP As String
     Public Property idLiquidacionAgente As Integer?
     <ForeignKey("idPolizaAgrario")> Public Overridable Property polizasagrario As polizasagrario
+    <ForeignKey("idCodigoAgente")> Public Overridable Property agentes As agentes
 End Class

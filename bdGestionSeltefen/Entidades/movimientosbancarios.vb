@@ -13,4 +13,5 @@ Partial Public Class movimientosbancarios
     Public Property ReferenciaBanco As String
     Public Property idExtracto As Integer?
     <ForeignKey("idExtracto")> Public Overridable Property extractosbancarios As extractosbancarios
+    <ForeignKey("idConciliacion")> Public Overridable Property conciliacionesbancarias As conciliacionesbancarias
 End Class

@@ -7,4 +7,6 @@ Partial Public Class procesos
     Public Property Descripcion As String
     <ForeignKey("idGrupo")> Public Overridable Property enumeraciones As enumeraciones
     <ForeignKey("idFichero")> Public Overridable Property ficheros As ficheros
+    Public Property idPermiso As Integer?
+    <ForeignKey("idPermiso")> Public Overridable Property permisos As permisos
 End Class

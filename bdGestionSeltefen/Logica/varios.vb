@@ -61,3 +61,37 @@ Partial Public Class entidades
         End Get
     End Property
 End Class
+
+Partial Public Class procesos
+    ' The current user's rights on the process's permission (all granted when it has none).
+    <NotMapped> Public ReadOnly Property Permiso As tsWPF.Permisos
+        Get
+            If Not idPermiso.HasValue Then Return New tsWPF.Permisos With {.Consultar = True, .Nuevos = True, .Modificar = True, .Eliminar = True, .Impresion = True, .Otros = True}
+            Using bd = gestionseltefenEntities.NuevoContexto()
+                Return Utilidades.ObtienePermisos(bd, idPermiso.Value.ToString(), If(Utilidades.dsc Is Nothing, 0, Utilidades.dsc.idUsuario))
+            End Using
+        End Get
+    End Property
+End Class
+
+Partial Public Class facturasrecibidas
+    ' Recomputes the VAT quotas and totals from the three taxable bases and their rates, and the IRPF withholding.
+    Public Sub RefrescaExtensiones()
+        CuotaIVA1 = Math.Round(BaseImponible1 * CDec(PorcentajeIVA1.GetValueOrDefault()) / 100D, 2)
+        CuotaIVA2 = Math.Round(BaseImponible2 * CDec(PorcentajeIVA2.GetValueOrDefault()) / 100D, 2)
+        CuotaIVA3 = Math.Round(BaseImponible3 * CDec(PorcentajeIVA3.GetValueOrDefault()) / 100D, 2)
+        TotalBaseImponible = BaseImponible1 + BaseImponible2 + BaseImponible3
+        TotalIVA = CuotaIVA1.Value + CuotaIVA2.Value + CuotaIVA3.Value
+        IRPF = Math.Round(TotalBaseImponible * PorcentajeIRPF / 100D, 2)
+        TotalFactura = TotalBaseImponible + TotalIVA - IRPF
+        ImportePendiente = TotalFactura - ImportePagado
+    End Sub
+End Class
+
+Partial Public Class detallesfacturasrecibidas
+    Public Sub RefrescaImporte()
+        Importe = Math.Round(Cantidad * Precio, 2)
+        ImporteIva = Math.Round(Importe * CDec(PorcentajeIVA) / 100D, 2)
+        ImporteIvaIncluido = Importe + ImporteIva
+    End Sub
+End Class

@@ -2,6 +2,9 @@
 -- view entity; each is dropped here and replaced by its view, computed from the tables the program writes.
 -- vx_* are helpers of this file only (no entity set); vx_booleanos gives computed flags the TINYINT(1) type read as Boolean.
 
+-- Literals and computed text take the tables' utf8mb4, which the client library can read (not utf8mb3).
+SET NAMES utf8mb4;
+
 CREATE TABLE IF NOT EXISTS vx_booleanos (Valor TINYINT(1) NOT NULL PRIMARY KEY);
 INSERT IGNORE INTO vx_booleanos (Valor) VALUES (0), (1);
 
@@ -26,7 +29,7 @@ FROM (SELECT tp.idPoliza, t.idEntidad, t.RazonSocial, t.Nombre, t.Apellidos, t.C
       JOIN entidades t ON t.idEntidad = ep.idEntidad) x;
 
 CREATE OR REPLACE VIEW vx_direcciones AS
-SELECT d.idDireccion, d.Direccion, d.CodigoPostal, m.Nombre AS Poblacion, pr.CodigoProvincia, pr.Nombre AS Provincia
+SELECT d.idDireccion, d.Direccion, d.CodigoPostal, m.Nombre AS Poblacion, CONVERT(pr.CodigoProvincia USING utf8mb4) AS CodigoProvincia, pr.Nombre AS Provincia
 FROM direcciones d
 LEFT JOIN municipios m ON m.CodigoMunicipio = d.CodigoMunicipio
 LEFT JOIN provincias pr ON pr.CodigoProvincia = COALESCE(NULLIF(d.CodigoProvincia, ''), m.CodigoProvincia);

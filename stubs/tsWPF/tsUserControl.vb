@@ -15,11 +15,6 @@ Namespace tsWPF
     Public Class tsUserControl
         Inherits UserControl
 
-        ' Lets screens of a program that has its own class Comun still write Comun.EstadosAplicacion.
-        Public Class Comun
-            Inherits Global.tsWPF.Comun
-        End Class
-
         Public Delegate Sub ErrorNoControlado(Aplicacion As tsUserControl, ex As Exception)
 
         Public Event Enlazar(Celda As EditGridCellData, Defecto As Boolean)

@@ -57,7 +57,7 @@ Namespace tsWPF
             Content = dp
         End Sub
 
-        Friend Sub MuestraEstado(e As tsUserControl.Comun.EstadosAplicacion)
+        Friend Sub MuestraEstado(e As Comun.EstadosAplicacion)
             siEstado.Content = e.ToString
         End Sub
 

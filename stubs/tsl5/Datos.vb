@@ -17,7 +17,7 @@ Namespace tsl5.Datos
     Public Class DatosSesionCliente
         Public Property idUsuario As Integer
         Public Property idGrupoMenu As Integer
-        Public Property idGruboBD As Integer?
+        Public Property idGruboBD As Integer
         Public Property IdSesion As Integer
     End Class
 End Namespace

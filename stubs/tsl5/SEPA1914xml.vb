@@ -68,8 +68,9 @@ Namespace tsl5.SEPA1914xml.Utilidades
                 New XElement(ns + "Nm", XmlSEPA.Texto(r.NombreTitularDomiciliacion, 70)),
                 If(String.IsNullOrWhiteSpace(r.IdentificacionTitularDomiciliacion), Nothing,
                    XmlSEPA.Identificacion(ns, r.TITitularDomiciliacion, r.IdentificacionTitularDomiciliacion, r.IdentificacionTitularDomiciliacionEmisorCodigo))))
+            Dim referencia = XmlSEPA.Texto(r.CodigoReferencia, 35)
             Return New XElement(ns + "DrctDbtTxInf",
-                New XElement(ns + "PmtId", New XElement(ns + "EndToEndId", XmlSEPA.Texto(r.CodigoReferencia, 35))),
+                New XElement(ns + "PmtId", New XElement(ns + "EndToEndId", If(referencia = "", "NOTPROVIDED", referencia))),
                 New XElement(ns + "InstdAmt", New XAttribute("Ccy", "EUR"), XmlSEPA.Importe(r.Importe)),
                 New XElement(ns + "DrctDbtTx", New XElement(ns + "MndtRltdInf",
                     New XElement(ns + "MndtId", XmlSEPA.Texto(r.CodigoReferenciaMandato, 35)),

@@ -10,9 +10,10 @@ Namespace tsl5.bbdd
             Return ConsultaEscalar(Of Date)(bd, "SELECT NOW()")
         End Function
 
-        ' The client's IP as the server sees it: the host part of USER() ("usuario@host").
+        ' The client's IP as the server sees it: the host part of USER() ("usuario@host"), converted to utf8mb4 because
+        ' MariaDB labels USER() utf8mb3, which MySql.Data 6.9 cannot read.
         Public Function ObtieneIPMysql(bd As Object) As String
-            Dim u As String = ConsultaEscalar(Of String)(bd, "SELECT USER()")
+            Dim u As String = ConsultaEscalar(Of String)(bd, "SELECT CONVERT(USER() USING utf8mb4)")
             If u Is Nothing Then Return ""
             Dim i = u.LastIndexOf("@"c)
             Return If(i >= 0, u.Substring(i + 1), u)
@@ -22,19 +23,16 @@ Namespace tsl5.bbdd
         ' or Database.SqlQuery on a DbContext, found by reflection so that either Entity Framework serves.
         Private Function ConsultaEscalar(Of T)(bd As Object, sql As String) As T
             If bd Is Nothing Then Throw New ArgumentNullException(NameOf(bd))
-            Dim ctx As Object = bd
-            Dim pOc = ctx.GetType().GetProperty("ObjectContext")
-            If pOc IsNot Nothing AndAlso ctx.GetType().GetMethod("ExecuteStoreQuery") Is Nothing Then ctx = pOc.GetValue(ctx)
-            Dim m = ctx.GetType().GetMethods(BindingFlags.Public Or BindingFlags.Instance).FirstOrDefault(
+            Dim m = bd.GetType().GetMethods(BindingFlags.Public Or BindingFlags.Instance).FirstOrDefault(
                 Function(x) x.Name = "ExecuteStoreQuery" AndAlso x.IsGenericMethodDefinition AndAlso x.GetParameters().Length = 2 AndAlso
                     x.GetParameters()(0).ParameterType Is GetType(String) AndAlso x.GetParameters()(1).ParameterType Is GetType(Object()))
             Dim resultado As IEnumerable
             If m IsNot Nothing Then
-                resultado = DirectCast(m.MakeGenericMethod(GetType(T)).Invoke(ctx, New Object() {sql, New Object() {}}), IEnumerable)
+                resultado = DirectCast(m.MakeGenericMethod(GetType(T)).Invoke(bd, New Object() {sql, New Object() {}}), IEnumerable)
             Else
-                Dim pDb = ctx.GetType().GetProperty("Database")
+                Dim pDb = bd.GetType().GetProperty("Database")
                 If pDb Is Nothing Then Throw New ArgumentException("El contexto no admite consultas directas al servidor", NameOf(bd))
-                Dim db = pDb.GetValue(ctx)
+                Dim db = pDb.GetValue(bd)
                 Dim q = db.GetType().GetMethods().First(Function(x) x.Name = "SqlQuery" AndAlso Not x.IsGenericMethod AndAlso x.GetParameters().Length = 3)
                 resultado = DirectCast(q.Invoke(db, New Object() {GetType(T), sql, New Object() {}}), IEnumerable)
             End If

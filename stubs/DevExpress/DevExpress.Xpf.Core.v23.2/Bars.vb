@@ -71,8 +71,10 @@ Namespace DevExpress.Xpf.Bars
         End Property
     End Class
 
+    <ContentProperty("ItemLinks")>
     Public Class BarSubItem
         Inherits BarItem
+        Public ReadOnly Property ItemLinks As New ObservableCollection(Of BarItemLink)
     End Class
 
     Public Class BarSplitButtonItem

@@ -77,6 +77,9 @@ Namespace DevExpress.Xpf.Docking
             Me.Manager = manager
         End Sub
         Public ReadOnly Property Manager As DockLayoutManager
+        Public Sub Activate(item As BaseLayoutItem)
+            item.Focus()
+        End Sub
     End Class
 
     <ContentProperty("LayoutRoot")>

@@ -245,13 +245,13 @@ Namespace DevExpress.Xpf.Editors
 
     Public Class TextEdit
         Inherits TextEditBase
+        Public ReadOnly Property Buttons As New ButtonInfoCollection
     End Class
 
     <ContentProperty("Buttons")>
     Public Class ButtonEdit
         Inherits TextEdit
         Public Event DefaultButtonClick As RoutedEventHandler
-        Public ReadOnly Property Buttons As New ButtonInfoCollection
         Public Property AllowDefaultButton As Boolean = True
         Public Property ClipboardCopyMode As ClipboardMode
         Public Property IsEditable As Boolean = True
@@ -314,6 +314,7 @@ Namespace DevExpress.Xpf.Editors
         Public Property FilterCondition As FilterCondition
     End Class
 
+    <ContentProperty("Items")>
     Public Class ComboBoxEdit
         Inherits LookUpEditBase
     End Class

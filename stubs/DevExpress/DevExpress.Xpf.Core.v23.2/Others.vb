@@ -75,6 +75,8 @@ Namespace DevExpress.Xpf.Accordion
     Public Class AccordionItem
         Inherits HeaderedItemsControl
         Public Property IsExpanded As Boolean
+        Public Property Command As System.Windows.Input.ICommand
+        Public Property CommandParameter As Object
     End Class
     Public Class AccordionCustomItemFilterEventArgs
         Inherits EventArgs

@@ -287,6 +287,7 @@ Namespace DevExpress.Xpf.Grid
         Public Property SortOrder As ColumnSortOrder
         Public Property HeaderToolTip As Object
         Public Property HorizontalHeaderContentAlignment As HorizontalAlignment
+        Public Property HorizontalContentAlignment As HorizontalAlignment
         Public Property ShowInColumnChooser As Boolean = True
         Public Property IsSmart As Boolean
         Public Property UnboundType As UnboundColumnType
@@ -490,6 +491,15 @@ Namespace DevExpress.Xpf.Grid
         Public Shared ReadOnly FocusedRowHandleProperty As DependencyProperty = R("FocusedRowHandle", GetType(Integer), GetType(DataViewBase), DataControlBase.InvalidRowHandle, True)
         Public Shared ReadOnly AllowEditingProperty As DependencyProperty = R("AllowEditing", GetType(Boolean), GetType(DataViewBase), True)
         Public Shared ReadOnly SearchStringProperty As DependencyProperty = R("SearchString", GetType(String), GetType(DataViewBase), twoWay:=True)
+        Public Shared ReadOnly FindFilterTextProperty As DependencyProperty = R("FindFilterText", GetType(String), GetType(DataViewBase))
+        Public Property FindFilterText As String
+            Get
+                Return GetValue(FindFilterTextProperty)
+            End Get
+            Set(value As String)
+                SetValue(FindFilterTextProperty, value)
+            End Set
+        End Property
         Public Event FocusedRowChanged As FocusedRowChangedEventHandler
         Public Event ShowingEditor As ShowingEditorEventHandler
         Friend ReadOnly PendingColumns As New GridColumnCollection
@@ -602,6 +612,18 @@ Namespace DevExpress.Xpf.Grid
         Public Property NewItemRowPosition As NewItemRowPosition
         Public Property ShowAutoFilterRow As Boolean
         Public Property FixedLineWidth As Double
+        Public Shared ReadOnly FixedLineColorProperty As DependencyProperty = R("FixedLineColor", GetType(Brush), GetType(TableView))
+        Public Property FixedLineColor As Brush
+            Get
+                Return GetValue(FixedLineColorProperty)
+            End Get
+            Set(value As Brush)
+                SetValue(FixedLineColorProperty, value)
+            End Set
+        End Property
+        Public Property ColumnWidthMode As Object
+        Public Property AutoGenerateColumns As AutoGenerateColumnsMode
+        Public Property PanelBorderThickness As Thickness
         Public Property ShowVerticalContentSplitter As Boolean
         Public Property ShowHorizontalContentSplitter As Boolean
         Public Property ShowTotalSummaryInFixedColumns As Boolean

@@ -38,6 +38,7 @@ Namespace DevExpress.Xpf.LayoutControl
         Public Property TabHeaderPosition As Dock = Dock.Top
         Public Property GroupBoxDisplayMode As GroupBoxDisplayMode
         Public Property Padding As Thickness
+        Public Property VerticalContentAlignment As VerticalAlignment
     End Class
 
     Public Enum ScrollBars
