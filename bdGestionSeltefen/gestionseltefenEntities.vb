@@ -131,6 +131,7 @@ Partial Public Class gestionseltefenEntities
         Next
         mb.Types().Configure(Sub(c) c.ToTable(c.ClrType.Name))
         mb.Properties(Of Decimal)().Configure(Sub(c) c.HasPrecision(18, 4))
+        mb.Properties(Of String)().Configure(Sub(c) c.IsUnicode(False)) ' varchar in the database character set, not nvarchar (utf8mb3)
         Return mb.Build(cn)
     End Function
 

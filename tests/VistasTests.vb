@@ -229,7 +229,7 @@ Public Class VistasTests
             For Each p In {"AP.CONTABILIDAD", "AP.SEG-GENERALES", "AP.ADMINISTRATIVOS", "SUPERUSUARIO"}
                 Assert.True(bd.permisos.Any(Function(x) x.Codigo = p AndAlso x.activo), p)
             Next
-            Assert.False(bd.usuarios.Any(Function(u) u.SHA1Passwd IsNot Nothing AndAlso u.SHA1Passwd <> ""))
+            Assert.DoesNotMatch("(?i)INSERT\s+INTO\s+`?usuarios`?[\s(]", gestionseltefenEntities.LeeScript("datos.sql"))
             Dim hijos = bd.menus.Where(Function(m) m.idMenuPadre.HasValue AndAlso m.MostrarEnPanel).ToList
             Assert.True(hijos.Count >= 100)
             For Each m In hijos

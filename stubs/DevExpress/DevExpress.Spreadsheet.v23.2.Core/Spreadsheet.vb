@@ -280,6 +280,9 @@ Namespace DevExpress.Spreadsheet
                 Return New CellRange(sh.ws.Row(Integer.Parse(heading)).AsRange())
             End Get
         End Property
+        Public Sub Insert(index As Integer)
+            sh.ws.Row(index + 1).InsertRowsAbove(1)
+        End Sub
     End Class
 
     Public Class ColumnCollection
@@ -485,6 +488,7 @@ Namespace DevExpress.Spreadsheet
         End Sub
     End Class
 
+    ' One edge of a range: Top/Bottom/Left/Right of the range's outer cells.
     Public Class Border
         Private ReadOnly o As CellRange, side As String
         Friend Sub New(o As CellRange, side As String)
@@ -493,20 +497,43 @@ Namespace DevExpress.Spreadsheet
         Friend Shared Function Map(s As BorderLineStyle) As XLBorderStyleValues
             Return CType([Enum].Parse(GetType(XLBorderStyleValues), s.ToString()), XLBorderStyleValues)
         End Function
+        Private Function Edge() As IXLBorder
+            Select Case side
+                Case "Top" : Return o.R.FirstRow().Style.Border
+                Case "Bottom" : Return o.R.LastRow().Style.Border
+                Case "Left" : Return o.R.FirstColumn().Style.Border
+                Case Else : Return o.R.LastColumn().Style.Border
+            End Select
+        End Function
         Public Property LineStyle As BorderLineStyle
             Get
-                Return CType([Enum].Parse(GetType(BorderLineStyle), CallByName(o.R.FirstCell().Style.Border, side & "Border", CallType.Get).ToString()), BorderLineStyle)
+                Dim b = o.R.FirstCell().Style.Border
+                Dim v = If(side = "Top", b.TopBorder, If(side = "Bottom", b.BottomBorder, If(side = "Left", b.LeftBorder, b.RightBorder)))
+                Return CType([Enum].Parse(GetType(BorderLineStyle), v.ToString()), BorderLineStyle)
             End Get
             Set(value As BorderLineStyle)
-                CallByName(o.R.Style.Border, "Outside" & side & "Border", CallType.Let, Map(value))
+                Dim b = Edge()
+                Select Case side
+                    Case "Top" : b.TopBorder = Map(value)
+                    Case "Bottom" : b.BottomBorder = Map(value)
+                    Case "Left" : b.LeftBorder = Map(value)
+                    Case Else : b.RightBorder = Map(value)
+                End Select
             End Set
         End Property
         Public Property Color As Color
             Get
-                Return CType(CallByName(o.R.FirstCell().Style.Border, side & "BorderColor", CallType.Get), XLColor).Color
+                Dim b = o.R.FirstCell().Style.Border
+                Return If(side = "Top", b.TopBorderColor, If(side = "Bottom", b.BottomBorderColor, If(side = "Left", b.LeftBorderColor, b.RightBorderColor))).Color
             End Get
             Set(value As Color)
-                CallByName(o.R.Style.Border, "Outside" & side & "BorderColor", CallType.Let, XLColor.FromColor(value))
+                Dim b = Edge(), c = XLColor.FromColor(value)
+                Select Case side
+                    Case "Top" : b.TopBorderColor = c
+                    Case "Bottom" : b.BottomBorderColor = c
+                    Case "Left" : b.LeftBorderColor = c
+                    Case Else : b.RightBorderColor = c
+                End Select
             End Set
         End Property
     End Class

@@ -58,6 +58,20 @@ Namespace DevExpress.Xpf.Docking
     Public Class LayoutGroup
         Inherits BaseLayoutItem
         Public ReadOnly Property Items As New ObservableCollection(Of BaseLayoutItem)
+        Public Sub New()
+            AddHandler Items.CollectionChanged, Sub(s, e)
+                                                    If e.OldItems IsNot Nothing Then
+                                                        For Each i In e.OldItems
+                                                            RemoveLogicalChild(i)
+                                                        Next
+                                                    End If
+                                                    If e.NewItems IsNot Nothing Then
+                                                        For Each i In e.NewItems
+                                                            AddLogicalChild(i)
+                                                        Next
+                                                    End If
+                                                End Sub
+        End Sub
         Public Property Orientation As Orientation
         Public Property DestroyOnClosingChildren As Boolean = True
         Public Sub Add(item As BaseLayoutItem)
@@ -80,6 +94,11 @@ Namespace DevExpress.Xpf.Docking
         Public Sub Activate(item As BaseLayoutItem)
             item.Focus()
         End Sub
+        Public Function RemovePanel(panel As BaseLayoutItem) As Boolean
+            Dim g = TryCast(LogicalTreeHelper.GetParent(panel), LayoutGroup)
+            If g Is Nothing Then Return False
+            Return g.Items.Remove(panel)
+        End Function
     End Class
 
     <ContentProperty("LayoutRoot")>
