@@ -44,7 +44,7 @@ Partial Public Class FuncionesDinamicas
         ' gets False.
         If Aplicacion.GetType Is GetType(ucRecibo) Or Aplicacion.GetType Is GetType(ucPolizaSG) Then
             Dim bd As gestionseltefenEntities = gestionseltefenEntities.NuevoContexto(False, False, True, Nothing, True, Nothing)
-            Dim permisos As Permisos = Utilidades.ObtienePermisos(bd, "SUPERUSUARIO", Utilidades.dsc.idUsuario)
+            Dim permisos As tsWPF.Permisos = Utilidades.ObtienePermisos(bd, "SUPERUSUARIO", Utilidades.dsc.idUsuario)
             ' The user is asked only if their SUPERUSUARIO permission has Otros set. A No answer
             ' also returns False.
             If permisos.Otros Then

@@ -13,7 +13,7 @@ Public Class Informes
 
             ' OverwriteChanges makes the query refresh an already tracked template, so edits saved
             ' since the context first loaded it are used.
-            bd.plantillas.MergeOption = System.Data.Objects.MergeOption.OverwriteChanges
+            bd.plantillas.MergeOption = MergeOption.OverwriteChanges
             ' First throws when no template has this id. The outer Catch shows that message to the
             ' user.
             Dim ms As plantillas = bd.plantillas.First(Function(x) x.idPlantilla = idPlantilla)
@@ -56,7 +56,7 @@ Public Class Informes
             If idPlantilla = 0 Then Throw New Exception("Seleccione primero la plantilla a imprimir")
             Dim xr As New DevExpress.XtraReports.UI.XtraReport
 
-            bd.plantillas.MergeOption = System.Data.Objects.MergeOption.OverwriteChanges
+            bd.plantillas.MergeOption = MergeOption.OverwriteChanges
             Dim ms As plantillas = bd.plantillas.First(Function(x) x.idPlantilla = idPlantilla)
             Dim s As String = Encoding.UTF8.GetString(ms.ficheros.Fichero)
             Using sw As New IO.StreamWriter(New IO.MemoryStream())

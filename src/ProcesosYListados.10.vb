@@ -92,7 +92,7 @@ Partial Public Class ProcesosYListados
                 ' the title.
                 wb.Worksheets(0).Rows.Insert(0)
                 wb.Worksheets(0).Range("A1:F1").Merge()
-                wb.Worksheets(0).Cells("A1").FillColor = Drawing.Color.LightGreen
+                wb.Worksheets(0).Cells("A1").FillColor = System.Drawing.Color.LightGreen
                 ' AddDays(-1) undoes the exclusive bound so that the title shows the day the user
                 ' picked.
                 wb.Worksheets(0).Cells("A1").Value = "Producción por agentes del " & InicioMes.Value.ToString("dd/MM/yyyy") & " al " & FinMes.Value.AddDays(-1).ToString("dd/MM/yyyy") & " Compañía: " & CiaSeleccionada

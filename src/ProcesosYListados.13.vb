@@ -44,7 +44,7 @@ Partial Public Class ProcesosYListados
                 ' First throws if no enumeration has this code; the Catch below reports it.
                 Dim ePendRecibo = gc.enumeraciones.First(Function(x) x.Codigo = "CABA.SUPL").idEnumeracion
 
-                Dim rutaFicheroTmp = Utilidades.ObtieneFicheroNoExistente(RutaTemporal, $"RecibosUltRecBajSUPL-{dxwdlgFechas.FechaInicial.Value.Year.ToString()}", "xlsx")
+                Dim rutaFicheroTmp = tsl5.Utilidades.ObtieneFicheroNoExistente(RutaTemporal, $"RecibosUltRecBajSUPL-{dxwdlgFechas.FechaInicial.Value.Year.ToString()}", "xlsx")
                 ' Policies are loaded with the receipts because the loop reads each receipt's
                 ' policy number and company.
                 Dim Recibos = gc.recibos.Include("polizassg") _
@@ -101,7 +101,7 @@ Partial Public Class ProcesosYListados
 
             Dim ePendRecibo = gc.enumeraciones.First(Function(x) x.Codigo = "CABA.SUPL").idEnumeracion
 
-            Dim rutaFicheroTmp = Utilidades.ObtieneFicheroNoExistente(RutaTemporal, "PolizasUltRecBajSUPL", "xlsx")
+            Dim rutaFicheroTmp = tsl5.Utilidades.ObtieneFicheroNoExistente(RutaTemporal, "PolizasUltRecBajSUPL", "xlsx")
             Dim lBajas = gc.vf_polizasextendidas.ToList.GroupBy(Function(x) x.CiaNumeroPoliza).Where(Function(x) x.Key = gc.vf_polizasextendidas.First(Function(y) y.NumeroSuplemento = x.Max(Function(z) z.NumeroSuplemento)).CiaNumeroPoliza).Select(Function(x) x.OrderByDescending(Function(y) y.NumeroSuplemento).First).ToList
 
             If lBajas.Count > 0 Then

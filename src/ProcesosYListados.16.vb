@@ -48,7 +48,7 @@ Partial Public Class ProcesosYListados
                     ' reading data leaves no partial file.
                     Dim liste = (From cns In cnsr Select (New ReciboPowerBI(cns))).ToList
 
-                    Utilidades.Varias.IEnumerableAExcel(liste, dlgSave.FileName)
+                    tsWPF.Utilidades.Varias.IEnumerableAExcel(liste, dlgSave.FileName)
 
                     DevExpress.Xpf.Core.DXSplashScreen.Close()
 
@@ -155,7 +155,7 @@ Partial Public Class ProcesosYListados
                                 .DocumentosPendientesComprobar = li.DocumentosPendientesComprobar
             }).ToList
 
-                Utilidades.Varias.IEnumerableAExcel(lista, dlgSave.FileName)
+                tsWPF.Utilidades.Varias.IEnumerableAExcel(lista, dlgSave.FileName)
 
                 DevExpress.Xpf.Core.DXSplashScreen.Close()
 

@@ -76,7 +76,7 @@ Public Class ucActAseguradosDesdeExcel
     End Function
     Public Overrides Function ObtienePermisos() As tsWPF.Permisos
 
-        Dim Permisos As Permisos = Utilidades.ObtienePermisos(bd, "AP.SEG-GENERALES", Utilidades.dsc.idUsuario)
+        Dim Permisos As tsWPF.Permisos = Utilidades.ObtienePermisos(bd, "AP.SEG-GENERALES", Utilidades.dsc.idUsuario)
         ' This screen only updates existing clients, so delete and new permissions are withdrawn.
         Permisos.Eliminar = False
         Permisos.Nuevos = False

@@ -366,7 +366,7 @@ Public Class ucAgente
                 ' with the program associated with its extension. Failures are silently ignored.
                 NombreFichero = tsl5.Utilidades.ObtieneDirectorioAleatorio("gestionseltefen") + "\" + ex.ficheros.NombreFichero
                 tsl5.Utilidades.ByteArrayAFichero(ex.ficheros.Fichero, NombreFichero, True)
-                Diagnostics.Process.Start(NombreFichero)
+                System.Diagnostics.Process.Start(NombreFichero)
             End If
         Catch ex As Exception
         End Try

@@ -98,7 +98,7 @@ Public Class ucAmortizacionesRecibos
 
     Public Overrides Function ObtienePermisos() As tsWPF.Permisos
 
-        Dim p As Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", dsc.idUsuario)
+        Dim p As tsWPF.Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", dsc.idUsuario)
 
         ' Deleting and creating are turned off, so this screen only lists and opens records.
         p.Eliminar = False

@@ -94,7 +94,7 @@ Public Class ucCambioContrasenna
     End Function
 
     Public Overrides Function ObtienePermisos() As tsWPF.Permisos
-        Dim permUsuario As New Permisos
+        Dim permUsuario As New tsWPF.Permisos
         permUsuario.Consultar = True
         permUsuario.Nuevos = False
         permUsuario.Eliminar = False

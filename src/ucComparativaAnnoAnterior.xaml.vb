@@ -99,7 +99,7 @@ Public Class ucComparativaAnnoAnterior
     'Vuelta a exceptuar el permiso de modificar que se justificó siendo responsable en la anterior versión
     Public Overrides Function ObtienePermisos() As tsWPF.Permisos
 
-        Dim P As Permisos = Utilidades.ObtienePermisos(bd, "AP.SEG-GENERALES", dsc.idUsuario)
+        Dim P As tsWPF.Permisos = Utilidades.ObtienePermisos(bd, "AP.SEG-GENERALES", dsc.idUsuario)
         ' This screen is a read-only listing, so modify and delete are turned off whatever the
         ' user's profile grants.
         P.Modificar = False

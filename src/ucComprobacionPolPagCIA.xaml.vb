@@ -59,7 +59,7 @@ Public Class ucComprobacionPolPagCIA
     Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         ' Permissions come from the AP.CONTABILIDAD entry; the edit, delete and new flags are then
         ' cleared so the list stays read-only whatever the user holds.
-        Dim ps As Permisos = Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", Utilidades.dsc.idUsuario)
+        Dim ps As tsWPF.Permisos = Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", Utilidades.dsc.idUsuario)
         ps.Modificar = False
         ps.Eliminar = False
         ps.Nuevos = False

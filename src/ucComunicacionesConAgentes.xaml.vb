@@ -300,7 +300,7 @@ Public Class ucComunicacionesConAgentes
     Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         ' This screen only selects rows and sends mail, so modify, delete and new are always
         ' switched off, whatever the role grants.
-        Dim p As Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.ADMINISTRATIVOS", dsc.idUsuario)
+        Dim p As tsWPF.Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.ADMINISTRATIVOS", dsc.idUsuario)
         p.Modificar = False
         p.Eliminar = False
         p.Nuevos = False

@@ -79,7 +79,7 @@ Partial Public Class ucDevolucionesACias
     End Function
 
     Public Overrides Function ObtienePermisos() As tsWPF.Permisos
-        Dim p As Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", dsc.idUsuario)
+        Dim p As tsWPF.Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", dsc.idUsuario)
         ' This screen never creates or deletes records, whatever the general accounting
         ' permissions allow.
         p.Eliminar = False

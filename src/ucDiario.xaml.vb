@@ -130,7 +130,7 @@ Public Class ucDiario
 	End Function
 
 
-	Public Overrides Function ObtienePermisos() As Permisos
+	Public Overrides Function ObtienePermisos() As tsWPF.Permisos
 		Dim rr = Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", Utilidades.dsc.idUsuario)
 		Return rr
 	End Function

@@ -75,7 +75,7 @@ Public Class ucDocumentosPolizasBaja
     End Function
 
     Public Overrides Function ObtienePermisos() As tsWPF.Permisos
-        Dim p As Permisos
+        Dim p As tsWPF.Permisos
 
         ' Permissions come from the "AP.SEG-GENERALES" key. Deleting and creating are always
         ' turned off here.
@@ -229,17 +229,17 @@ Public Class ucDocumentosPolizasBaja
         Try
             ' Only modified rows of the view entity set are handled. The set name is compared in
             ' lower case.
-            Dim ff As IEnumerable(Of Data.Objects.ObjectStateEntry) = bd.ObjectStateManager.GetObjectStateEntries(Data.EntityState.Modified).Where(Function(x) x.EntitySet.Name.ToLower = "vf_documentospolizassgextendidas")
+            Dim ff As IEnumerable(Of ObjectStateEntry) = bd.ObjectStateManager.GetObjectStateEntries(EntityState.Modified).Where(Function(x) x.EntitySet.Name.ToLower = "vf_documentospolizassgextendidas")
             Dim bd2 As gestionseltefenEntities = gestionseltefenEntities.NuevoContexto(True, False, True, Nothing, True, Nothing)
             bd2.Aplicacion = Me
 
-            For Each f As Data.Objects.ObjectStateEntry In ff
+            For Each f As ObjectStateEntry In ff
                 Dim fp As vf_documentospolizassgextendidas = CType(f.Entity, vf_documentospolizassgextendidas)
                 Dim docu As documentospolizassg
 
                 ' The view row is reset to Unchanged so bd no longer treats it as modified. Its
                 ' values are copied onto the documentospolizassg row loaded in bd2.
-                bd.ObjectStateManager.ChangeObjectState(fp, Data.EntityState.Unchanged)
+                bd.ObjectStateManager.ChangeObjectState(fp, EntityState.Unchanged)
 
 
                 docu = bd2.documentospolizassg.First(Function(x) x.idDocumento = fp.idDocumento)

@@ -231,7 +231,7 @@ Public Class ucDocumentosPolizasSG
 
     Public Overrides Function ObtienePermisos() As tsWPF.Permisos
 
-        Dim p As Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.SEG-GENERALES", bdGestionSeltefen.Utilidades.dsc.idUsuario)
+        Dim p As tsWPF.Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.SEG-GENERALES", bdGestionSeltefen.Utilidades.dsc.idUsuario)
         ' Deleting and creating are turned off here whatever the user's permissions allow.
         p.Eliminar = False
         p.Nuevos = False

@@ -660,7 +660,7 @@ Public Class ucEjercicioContable
     Private Sub EstableceEstiloGrupo(rg As DevExpress.Spreadsheet.CellRange)
         Dim f As DevExpress.Spreadsheet.Formatting = rg.BeginUpdateFormatting
         f.Font.Bold = True
-        f.Fill.BackgroundColor = Drawing.Color.LightCyan
+        f.Fill.BackgroundColor = System.Drawing.Color.LightCyan
         f.Borders.BottomBorder.LineStyle = DevExpress.Spreadsheet.BorderLineStyle.DashDot
         f.Borders.TopBorder.LineStyle = DevExpress.Spreadsheet.BorderLineStyle.DashDot
         f.Borders.LeftBorder.LineStyle = DevExpress.Spreadsheet.BorderLineStyle.DashDot

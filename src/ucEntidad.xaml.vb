@@ -695,7 +695,7 @@ Public Class ucEntidad
         Else
             ' Counts modified entries in the whole context, not only ra. DespuesGuardar reads this
             ' flag to decide whether to offer copying data to policies.
-            ActualizarDatos = (bd.ObjectStateManager.GetObjectStateEntries(System.Data.EntityState.Modified)).Count > 0
+            ActualizarDatos = (bd.ObjectStateManager.GetObjectStateEntries(EntityState.Modified)).Count > 0
         End If
     End Sub
 

@@ -60,7 +60,7 @@ Partial Public Class ucExcelConAgente
     End Function
 
     Public Overrides Function ObtienePermisos() As tsWPF.Permisos
-        Dim pp As Permisos
+        Dim pp As tsWPF.Permisos
         pp = Utilidades.ObtienePermisos(bd, "AP.SEG-GENERALES", Utilidades.dsc.idUsuario)
         ' This screen only generates files, so delete and new are switched off.
         pp.Eliminar = False

@@ -65,7 +65,7 @@ Public Class ucFacturacionRecibos
         Return bd
     End Function
     Public Overrides Function ObtienePermisos() As tsWPF.Permisos
-        Dim p As Permisos = Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", Utilidades.dsc.idUsuario)
+        Dim p As tsWPF.Permisos = Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", Utilidades.dsc.idUsuario)
         ' This screen only bills receipts. Deleting and creating records are disabled whatever the
         ' user's permissions.
         p.Eliminar = False

@@ -99,7 +99,7 @@ Public Class ucGeneraTransferenciaExtornos
 
     Public Overrides Function ObtienePermisos() As tsWPF.Permisos
 
-        Dim p As Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", dsc.idUsuario)
+        Dim p As tsWPF.Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", dsc.idUsuario)
 
 
         ' This screen never creates or deletes records, whatever the user's accounting permissions

@@ -121,7 +121,7 @@ Public Class ucImportacionRecibos
     End Function
 
     Public Overrides Function ObtienePermisos() As tsWPF.Permisos
-        Dim Pers As Permisos = Utilidades.ObtienePermisos(bdap, "AP.IMPORTACIONES", Utilidades.dsc.idUsuario)
+        Dim Pers As tsWPF.Permisos = Utilidades.ObtienePermisos(bdap, "AP.IMPORTACIONES", Utilidades.dsc.idUsuario)
         ' The screen is read-only for the base editing actions; receipts are incorporated through
         ' AntesGuardar instead.
         Pers.Modificar = False
@@ -288,11 +288,11 @@ Public Class ucImportacionRecibos
                         Dim listacomag As List(Of comisionesagentes) = bdinc.comisionesagentes.ToList
                         Dim lprecibo As List(Of enumeraciones) = bdinc.enumeraciones.Where(Function(x) x.gruposenumeraciones.Grupo = "DUR").ToList
                         If resp = MsgBoxResult.Yes Then
-                            recibos.GuardaRecibosEIAC(bdinc, rnewinc, recsanu, reactualizados, reparcialpagados, True, fics, listacom, listacomag, lprecibo)
+                            bdGestionSeltefen.recibos.GuardaRecibosEIAC(bdinc, rnewinc, recsanu, reactualizados, reparcialpagados, True, fics, listacom, listacomag, lprecibo)
                         Else
-                            recibos.GuardaRecibosEIAC(bdinc, rnewinc, recsanu, reactualizados, reparcialpagados, True, Nothing, listacom, listacomag, lprecibo)
+                            bdGestionSeltefen.recibos.GuardaRecibosEIAC(bdinc, rnewinc, recsanu, reactualizados, reparcialpagados, True, Nothing, listacom, listacomag, lprecibo)
                         End If
-                        recibos.GeneraEmailRecibosIncorporados(rnewinc, reanu, reincor, reactualizados, reparcialpagados)
+                        bdGestionSeltefen.recibos.GeneraEmailRecibosIncorporados(rnewinc, reanu, reincor, reactualizados, reparcialpagados)
                         DXMessageBox.Show("Se han incorporado " & rnewinc.Count.ToString & " recibos, y se han anulado " & reanu.Count.ToString & " recibos.", "Incorporación de recibos")
                         ' Clearing both the grid and rai makes a second save of the same rows show
                         ' the "Primero incorpore" message instead.
@@ -402,7 +402,7 @@ Public Class ucImportacionRecibos
 
             ' The fresh recsdup and recsanu lists are passed in here. Actions 3 and 4 and the save
             ' read them afterwards.
-            rai = recibos.ImportaRecibosFicsCias(bdinc, fics, criterioperiodo, True, False, False, recsdup, recsanu, Nothing)
+            rai = bdGestionSeltefen.recibos.ImportaRecibosFicsCias(bdinc, fics, criterioperiodo, True, False, False, recsdup, recsanu, Nothing)
             gc.ItemsSource = rai
             If rai.Count > 0 Then
                 ContenedorAplicacion.btGuardar.IsEnabled = True

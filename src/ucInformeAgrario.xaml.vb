@@ -118,7 +118,7 @@ Public Class ucInformeAgrario
     End Function
 
     Public Overrides Function ObtienePermisos() As tsWPF.Permisos
-        Dim p As Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.SEG-AGRARIOS", Utilidades.dsc.idUsuario)
+        Dim p As tsWPF.Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.SEG-AGRARIOS", Utilidades.dsc.idUsuario)
         ' This screen only generates reports, so deleting and creating records are always turned
         ' off whatever the stored permission says.
         p.Eliminar = False

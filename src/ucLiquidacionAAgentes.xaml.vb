@@ -69,7 +69,7 @@ Public Class ucLiquidacionAAgentes
 
 
     Public Overrides Function ObtienePermisos() As tsWPF.Permisos
-        Dim psz As Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", bdGestionSeltefen.Utilidades.dsc.idUsuario)
+        Dim psz As tsWPF.Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", bdGestionSeltefen.Utilidades.dsc.idUsuario)
         ' This screen neither deletes nor creates records directly; saving runs the settlement
         ' instead.
         psz.Eliminar = False

@@ -77,7 +77,7 @@ Public Class ucLiquidacionCompania
     End Function
 
     Public Overrides Function ObtienePermisos() As tsWPF.Permisos
-        Dim p As Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", bdGestionSeltefen.Utilidades.dsc.idUsuario)
+        Dim p As tsWPF.Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", bdGestionSeltefen.Utilidades.dsc.idUsuario)
         p.Eliminar = False
         p.Nuevos = False
         ' The pending-settlements listing is read-only regardless of the user's rights.

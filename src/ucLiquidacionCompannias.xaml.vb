@@ -108,7 +108,7 @@ Public Class ucLiquidacionCompannias
 
     Public Overrides Function ObtienePermisos() As tsWPF.Permisos
 
-        Dim permisosComputados As Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", bdGestionSeltefen.Utilidades.dsc.idUsuario)
+        Dim permisosComputados As tsWPF.Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", bdGestionSeltefen.Utilidades.dsc.idUsuario)
         ' These are cleared after the role lookup, so no user can edit or delete here.
         permisosComputados.Eliminar = False
         permisosComputados.Modificar = False

@@ -108,7 +108,7 @@ Public Class ucListadoPolAgrAgePlan
         Return bd
     End Function
     Public Overrides Function ObtienePermisos() As tsWPF.Permisos
-        Dim oPermiso As Permisos = Utilidades.ObtienePermisos(bd, "AP.SEG-AGRARIOS", Utilidades.dsc.idUsuario)
+        Dim oPermiso As tsWPF.Permisos = Utilidades.ObtienePermisos(bd, "AP.SEG-AGRARIOS", Utilidades.dsc.idUsuario)
         ' The screen only lists and reports, so delete and new are turned off whatever the stored
         ' permission says.
         oPermiso.Eliminar = False

@@ -30,7 +30,7 @@ Public Class ucMovimientoCaja
             _idMovimiento = Nothing
             ' First throws if the current user has no row in usuarios.
             mc.usuarios = (From x In bd.usuarios Where x.idUsuario = Utilidades.dsc.idUsuario).First
-            mc.FechaCreacion = AhoraMysql(bd)
+            mc.FechaCreacion = tsl5.bbdd.AhoraMysql(bd)
             mc.Fecha = mc.FechaCreacion
             ' The box is filled in only when exactly one box has no FechaBaja. With none or
             ' several, idCaja stays empty for the user to choose.
@@ -175,7 +175,7 @@ Public Class ucMovimientoCaja
                     ' An unset date is filled with server time, and FechaCreacion follows it. This
                     ' method does not save that change.
                     If mc.Fecha = Nothing Then
-                        mc.Fecha = AhoraMysql(bd)
+                        mc.Fecha = tsl5.bbdd.AhoraMysql(bd)
                         mc.FechaCreacion = mc.Fecha
                     End If
                     mcs.Add(mc)

@@ -57,7 +57,7 @@ Partial Public Class ucPolizaSG
 
     Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         ' Uses the context assigned in ObtieneBD, so that must have run first.
-        Dim permisosUsuario As Permisos = Utilidades.ObtienePermisos(bd, "AP.SEG-GENERALES", Utilidades.dsc.idUsuario)
+        Dim permisosUsuario As tsWPF.Permisos = Utilidades.ObtienePermisos(bd, "AP.SEG-GENERALES", Utilidades.dsc.idUsuario)
         ' Deletion is always denied, whatever the user's permissions say.
         permisosUsuario.Eliminar = False
         ' New records are allowed only when the user already has that right and the context id,

@@ -144,7 +144,7 @@ Partial Public Class ucPolizaSG
             If ra.recibos.Count > 0 AndAlso tsl5.Extensiones.StringExtensions.NothingAVacio(ra.NumeroPoliza) = "" Then
                 hs.Add("Almacenar-NumeroPolizaObligatorio", "No se puede eliminar el nº de póliza si ya tiene recibos")
             End If
-            If ra.entidadespolizas.Count(Function(x) x.EsTomador) > 1 Then
+            If ra.entidadespolizas.AsEnumerable.Count(Function(x) x.EsTomador) > 1 Then
                 hs.Add("Almacenar-EsTomadorErroneo", "La póliza debe contener un solo Tomador")
             Else
                 ' An invalid or foreign NIF only asks for confirmation. Answering No blocks the
@@ -163,11 +163,11 @@ Partial Public Class ucPolizaSG
 
             ' Counts payers among the non-policyholder links plus one for the policyholder flag.
             ' One insured payer plus TomadorEsPagadorTmp gives 2 and fails.
-            If ra.entidadespolizas.Count(Function(x) x.EsPagador AndAlso Not x.EsTomador) + If(ra.TomadorEsPagadorTmp, 1, 0) > 1 Then
+            If ra.entidadespolizas.AsEnumerable.Count(Function(x) x.EsPagador AndAlso Not x.EsTomador) + If(ra.TomadorEsPagadorTmp, 1, 0) > 1 Then
                 hs.Add("Almacenar-EspagadorErroneo", "Solo puede haber un asegurado que sea pagador")
             End If
 
-            If ra.entidadespolizas.Count(Function(x) x.EsConductorHabitual AndAlso Not x.EsTomador) + If(ra.TomadorEsConductorHabitualTmp, 1, 0) > 1 Then
+            If ra.entidadespolizas.AsEnumerable.Count(Function(x) x.EsConductorHabitual AndAlso Not x.EsTomador) + If(ra.TomadorEsConductorHabitualTmp, 1, 0) > 1 Then
                 hs.Add("Almacenar-EsConductorHabitualErroneo", "Solo puede haber un asegurado que sea conductor habitual")
             End If
 

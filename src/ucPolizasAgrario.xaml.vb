@@ -130,7 +130,7 @@ Partial Public Class ucPolizasAgrario
     End Function
 
     Public Overrides Function ObtienePermisos() As tsWPF.Permisos
-        Dim per As Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.SEG-AGRARIOS", bdGestionSeltefen.Utilidades.dsc.idUsuario)
+        Dim per As tsWPF.Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.SEG-AGRARIOS", bdGestionSeltefen.Utilidades.dsc.idUsuario)
         ' Deleting and creating are always disabled here, whatever AP.SEG-AGRARIOS grants.
         per.Eliminar = False
         per.Nuevos = False

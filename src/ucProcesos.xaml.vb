@@ -148,7 +148,7 @@ Public Class ucProcesos
     End Sub
 
     Private Sub ap_Enlazar(Celda As DevExpress.Xpf.Grid.EditGridCellData, Defecto As Boolean) Handles Me.Enlazar
-        Dim permisosModificacionAdministrador As Permisos = Utilidades.ObtienePermisos(bd, "AP.ADMINISTRADOR", Utilidades.dsc.idUsuario)
+        Dim permisosModificacionAdministrador As tsWPF.Permisos = Utilidades.ObtienePermisos(bd, "AP.ADMINISTRADOR", Utilidades.dsc.idUsuario)
 
         If permisosModificacionAdministrador.Modificar Then
             Dim idRegistro = CType(gcProcesos.CurrentItem, procesos).idProceso

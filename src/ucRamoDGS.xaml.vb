@@ -58,7 +58,7 @@ Public Class ucRamoDGS
 			Dim cIng = _idRamoDGS.Value
 			' First throws if no record has this key.
 			ra = bd.ramosdgs.First(Function(X) X.idRamoDGS = cIng)
-			Estado = Comun.EstadosAplicacion.Edición
+			Estado = Comun.EstadosAplicacion.Edicion
 		End If
 
 		Me.DataContext = ra
@@ -76,7 +76,7 @@ Public Class ucRamoDGS
 	End Function
 
 	Public Overrides Function ObtienePermisos() As tsWPF.Permisos
-		Dim p As Permisos
+		Dim p As tsWPF.Permisos
 
 		p = Utilidades.ObtienePermisos(bd, "AP.RAMOS", Utilidades.dsc.idUsuario)
 		' Adding and deleting stay off whatever the AP.RAMOS permission allows.

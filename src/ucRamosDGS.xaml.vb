@@ -78,7 +78,7 @@ Public Class ucRamosDGS
                 If TextoBusqueda <> "" Then
                     ' Each search term must match Descripcion or Clave, and all terms are
                     ' joined with "and".
-                    Dim WhereBusqueda As String = Utilidades.Varias.GeneraExpresionBusqueda(TextoBusqueda, , _CamposBusquedaAlfabeticos, , , "and")
+                    Dim WhereBusqueda As String = tsWPF.Utilidades.Varias.GeneraExpresionBusqueda(TextoBusqueda, , _CamposBusquedaAlfabeticos, , , "and")
                     Res = qram.Where(WhereBusqueda, Param).ToList
                 Else
                     Res = qram.ToList

@@ -74,7 +74,7 @@ Public Class ucRecalculaComisionAgentes
 
     Public Overrides Function ObtienePermisos() As tsWPF.Permisos
         ' Rows here are never created or deleted, only corrected or turned into adjustments.
-        Dim p As Permisos = Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", dsc.idUsuario)
+        Dim p As tsWPF.Permisos = Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", dsc.idUsuario)
         p.Eliminar = False
         p.Nuevos = False
         Return p

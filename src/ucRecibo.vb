@@ -17,7 +17,7 @@ Partial Public Class ucRecibo
 
     Public Overrides Function ObtienePermisos() As tsWPF.Permisos
 
-        Dim Permisos As Permisos
+        Dim Permisos As tsWPF.Permisos
         Permisos = Utilidades.ObtienePermisos(bd, "AP.SEG-GENERALES", Utilidades.dsc.idUsuario)
 
         ' This condition also appears in ap_EstadoCambiado. Both copies must list the same
@@ -209,7 +209,7 @@ Partial Public Class ucRecibo
 
                     Else
 
-                        Dim Permisos As Permisos
+                        Dim Permisos As tsWPF.Permisos
                         Permisos = Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", Utilidades.dsc.idUsuario)
 
                         ' A billed receipt always locks its amounts and type. The agent and the

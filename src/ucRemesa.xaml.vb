@@ -86,7 +86,7 @@ Public Class ucRemesa
     End Function
 
     Public Overrides Function ObtienePermisos() As tsWPF.Permisos
-        Dim pr As Permisos = Utilidades.ObtienePermisos(bd, "AP.ADMINISTRATIVOS", Utilidades.dsc.idUsuario)
+        Dim pr As tsWPF.Permisos = Utilidades.ObtienePermisos(bd, "AP.ADMINISTRATIVOS", Utilidades.dsc.idUsuario)
         ' Deleting and creating are switched off here whatever the AP.ADMINISTRATIVOS
         ' permissions allow.
         pr.Eliminar = False

@@ -67,7 +67,7 @@ Partial Public Class ucRemesaRecibos
         Return bd
     End Function
     Public Overrides Function ObtienePermisos() As tsWPF.Permisos
-        Dim p As Permisos
+        Dim p As tsWPF.Permisos
         p = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", bdGestionSeltefen.Utilidades.dsc.idUsuario)
         ' Accounting permissions apply, with deleting and creating disabled, because the only
         ' action here is the remittance run through save.
@@ -494,7 +494,7 @@ Partial Public Class ucRemesaRecibos
                 ContenedorAplicacion.IsEnabled = False
                 ' The background load runs off the UI thread on the shared context, with the
                 ' container disabled. Finally always re-enables it.
-                Await Threading.Tasks.Task.Run(Sub() Rec = ObtieneRecibos(bd, Background, FechaFin))
+                Await System.Threading.Tasks.Task.Run(Sub() Rec = ObtieneRecibos(bd, Background, FechaFin))
             Else
                 If DXSplashScreen.IsActive = False Then DXSplashScreen.Show(Of SplashScreenJalberen)()
                 DXSplashScreen.SetState("Buscando Recibos ...")

@@ -105,7 +105,7 @@ Public Class ucRemesas
 
 
     Public Overrides Function ObtienePermisos() As tsWPF.Permisos
-        Dim p As Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.ADMINISTRATIVOS", bdGestionSeltefen.Utilidades.dsc.idUsuario)
+        Dim p As tsWPF.Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.ADMINISTRATIVOS", bdGestionSeltefen.Utilidades.dsc.idUsuario)
         ' The permission set is forced to read-only to match SoloLectura.
         p.Eliminar = False
         p.Nuevos = False

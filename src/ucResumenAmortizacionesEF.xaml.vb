@@ -82,7 +82,7 @@ Public Class ucResumenAmortizacionesEF
     End Function
 
     Public Overrides Function ObtienePermisos() As tsWPF.Permisos
-        Dim p As Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", bdGestionSeltefen.Utilidades.dsc.idUsuario)
+        Dim p As tsWPF.Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", bdGestionSeltefen.Utilidades.dsc.idUsuario)
         ' Deleting and creating are turned off whatever the user's permissions allow.
         p.Eliminar = False
         p.Nuevos = False

@@ -271,7 +271,7 @@ Partial Public Class ucSiniestro
 
     Public Overrides Function ObtienePermisos() As tsWPF.Permisos
 
-        Dim PermisosObtenidos As Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.SINIESTROS-SG", bdGestionSeltefen.Utilidades.dsc.idUsuario)
+        Dim PermisosObtenidos As tsWPF.Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.SINIESTROS-SG", bdGestionSeltefen.Utilidades.dsc.idUsuario)
         Return PermisosObtenidos
 
     End Function

@@ -92,7 +92,7 @@ Public Class ucSiniestros
         Return bd
     End Function
     Public Overrides Function ObtienePermisos() As tsWPF.Permisos
-        Dim _Permisos As Permisos = Utilidades.ObtienePermisos(bd, "AP.SINIESTROS-SG", Utilidades.dsc.idUsuario)
+        Dim _Permisos As tsWPF.Permisos = Utilidades.ObtienePermisos(bd, "AP.SINIESTROS-SG", Utilidades.dsc.idUsuario)
         ' Deleting is disabled on this screen whatever the stored permissions grant.
         _Permisos.Eliminar = False
         Return _Permisos

@@ -103,7 +103,7 @@ Public Class ucSiniestrosEiac
 
     'Obtiene los permisos para esta opción del menú
     Public Overrides Function ObtienePermisos() As tsWPF.Permisos
-        Dim p As Permisos
+        Dim p As tsWPF.Permisos
 
 
         p = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.SINIESTROS-SG", bdGestionSeltefen.Utilidades.dsc.idUsuario)

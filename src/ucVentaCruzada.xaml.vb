@@ -279,7 +279,7 @@ Inicio:
 
                         ' Throws if no entidad has this CIF. That sends control to the retry loop.
                         dato.idEntidad = CCVC.First(Function(x) x.CIF = Poliza.CIFTomador).idEntidad
-                        dato.NumeroCorreosVentaCruzada = NCVC.Count(Function(x) x.idAplicacion = dato.idEntidad)
+                        dato.NumeroCorreosVentaCruzada = NCVC.AsEnumerable.Count(Function(x) x.idAplicacion = dato.idEntidad)
 
                         dato.Compañías = Compañias
                         If SubAgente IsNot Nothing Then
@@ -341,7 +341,7 @@ Inicio:
 
 
                         dato.idEntidad = CCVC.First(Function(x) x.CIF = Poliza.CIFTomador).idEntidad
-                        dato.NumeroCorreosVentaCruzada = NCVC.Count(Function(x) x.Destinatario = dato.Telefono1)
+                        dato.NumeroCorreosVentaCruzada = NCVC.AsEnumerable.Count(Function(x) x.Destinatario = dato.Telefono1)
 
                         dato.Compañías = Compañias
                         If SubAgente IsNot Nothing Then

@@ -1,8 +1,8 @@
 ' Stand-in for tsWPF (the maker's WPF framework): Rutinas, tag parsing of menu/parameter strings and type look-up by name.
 Namespace tsWPF
-    Public Class Rutinas
+    Public Module Rutinas
         ' The value of <Tag> in Texto: up to </Tag>, else up to the next "<" or Separador; "" when the tag is absent.
-        Public Shared Function Ttagi(Texto As String, Tag As String, Optional Separador As String = Nothing) As String
+        Public Function Ttagi(Texto As String, Tag As String, Optional Separador As String = Nothing) As String
             If String.IsNullOrEmpty(Texto) OrElse String.IsNullOrEmpty(Tag) Then Return ""
             Dim abre = "<" & Tag & ">"
             Dim i = Texto.IndexOf(abre, StringComparison.OrdinalIgnoreCase)
@@ -21,7 +21,7 @@ Namespace tsWPF
         End Function
 
         ' A type by full or simple name (case-insensitive) among the loaded assemblies, the entry assembly first.
-        Public Shared Function FindType(Nombre As String) As Type
+        Public Function FindType(Nombre As String) As Type
             If String.IsNullOrEmpty(Nombre) Then Return Nothing
             Dim t = Type.GetType(Nombre, False, True)
             If t IsNot Nothing Then Return t
@@ -39,5 +39,5 @@ Namespace tsWPF
             Next
             Return Nothing
         End Function
-    End Class
+    End Module
 End Namespace

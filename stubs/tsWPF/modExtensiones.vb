@@ -11,7 +11,7 @@ Namespace tsWPF
     Public Module modExtensiones
         ' Adds a column for each simple public property of Tipo that the grid has no column for yet.
         <Extension>
-        Public Sub AgregaTodosCampos(gc As GridControl, Tipo As Type, Visibles As Boolean, SoloLectura As Boolean)
+        Public Sub AgregaTodosCampos(gc As GridControl, Tipo As Type, Optional Visibles As Boolean = True, Optional SoloLectura As Boolean = False)
             Dim existentes = New HashSet(Of String)(gc.Columns.Select(Function(c) c.FieldName), StringComparer.OrdinalIgnoreCase)
             For Each n In ObtieneCampos(Tipo)
                 If existentes.Add(n) Then gc.Columns.Add(New GridColumn With {.FieldName = n, .Header = n, .Visible = Visibles, .ReadOnly = SoloLectura})

@@ -5,6 +5,13 @@ Imports System.Text.RegularExpressions
 
 Namespace tsl5.Extensiones
     Public Module StringExtensions
+        ' The text without accents or other combining marks ("Camión" -> "Camion"), for accent-insensitive searches.
+        <Extension>
+        Public Function RemoveDiacritics(Texto As String) As String
+            If Texto Is Nothing Then Return Nothing
+            Return New String(Texto.Normalize(Text.NormalizationForm.FormD).Where(Function(c) CharUnicodeInfo.GetUnicodeCategory(c) <> UnicodeCategory.NonSpacingMark).ToArray).Normalize(Text.NormalizationForm.FormC)
+        End Function
+
         <Extension>
         Public Function NothingAVacio(Texto As String) As String
             Return If(Texto, "")
@@ -90,6 +97,15 @@ Namespace tsl5.Extensiones
         <Extension>
         Public Function ObjetoNothingAVacio(Valor As Object) As String
             Return If(Valor Is Nothing OrElse TypeOf Valor Is DBNull, "", Valor.ToString())
+        End Function
+    End Module
+
+    Public Module FechaExtensions
+        ' The date and time as text, or "" for an unset date (Nothing).
+        <Extension>
+        Public Function FechaHoraAstring(Fecha As Date) As String
+            If Fecha = Nothing Then Return ""
+            Return Fecha.ToString("dd/MM/yyyy HH:mm:ss", CultureInfo.InvariantCulture)
         End Function
     End Module
 End Namespace

@@ -272,16 +272,21 @@ Namespace DevExpress.Spreadsheet
         End Sub
         Default Public ReadOnly Property Item(index As Integer) As CellRange
             Get
-                Return New CellRange(sh.ws.Row(index + 1).AsRange())
+                Dim r = sh.ws.Row(index + 1)
+                Return New CellRange(r.AsRange(), r)
             End Get
         End Property
         Default Public ReadOnly Property Item(heading As String) As CellRange
             Get
-                Return New CellRange(sh.ws.Row(Integer.Parse(heading)).AsRange())
+                Dim r = sh.ws.Row(Integer.Parse(heading))
+                Return New CellRange(r.AsRange(), r)
             End Get
         End Property
+        ' Shifts the used cells from the row down by one (ClosedXML is slow on whole-row inserts).
         Public Sub Insert(index As Integer)
-            sh.ws.Row(index + 1).InsertRowsAbove(1)
+            Dim used = sh.ws.RangeUsed()
+            If used Is Nothing OrElse used.LastRow().RowNumber() < index + 1 Then Return
+            sh.ws.Range(index + 1, 1, used.LastRow().RowNumber(), used.LastColumn().ColumnNumber()).InsertRowsAbove(1)
         End Sub
     End Class
 
@@ -292,22 +297,30 @@ Namespace DevExpress.Spreadsheet
         End Sub
         Default Public ReadOnly Property Item(index As Integer) As CellRange
             Get
-                Return New CellRange(sh.ws.Column(index + 1).AsRange())
+                Dim c = sh.ws.Column(index + 1)
+                Return New CellRange(c.AsRange(), Nothing, c)
             End Get
         End Property
         Default Public ReadOnly Property Item(heading As String) As CellRange
             Get
-                Return New CellRange(sh.ws.Column(heading).AsRange())
+                Dim c = sh.ws.Column(heading)
+                Return New CellRange(c.AsRange(), Nothing, c)
             End Get
         End Property
     End Class
 
     ' A range of cells (a cell, row or column in DevExpress terms). Value reads the first cell: a String, Double, Boolean or DateTime, "" when empty.
     Public Class CellRange
-        Friend ReadOnly R As IXLRange
-        Friend Sub New(r As IXLRange)
-            Me.R = r
+        Friend ReadOnly R As IXLRange, Row As IXLRow, Col As IXLColumn
+        Friend Sub New(r As IXLRange, Optional row As IXLRow = Nothing, Optional col As IXLColumn = Nothing)
+            Me.R = r : Me.Row = row : Me.Col = col
         End Sub
+        ' Whole rows and columns are styled as such, not cell by cell.
+        Friend ReadOnly Property S As IXLStyle
+            Get
+                Return If(Row IsNot Nothing, Row.Style, If(Col IsNot Nothing, Col.Style, R.Style))
+            End Get
+        End Property
         Public Property Value As Object
             Get
                 Dim c = R.FirstCell()
@@ -354,7 +367,7 @@ Namespace DevExpress.Spreadsheet
                 Return R.FirstCell().Style.NumberFormat.Format
             End Get
             Set(value As String)
-                R.Style.NumberFormat.Format = value
+                S.NumberFormat.Format = value
             End Set
         End Property
         Public Property FillColor As Color
@@ -362,16 +375,17 @@ Namespace DevExpress.Spreadsheet
                 Return Color.Empty
             End Get
             Set(value As Color)
-                R.Style.Fill.BackgroundColor = XLColor.FromColor(value)
+                S.Fill.BackgroundColor = XLColor.FromColor(value)
             End Set
         End Property
         Public Property Height As Double
             Get
-                Return R.FirstRow().WorksheetRow().Height
+                Return If(Row, R.FirstRow().WorksheetRow()).Height
             End Get
             Set(value As Double)
-                For Each row In R.Rows()
-                    row.WorksheetRow().Height = value
+                If Row IsNot Nothing Then Row.Height = value : Return
+                For Each rr In R.Rows()
+                    rr.WorksheetRow().Height = value
                 Next
             End Set
         End Property
@@ -384,9 +398,13 @@ Namespace DevExpress.Spreadsheet
         End Sub
         Public Sub AutoFitColumns()
             Try
-                For Each col In R.Columns()
-                    col.WorksheetColumn().AdjustToContents()
-                Next
+                If Col IsNot Nothing Then
+                    Col.AdjustToContents()
+                Else
+                    For Each c In R.Columns()
+                        c.WorksheetColumn().AdjustToContents()
+                    Next
+                End If
             Catch
                 ' Measuring text needs a font rasteriser; without one widths stay as they are.
             End Try
@@ -418,7 +436,7 @@ Namespace DevExpress.Spreadsheet
                 Return CType([Enum].Parse(GetType(SpreadsheetHorizontalAlignment), o.R.FirstCell().Style.Alignment.Horizontal.ToString()), SpreadsheetHorizontalAlignment)
             End Get
             Set(value As SpreadsheetHorizontalAlignment)
-                o.R.Style.Alignment.Horizontal = CType([Enum].Parse(GetType(XLAlignmentHorizontalValues), value.ToString()), XLAlignmentHorizontalValues)
+                o.S.Alignment.Horizontal = CType([Enum].Parse(GetType(XLAlignmentHorizontalValues), value.ToString()), XLAlignmentHorizontalValues)
             End Set
         End Property
     End Class
@@ -433,7 +451,7 @@ Namespace DevExpress.Spreadsheet
                 Return o.R.FirstCell().Style.Font.Bold
             End Get
             Set(value As Boolean)
-                o.R.Style.Font.Bold = value
+                o.S.Font.Bold = value
             End Set
         End Property
         Public Property Size As Double
@@ -441,7 +459,7 @@ Namespace DevExpress.Spreadsheet
                 Return o.R.FirstCell().Style.Font.FontSize
             End Get
             Set(value As Double)
-                o.R.Style.Font.FontSize = value
+                o.S.Font.FontSize = value
             End Set
         End Property
         Public Property Color As Color
@@ -449,7 +467,7 @@ Namespace DevExpress.Spreadsheet
                 Return o.R.FirstCell().Style.Font.FontColor.Color
             End Get
             Set(value As Color)
-                o.R.Style.Font.FontColor = XLColor.FromColor(value)
+                o.S.Font.FontColor = XLColor.FromColor(value)
             End Set
         End Property
     End Class
@@ -464,7 +482,7 @@ Namespace DevExpress.Spreadsheet
                 Return o.R.FirstCell().Style.Fill.BackgroundColor.Color
             End Get
             Set(value As Color)
-                o.R.Style.Fill.BackgroundColor = XLColor.FromColor(value)
+                o.S.Fill.BackgroundColor = XLColor.FromColor(value)
             End Set
         End Property
     End Class
