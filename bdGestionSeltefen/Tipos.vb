@@ -119,6 +119,7 @@ Public Class ReciboAIncorporar
     Public Property Mensaje As String
     Public Property Código_Recibo As String
     Public Property Número_Póliza As String
+    Public Property Código_Cia As String
     Public Property Tipo As String
     Public Property Tomador As String
     Public Property Matrícula As String

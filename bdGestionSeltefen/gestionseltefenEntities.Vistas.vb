@@ -161,16 +161,17 @@ Partial Public Class gestionseltefenEntities
                Let v = vf_recibosextendidos.FirstOrDefault(Function(x) x.idRecibo = a.idRecibo)
                Let ultimo = a.detallesamortizacionrecibos.OrderByDescending(Function(d) d.Mes).FirstOrDefault
                Select New ve_amortizacionrecibos With {.idAmortizacion = a.idAmortizacion, .idRecibo = a.idRecibo, .CodigoRecibo = v.CodigoRecibo,
-                   .NumeroPoliza = v.NumeroPoliza, .Tomador = v.Tomador, .NumeroCuenta = v.CodigoCia, .TotalRecibo = v.TotalRecibo, .FechaAlta = a.FechaAlta,
+                   .NumeroPoliza = v.NumeroPoliza, .Tomador = v.Tomador, .CIFTomador = v.CIFTomador, .NumeroCuenta = v.CodigoCia, .TotalRecibo = v.TotalRecibo, .FechaAlta = a.FechaAlta,
                    .FechaFinAmortizacion = a.FechaFinAmortizacion, .FechaBaja = v.FechaBaja,
                    .ValorAmortizado = a.detallesamortizacionrecibos.Sum(Function(d) CType(d.ValorAmortizado, Double?)), .ValorResidual = CType(ultimo.ValorResidual, Decimal?)}
     End Function
 
     Public Function Obtiene_ve_detallesamortizacionrecibos(FechaInicio As Date?, FechaFin As Date?) As IQueryable(Of ve_detallesamortizacionrecibos)
-        Dim q = From a In amortizacionrecibos From d In a.detallesamortizacionrecibos
-                Let v = vf_recibosextendidos.FirstOrDefault(Function(x) x.idRecibo = a.idRecibo)
-                Select New ve_detallesamortizacionrecibos With {.idDetalle = d.idDetalle, .idAmortizacion = a.idAmortizacion, .CodigoRecibo = v.CodigoRecibo,
-                    .Tomador = v.Tomador, .Empresa = v.Compania, .NumeroCuenta = v.CodigoCia, .DenominacionCuenta = v.Compania, .Mes = d.Mes,
+        Dim q = From d In detallesamortizacionrecibos Join a In amortizacionrecibos On d.idAmortizacion Equals a.idAmortizacion
+                Group Join vr In vf_recibosextendidos On a.idRecibo Equals CType(vr.idRecibo, Integer?) Into vs = Group
+                From v In vs.DefaultIfEmpty
+                Select New ve_detallesamortizacionrecibos With {.idDetalle = d.idDetalle, .idAmortizacion = a.idAmortizacion, .idRecibo = a.idRecibo, .CodigoRecibo = v.CodigoRecibo,
+                    .Tomador = v.Tomador, .CIFTomador = v.CIFTomador, .Empresa = v.Compania, .NumeroCuenta = v.CodigoCia, .DenominacionCuenta = v.Compania, .Mes = d.Mes,
                     .FechaAplicacion = d.FechaAplicacion, .FechaAlta = a.FechaAlta, .FechaBaja = v.FechaBaja, .ValorAmortizado = d.ValorAmortizado,
                     .ValorAcumulado = d.ValorAcumulado, .ValorResidual = d.ValorResidual}
         If FechaInicio.HasValue Then

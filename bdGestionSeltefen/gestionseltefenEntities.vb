@@ -143,6 +143,11 @@ Partial Public Class gestionseltefenEntities
         Return Utilidades.AhoraMysql(Me)
     End Function
 
+    ' The same through the type, for screens that import gestionseltefenEntities and write AhoraMysql(bd).
+    Public Shared Function AhoraMysql(bd As gestionseltefenEntities) As Date
+        Return Utilidades.AhoraMysql(bd)
+    End Function
+
     Public Overrides Function SaveChanges(options As System.Data.Entity.Core.Objects.SaveOptions) As Integer
         If SoloLectura Then Throw New InvalidOperationException("Este contexto es de solo lectura.")
         Return MyBase.SaveChanges(options)

@@ -2,6 +2,7 @@ Imports System.Data.Objects
 Imports System.Windows
 Imports bdGestionSeltefen
 Imports DevExpress.Xpf.Core
+Imports AccesoWSZurichDocumentos
 
 Partial Public Class ucRecibo
   Inherits tsWPF.tsUserControl

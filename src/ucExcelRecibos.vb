@@ -252,7 +252,7 @@ Public Class ucExcelRecibos
 								Next
 							Else
 								bHayErrores = True
-								wkb.Worksheets(hoja).Rows(filaInicio.ToString).Font.Color = Drawing.Color.Red
+								wkb.Worksheets(hoja).Rows(filaInicio.ToString).Font.Color = System.Drawing.Color.Red
 							End If
 						Catch ex As Exception
 							' Any failure in a row is only counted and that row is skipped without

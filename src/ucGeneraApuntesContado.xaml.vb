@@ -72,8 +72,14 @@ Public Class ucGeneraApuntesContado
         InitializeComponent()
 
         ' Inicialice cualquier otra inicialización después de la llamada a InitializeComponent().
-        AddHandler AntesGuardar, AddressOf ucFacturacionRecibos_AntesGuardar
+        AddHandler AntesGuardar, AddressOf ucGeneraApuntesContado_AntesGuardar
 
+    End Sub
+
+    ' The screen only lists the cash receipts: no rule for their entries exists yet, so saving is refused.
+    Private Sub ucGeneraApuntesContado_AntesGuardar(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, OpcionGuardado As Integer)
+        Cancelar = True
+        DevExpress.Xpf.Core.DXMessageBox.Show("La generación de apuntes de contado no está disponible.", "Atención")
     End Sub
 
 

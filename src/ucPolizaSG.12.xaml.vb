@@ -14,6 +14,7 @@ Imports tsl5
 Imports tsl5.Utilidades
 Imports tsWPF
 Imports tsWPF.Comun
+Imports AccesoWSZurichDocumentos
 
 Partial Public Class ucPolizaSG
     Inherits tsWPF.tsUserControl

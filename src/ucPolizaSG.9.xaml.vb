@@ -6,6 +6,7 @@ Imports DevExpress.Xpf.Grid
 Imports tsl5.Extensiones
 Imports tsWPF
 Imports tsWPF.Extensiones
+Imports AccesoWSZurichDocumentos.Codigos
 
 Partial Public Class ucPolizaSG
     Inherits tsWPF.tsUserControl

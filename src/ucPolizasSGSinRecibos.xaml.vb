@@ -71,7 +71,7 @@ Public Class ucPolizasSGSinRecibos
             Return Comun.EstadosAplicacion.BuscandoRegistros
         Catch ex As Exception
 
-            ErrorNoControladoAp(ex)
+            ErrorNoControladoAp(Me, ex)
             DevExpress.Xpf.Core.DXMessageBox.Show(ex.Message, "Error")
         End Try
     End Function
@@ -214,7 +214,7 @@ Public Class ucPolizasSGSinRecibos
             ' The splash is closed before the message box so it does not stay in front of it.
             ' Finally closes it only if it is still active.
             DevExpress.Xpf.Core.DXSplashScreen.Close()
-            ErrorNoControladoAp(ex)
+            ErrorNoControladoAp(Me, ex)
             DevExpress.Xpf.Core.DXMessageBox.Show(ex.Message & vbCrLf & ex.StackTrace, "Error")
         Finally
             If (DevExpress.Xpf.Core.DXSplashScreen.IsActive) Then DevExpress.Xpf.Core.DXSplashScreen.Close()

@@ -58,7 +58,7 @@ Public Class ucRamoDGS
 			Dim cIng = _idRamoDGS.Value
 			' First throws if no record has this key.
 			ra = bd.ramosdgs.First(Function(X) X.idRamoDGS = cIng)
-			Estado = Comun.EstadosAplicacion.Edicion
+			Estado = Comun.EstadosAplicacion.Edición
 		End If
 
 		Me.DataContext = ra

@@ -29,7 +29,7 @@ Partial Public Class ucRecibo
 
         'Montamos el desplegable de tipos de pago
         cbTipoPago.ItemsSource = (From X In bd.enumeraciones.Where(Function(x) x.gruposenumeraciones.Grupo = "TIPP").ToList
-                                  Select New be(Of Integer, String)(X.idEnumeracion, X.Codigo.Split("."c)(1) & " - " & X.Descripcion)).OrderBy(Function(x) x.CodigoDescripcion).ToList
+                                  Select New With {X.idEnumeracion, .CodigoDescripcion = X.Codigo.Split("."c)(1) & " - " & X.Descripcion}).OrderBy(Function(x) x.CodigoDescripcion).ToList
 
         'Montamos el desplegable de sexo
         cbSexo.ItemsSource = bd.enumeraciones.Where(Function(x) x.gruposenumeraciones.Grupo = "SEXO").OrderBy(Function(x) x.Descripcion).ToList

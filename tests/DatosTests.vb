@@ -157,4 +157,114 @@ Public Class DatosTests
             Assert.True(bd.agentes.First(Function(x) x.idAgente = idAg1).FechaBaja.HasValue)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub Las_claves_ajenas_tienen_su_columna_con_el_nombre_del_programa()
+        Dim columnas As New List(Of String)
+        Using cn As New MySql.Data.MySqlClient.MySqlConnection(BaseDatosPrueba.Cadena)
+            cn.Open()
+            Using cmd As New MySql.Data.MySqlClient.MySqlCommand("SELECT CONVERT(CONCAT(TABLE_NAME, '.', COLUMN_NAME) USING utf8mb4) FROM information_schema.COLUMNS WHERE TABLE_SCHEMA = DATABASE() AND TABLE_NAME IN (@a, @b, @c)", cn)
+                cmd.Parameters.AddWithValue("@a", "detallesamortizacionrecibos")
+                cmd.Parameters.AddWithValue("@b", "movimientoscaja")
+                cmd.Parameters.AddWithValue("@c", "liquidacionesagenterecibos")
+                Using rd = cmd.ExecuteReader()
+                    While rd.Read() : columnas.Add(rd.GetString(0).ToLowerInvariant) : End While
+                End Using
+            End Using
+        End Using
+        Assert.Contains("detallesamortizacionrecibos.idamortizacion", columnas)
+        Assert.Contains("liquidacionesagenterecibos.idliquidacionesagente", columnas)
+        Assert.DoesNotContain(columnas, Function(c) c.Contains("_id"))
+        Assert.Contains("movimientoscaja.idmovimientocierre", columnas)
+    End Sub
+
+    <Fact>
+    Public Sub La_conciliacion_marca_los_apuntes_y_movimientos_en_la_actual_y_respeta_los_de_otra()
+        Dim idActual, idOtra, idA1, idA2, idM1, idEjercicio As Integer
+        Using bd = gestionseltefenEntities.NuevoContexto()
+            Dim u = NuevoUsuario(bd)
+            Dim e As New ejercicioscontables With {.Descripcion = "E" & sufijo, .FechaInicio = #1/1/2031#, .FechaFin = #12/31/2031#, .FechaApertura = Now}
+            Dim cta As New cuentas With {.NumeroCuenta = "5720000001", .Denominacion = "Banco " & sufijo, .EsCuentaFinal = True}
+            e.cuentas.Add(cta)
+            Dim caja As New cajas With {.Codigo = "K" & sufijo, .Descripcion = "Banco " & sufijo, .IBAN = "ES00" & sufijo, .CuentaContable = "5720000001"}
+            Dim otra As New conciliacionesbancarias With {.idCaja = 0, .Mes = "Enero", .Año = "2031", .FechaConciliacion = Now, .FechaFin = #1/31/2031#}
+            Dim actual As New conciliacionesbancarias With {.idCaja = 0, .Mes = "Febrero", .Año = "2031", .FechaConciliacion = Now, .FechaFin = #2/28/2031#}
+            bd.cajas.AddObject(caja) : bd.conciliacionesbancarias.AddObject(otra) : bd.conciliacionesbancarias.AddObject(actual)
+            Dim apertura As New asientos With {.Fecha = #1/1/2031#, .FechaIntroduccion = Now, .Tipo = tiposasientos.Apertura, .usuarios = u, .ejercicioscontables = e}
+            Dim a1 As New apuntes With {.Concepto = "Uno", .Debe = 50D, .cuentas = cta}
+            Dim a2 As New apuntes With {.Concepto = "Dos", .Debe = 20D, .cuentas = cta, .conciliacionesbancarias = otra}
+            apertura.apuntes.Add(a1) : apertura.apuntes.Add(a2)
+            bd.asientos.AddObject(apertura)
+            bd.asientos.AddObject(New asientos With {.Fecha = #12/31/2031#, .FechaIntroduccion = Now, .Tipo = tiposasientos.Regularizacion, .usuarios = u, .ejercicioscontables = e})
+            Dim ext As New extractosbancarios With {.cajas = caja, .idUsuario = u.idUsuario, .FechaInicial = #2/1/2031#, .FechaFinal = #2/28/2031#, .FechaLectura = Now}
+            Dim m1 As New movimientosbancarios With {.Importe = 50, .FechaOperacion = #2/3/2031#, .FechaValor = #2/3/2031#}
+            ext.movimientosbancarios.Add(m1)
+            bd.extractosbancarios.AddObject(ext)
+            bd.SaveChanges()
+            idActual = actual.idconciliacion : idOtra = otra.idconciliacion : idA1 = a1.idApunte : idA2 = a2.idApunte : idM1 = m1.idMovimientoBancario : idEjercicio = e.idEjercicio
+        End Using
+        Using bd = gestionseltefenEntities.NuevoContexto()
+            Dim actual = bd.conciliacionesbancarias.First(Function(x) x.idconciliacion = idActual)
+            Dim a1 = bd.apuntes.First(Function(x) x.idApunte = idA1), a2 = bd.apuntes.First(Function(x) x.idApunte = idA2)
+            Dim m1 = bd.movimientosbancarios.First(Function(x) x.idMovimientoBancario = idM1)
+            For Each a In {a1, a2} : a.ConciliacionActual_TMP = actual : Next
+            m1.ConciliacionActual_TMP = actual
+            Assert.False(a1.Conciliado)
+            Assert.Null(a1.ConciliadoEn)
+            Assert.True(a2.Conciliado)
+            Assert.Equal("Enero 2031", a2.ConciliadoEn)
+            a1.Conciliado = True : m1.Conciliado = True : a2.Conciliado = False
+            Assert.Null(a1.ConciliadoEn)
+            bd.SaveChanges()
+        End Using
+        Using bd = gestionseltefenEntities.NuevoContexto()
+            Assert.Equal(idActual, bd.apuntes.First(Function(x) x.idApunte = idA1).idConciliacion)
+            Assert.Equal(idOtra, bd.apuntes.First(Function(x) x.idApunte = idA2).idConciliacion)
+            Dim m1 = bd.movimientosbancarios.First(Function(x) x.idMovimientoBancario = idM1)
+            Assert.Equal(idActual, m1.idConciliacion)
+            Assert.Equal("Febrero 2031", m1.ConciliadoEn)
+            m1.ConciliacionActual_TMP = bd.conciliacionesbancarias.First(Function(x) x.idconciliacion = idActual)
+            m1.Conciliado = False
+            bd.SaveChanges()
+        End Using
+        Using bd = gestionseltefenEntities.NuevoContexto()
+            Assert.Null(bd.movimientosbancarios.First(Function(x) x.idMovimientoBancario = idM1).idConciliacion)
+            Dim e = bd.ejercicioscontables.First(Function(x) x.idEjercicio = idEjercicio)
+            Assert.Equal(2, e.AsientoApertura.apuntes.Count)
+            Assert.Equal(tiposasientos.Regularizacion, e.AsientoRegularizacion.Tipo)
+            Dim ap = e.AsientoApertura
+            ap.RellenaCuentaTmp()
+            Assert.Equal("E" & sufijo, ap.EjercicioTmp)
+            Assert.All(ap.apuntes, Sub(x) Assert.Equal("5720000001", x.NumeroCuentaTmp))
+            Assert.All(ap.apuntes, Sub(x) Assert.Equal("Banco " & sufijo, x.DescripcionCuentaTmp))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub La_poliza_avisa_a_la_pantalla_solo_de_los_datos_del_tomador_que_cambiaron()
+        Dim p As New polizassg With {.CodigoPostalTomadorTmp = "14001", .PoblacionTomadorTmp = "Córdoba"}
+        Dim avisos As New List(Of String)
+        AddHandler p.PropertyChanged, Sub(s, e) avisos.Add(e.PropertyName)
+        p.PoblacionTomadorTmp = "Montoro" : p.ProvinciaTomadorTmp = "Córdoba" : p.CodigoPoblacionTomadorTmp = "14043"
+        p.RefrescaDatosTomadorTMP()
+        Assert.Equal({"CodigoPoblacionTomadorTmp", "PoblacionTomadorTmp", "ProvinciaTomadorTmp"}, avisos.OrderBy(Function(x) x))
+        avisos.Clear()
+        p.RefrescaDatosTomadorTMP()
+        Assert.Empty(avisos)
+        p.CodigoPostalTomadorTmp = "14600"
+        p.RefrescaDatosTomadorTMP()
+        Assert.Equal({"CodigoPostalTomadorTmp"}, avisos)
+        avisos.Clear()
+        p.RefrescaNombreSubAgente()
+        Assert.Contains("idSubAgente", avisos)
+        Dim r As New recibos
+        Dim avisosRecibo As New List(Of String)
+        AddHandler r.PropertyChanged, Sub(s, e) avisosRecibo.Add(e.PropertyName)
+        r.RefrescaNombreSubAgente()
+        Assert.Contains("idSubagente", avisosRecibo)
+        Assert.Equal("AP.X", New permisos With {.CodigoPermiso = "AP.X"}.Codigo)
+        Using bd = gestionseltefenEntities.NuevoContexto()
+            Assert.True(Math.Abs((gestionseltefenEntities.AhoraMysql(bd) - bd.AhoraMysql()).TotalMinutes) < 1)
+        End Using
+    End Sub
 End Class

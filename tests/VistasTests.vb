@@ -148,7 +148,7 @@ Public Class VistasTests
             Dim idLiquidado = ids("liquidado")
             Assert.NotNull(bd.vf_recibosextendidos.Single(Function(x) x.idRecibo = idLiquidado).FechaLiquidacionAgente)
             Dim reg = bd.regularizacionespagosagentes.First(Function(x) x.idRegularizacion = idReg)
-            reg.idLiquidacionAgente = bd.liquidacionesagenterecibos.First(Function(x) x.idRecibo = reg.idRecibo).idLiquidacionAgente
+            reg.idLiquidacionAgente = bd.liquidacionesagenterecibos.First(Function(x) x.idRecibo = reg.idRecibo).idLiquidacionesAgente
             bd.SaveChanges()
             Assert.DoesNotContain(bd.ObtieneRecibosPendientesLiquidacionAgentes, Function(x) x.EsRetornoComision_TMP AndAlso x.idRegularizacion_TMP = idReg)
         End Using
@@ -197,7 +197,7 @@ Public Class VistasTests
             Assert.Contains(pendiente, l)
             Assert.DoesNotContain(liquidada, l)
             Dim v = bd.vf_polagrextendidas.Single(Function(x) x.poliza = "AG" & sufijo)
-            Assert.Equal(28.0, v.totalComisiones, 6)
+            Assert.Equal(28.0, v.totalComisiones.Value, 6)
             Assert.Equal("Agente " & sufijo, v.Agente)
         End Using
     End Sub
@@ -239,6 +239,35 @@ Public Class VistasTests
             Next
             Assert.Contains(hijos, Function(m) m.Accion.Contains("<PAR>ucLiquidacionAAgentes</PAR>"))
             Assert.Contains(hijos, Function(m) m.Accion.Contains("<SUB>GeneraExcelCMI</SUB>"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Las_amortizaciones_y_las_liquidaciones_a_compania_llevan_el_recibo_la_poliza_y_el_tomador()
+        Dim idRecibo, idPoliza, idAmortizacion As Integer
+        Using bd = gestionseltefenEntities.NuevoContexto()
+            Dim c = NuevaCartera(bd)
+            Dim r = NuevoRecibo(bd, c, "AMO")
+            idRecibo = r.idRecibo : idPoliza = c.Poliza.idPoliza
+            LiquidaACompania(bd, r, "TIPLIQ.LIQUIDACION")
+            Dim a As New amortizacionrecibos With {.recibos = r, .FechaAlta = Today, .FechaInicioAmortizacion = Today, .FechaFinAmortizacion = Today.AddMonths(12)}
+            a.detallesamortizacionrecibos.Add(New detallesamortizacionrecibos With {.Mes = 203101, .ValorAmortizado = 60, .ValorAcumulado = 60, .ValorResidual = 40D, .FechaAplicacion = Today})
+            a.detallesamortizacionrecibos.Add(New detallesamortizacionrecibos With {.Mes = 203102, .ValorAmortizado = 40, .ValorAcumulado = 100, .ValorResidual = 0D, .FechaAplicacion = Today})
+            bd.amortizacionrecibos.AddObject(a)
+            bd.SaveChanges()
+            idAmortizacion = a.idAmortizacion
+        End Using
+        Using bd = gestionseltefenEntities.NuevoContexto()
+            Dim va = bd.Obtiene_ve_amortizacionrecibos.Single(Function(x) x.idAmortizacion = idAmortizacion)
+            Assert.Equal("T" & sufijo, va.CIFTomador)
+            Assert.Equal(100.0, va.ValorAmortizado.Value, 6)
+            Assert.Equal(0D, va.ValorResidual.Value)
+            Dim vd = bd.Obtiene_ve_detallesamortizacionrecibos(Today, Today).Where(Function(x) x.idAmortizacion = idAmortizacion).ToList
+            Assert.Equal(2, vd.Count)
+            Assert.All(vd, Sub(x) Assert.Equal(idRecibo, x.idRecibo.Value))
+            Assert.All(vd, Sub(x) Assert.Equal("T" & sufijo, x.CIFTomador))
+            Assert.Equal(2, bd.detallesamortizacionrecibos.Count(Function(x) x.idAmortizacion = idAmortizacion))
+            Assert.Equal(idPoliza, bd.vf_liquidacionesrecibosextendidas.First(Function(x) x.idRecibo = idRecibo).idPoliza)
         End Using
     End Sub
 End Class

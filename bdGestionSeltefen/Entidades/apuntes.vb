@@ -1,8 +1,6 @@
 Partial Public Class apuntes
     <Key> Public Property idApunte As Integer
     Public Property Concepto As String
-    Public Property Conciliado As Boolean
-    Public Property ConciliadoEn As String
     Public Property Debe As Decimal
     <NotMapped> Public Property DescripcionCuentaTmp As String
     Public Property Haber As Decimal

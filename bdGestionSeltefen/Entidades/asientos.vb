@@ -9,8 +9,6 @@ Partial Public Class asientos
     Public Property Importe As Decimal
     Public Property NumeroAsiento As Integer
     Public Property Punteado As Boolean
-    Public Property RefrescaExtensiones As String
-    <NotMapped> Public Property RellenaCuentaTmp As String
     Public Property Tipo As Integer
     <ForeignKey("idEjercicio")> Public Overridable Property ejercicioscontables As ejercicioscontables
     <ForeignKey("idUsuario")> Public Overridable Property usuarios As usuarios

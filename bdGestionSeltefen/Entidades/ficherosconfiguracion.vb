@@ -3,5 +3,5 @@ Partial Public Class ficherosconfiguracion
     Public Property Codigo As String
     Public Property Configuracion As Byte()
     Public Property Descripcion As String
-    Public Property idUsuario As Integer
+    Public Property idUsuario As Integer?
 End Class

@@ -3,7 +3,7 @@ Partial Public Class liquidacionesagenterecibos
     Public Property idRecibo As Integer
     Public Property idRegularizacion As Integer?
     Public Property Importe As Decimal
-    Public Property idLiquidacionAgente As Integer?
-    <ForeignKey("idLiquidacionAgente")> Public Overridable Property liquidacionesagentes As liquidacionesagentes
+    Public Property idLiquidacionesAgente As Integer
+    <ForeignKey("idLiquidacionesAgente")> Public Overridable Property liquidacionesagentes As liquidacionesagentes
     <ForeignKey("idRecibo")> Public Overridable Property recibos As recibos
 End Class

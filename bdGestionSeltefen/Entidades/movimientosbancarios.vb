@@ -2,8 +2,6 @@ Partial Public Class movimientosbancarios
     <Key> Public Property idMovimientoBancario As Integer
     Public Property CodigoConcepto As String
     Public Property ConceptoPropio As String
-    Public Property Conciliado As Boolean
-    Public Property ConciliadoEn As String
     Public Property Detalle As String
     Public Property FechaOperacion As Date
     Public Property FechaValor As Date

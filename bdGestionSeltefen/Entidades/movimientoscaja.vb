@@ -19,4 +19,5 @@ Partial Public Class movimientoscaja
     <ForeignKey("idFacturaEmitida")> Public Overridable Property facturas As facturas
     <ForeignKey("idFacturaRecibida")> Public Overridable Property facturasrecibidas As facturasrecibidas
     <ForeignKey("idUsuario")> Public Overridable Property usuarios As usuarios
+    <ForeignKey("idMovimientoCierre")> Public Overridable Property movimientoscaja2 As movimientoscaja
 End Class

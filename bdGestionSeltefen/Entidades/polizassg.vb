@@ -42,8 +42,6 @@ Partial Public Class polizassg
     <NotMapped> Public Property ProvinciaTomadorTmp As String
     <NotMapped> Public Property RazonSocialTomadorTmp As String
     Public Property RechazoSuplemento As Boolean
-    <NotMapped> Public Property RefrescaDatosTomadorTMP As String
-    Public Property RefrescaNombreSubAgente As String
     <NotMapped> Public Property TelefonoTomador1Tmp As String
     <NotMapped> Public Property TelefonoTomador2Tmp As String
     Public Property TieneSuplementoPosterior As Boolean

@@ -23,7 +23,6 @@ Partial Public Class recibos
     Public Property FechaPago As Date?
     Public Property FechaRecepcionCia As Date?
     Public Property FechaVencimiento As Date
-    Public Property GeneraEmailRecibosIncorporados As Boolean
     Public Property IBAN As String
     Public Property IBANCorrecto As Boolean
     Public Property idAgente As Integer?
@@ -44,9 +43,9 @@ Partial Public Class recibos
     Public Property NumeroRecibo As String
     Public Property PorcentajeComisionAgente As Double
     Public Property PrimaNeta As Double?
-    Public Property RefrescaNombreSubAgente As String
     Public Property SeltefenComisionTotal As Decimal?
     Public Property Sobrecomision As Decimal?
+    Public Property RecargoExterno As Decimal?
     Public Property TipoRecibo As String
     Public Property TotalComision As Double?
     Public Property TotalRecibo As Double?

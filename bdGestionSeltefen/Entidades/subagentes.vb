@@ -5,6 +5,7 @@ Partial Public Class subagentes
     Public Property Email As String
     Public Property FechaBaja As Date?
     Public Property idAgente As Integer
+    Public Property idSuborganizacion As Integer?
     Public Property Nombre As String
     Public Property Telefono As String
 End Class

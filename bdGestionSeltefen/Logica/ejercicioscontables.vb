@@ -19,3 +19,17 @@ Partial Public Class ejercicioscontables
         Return e
     End Function
 End Class
+
+Partial Public Class ejercicioscontables
+    ' The year's opening entry and its closing (regularisation) entry, by asientos.Tipo; Nothing while not generated.
+    <NotMapped> Public ReadOnly Property AsientoApertura As asientos
+        Get
+            Return asientos.FirstOrDefault(Function(x) x.Tipo = tiposasientos.Apertura)
+        End Get
+    End Property
+    <NotMapped> Public ReadOnly Property AsientoRegularizacion As asientos
+        Get
+            Return asientos.FirstOrDefault(Function(x) x.Tipo = tiposasientos.Regularizacion)
+        End Get
+    End Property
+End Class

@@ -1,4 +1,53 @@
+Imports System.ComponentModel
+
 Partial Public Class polizassg
+    Implements INotifyPropertyChanged
+
+    ' The screen binds the policy; these Refresca... methods tell it which helper fields the code changed. The first
+    ' binding to the policy records the policyholder's helper fields as the screen shows them.
+    Private _AlCambiar As PropertyChangedEventHandler
+    Private _DatosTomadorMostrados As Dictionary(Of String, Object)
+    Public Custom Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
+        AddHandler(value As PropertyChangedEventHandler)
+            If _DatosTomadorMostrados Is Nothing Then _DatosTomadorMostrados = DatosTomadorTmp()
+            _AlCambiar = CType([Delegate].Combine(_AlCambiar, value), PropertyChangedEventHandler)
+        End AddHandler
+        RemoveHandler(value As PropertyChangedEventHandler)
+            _AlCambiar = CType([Delegate].Remove(_AlCambiar, value), PropertyChangedEventHandler)
+        End RemoveHandler
+        RaiseEvent(sender As Object, e As PropertyChangedEventArgs)
+            _AlCambiar?.Invoke(sender, e)
+        End RaiseEvent
+    End Event
+
+    Private Function DatosTomadorTmp() As Dictionary(Of String, Object)
+        Return New Dictionary(Of String, Object) From {
+            {NameOf(CifTomadorTmp), CifTomadorTmp}, {NameOf(RazonSocialTomadorTmp), RazonSocialTomadorTmp}, {NameOf(idSexoTomadorTmp), idSexoTomadorTmp},
+            {NameOf(FechaNacimientoTomadorTmp), FechaNacimientoTomadorTmp}, {NameOf(FechaCarnetTomadorTmp), FechaCarnetTomadorTmp},
+            {NameOf(DomicilioTomadorTmp), DomicilioTomadorTmp}, {NameOf(CodigoPostalTomadorTmp), CodigoPostalTomadorTmp},
+            {NameOf(CodigoPoblacionTomadorTmp), CodigoPoblacionTomadorTmp}, {NameOf(PoblacionTomadorTmp), PoblacionTomadorTmp},
+            {NameOf(ProvinciaTomadorTmp), ProvinciaTomadorTmp}, {NameOf(TelefonoTomador1Tmp), TelefonoTomador1Tmp},
+            {NameOf(TelefonoTomador2Tmp), TelefonoTomador2Tmp}, {NameOf(EmailTomadorTmp), EmailTomadorTmp}}
+    End Function
+
+    ' Shows the policyholder's helper fields the code changed since the screen last showed them (a field being
+    ' validated, whose new value is not in the policy yet, is left alone).
+    Public Sub RefrescaDatosTomadorTMP()
+        Dim actuales = DatosTomadorTmp()
+        For Each d In actuales
+            Dim antes As Object = Nothing
+            If _DatosTomadorMostrados IsNot Nothing AndAlso _DatosTomadorMostrados.TryGetValue(d.Key, antes) AndAlso Equals(antes, d.Value) Then Continue For
+            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(d.Key))
+        Next
+        _DatosTomadorMostrados = actuales
+    End Sub
+
+    ' Shows the sub-agent after the code set or cleared it.
+    Public Sub RefrescaNombreSubAgente()
+        RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(NameOf(idSubAgente)))
+        RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(NameOf(subagentes)))
+    End Sub
+
     <NotMapped> Public Property idCompania_Nulable As Integer?
         Get
             Return If(idCompania = 0, CType(Nothing, Integer?), idCompania)

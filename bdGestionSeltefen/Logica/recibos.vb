@@ -1,4 +1,35 @@
+Imports System.ComponentModel
+
 Partial Public Class recibos
+    Implements INotifyPropertyChanged
+    Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
+
+    ' Shows the sub-agent after the code set or cleared it.
+    Public Sub RefrescaNombreSubAgente()
+        RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(NameOf(idSubagente)))
+        RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(NameOf(subagentes)))
+    End Sub
+
+    ' Mails the summary of an incorporation of insurers' receipts to the address in enumeraciones CONF.EMAILEIAC
+    ' (nothing is sent when it is not configured).
+    Public Shared Sub GeneraEmailRecibosIncorporados(Incorporados As List(Of ReciboAIncorporar), Anulados As List(Of ReciboAIncorporar), NoIncorporados As List(Of ReciboAIncorporar), Actualizados As List(Of ReciboAIncorporar), ParcialmentePagados As List(Of ReciboAIncorporar))
+        Using bd = gestionseltefenEntities.NuevoContexto()
+            Dim destino = bd.enumeraciones.Where(Function(x) x.Codigo = "CONF.EMAILEIAC").Select(Function(x) x.ValorAlfabetico1).FirstOrDefault()
+            If String.IsNullOrEmpty(destino) Then Return
+            Dim cta = bd.cuentascorreo.FirstOrDefault(Function(x) x.Codigo = Utilidades.CuentaCorreoErrores)
+            Dim cuerpo As New Text.StringBuilder
+            For Each g In {("Recibos incorporados", Incorporados), ("Recibos anulados", Anulados), ("Recibos actualizados", Actualizados),
+                           ("Recibos pagados parcialmente en la compañía", ParcialmentePagados), ("Recibos no incorporados", NoIncorporados)}
+                Dim l = If(g.Item2, New List(Of ReciboAIncorporar))
+                cuerpo.AppendLine($"{g.Item1}: {l.Count}")
+                For Each r In l
+                    cuerpo.AppendLine($"  {r.Código_Recibo} {r.Número_Póliza} {r.Tomador} {r.Total_Recibo:N2}{If(String.IsNullOrEmpty(r.Mensaje), "", ": " & r.Mensaje)}")
+                Next
+            Next
+            correos.GeneraRegistroCorreo(bd, "Incorporación de recibos de compañías", cuerpo.ToString(), cta, destino, "", "", Nothing, False, "", "")
+        End Using
+    End Sub
+
     Public Function AListadoBajas() As ListadoBajas
         Dim p = polizassg
         Dim t = p?.Tomador

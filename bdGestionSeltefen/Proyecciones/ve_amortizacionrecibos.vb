@@ -5,6 +5,7 @@ Public Class ve_amortizacionrecibos
     Public Property CodigoRecibo As String
     Public Property NumeroPoliza As String
     Public Property Tomador As String
+    Public Property CIFTomador As String
     Public Property NumeroCuenta As String
     Public Property TotalRecibo As Double?
     Public Property FechaAlta As Date

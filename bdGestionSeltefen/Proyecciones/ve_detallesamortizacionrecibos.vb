@@ -2,8 +2,10 @@
 Public Class ve_detallesamortizacionrecibos
     Public Property idDetalle As Integer
     Public Property idAmortizacion As Integer
+    Public Property idRecibo As Integer?
     Public Property CodigoRecibo As String
     Public Property Tomador As String
+    Public Property CIFTomador As String
     Public Property Empresa As String
     Public Property NumeroCuenta As String
     Public Property DenominacionCuenta As String

@@ -36,7 +36,7 @@ LEFT JOIN provincias pr ON pr.CodigoProvincia = COALESCE(NULLIF(d.CodigoProvinci
 
 CREATE OR REPLACE VIEW vx_fechasliquidacionrecibos AS
 SELECT r.idRecibo,
-       (SELECT MAX(la.Fecha) FROM liquidacionesagenterecibos lr JOIN liquidacionesagentes la ON la.idLiquidacionAgente = lr.idLiquidacionAgente
+       (SELECT MAX(la.Fecha) FROM liquidacionesagenterecibos lr JOIN liquidacionesagentes la ON la.idLiquidacionAgente = lr.idLiquidacionesAgente
         WHERE lr.idRecibo = r.idRecibo) AS FechaLiquidacionAgente,
        (SELECT MAX(lc.Fecha) FROM liquidacionescompaniasrecibos lcr JOIN liquidacionescompanias lc ON lc.idLiquidacionCia = lcr.idLiquidacionCia
         JOIN enumeraciones e ON e.idEnumeracion = lc.idTipoLiquidacion WHERE lcr.idRecibo = r.idRecibo AND e.Codigo = 'TIPLIQ.LIQUIDACION') AS FechaLiquidacionCia,
@@ -216,7 +216,7 @@ LEFT JOIN enumeraciones e ON e.idEnumeracion = l.idTipoLiquidacion;
 
 DROP TABLE IF EXISTS vf_liquidacionesrecibosextendidas;
 CREATE OR REPLACE VIEW vf_liquidacionesrecibosextendidas AS
-SELECT lr.idLiquidacionCompaniaRecibo, lr.idLiquidacionCia, IFNULL(l.idPagoLiquidacionCia, 0) AS idPagoLiquidacionCia, lr.idRecibo, r.CodigoRecibo,
+SELECT lr.idLiquidacionCompaniaRecibo, lr.idLiquidacionCia, IFNULL(l.idPagoLiquidacionCia, 0) AS idPagoLiquidacionCia, lr.idRecibo, r.idPoliza, r.CodigoRecibo,
        p.NumeroPoliza AS numeroPoliza, vt.Tomador AS nombreTomador, a.Nombre AS nombreCobrador,
        CASE WHEN p.FechaBaja IS NULL THEN 'EN VIGOR' ELSE 'BAJA' END AS estadoPoliza,
        r.TotalRecibo AS totalRecibo, lr.Importe AS totalCia, r.TotalComision AS totalASG, r.TotalRecibo AS importeRecibido,

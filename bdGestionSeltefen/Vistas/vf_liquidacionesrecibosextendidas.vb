@@ -4,6 +4,7 @@ Partial Public Class vf_liquidacionesrecibosextendidas
     Public Property idLiquidacionCia As Integer
     Public Property idPagoLiquidacionCia As Integer
     Public Property idRecibo As Integer
+    Public Property idPoliza As Integer
     Public Property CodigoRecibo As String
     Public Property numeroPoliza As String
     Public Property nombreTomador As String

@@ -35,9 +35,9 @@ Partial Public Class vf_polagrextendidas
     Public Property porcentajeAplicado As Double?
     Public Property comisionesComisionAgente As Double?
     Public Property comisionesIncentivoAgente As Double?
-    Public Property previstasComisionAgente As Double
-    Public Property previstasIncentivoAgente As Double
-    Public Property totalComisiones As Double
-    Public Property totalPrevistas As Double
+    Public Property previstasComisionAgente As Double?
+    Public Property previstasIncentivoAgente As Double?
+    Public Property totalComisiones As Double?
+    Public Property totalPrevistas As Double?
     Public Property diferencia As Double?
 End Class

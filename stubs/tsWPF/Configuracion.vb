@@ -25,6 +25,8 @@ Namespace tsWPF
             SoloLectura
             SoloVisualizar
             Edicion
+            Edición
+            Estándar
             EdicionRegistro
             Editar
             Editando

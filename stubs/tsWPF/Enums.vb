@@ -90,3 +90,10 @@ Namespace tsWPF
         End Sub
     End Class
 End Namespace
+
+Namespace tsWPF.Enumeraciones
+    ' Scope of a log entry written with tsUserControl.AñadeLog.
+    Public Enum TipoLog
+        TodasAplicaciones = 0
+    End Enum
+End Namespace

@@ -377,7 +377,7 @@ Namespace tsWPF
             Next
         End Sub
 
-        Public Sub AñadeLog(Tipo As Object, Titulo As String, Mensaje As String, ex As Exception)
+        Public Sub AñadeLog(Tipo As Enumeraciones.TipoLog, Titulo As String, Mensaje As String, ex As Exception)
             Trace.WriteLine(String.Format("{0:s} [{1}] {2}: {3}", Date.Now, Tipo, Titulo, Mensaje))
             If ex IsNot Nothing Then Trace.WriteLine(ex.ToString)
         End Sub

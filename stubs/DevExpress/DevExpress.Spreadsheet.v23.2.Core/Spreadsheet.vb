@@ -125,14 +125,17 @@ Namespace DevExpress.Spreadsheet
         Public Sub SaveDocument(stream As Stream, format As DocumentFormat) Implements IWorkbook.SaveDocument
             Select Case format
                 Case DocumentFormat.Xlsx, DocumentFormat.Xlsm, DocumentFormat.Undefined
-                    wb.SaveAs(stream)
+                    ' ClosedXML keeps the stream it last saved to and reads it on the next save, so it gets a private one.
+                    Dim ms As New MemoryStream
+                    wb.SaveAs(ms)
+                    ms.WriteTo(stream)
                 Case DocumentFormat.Csv, DocumentFormat.Text
                     Dim sep = If(format = DocumentFormat.Csv, ",", vbTab)
                     Dim sb As New StringBuilder
                     Dim used = wb.Worksheet(1).RangeUsed()
                     If used IsNot Nothing Then
                         For Each row In used.Rows()
-                            sb.AppendLine(String.Join(sep, row.Cells().Select(Function(c) Quote(c.GetFormattedString(), sep))))
+                            sb.AppendLine(String.Join(sep, row.Cells().Select(Function(c) Quote(If(c.DataType = XLDataType.DateTime, CDate(c.Value).ToShortDateString(), c.GetFormattedString()), sep))))
                         Next
                     End If
                     Dim b = New UTF8Encoding(False).GetBytes(sb.ToString())

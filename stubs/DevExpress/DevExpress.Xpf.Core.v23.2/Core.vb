@@ -52,20 +52,26 @@ Namespace DevExpress.Xpf.Core
         End Property
         Public Shared Sub Show(Of T As New)(Optional startupLocation As WindowStartupLocation = WindowStartupLocation.CenterScreen, Optional owner As Object = Nothing, Optional closingMode As SplashScreenClosingMode = SplashScreenClosingMode.Default)
             If win IsNot Nothing Then Throw New InvalidOperationException("Splash screen is already shown.")
-            Dim ready As New Threading.ManualResetEvent(False)
+            Dim ready As New Threading.ManualResetEvent(False), err As Exception = Nothing
             Dim th As New Threading.Thread(Sub()
-                                               Dim o As Object = New T, w = TryCast(o, Window)
-                                               If w Is Nothing Then w = New Window With {.Content = o, .WindowStyle = WindowStyle.None, .SizeToContent = SizeToContent.WidthAndHeight}
-                                               w.WindowStartupLocation = startupLocation : w.ShowActivated = False : w.Topmost = True
-                                               win = w : disp = Dispatcher.CurrentDispatcher
-                                               w.Show()
-                                               ready.Set()
-                                               Dispatcher.Run()
+                                               Try
+                                                   Dim o As Object = New T, w = TryCast(o, Window)
+                                                   If w Is Nothing Then w = New Window With {.Content = o, .WindowStyle = WindowStyle.None, .SizeToContent = SizeToContent.WidthAndHeight}
+                                                   w.WindowStartupLocation = startupLocation : w.ShowActivated = False : w.Topmost = True
+                                                   w.Show()
+                                                   win = w : disp = Dispatcher.CurrentDispatcher
+                                               Catch ex As Exception
+                                                   err = ex
+                                               Finally
+                                                   ready.Set()
+                                               End Try
+                                               If err Is Nothing Then Dispatcher.Run()
                                            End Sub)
             th.SetApartmentState(Threading.ApartmentState.STA)
             th.IsBackground = True
             th.Start()
             ready.WaitOne()
+            If err IsNot Nothing Then Throw New InvalidOperationException("Splash screen could not be shown.", err)
         End Sub
         Public Shared Sub Show(Of T As New)(startLocation As WindowStartupLocation?, Optional owner As Object = Nothing, Optional closingMode As SplashScreenClosingMode = SplashScreenClosingMode.Default)
             Show(Of T)(startLocation.GetValueOrDefault(), owner, closingMode)
