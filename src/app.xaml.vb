@@ -12,5 +12,7 @@ Partial Public Class Application
 
     Private Sub App_Startup(sender As Object, e As StartupEventArgs) Handles Me.Startup
         System.Threading.Thread.CurrentThread.CurrentCulture = System.Globalization.CultureInfo.CreateSpecificCulture("es-ES")
+        ' The data layer's reports (bdGestionSeltefen.Informes.GeneraPDF) are rendered by the program's report code.
+        bdGestionSeltefen.Informes.Generador = AddressOf Informes.GeneraPDF
     End Sub
 End Class

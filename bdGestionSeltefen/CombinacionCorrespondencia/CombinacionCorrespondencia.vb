@@ -1,12 +1,9 @@
 Namespace CombinacionCorrespondencia
-    ' Merge fields of the mail-merge templates (plantillas.Plantilla). The merge itself (template + rows -> PDF) is
-    ' done by the program's document engine, set in Utilidades.Fusionador at start-up.
+    ' Merge fields of the mail-merge templates (plantillas.Plantilla).
     Public Class Utilidades
-        Public Shared Property Fusionador As Func(Of Byte(), IEnumerable, Boolean, Byte())
-
+        ' The merge itself (template + rows -> PDF) needs DevExpress's document engine, which only has a stand-in here.
         Public Shared Function FusionaPlantillaENPDF(plantilla As Byte(), datos As IEnumerable, UnDocumentoPorFila As Boolean) As Byte()
-            If Fusionador Is Nothing Then Throw New InvalidOperationException("No hay motor de combinación de correspondencia: el programa debe asignar CombinacionCorrespondencia.Utilidades.Fusionador.")
-            Return Fusionador(plantilla, datos, UnDocumentoPorFila)
+            Throw New NotSupportedException("La combinación de correspondencia en PDF necesita el motor de documentos de DevExpress, que aquí es un sustituto sin él.")
         End Function
 
         Public Shared Function ObtieneCCFacturaAG(factura As liquidacionesagentes, IncluyeRecibos As Boolean) As List(Of CombinacionCorrespondenciaFacturaAG)

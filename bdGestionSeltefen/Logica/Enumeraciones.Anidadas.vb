@@ -36,8 +36,4 @@ Partial Public Class enumeraciones
         devueltosBanco = 5
         devueltosCia = 6
     End Enum
-
-    Public Enum TipoLog
-        TodasAplicaciones = 0
-    End Enum
 End Class
