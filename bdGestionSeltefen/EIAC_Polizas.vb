@@ -1,9 +1,8 @@
 ' Policies sent by the insurers in EIAC files (ficheroscompanias rows): reading, saving and the summary mail.
 Public Class EIAC_Polizas
-    ' Parses the files' EIAC policy records and checks them against the database. The EIAC record layout is
-    ' not in this repository yet, so reading is not implemented; files that cannot be read go to FicherosErroneos.
+    ' Parsing the files' EIAC policy records needs the EIAC record layout, which is not in this program.
     Public Shared Function ImportaPolizasEIAC(bd As gestionseltefenEntities, SoloNoProcesados As Boolean, ficheros As List(Of ficheroscompanias), busqueda As String, ByRef FicherosErroneos As List(Of ficheroscompanias)) As List(Of PolizaEIAC_Seltefen)
-        Throw New NotImplementedException("Lectura de pólizas EIAC: falta el formato de registro EIAC.")
+        Throw New NotSupportedException("No se pueden leer las pólizas EIAC: el formato del registro de pólizas EIAC no está en este programa; lo leían las librerías ProcesosEIAC, que no se incluyen.")
     End Function
 
     ' Cancels, with cause idCausaBaja, the live policies whose EIAC row says they are cancelled (FechaBaja) and

@@ -150,7 +150,21 @@ Partial Public Class gestionseltefenEntities
 
     Public Overrides Function SaveChanges(options As System.Data.Entity.Core.Objects.SaveOptions) As Integer
         If SoloLectura Then Throw New InvalidOperationException("Este contexto es de solo lectura.")
-        Return MyBase.SaveChanges(options)
+        Dim filas = If(RegistraLogs, bdGestionSeltefen.logs.Pendientes(Me), New List(Of Object))
+        If filas.Count = 0 Then Return MyBase.SaveChanges(options)
+        ' The rows and their logs are saved in one transaction.
+        Dim abierta = Connection.State = Data.ConnectionState.Open
+        If Not abierta Then Connection.Open()
+        Try
+            Using t = Connection.BeginTransaction()
+                Dim n = MyBase.SaveChanges(options)
+                bdGestionSeltefen.logs.Registra(Me, filas)
+                t.Commit()
+                Return n
+            End Using
+        Finally
+            If Not abierta Then Connection.Close()
+        End Try
     End Function
 
     Protected Function Conjunto(Of T As Class)(nombre As String, ByRef campo As ObjectSet(Of T)) As ObjectSet(Of T)

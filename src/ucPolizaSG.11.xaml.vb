@@ -15,6 +15,12 @@ Partial Public Class ucPolizaSG
     Private Sub ucPolizaSG_EstadoCambiado(estadoAnterior As EstadosAplicacion, estadoNuevo As EstadosAplicacion) Handles Me.EstadoCambiado
         apCL_EstadoCambiado(estadoAnterior, estadoNuevo)
     End Sub
+
+    Private Sub ucPolizaSG_DespuesGuardar(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, OpcionGuardado As Integer) Handles Me.DespuesGuardar
+        ' Keeps the saved id so the refresh reloads this policy, a new one included.
+        _idPoliza = ra.idPoliza
+        RefrescaUC(False, False)
+    End Sub
 #End Region
 
 End Class

@@ -83,6 +83,14 @@ Partial Public Class ucRecibo
         If DXSplashScreen.IsActive Then DXSplashScreen.Close()
     End Sub
 
+    Private Sub ucRecibo_DespuesGuardar(sender As Object, e As ItemClickEventArgs, OpcionGuardado As Integer) Handles Me.DespuesGuardar
+        _idRecibo = ra.idRecibo
+        ' AntesGuardar leaves the splash open for the save and sets GenerarAsientoPagoCIA when an invoiced
+        ' CIA/FAE receipt got its payment date; its entry is made now, silently if it already exists.
+        If DXSplashScreen.IsActive Then DXSplashScreen.Close()
+        If GenerarAsientoPagoCIA AndAlso ra.FechaFacturacion IsNot Nothing Then GeneraApunteCobradoEnCiaYaFacturado(False)
+    End Sub
+
     Private Sub TbAlerta_Loaded(sender As Object, e As Windows.RoutedEventArgs)
         Try
             ' Only the first Loaded event captures the TextBlock and sets the alert. Later Loaded

@@ -95,6 +95,30 @@ Public Class DatosTests
     End Sub
 
     <Fact>
+    Public Sub Un_proceso_sin_permiso_lo_ve_todo_el_mundo_y_con_permiso_quien_tiene_la_consulta()
+        Dim antes = Utilidades.dsc
+        Try
+            Using bd = gestionseltefenEntities.NuevoContexto()
+                Dim u = NuevoUsuario(bd)
+                Dim p As New permisos With {.Codigo = "AP.PROC-" & sufijo}
+                p.autorizacionesusuarios.Add(New autorizacionesusuarios With {.idUsuario = u.idUsuario, .PermitirConsultas = True})
+                Dim libre As New procesos With {.Descripcion = "Libre " & sufijo}
+                Dim conPermiso As New procesos With {.Descripcion = "Con permiso " & sufijo, .permisos = p}
+                bd.procesos.AddObject(libre) : bd.procesos.AddObject(conPermiso)
+                bd.SaveChanges()
+                Utilidades.dsc = Nothing
+                Assert.True(libre.Permiso.Consultar And libre.Permiso.Eliminar And libre.Permiso.Otros)
+                Assert.False(conPermiso.Permiso.Consultar)
+                Utilidades.dsc = New tsl5.Datos.DatosSesionCliente With {.idUsuario = u.idUsuario}
+                Assert.True(conPermiso.Permiso.Consultar)
+                Assert.False(conPermiso.Permiso.Nuevos)
+            End Using
+        Finally
+            Utilidades.dsc = antes
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Un_correo_queda_en_cola_con_su_adjunto()
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim cta As New cuentascorreo With {.Codigo = "C" & sufijo, .Email = "envios@empresa.example"}

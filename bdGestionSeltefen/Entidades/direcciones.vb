@@ -1,3 +1,5 @@
+Imports System.Xml.Serialization
+
 Partial Public Class direcciones
     <Key> Public Property idDireccion As Integer
     <StringLength(10)> Public Property CodigoMunicipio As String
@@ -8,7 +10,7 @@ Partial Public Class direcciones
     <NotMapped> Public Property ProvinciaTmp As String
     <NotMapped> Public Property CodigoPostalTmp As String
     Public Property Domicilio As String
-    <ForeignKey("CodigoMunicipio")> Public Overridable Property municipios As municipios
+    <XmlIgnore> <ForeignKey("CodigoMunicipio")> Public Overridable Property municipios As municipios
     <StringLength(10)> Public Property CodigoProvincia As String
-    <ForeignKey("CodigoProvincia")> Public Overridable Property provincias2 As provincias
+    <XmlIgnore> <ForeignKey("CodigoProvincia")> Public Overridable Property provincias2 As provincias
 End Class

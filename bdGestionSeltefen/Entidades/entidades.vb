@@ -1,3 +1,5 @@
+Imports System.Xml.Serialization
+
 Partial Public Class entidades
     <Key> Public Property idEntidad As Integer
     Public Property Apellidos As String
@@ -27,14 +29,14 @@ Partial Public Class entidades
     Public Property Telefono2 As String
     Public Property VIP As Boolean
     Public Property Direccion As String
-    <ForeignKey("idDireccionPrincipal")> Public Overridable Property direcciones1 As direcciones
-    Public Overridable Property direcciones As ICollection(Of direcciones) = New HashSet(Of direcciones)
-    <InverseProperty("entidades")> Public Overridable Property entidadespolizas As ICollection(Of entidadespolizas) = New HashSet(Of entidadespolizas)
-    <InverseProperty("entidades")> Public Overridable Property entidadesrelacionadas As ICollection(Of entidadesrelacionadas) = New HashSet(Of entidadesrelacionadas)
-    <InverseProperty("entidades1")> Public Overridable Property entidadesrelacionadas1 As ICollection(Of entidadesrelacionadas) = New HashSet(Of entidadesrelacionadas)
-    Public Overridable Property personasdecontactoentidades As ICollection(Of personasdecontactoentidades) = New HashSet(Of personasdecontactoentidades)
-    <InverseProperty("entidades")> Public Overridable Property polizasagrario As ICollection(Of polizasagrario) = New HashSet(Of polizasagrario)
-    <InverseProperty("entidades1")> Public Overridable Property polizasagrario1 As ICollection(Of polizasagrario) = New HashSet(Of polizasagrario)
-    <InverseProperty("entidades")> Public Overridable Property siniestros As ICollection(Of siniestros) = New HashSet(Of siniestros)
-    <InverseProperty("entidades1")> Public Overridable Property siniestros1 As ICollection(Of siniestros) = New HashSet(Of siniestros)
+    <XmlIgnore> <ForeignKey("idDireccionPrincipal")> Public Overridable Property direcciones1 As direcciones
+    <XmlIgnore> Public Overridable Property direcciones As ICollection(Of direcciones) = New HashSet(Of direcciones)
+    <XmlIgnore> <InverseProperty("entidades")> Public Overridable Property entidadespolizas As ICollection(Of entidadespolizas) = New HashSet(Of entidadespolizas)
+    <XmlIgnore> <InverseProperty("entidades")> Public Overridable Property entidadesrelacionadas As ICollection(Of entidadesrelacionadas) = New HashSet(Of entidadesrelacionadas)
+    <XmlIgnore> <InverseProperty("entidades1")> Public Overridable Property entidadesrelacionadas1 As ICollection(Of entidadesrelacionadas) = New HashSet(Of entidadesrelacionadas)
+    <XmlIgnore> Public Overridable Property personasdecontactoentidades As ICollection(Of personasdecontactoentidades) = New HashSet(Of personasdecontactoentidades)
+    <XmlIgnore> <InverseProperty("entidades")> Public Overridable Property polizasagrario As ICollection(Of polizasagrario) = New HashSet(Of polizasagrario)
+    <XmlIgnore> <InverseProperty("entidades1")> Public Overridable Property polizasagrario1 As ICollection(Of polizasagrario) = New HashSet(Of polizasagrario)
+    <XmlIgnore> <InverseProperty("entidades")> Public Overridable Property siniestros As ICollection(Of siniestros) = New HashSet(Of siniestros)
+    <XmlIgnore> <InverseProperty("entidades1")> Public Overridable Property siniestros1 As ICollection(Of siniestros) = New HashSet(Of siniestros)
 End Class

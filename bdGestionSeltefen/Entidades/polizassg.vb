@@ -1,3 +1,5 @@
+Imports System.Xml.Serialization
+
 Partial Public Class polizassg
     <Key> Public Property idPoliza As Integer
     Public Property AvisosEntidades As String
@@ -55,17 +57,17 @@ Partial Public Class polizassg
     Public Property SexoTomador As String
     Public Property TelefonoTomador As String
     Public Property tsSoloLectura As String
-    <ForeignKey("idAgente")> Public Overridable Property agentes As agentes
-    <ForeignKey("idCompania")> Public Overridable Property companias As companias
-    <ForeignKey("idTipoPago")> Public Overridable Property enumeraciones2 As enumeraciones
-    <ForeignKey("idDuracion")> Public Overridable Property enumeraciones3 As enumeraciones
-    <ForeignKey("idFicheroPresupuesto")> Public Overridable Property ficheros As ficheros
-    <ForeignKey("idRamo")> Public Overridable Property ramos As ramos
-    <ForeignKey("idSubAgente")> Public Overridable Property subagentes As subagentes
+    <XmlIgnore> <ForeignKey("idAgente")> Public Overridable Property agentes As agentes
+    <XmlIgnore> <ForeignKey("idCompania")> Public Overridable Property companias As companias
+    <XmlIgnore> <ForeignKey("idTipoPago")> Public Overridable Property enumeraciones2 As enumeraciones
+    <XmlIgnore> <ForeignKey("idDuracion")> Public Overridable Property enumeraciones3 As enumeraciones
+    <XmlIgnore> <ForeignKey("idFicheroPresupuesto")> Public Overridable Property ficheros As ficheros
+    <XmlIgnore> <ForeignKey("idRamo")> Public Overridable Property ramos As ramos
+    <XmlIgnore> <ForeignKey("idSubAgente")> Public Overridable Property subagentes As subagentes
     Public Property idUsuario As Integer?
-    <ForeignKey("idUsuario")> Public Overridable Property usuarios As usuarios
-    <InverseProperty("polizassg")> Public Overridable Property documentospolizassg As ICollection(Of documentospolizassg) = New HashSet(Of documentospolizassg)
-    <InverseProperty("polizassg")> Public Overridable Property entidadespolizas As ICollection(Of entidadespolizas) = New HashSet(Of entidadespolizas)
-    <InverseProperty("polizassg")> Public Overridable Property recibos As ICollection(Of recibos) = New HashSet(Of recibos)
+    <XmlIgnore> <ForeignKey("idUsuario")> Public Overridable Property usuarios As usuarios
+    <XmlIgnore> <InverseProperty("polizassg")> Public Overridable Property documentospolizassg As ICollection(Of documentospolizassg) = New HashSet(Of documentospolizassg)
+    <XmlIgnore> <InverseProperty("polizassg")> Public Overridable Property entidadespolizas As ICollection(Of entidadespolizas) = New HashSet(Of entidadespolizas)
+    <XmlIgnore> <InverseProperty("polizassg")> Public Overridable Property recibos As ICollection(Of recibos) = New HashSet(Of recibos)
     Public Property FechaEnvioCompania As Date?
 End Class

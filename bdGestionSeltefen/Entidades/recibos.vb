@@ -1,3 +1,5 @@
+Imports System.Xml.Serialization
+
 Partial Public Class recibos
     <Key> Public Property idRecibo As Integer
     Public Property BaseComisionAgente As Double?
@@ -53,14 +55,14 @@ Partial Public Class recibos
     Public Property idAgrupacionRecibosSepa As Integer?
     Public Property idRecibosSEPA As Integer?
     Public Property NumeroSuplemento As String
-    <ForeignKey("idAgente")> Public Overridable Property agentes As agentes
-    <ForeignKey("idTipo")> Public Overridable Property enumeraciones1 As enumeraciones
-    <ForeignKey("idTipoPago")> Public Overridable Property enumeraciones2 As enumeraciones
-    <ForeignKey("idPoliza")> Public Overridable Property polizassg As polizassg
-    <ForeignKey("idRemesa")> Public Overridable Property remesas As remesas
-    <ForeignKey("idSubagente")> Public Overridable Property subagentes As subagentes
-    <InverseProperty("recibos")> Public Overridable Property documentospolizassg As ICollection(Of documentospolizassg) = New HashSet(Of documentospolizassg)
-    <InverseProperty("recibos")> Public Overridable Property liquidacionesagenterecibos As ICollection(Of liquidacionesagenterecibos) = New HashSet(Of liquidacionesagenterecibos)
-    <InverseProperty("recibos")> Public Overridable Property liquidacionescompaniasrecibos As ICollection(Of liquidacionescompaniasrecibos) = New HashSet(Of liquidacionescompaniasrecibos)
-    <InverseProperty("recibos")> Public Overridable Property regularizacionespagosagentes As ICollection(Of regularizacionespagosagentes) = New HashSet(Of regularizacionespagosagentes)
+    <XmlIgnore> <ForeignKey("idAgente")> Public Overridable Property agentes As agentes
+    <XmlIgnore> <ForeignKey("idTipo")> Public Overridable Property enumeraciones1 As enumeraciones
+    <XmlIgnore> <ForeignKey("idTipoPago")> Public Overridable Property enumeraciones2 As enumeraciones
+    <XmlIgnore> <ForeignKey("idPoliza")> Public Overridable Property polizassg As polizassg
+    <XmlIgnore> <ForeignKey("idRemesa")> Public Overridable Property remesas As remesas
+    <XmlIgnore> <ForeignKey("idSubagente")> Public Overridable Property subagentes As subagentes
+    <XmlIgnore> <InverseProperty("recibos")> Public Overridable Property documentospolizassg As ICollection(Of documentospolizassg) = New HashSet(Of documentospolizassg)
+    <XmlIgnore> <InverseProperty("recibos")> Public Overridable Property liquidacionesagenterecibos As ICollection(Of liquidacionesagenterecibos) = New HashSet(Of liquidacionesagenterecibos)
+    <XmlIgnore> <InverseProperty("recibos")> Public Overridable Property liquidacionescompaniasrecibos As ICollection(Of liquidacionescompaniasrecibos) = New HashSet(Of liquidacionescompaniasrecibos)
+    <XmlIgnore> <InverseProperty("recibos")> Public Overridable Property regularizacionespagosagentes As ICollection(Of regularizacionespagosagentes) = New HashSet(Of regularizacionespagosagentes)
 End Class

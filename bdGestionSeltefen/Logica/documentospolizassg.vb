@@ -3,8 +3,8 @@ Partial Public Class documentospolizassg
     ' chosen (idsSeleccionados), or, when Nothing (supplements), every active one of the branch. Not saved here.
     Public Shared Sub GeneraDocumentosASolicitar(bd As gestionseltefenEntities, poliza As polizassg, idsSeleccionados As List(Of Integer))
         Dim idRamo = poliza.idRamo
-        Dim q = bd.documentosasolicitar.Where(Function(x) x.idRamo = idRamo AndAlso Not x.FechaBaja.HasValue)
-        If idsSeleccionados IsNot Nothing Then q = q.Where(Function(x) idsSeleccionados.Contains(x.idDocumento))
+        Dim q = bd.documentosasolicitar.Where(Function(x) x.idRamo = idRamo)
+        q = If(idsSeleccionados Is Nothing, q.Where(Function(x) Not x.FechaBaja.HasValue), q.Where(Function(x) idsSeleccionados.Contains(x.idDocumento)))
         Dim ahora = Utilidades.AhoraMysql(bd)
         For Each d In q.ToList()
             Dim idDoc = d.idDocumento

@@ -1,10 +1,11 @@
 Partial Public Class ejercicioscontables
     ' Opens the calendar year that holds the date (1 January to 31 December) for the company of the latest year,
-    ' copying that year's accounts. Returns the year already open for the date if there is one.
+    ' copying that year's accounts. Returns the year already open for the date if there is one; a closed one is an error.
     Public Shared Function AbreEjercicio(bd As gestionseltefenEntities, fecha As Date) As ejercicioscontables
         Dim d = fecha.Date
         Dim abierto = bd.ejercicioscontables.FirstOrDefault(Function(x) x.FechaInicio <= d AndAlso x.FechaFin >= d AndAlso x.FechaCierre Is Nothing)
         If abierto IsNot Nothing Then Return abierto
+        If bd.ejercicioscontables.Any(Function(x) x.FechaInicio <= d AndAlso x.FechaFin >= d) Then Throw New InvalidOperationException($"El ejercicio del {d:dd/MM/yyyy} está cerrado.")
         Dim anterior = bd.ejercicioscontables.Where(Function(x) x.FechaInicio < d).OrderByDescending(Function(x) x.FechaInicio).FirstOrDefault()
         Dim e As New ejercicioscontables With {.Descripcion = "Ejercicio " & d.Year, .FechaInicio = New Date(d.Year, 1, 1), .FechaFin = New Date(d.Year, 12, 31),
             .FechaApertura = Utilidades.AhoraMysql(bd), .idEmpresa = If(anterior Is Nothing, 0, anterior.idEmpresa)}

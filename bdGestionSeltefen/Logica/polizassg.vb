@@ -143,19 +143,23 @@ Partial Public Class polizassg
             .Matricula = Matricula, .Agente = agentes?.Nombre, .FechaEfecto = FechaEfecto, .FechaVencimiento = FechaVencimiento, .FechaBaja = FechaBaja}
     End Function
 
-    ' Mails the user (usuarios.email) the list of the user's live policies whose SEPA mandate has not been received
-    ' (no FechaMandato) and whose payment is by bank; returns the text of the list ("" when there is none).
+    ' Claims the SEPA mandates not received: the user's live policies paid by bank (TIPP.BA, as ucPolizaSG warns) with
+    ' no FechaMandato get one queued mail per sub-agent (or agent when the sub-agent has no address), replies to the
+    ' user; returns the summary the screen shows, with the policies whose agent has no address.
     Public Shared Function GeneraEmailsMandatosSinRecibir(idUsuario As Integer) As String
         Using bd = gestionseltefenEntities.NuevoContexto()
-            Dim pols = bd.polizassg.Where(Function(p) p.idUsuario = idUsuario AndAlso p.FechaBaja Is Nothing AndAlso p.FechaMandato Is Nothing AndAlso p.IBAN IsNot Nothing AndAlso p.IBAN <> "" AndAlso Not p.TieneSuplementoPosterior).OrderBy(Function(p) p.FechaEfecto).ToList()
-            If pols.Count = 0 Then Return ""
-            Dim texto = String.Join(vbCrLf, pols.Select(Function(p) $"{p.NumeroPoliza} ({p.FechaEfecto:dd/MM/yyyy}) {p.Tomador?.RazonSocial}"))
-            Dim email = bd.usuarios.Where(Function(u) u.idUsuario = idUsuario).Select(Function(u) u.email).FirstOrDefault()
-            If Not String.IsNullOrEmpty(email) Then
-                Dim cta = bd.cuentascorreo.FirstOrDefault(Function(x) x.Codigo = Utilidades.CuentaCorreoErrores)
-                correos.GeneraRegistroCorreo(bd, "Pólizas con mandato SEPA sin recibir", texto, cta, email, "", "", Nothing, False, "", "")
-            End If
-            Return texto
+            Dim idBanco = bd.enumeraciones.Where(Function(x) x.Codigo = "TIPP.BA").Select(Function(x) x.idEnumeracion).FirstOrDefault()
+            Dim pols = bd.polizassg.Where(Function(p) p.idUsuario = idUsuario AndAlso p.FechaBaja Is Nothing AndAlso p.FechaMandato Is Nothing AndAlso p.idTipoPago.HasValue AndAlso p.idTipoPago.Value = idBanco AndAlso Not p.TieneSuplementoPosterior).OrderBy(Function(p) p.FechaEfecto).ToList()
+            If pols.Count = 0 Then Return "No hay pólizas con el mandato SEPA sin recibir."
+            Dim respuesta = bd.usuarios.Where(Function(u) u.idUsuario = idUsuario).Select(Function(u) u.email).FirstOrDefault()
+            Dim cta = bd.cuentascorreo.FirstOrDefault(Function(x) x.Codigo = Utilidades.CuentaCorreoErrores)
+            Dim resumen As New List(Of String)
+            For Each g In pols.GroupBy(Function(p) If(String.IsNullOrEmpty(p.subagentes?.Email), If(p.agentes?.Email, ""), p.subagentes.Email))
+                Dim lista = String.Join(vbCrLf, g.Select(Function(p) $"{p.NumeroPoliza} ({p.FechaEfecto:dd/MM/yyyy}) {p.Tomador?.RazonSocial}"))
+                If g.Key <> "" Then correos.GeneraRegistroCorreo(bd, "Mandatos SEPA sin recibir", "Les rogamos nos remitan firmados los mandatos SEPA de estas pólizas:" & vbCrLf & lista, cta, g.Key, "", "", Nothing, False, respuesta, "")
+                resumen.Add(If(g.Key = "", "Sin dirección de correo:", $"Correo a {g.Key}:") & vbCrLf & lista)
+            Next
+            Return String.Join(vbCrLf, resumen)
         End Using
     End Function
 

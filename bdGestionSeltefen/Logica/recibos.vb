@@ -39,24 +39,51 @@ Partial Public Class recibos
             .TotalRecibo = TotalRecibo}
     End Function
 
-    ' Posts the entries of the receipts paid to the agent (payment type TIPP.AG) that have no entry yet. Needs the
-    ' entry layout of the accounting jobs; not implemented yet.
+    ' Nightly job (ProcesosYListados.EstableceFechaPagoRecibosAG; the receipt screen leaves these payment dates to it):
+    ' each receipt paid to the agent (TIPP.AG) that is billed, live, due (FechaEfecto up to today), still without payment
+    ' date and without an entry applied passes from the insurer's receipts to collect to its agent: one entry, Debe the
+    ' agent's CuentaContableR / Haber 4400+cía for the total, applied to the receipt (aplicacionesasientos Recibos), and the
+    ' receipt gets the payment date. The agents' remittance (ucRemesaRecibosAgentes) later credits CuentaContableR against
+    ' the bank. Receipts whose agent has no CuentaContableR wait for it. Returns the number of entries.
     Public Shared Function ContabilizaRecibosPagoAG() As Integer
-        Throw New NotImplementedException("Contabilización de recibos con pago al agente.")
+        Using bd = gestionseltefenEntities.NuevoContexto()
+            Dim idAG = bd.enumeraciones.First(Function(x) x.Codigo = "TIPP.AG").idEnumeracion
+            Dim ahora = Utilidades.AhoraMysql(bd), hoy = ahora.Date
+            Dim tipo = CInt(Enums.TipoAplicacionAsientoEnum.Recibos)
+            Dim recs = bd.recibos.Where(Function(x) x.idTipoPago = idAG AndAlso x.FechaFacturacion.HasValue AndAlso Not x.FechaBaja.HasValue AndAlso Not x.FechaPago.HasValue AndAlso
+                x.FechaEfecto <= hoy AndAlso Not String.IsNullOrEmpty(x.agentes.CuentaContableR) AndAlso
+                Not bd.aplicacionesasientos.Any(Function(a) a.Tipo = tipo AndAlso a.idAplicacion = x.idRecibo)).OrderBy(Function(x) x.idRecibo).ToList()
+            If recs.Count = 0 Then Return 0
+            Dim ej = ejercicioscontables.AbreEjercicio(bd, hoy)
+            Dim idConcepto = bd.conceptosapuntes.First(Function(x) x.Codigo = "001").idConcepto
+            Dim numgen = asientos.AbreGeneracion(bd)
+            For Each r In recs
+                Dim ag = r.agentes, cia = r.polizassg.companias
+                Dim ctaAgente = cuentas.CreaCuenta(bd, ej.idEjercicio, ag.CuentaContableR, ag.Nombre, "")
+                Dim cta4400 = asientos.CuentaCompania(bd, ej.idEjercicio, "4400", cia?.Codigo, cia?.Nombre)
+                Dim total = asientos.Redondea(r.TotalRecibo.GetValueOrDefault())
+                Dim a = asientos.Nuevo(bd, ej.idEjercicio, hoy)
+                Dim texto = $"RECIBO {r.CodigoRecibo} PAGO AGENTE {ag.Nombre}"
+                a.Apunta(ctaAgente, total, 0D, texto, idConcepto, r.CodigoRecibo)
+                a.Apunta(cta4400, 0D, total, texto, idConcepto, r.CodigoRecibo)
+                a.Importe = total
+                a.AplicaARecibo(bd, r.idRecibo)
+                r.FechaPago = ahora
+                bd.SaveChanges()
+            Next
+            asientos.CierraGeneracion(bd, numgen)
+            Return recs.Count
+        End Using
     End Function
 
-    ' Reads receipts from the insurers' files. The file layouts are not in this repository yet.
+    ' The insurers' receipt files: their layouts (per insurer, and the EIAC receipt record) are not in this program.
     Public Shared Function ImportaRecibosFicsCias(bd As gestionseltefenEntities, ficheros As List(Of ficheroscompanias), criterioPeriodo As String, SoloNoProcesados As Boolean, IncluyeAnulados As Boolean, IncluyePagados As Boolean, ByRef duplicados As List(Of String), ByRef anulados As List(Of String), Optional Poliza As polizassg = Nothing) As List(Of ReciboAIncorporar)
-        Throw New NotImplementedException("Lectura de recibos de los ficheros de compañías: falta el formato de los ficheros.")
+        Throw New NotSupportedException("No se pueden leer los ficheros de recibos de las compañías: su formato (el de cada compañía y el registro de recibos EIAC) no está en este programa; lo leían las librerías ProcesosEIAC, que no se incluyen.")
     End Function
 
+    ' Saving the rows read from those files needs what the EIAC receipt record carries beyond ReciboAIncorporar (premiums,
+    ' taxes, commissions), which is not in this program either.
     Public Shared Sub GuardaRecibosEIAC(bd As gestionseltefenEntities, nuevos As List(Of ReciboAIncorporar), anulados As List(Of String), actualizados As List(Of ReciboAIncorporar), parcialmentePagados As List(Of ReciboAIncorporar), GeneraAsientos As Boolean, ficheros As List(Of ficheroscompanias), comisiones As List(Of comisionescompanias), comisionesAgentes As List(Of comisionesagentes), periodicidades As List(Of enumeraciones))
-        Throw New NotImplementedException("Incorporación de recibos EIAC.")
+        Throw New NotSupportedException("No se pueden incorporar recibos EIAC: faltan el registro de recibos EIAC y la forma de pasarlo a recibos (primas, impuestos, comisiones y asientos), que estaban en las librerías ProcesosEIAC, no incluidas.")
     End Sub
-End Class
-
-Partial Public Class asientos
-    Public Shared Function GeneraAsientoReciboPagadoEnCiaYaFacturado(bd As gestionseltefenEntities, recibo As recibos, idEjercicio As Integer) As asientos
-        Throw New NotImplementedException("Asiento de recibo pagado en la compañía ya facturado.")
-    End Function
 End Class

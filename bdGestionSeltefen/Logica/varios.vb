@@ -75,14 +75,15 @@ Partial Public Class procesos
 End Class
 
 Partial Public Class facturasrecibidas
-    ' Recomputes the VAT quotas and totals from the three taxable bases and their rates, and the IRPF withholding.
+    ' Recomputes the VAT quotas and totals from the three taxable bases and their rates, and the IRPF withholding
+    ' (cents rounded half away from zero, as the screen does).
     Public Sub RefrescaExtensiones()
-        CuotaIVA1 = Math.Round(BaseImponible1 * CDec(PorcentajeIVA1.GetValueOrDefault()) / 100D, 2)
-        CuotaIVA2 = Math.Round(BaseImponible2 * CDec(PorcentajeIVA2.GetValueOrDefault()) / 100D, 2)
-        CuotaIVA3 = Math.Round(BaseImponible3 * CDec(PorcentajeIVA3.GetValueOrDefault()) / 100D, 2)
+        CuotaIVA1 = Math.Round(BaseImponible1 * CDec(PorcentajeIVA1.GetValueOrDefault()) / 100D, 2, MidpointRounding.AwayFromZero)
+        CuotaIVA2 = Math.Round(BaseImponible2 * CDec(PorcentajeIVA2.GetValueOrDefault()) / 100D, 2, MidpointRounding.AwayFromZero)
+        CuotaIVA3 = Math.Round(BaseImponible3 * CDec(PorcentajeIVA3.GetValueOrDefault()) / 100D, 2, MidpointRounding.AwayFromZero)
         TotalBaseImponible = BaseImponible1 + BaseImponible2 + BaseImponible3
         TotalIVA = CuotaIVA1.Value + CuotaIVA2.Value + CuotaIVA3.Value
-        IRPF = Math.Round(TotalBaseImponible * PorcentajeIRPF / 100D, 2)
+        IRPF = Math.Round(TotalBaseImponible * PorcentajeIRPF / 100D, 2, MidpointRounding.AwayFromZero)
         TotalFactura = TotalBaseImponible + TotalIVA - IRPF
         ImportePendiente = TotalFactura - ImportePagado
     End Sub
@@ -90,8 +91,8 @@ End Class
 
 Partial Public Class detallesfacturasrecibidas
     Public Sub RefrescaImporte()
-        Importe = Math.Round(Cantidad * Precio, 2)
-        ImporteIva = Math.Round(Importe * CDec(PorcentajeIVA) / 100D, 2)
+        Importe = Math.Round(Cantidad * Precio, 2, MidpointRounding.AwayFromZero)
+        ImporteIva = Math.Round(Importe * CDec(PorcentajeIVA) / 100D, 2, MidpointRounding.AwayFromZero)
         ImporteIvaIncluido = Importe + ImporteIva
     End Sub
 End Class

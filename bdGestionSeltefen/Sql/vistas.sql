@@ -8,6 +8,11 @@ SET NAMES utf8mb4;
 CREATE TABLE IF NOT EXISTS vx_booleanos (Valor TINYINT(1) NOT NULL PRIMARY KEY);
 INSERT IGNORE INTO vx_booleanos (Valor) VALUES (0), (1);
 
+-- Stamps of the accounting runs (no entity set): each run raises enumeraciones CONT.NUMGEN and, once saved, sets
+-- FechaCreacion on the rows of that NumeroGeneracion; the rows themselves are written outside the program.
+CREATE TABLE IF NOT EXISTS registrosactualizados (idRegistroActualizado INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  NumeroGeneracion INT NULL, FechaCreacion DATETIME NULL, KEY IX_NumeroGeneracion (NumeroGeneracion));
+
 CREATE OR REPLACE VIEW vx_tomadorpoliza AS
 SELECT ep.idPoliza, MIN(ep.idEntidadPoliza) AS idEntidadPoliza
 FROM entidadespolizas ep WHERE ep.EsTomador = 1 GROUP BY ep.idPoliza;

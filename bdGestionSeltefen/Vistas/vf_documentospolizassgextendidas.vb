@@ -5,7 +5,7 @@ Partial Public Class vf_documentospolizassgextendidas
     Public Property idPoliza As Integer
     Public Property idFichero As Integer?
     Public Property idDocumentoASolicitar As Integer?
-    Public Property idUsuarioAdjuntaFichero As Integer
+    Public Property idUsuarioAdjuntaFichero As Integer?
     Public Property idUsuarioComprueba As Integer?
     Public Property Descripcion As String
     Public Property NombreFichero As String

@@ -59,12 +59,10 @@ Namespace tsWPF
             Datos
             Desconocido
             EN_MODIFICACION
-            Edici
             EnEdicion
             EnModificacion
             EnModoEdicion
             EnProceso
-            Est
             Hecho
             Ins
             Listando
