@@ -65,6 +65,10 @@ Partial Public Class gestionseltefenEntities
                 If String.IsNullOrEmpty(etiqueta) Then etiqueta = b.Database
                 bdga = New tsl5.Datos.BaseDatos With {.id = etiqueta, .Servidor = b.Server, .DataBase = b.Database}
                 CadenaSeleccionada = b.ConnectionString
+                ' A database that does not exist yet is created from the model, with its views and seed data.
+                Using ctx = ContextoPara(CadenaSeleccionada)
+                    If Not ctx.DatabaseExists() Then CreaBaseDatos(CadenaSeleccionada)
+                End Using
             End If
             Return bdga
         End SyncLock

@@ -46,6 +46,24 @@ Public Class DatosTests
     End Sub
 
     <Fact>
+    Public Sub La_primera_conexion_a_una_base_que_no_existe_la_crea_con_vistas_y_semilla()
+        Dim cadena = BaseDatosPrueba.Cadena.Replace("database=gestionseltefen_test", "database=gestionseltefen_nueva" & sufijo)
+        Try
+            gestionseltefenEntities.CadenaConexion = cadena
+            Using bd = gestionseltefenEntities.NuevoContexto()
+                Assert.True(bd.enumeraciones.Any(Function(x) x.Codigo = "CONF.VERCL"))
+                Assert.Empty(bd.vf_recibosextendidos.ToList)
+            End Using
+        Finally
+            Using cn As New MySql.Data.MySqlClient.MySqlConnection(cadena.Replace("database=gestionseltefen_nueva" & sufijo, "database=mysql"))
+                cn.Open()
+                Call New MySql.Data.MySqlClient.MySqlCommand("DROP DATABASE IF EXISTS gestionseltefen_nueva" & sufijo, cn).ExecuteNonQuery()
+            End Using
+            gestionseltefenEntities.CadenaConexion = BaseDatosPrueba.Cadena
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Un_usuario_lee_su_grupo_y_los_menus_del_grupo_por_navegacion()
         Dim idUsuario As Integer
         Using bd = gestionseltefenEntities.NuevoContexto()

@@ -8,7 +8,7 @@ Imports GestionSeltefen
 ' Shared rellenarDatos builders. Each test declares a year of its own, so only its rows fall in it.
 <Collection("BD")>
 Public Class DeclaracionDGSTests
-    Private Shared ultimoAño As Integer = 2200
+    Private Shared ultimoAño As Integer = 2200 ' years of their own: rows of another year go 100 years back
     Private ReadOnly sufijo As String = Guid.NewGuid().ToString("N").Substring(0, 8)
     Private ReadOnly año As Integer = Threading.Interlocked.Increment(ultimoAño)
     Private Const Clave = "J0805"
@@ -53,11 +53,16 @@ Public Class DeclaracionDGSTests
         Return a
     End Function
 
-    ' A province of a region of its own; the region's enumeration holds its DGS code in ValorNumerico1.
+    ' A province of a region of its own; the region's enumeration holds its DGS code in ValorNumerico1. The return needs
+    ' every province in a region with a code (one without makes devolverListadoComunidades throw): provinces other tests
+    ' left without one are put in a region "Otras".
     Private Function Provincia(bd As gestionseltefenEntities, codigoDGS As Integer) As String
         Dim ccaa = Enumeracion(bd, "CCAA." & sufijo, "Comunidad " & sufijo)
         ccaa.ValorNumerico1 = codigoDGS
         bd.SaveChanges()
+        For Each p In bd.provincias.Where(Function(x) x.ComunidadAutonoma Is Nothing OrElse Not bd.enumeraciones.Any(Function(e) e.idEnumeracion = x.idCCAA)).ToList
+            p.ComunidadAutonoma = "Otras" : p.idCCAA = ccaa.idEnumeracion
+        Next
         Dim codigo = "D" & sufijo.Substring(0, 5)
         bd.provincias.AddObject(New provincias With {.CodigoProvincia = codigo, .Nombre = "Provincia " & sufijo, .ComunidadAutonoma = "Comunidad " & sufijo, .idCCAA = ccaa.idEnumeracion})
         bd.SaveChanges()
@@ -240,31 +245,35 @@ Public Class DeclaracionDGSTests
         Assert.Equal(4, ramos.Count)
         Assert.All(d.D_MOD24_DISTRIBUCION_TERRITORIAL_CCAA, Sub(x) Assert.Equal(New Date(2024, 10, 10), x.TRIMESTRE))
         Assert.Equal(Clave, d.D_MOD00_DATOS_COMPLEMENTARIOS.CLAVE)
+        ' An unset optional date (the declarant's policy dates are not configured) is left out, not written as 0001-01-01.
+        Assert.DoesNotContain("<DFECINIPOLIZA>", texto)
     End Sub
 
     <Fact>
-    Public Sub Cuentan_los_recibos_facturados_en_el_año_con_agente_y_los_cobrados_por_la_compania_con_efecto_en_el_año()
-        Dim idCia As Integer
+    Public Sub Cuentan_los_recibos_del_año_facturados_a_un_agente_y_los_cobrados_por_la_compania_que_no_tienen_cobertura_inmediata()
+        Dim idCia, idCiaCobro As Integer
         Using bd = gestionseltefenEntities.NuevoContexto()
             AgentePropio(bd, "1") : AgentePropio(bd, "2")
-            Dim cia = Compania(bd, "Sur") : idCia = cia.idCompania
+            Dim cia = Compania(bd, "Sur"), ciaCobro = Compania(bd, "Cobro")
+            idCia = cia.idCompania : idCiaCobro = ciaCobro.idCompania
             Dim r = Ramo(bd, Familia(bd, False)), ag = Agente(bd), pf = Persona(bd, False)
             Recibo(bd, cia, r, ag, pf, "TRC.E", 100, 10, 4)
             Recibo(bd, cia, r, ag, pf, "TRC.E", 7, 1, 1).FechaBaja = New Date(año, 6, 1)
-            Recibo(bd, cia, r, ag, pf, "TRC.E", 11, 1, 1, facturado:=New Date(año + 1, 1, 2))
-            Recibo(bd, cia, r, Nothing, pf, "TRC.E", 13, 1, 1)
-            Dim noFacturado = Recibo(bd, cia, r, ag, pf, "TRC.E", 17, 1, 1) : noFacturado.FechaFacturacion = Nothing
-            Dim enCompania = Recibo(bd, cia, r, ag, pf, "TRC.E", 40, 4, 2) : enCompania.FechaFacturacion = Nothing : enCompania.idTipoPago = Id(bd, "TIPP.CIA")
-            Recibo(bd, cia, r, ag, pf, "TRC.E", 60, 6, 3).idTipoPago = Id(bd, "TIPP.CIA")
+            Recibo(bd, cia, r, ag, pf, "TRC.E", 11, 1, 1, facturado:=New Date(año - 100, 1, 2))
+            Recibo(bd, cia, r, ag, pf, "TRC.E", 13, 1, 1).agentes = Nothing
+            Recibo(bd, cia, r, ag, pf, "TRC.E", 17, 1, 1).FechaFacturacion = Nothing
+            ' Paid at the insurer (TIPP.CIA): one billed to the agent, one only taking effect in the year.
+            Recibo(bd, ciaCobro, r, ag, pf, "TRC.E", 60, 6, 3).idTipoPago = Id(bd, "TIPP.CIA")
+            Dim enCompania = Recibo(bd, ciaCobro, r, ag, pf, "TRC.E", 40, 4, 2)
+            enCompania.FechaFacturacion = Nothing : enCompania.idTipoPago = Id(bd, "TIPP.CIA")
             bd.SaveChanges()
         End Using
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim u As New UtilidadesXMLCorredores(bd, año)
-            Dim facturados = u.ObtieneDatosEstDGS("", idCia).PrimasDevengadasTotal
-            Assert.Contains(facturados, {160.0, 200.0})
-            ' Paid at the insurer (TIPP.CIA), effect in the year: in the return, and without immediate cover.
             Dim d = u.ObtieneDatosEstDGS("", idCia)
-            Assert.Equal((200.0, 100.0), (d.PrimasDevengadasTotal, d.SinCoberturaInmediataTotal))
+            Assert.Equal((100.0, 1, 100.0, 0.0), (d.PrimasDevengadasTotal, d.NumeroPolizas, d.CoberturaInmediataTotal, d.SinCoberturaInmediataTotal))
+            Dim c = u.ObtieneDatosEstDGS("", idCiaCobro)
+            Assert.Equal((100.0, 0.0, 100.0), (c.PrimasDevengadasTotal, c.CoberturaInmediataTotal, c.SinCoberturaInmediataTotal))
         End Using
     End Sub
 
@@ -283,7 +292,9 @@ Public Class DeclaracionDGSTests
             Recibo(bd, cia, otro, ag, pj, "TRC.E", 200, 20, 8)
         End Using
         Using bd = gestionseltefenEntities.NuevoContexto()
-            Dim filas = New UtilidadesXMLCorredores(bd, año).devolverListadoRamos().Where(Function(x) x.CodigoRamo = fam).ToList
+            Dim todas = New UtilidadesXMLCorredores(bd, año).devolverListadoRamos()
+            Assert.DoesNotContain(todas, Function(x) x.CodigoRamo = 0)
+            Dim filas = todas.Where(Function(x) x.CodigoRamo = fam).ToList
             Assert.Equal({1, 2}, filas.Select(Function(x) x.CodigoDistriRamo))
             Assert.All(filas, Sub(x) Assert.Equal((2, 20, 3), (x.CodigoGrupoRamo, x.CodigoTramo, x.NumListTramo)))
             Assert.Equal({100.0, 300.0, 40.0}, {filas(0).PrimasDevengadasPF, filas(0).PrimasDevengadasPJ, filas(0).Comisiones})
@@ -307,7 +318,8 @@ Public Class DeclaracionDGSTests
             Dim c = New UtilidadesXMLCorredores(bd, año).devolverListadoComunidades().Single
             Dim fila = DistribucionTerritorialCCAA2024.rellenarDatos(bd, "2024-10-10T00:00:00", Clave, c)
             Assert.Equal(("Comunidad " & sufijo, "07"), (c.ComunidadAutonoma, fila.NCODCCAA))
-            Assert.Equal({125D, 75D, 12.5D, 62.5D}, {fila.NVALPRIMAS_PF, fila.NVALPRIMAS_PJ, fila.NRATVIDAR_PF, fila.NRATNOVIDA_PF})
+            ' Shares over the region's whole premium (200): life 25 of natural persons; non-life 100 (agrarian) of natural persons.
+            Assert.Equal({125D, 75D, 12.5D, 50D}, {fila.NVALPRIMAS_PF, fila.NVALPRIMAS_PJ, fila.NRATVIDAR_PF, fila.NRATNOVIDA_PF})
         End Using
     End Sub
 
@@ -344,7 +356,7 @@ Public Class DeclaracionDGSTests
                           End Sub
             asiento(New Date(año, 3, 1), 0, {("7050000001", 0D, 1000D), ("6400000001", 300D, 0D), ("6290000001", 50D, 0D), ("7690000001", 0D, 20D)})
             asiento(New Date(año, 12, 31), 2, {("7050000001", 1000D, 0D)})
-            asiento(New Date(año + 1, 1, 1), 0, {("7050000001", 0D, 500D)})
+            asiento(New Date(año - 100, 1, 1), 0, {("7050000001", 0D, 500D)})
             bd.SaveChanges()
         End Using
         Using bd = gestionseltefenEntities.NuevoContexto()

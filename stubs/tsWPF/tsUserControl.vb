@@ -229,7 +229,10 @@ Namespace tsWPF
             End If
             Try
                 If Contexto Is Nothing Then Contexto = ObtieneBD()
-                If Contexto IsNot Nothing Then Contexto.SaveChanges()
+                If Contexto IsNot Nothing Then
+                    AñadeRegistroNuevo()
+                    Contexto.SaveChanges()
+                End If
             Catch ex As Exception
                 RaiseEvent ErrorGuardando(sender, ex, OpcionGuardado)
                 Muestra("No se han podido guardar los cambios: " & If(ex.InnerException IsNot Nothing, ex.InnerException.Message, ex.Message))
@@ -244,6 +247,15 @@ Namespace tsWPF
             RefrescaAplicaciones()
             Return False
         End Function
+
+        ' A new record that the screen has not added itself goes into its table (NombreTablaBase) before saving.
+        Private Sub AñadeRegistroNuevo()
+            If String.IsNullOrEmpty(NombreTablaBase) OrElse DataContext Is Nothing Then Return
+            If Not {Comun.EstadosAplicacion.Nuevo, Comun.EstadosAplicacion.NuevoRegistro, Comun.EstadosAplicacion.CreacionNuevo, Comun.EstadosAplicacion.Insertar, Comun.EstadosAplicacion.Insertando, Comun.EstadosAplicacion.Adicion}.Contains(Estado) Then Return
+            Dim entrada As Object = Nothing
+            If Contexto.ObjectStateManager.TryGetObjectStateEntry(DataContext, entrada) Then Return
+            CallByName(Contexto, NombreTablaBase, CallType.Get).AddObject(DataContext)
+        End Sub
 
         Private Sub Muestra(texto As String)
             DevExpress.Xpf.Core.DXMessageBox.Show(texto, "Atención", MessageBoxButton.OK, MessageBoxImage.Warning)
