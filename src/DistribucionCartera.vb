@@ -67,9 +67,8 @@ Public Class DistribucionCartera
                 valorListadoRedPPPJ = listadoCompanias.Sum(Function(x) x.RedPropiaPJ)
             End If
 
-            ' These two sums ignore tipoListado.
-            valorListadoRedAux = listadoCompanias.Sum(Function(x) x.ColaboradoresExternosPF)
-            valorListadoRedAuxPJ = listadoCompanias.Sum(Function(x) x.ColaboradoresExternosPJ)
+            valorListadoRedAux = listadoCompanias.Sum(Function(x) If(tipoListado <> 1, x.ColaboradoresExternosNuevaProduccionPF, x.ColaboradoresExternosPF))
+            valorListadoRedAuxPJ = listadoCompanias.Sum(Function(x) If(tipoListado <> 1, x.ColaboradoresExternosNuevaProduccionPJ, x.ColaboradoresExternosPJ))
 
             If tipoListado <> 1 Then
                 valorListadoRedOtros = listadoCompanias.Sum(Function(x) x.OtrosCorredoresNuevaProduccionPF)

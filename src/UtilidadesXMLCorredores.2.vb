@@ -20,6 +20,7 @@ Partial Public Class UtilidadesXMLCorredores
         idTRE = (From x In bd.enumeraciones Where x.Codigo = "TRC.E").First.idEnumeracion
         idTRES = (From x In bd.enumeraciones Where x.Codigo = "TRC.ES").First.idEnumeracion
         idTREX = (From x In bd.enumeraciones Where x.Codigo = "TRC.EX").First.idEnumeracion
+        idCobroCia = (From x In bd.enumeraciones Where x.Codigo = "TIPP.CIA").First.idEnumeracion
 
         ' Cancelled receipts are left out. A receipt counts if it was billed this year to an
         ' agent, or took effect this year and was collected by the company.

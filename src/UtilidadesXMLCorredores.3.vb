@@ -72,8 +72,8 @@ Partial Public Class UtilidadesXMLCorredores
                 lrs_Naturales = lrs_Naturales.Where(Function(X) Provincias.Contains(X.ProvinciaAgente)).ToList
                 lrs_Juridicas = lrs_Juridicas.Where(Function(X) Provincias.Contains(X.ProvinciaAgente)).ToList
 
-                lps_Naturales = lps_Naturales.Where(Function(X) Not X.entidades1.CIF.EsCIFValido AndAlso Provincias.Contains(X.agentes.direcciones.CodigoPostal)).ToList
-                lps_Juridicas = lps_Juridicas.Where(Function(X) X.entidades1.CIF.EsCIFValido AndAlso Provincias.Contains(X.agentes.direcciones.CodigoPostal)).ToList
+                lps_Naturales = lps_Naturales.Where(Function(X) Not X.entidades1.CIF.EsCIFValido AndAlso Provincias.Contains(X.agentes.direcciones.CodigoProvincia)).ToList
+                lps_Juridicas = lps_Juridicas.Where(Function(X) X.entidades1.CIF.EsCIFValido AndAlso Provincias.Contains(X.agentes.direcciones.CodigoProvincia)).ToList
 
                 ' Only the first province decides ComunidadAutonoma and CodigoDGS. An empty list
                 ' makes the First below throw.

@@ -50,8 +50,8 @@ Partial Public Class UtilidadesXMLCorredores
                 ' first. For example, 500 over 2000 + 3000 gives 10.00. A zero divisor gives
                 ' Infinity or NaN rather than an exception.
                 .PorcentajePrimasTotal = Math.Round(.PrimasDevengadasTotal * 100 / (PrimaTotalPF + PrimaTotalPJ), 2, MidpointRounding.AwayFromZero)
-                .PorcentajePrimasPF = Math.Round(.PrimasDevengadasTotal * 100 / PrimaTotalPF, 2, MidpointRounding.AwayFromZero)
-                .PorcentajePrimasPJ = Math.Round(.PrimasDevengadasTotal * 100 / PrimaTotalPJ, 2, MidpointRounding.AwayFromZero)
+                .PorcentajePrimasPF = Math.Round(.PrimasDevengadasPF * 100 / PrimaTotalPF, 2, MidpointRounding.AwayFromZero)
+                .PorcentajePrimasPJ = Math.Round(.PrimasDevengadasPJ * 100 / PrimaTotalPJ, 2, MidpointRounding.AwayFromZero)
 
                 .ComisionesDevengadasTotal = Math.Round(lrams.Sum(Function(x) x.TotalComision.Value), 2, MidpointRounding.AwayFromZero)
                 .ComisionesDevengadasPF = Math.Round(lrams.Where(Function(x) x.CIFTomador.EsCIFValido = False).Sum(Function(x) x.TotalComision.Value), 2, MidpointRounding.AwayFromZero)
@@ -67,8 +67,8 @@ Partial Public Class UtilidadesXMLCorredores
 
                 ' Same rule as the sales shares, but against the new-business totals.
                 .PorcentajePrimasNuevaProduccion = Math.Round(.PrimasDevengadasNuevaProduccion * 100 / (PrimaTotalNPPF + PrimaTotalNPPJ), 2, MidpointRounding.AwayFromZero)
-                .PorcentajePrimasNuevaProduccionPF = Math.Round(.PrimasDevengadasNuevaProduccion * 100 / PrimaTotalNPPF, 2, MidpointRounding.AwayFromZero)
-                .PorcentajePrimasNuevaProduccionPJ = Math.Round(.PrimasDevengadasNuevaProduccion * 100 / PrimaTotalNPPJ, 2, MidpointRounding.AwayFromZero)
+                .PorcentajePrimasNuevaProduccionPF = Math.Round(.PrimasDevengadasNuevaProduccionPF * 100 / PrimaTotalNPPF, 2, MidpointRounding.AwayFromZero)
+                .PorcentajePrimasNuevaProduccionPJ = Math.Round(.PrimasDevengadasNuevaProduccionPJ * 100 / PrimaTotalNPPJ, 2, MidpointRounding.AwayFromZero)
 
                 .ComisionesDevengadasNuevaProduccion = Math.Round(lrsH.Sum(Function(x) x.TotalComision.Value), 2, MidpointRounding.AwayFromZero)
                 .ComisionesDevengadasNuevaProduccionPF = Math.Round(lrsH.Where(Function(x) x.CIFTomador.EsCIFValido = False).Sum(Function(x) x.TotalComision.Value), 2, MidpointRounding.AwayFromZero)

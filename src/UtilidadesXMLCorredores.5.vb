@@ -33,8 +33,8 @@ Partial Public Class UtilidadesXMLCorredores
                 End With
                 listaCon.Add(record)
             Next
-            ' Only exact matches on the account number are summed; if none match, the result is 0.
-            Return (From x In listaCon Where listadoCodigos.Contains(x.Cuenta)).Sum(Function(x) x.Importe)
+            ' The accounts under each code (e.g. 705 takes 7050xxxx) are summed; if none match, the result is 0.
+            Return (From x In listaCon Where listadoCodigos.Any(Function(c) x.Cuenta.StartsWith(c))).Sum(Function(x) x.Importe)
         Catch
             Return 0
         End Try

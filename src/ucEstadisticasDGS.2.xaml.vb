@@ -40,6 +40,7 @@ Partial Public Class ucEstadisticasDGS
 					idTRE = bd.enumeraciones.First(Function(x) x.Codigo = "TRC.E").idEnumeracion
 					idTRES = bd.enumeraciones.First(Function(x) x.Codigo = "TRC.ES").idEnumeracion
 					idTREX = bd.enumeraciones.First(Function(x) x.Codigo = "TRC.EX").idEnumeracion
+					idCobroCia = bd.enumeraciones.First(Function(x) x.Codigo = "TIPP.CIA").idEnumeracion
 
 					' AndAlso and And bind tighter than OrElse, so a receipt must have no
 					' FechaBaja and then match either branch: invoiced in the year with an agent,

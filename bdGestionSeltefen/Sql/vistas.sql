@@ -56,7 +56,7 @@ SELECT r.idRecibo, r.idPoliza, r.idAgente, IFNULL(r.idSubagente, 0) AS idSubAgen
        r.CodigoRecibo, r.NumeroRecibo, COALESCE(NULLIF(r.TipoRecibo, ''), etr.Descripcion) AS TipoRecibo,
        p.NumeroPoliza, CONCAT(IFNULL(c.Codigo, ''), '-', IFNULL(p.NumeroPoliza, '')) AS CiaNumeroPoliza, p.BienesAsegurados, p.Matricula,
        c.Codigo AS CodigoCia, c.Nombre AS Compania, ra.Descripcion AS Ramo, a.Codigo AS CodigoAgente, a.Nombre AS Agente, s.Nombre AS SubAgente,
-       da.Poblacion AS Oficina, da.Provincia AS ProvinciaAgente,
+       da.Poblacion AS Oficina, da.CodigoProvincia AS ProvinciaAgente,
        vt.Tomador, vt.CIF AS CIFTomador, vt.Email AS EmailTomador, vt.Telefono1 AS Telefono1Tomador, vt.Telefono2 AS Telefono2Tomador,
        IFNULL(vt.TelefonoMovilValido, '') AS TelefonoMovilValido,
        ecb.Descripcion AS CausaBaja, etp.Descripcion AS TipoPago, r.IBAN, r.IBANCorrecto,
