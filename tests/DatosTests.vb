@@ -8,7 +8,7 @@ Public Class BaseDatosPrueba
 
     Public Sub New()
         gestionseltefenEntities.CadenaConexion = Cadena
-        gestionseltefenEntities.CreaBaseDatos(Cadena, Environment.GetEnvironmentVariable("GESTIONSELTEFEN_BD_SINDATOS") Is Nothing)
+        gestionseltefenEntities.CreaBaseDatos(Cadena)
     End Sub
 End Class
 
