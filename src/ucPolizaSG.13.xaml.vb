@@ -72,6 +72,19 @@ Partial Public Class ucPolizaSG
         gcLogs.ItemsSource = bd.logs.Where(Function(x) x.id = ra.idPoliza AndAlso x.Tabla = "POLIZASSG").ToList
         ' The agent's sub-agents still active, and the policy's own one even if it is not.
         cbSubAgente.ItemsSource = bd.subagentes.Where(Function(x) x.idAgente = ra.idAgente).ToList.Where(Function(x) Not x.FechaBaja.HasValue OrElse x.idSubagente = ra.idSubAgente.GetValueOrDefault).ToList
+        ' The actions ucPolizaSG_EjecutarAccionAsync runs, offered once per container as ucRecibo does.
+        If ContenedorAplicacion.cbAcciones.ItemsSource Is Nothing Then
+            Dim Acciones As New List(Of tsWPF.Accion)
+            Acciones.Add(New tsWPF.Accion With {.idAccion = 3, .Descripcion = "CREA SUPLEMENTO DE LA PÓLIZA"})
+            Acciones.Add(New tsWPF.Accion With {.idAccion = 4, .Descripcion = "CAMBIOS DEL SUPLEMENTO RESPECTO AL ANTERIOR"})
+            Acciones.Add(New tsWPF.Accion With {.idAccion = 5, .Descripcion = "NUEVO RECIBO DE LA PÓLIZA"})
+            Acciones.Add(New tsWPF.Accion With {.idAccion = 6, .Descripcion = "NUEVO SINIESTRO DE LA PÓLIZA"})
+            Acciones.Add(New tsWPF.Accion With {.idAccion = 7, .Descripcion = "GESTIÓN DOCUMENTAL: DOCUMENTOS A SOLICITAR"})
+            Acciones.Add(New tsWPF.Accion With {.idAccion = 8, .Descripcion = "DESCARGAR PRESUPUESTO"})
+            Acciones.Add(New tsWPF.Accion With {.idAccion = 9, .Descripcion = "DESCARGAR DOCUMENTOS DE LA PÓLIZA DESDE LA COMPAÑÍA"})
+            ContenedorAplicacion.cbAcciones.ItemsSource = Acciones
+            ContenedorAplicacion.beAcciones.EditValue = Acciones.First.idAccion
+        End If
         Return Resultado
     End Function
 
