@@ -13,8 +13,6 @@ Partial Public Class ucPolizaSG
 
 #End Region
 
-    Public WithEvents btNuevoAsegurado As BarButtonItem
-    Public WithEvents btAñadirAseguradoExistente As BarButtonItem
 
     Private Sub apCL_Enlazar(ByVal Celda As EditGridCellData, ByVal Defecto As Boolean) Handles Me.Enlazar
 
