@@ -79,7 +79,7 @@ Partial Public Class ucRecibo
 
     End Sub
 
-    Private Sub hlPropuesta_Click(sender As Object, e As RoutedEventArgs)
+    Private Sub hlPropuesta_Click(sender As Object, e As RoutedEventArgs) Handles hlPropuesta.Click
 
         FuncionesDinamicas.AbrirAp(New ucPolizaSG(ra.idPoliza, Nothing, Nothing), "")
 

@@ -90,7 +90,7 @@ Partial Public Class ucSiniestro
 
     End Function
 
-    Private Sub bePoliza_DefaultButtonClick(sender As Object, e As RoutedEventArgs)
+    Private Sub bePoliza_DefaultButtonClick(sender As Object, e As RoutedEventArgs) Handles bePoliza.DefaultButtonClick
 
         Try
             Dim ra As siniestros = Me.DataContext

@@ -188,7 +188,7 @@ Partial Public Class ucSiniestro
         gcDocumentos.SetCellValue(e.RowHandle, "Fecha", Hora)
     End Sub
 
-    Private Sub biVerPoliza_Click(sender As Object, e As Windows.RoutedEventArgs)
+    Private Sub biVerPoliza_Click(sender As Object, e As Windows.RoutedEventArgs) Handles biVerPoliza.Click
         Dim sin As siniestros = DataContext
         ' Nothing opens for a claim without a linked policy.
         If Not sin.idPoliza_Nulable Is Nothing Then
@@ -313,7 +313,7 @@ Partial Public Class ucSiniestro
         End Select
     End Sub
 
-    Private Sub GcGestiones_CustomColumnDisplayText(sender As Object, e As DevExpress.Xpf.Grid.CustomColumnDisplayTextEventArgs)
+    Private Sub GcGestiones_CustomColumnDisplayText(sender As Object, e As DevExpress.Xpf.Grid.CustomColumnDisplayTextEventArgs) Handles gcGestiones.CustomColumnDisplayText
         Select Case e.Column.FieldName.ToLower
             Case "idtipo"
                 Dim idTipoGestion As Integer? = e.Value
@@ -328,7 +328,7 @@ Partial Public Class ucSiniestro
         End Select
     End Sub
 
-    Private Sub BeCIFTaller_DefaultButtonClick(sender As Object, e As Windows.RoutedEventArgs)
+    Private Sub BeCIFTaller_DefaultButtonClick(sender As Object, e As Windows.RoutedEventArgs) Handles beCIFTaller.DefaultButtonClick
         Dim ent As New dxwEntidades(bd, True, False)
         Dim s As siniestros = Me.DataContext
         If ent.ShowDialog Then
@@ -344,7 +344,7 @@ Partial Public Class ucSiniestro
         End If
     End Sub
 
-    Private Sub BtCancelarTaller_Click(sender As Object, e As Windows.RoutedEventArgs)
+    Private Sub BtCancelarTaller_Click(sender As Object, e As Windows.RoutedEventArgs) Handles btCancelarTaller.Click
         Dim s As siniestros = DataContext
         s.entidades1 = Nothing
         s.idEntidadTaller = Nothing

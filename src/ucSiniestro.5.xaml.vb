@@ -22,7 +22,7 @@ Imports System.Windows.Media.Animation
 Partial Public Class ucSiniestro
     Inherits tsUserControl
 
-    Private Sub BeCodigoPostalTaller_DefaultButtonClick(sender As Object, e As RoutedEventArgs)
+    Private Sub BeCodigoPostalTaller_DefaultButtonClick(sender As Object, e As RoutedEventArgs) Handles beCodigoPostalTaller.DefaultButtonClick
         Dim siniestro As siniestros = DataContext
 
         Dim dxwMunicipios As New dxwMunicipios(bd, "")
@@ -39,12 +39,12 @@ Partial Public Class ucSiniestro
         End If
     End Sub
 
-    Private Sub BtCancelarCodigoPostalTaller_Click(sender As Object, e As RoutedEventArgs)
+    Private Sub BtCancelarCodigoPostalTaller_Click(sender As Object, e As RoutedEventArgs) Handles btCancelarCodigoPostalTaller.Click
         Dim siniestro As siniestros = DataContext
         siniestro.CodigoPostalTallerTmp = ""
     End Sub
 
-    Private Sub BeCodigoPostalContrario_DefaultButtonClick(sender As Object, e As RoutedEventArgs)
+    Private Sub BeCodigoPostalContrario_DefaultButtonClick(sender As Object, e As RoutedEventArgs) Handles beCodigoPostalContrario.DefaultButtonClick
         Dim siniestro As siniestros = DataContext
 
         Dim dxwMunicipios As New dxwMunicipios(bd, "")
@@ -57,12 +57,12 @@ Partial Public Class ucSiniestro
         End If
     End Sub
 
-    Private Sub BtCancelarCodigoPostalContrario_Click(sender As Object, e As RoutedEventArgs)
+    Private Sub BtCancelarCodigoPostalContrario_Click(sender As Object, e As RoutedEventArgs) Handles btCancelarCodigoPostalContrario.Click
         Dim siniestro As siniestros = DataContext
         siniestro.CodigoPostalContrarioTmp = ""
     End Sub
 
-    Private Sub BeDescripcion_DefaultButtonClick(sender As Object, e As RoutedEventArgs)
+    Private Sub BeDescripcion_DefaultButtonClick(sender As Object, e As RoutedEventArgs) Handles beDescripcion.DefaultButtonClick
 
         Dim siniestro As siniestros = DataContext
 
@@ -89,7 +89,7 @@ Partial Public Class ucSiniestro
         If dxw.ShowDialog Then siniestro.DescripcionSiniestro = dxw.Descripcion
     End Sub
 
-    Private Sub BiBuscarTipoGestion_Click(sender As Object, e As RoutedEventArgs)
+    Private Sub BiBuscarTipoGestion_Click(sender As Object, e As RoutedEventArgs) Handles biBuscarTipoGestion.Click
         Dim siniestro As bdGestionSeltefen.siniestros = DataContext
 
         Dim Gestion As gestionessiniestros
@@ -115,7 +115,7 @@ Partial Public Class ucSiniestro
         End If
 
     End Sub
-    Private Sub BeCIAContrario_DefaultButtonClick(sender As Object, e As RoutedEventArgs)
+    Private Sub BeCIAContrario_DefaultButtonClick(sender As Object, e As RoutedEventArgs) Handles beCIAContrario.DefaultButtonClick
 
         Dim siniestro As siniestros = DataContext
 
