@@ -104,7 +104,7 @@ Namespace tsWPF
 
     ' Attached settings the framework reads from controls.
     Public Class tsControl
-        Public Shared ReadOnly PropiedadProperty As DependencyProperty = DependencyProperty.RegisterAttached("Propiedad", GetType(String), GetType(tsControl))
+        Public Shared ReadOnly PropiedadProperty As DependencyProperty = DependencyProperty.RegisterAttached("Propiedad", GetType(String), GetType(tsControl), New PropertyMetadata(Nothing, AddressOf PropiedadCambiada))
         Public Shared ReadOnly DescipcionProperty As DependencyProperty = DependencyProperty.RegisterAttached("Descipcion", GetType(String), GetType(tsControl))
         Public Shared ReadOnly EstadosDeAplicacionProperty As DependencyProperty = DependencyProperty.RegisterAttached("EstadosDeAplicacion", GetType(String), GetType(tsControl))
         Public Shared ReadOnly tsClaxonProperty As DependencyProperty = DependencyProperty.RegisterAttached("tsClaxon", GetType(Boolean), GetType(tsControl))
@@ -113,6 +113,23 @@ Namespace tsWPF
         Public Shared ReadOnly NoTocarFechaProperty As DependencyProperty = DependencyProperty.RegisterAttached("NoTocarFecha", GetType(Boolean), GetType(tsControl))
         Public Shared ReadOnly tsFiltroBusquedaProperty As DependencyProperty = DependencyProperty.RegisterAttached("tsFiltroBusqueda", GetType(String), GetType(tsControl))
         Public Shared ReadOnly tsPrimeraColumnaProperty As DependencyProperty = DependencyProperty.RegisterAttached("tsPrimeraColumna", GetType(Boolean), GetType(tsControl))
+        ' An editor with Propiedad (and no Desenlazar) edits that field of its DataContext: its EditValue is bound to
+        ' the property of that name, matched without regard to case.
+        Private Shared Sub PropiedadCambiada(d As DependencyObject, e As DependencyPropertyChangedEventArgs)
+            Dim ed = TryCast(d, BaseEdit)
+            If ed Is Nothing Then Return
+            RemoveHandler ed.DataContextChanged, AddressOf Enlaza
+            AddHandler ed.DataContextChanged, AddressOf Enlaza
+            Enlaza(ed, Nothing)
+        End Sub
+        Private Shared Sub Enlaza(sender As Object, e As DependencyPropertyChangedEventArgs)
+            Dim ed As BaseEdit = sender
+            Dim nombre = GetPropiedad(ed)
+            If GetDesenlazar(ed) OrElse ed.DataContext Is Nothing OrElse String.IsNullOrEmpty(nombre) Then Return
+            Dim props = ed.DataContext.GetType.GetProperties
+            Dim pi = If(props.FirstOrDefault(Function(x) x.Name = nombre), props.FirstOrDefault(Function(x) String.Equals(x.Name, nombre, StringComparison.OrdinalIgnoreCase)))
+            If pi IsNot Nothing Then BindingOperations.SetBinding(ed, BaseEdit.EditValueProperty, New Binding(pi.Name) With {.Mode = If(pi.CanWrite, BindingMode.TwoWay, BindingMode.OneWay)})
+        End Sub
         Public Shared Function GetPropiedad(o As DependencyObject) As String
             Return o.GetValue(PropiedadProperty)
         End Function
