@@ -72,14 +72,30 @@ Public Class ucGeneraApuntesContado
         InitializeComponent()
 
         ' Inicialice cualquier otra inicialización después de la llamada a InitializeComponent().
-        AddHandler AntesGuardar, AddressOf ucGeneraApuntesContado_AntesGuardar
+        AddHandler AntesGuardar, AddressOf ucFacturacionRecibos_AntesGuardar
 
     End Sub
 
-    ' The screen only lists the cash receipts: no rule for their entries exists yet, so saving is refused.
-    Private Sub ucGeneraApuntesContado_AntesGuardar(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, OpcionGuardado As Integer)
+    ' The entries of the selected cash receipts are generated as the billing screen generates its own
+    ' (ucFacturacionRecibos.GeneraAsientoFacturacion); the container's own save never runs.
+    Private Sub ucFacturacionRecibos_AntesGuardar(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, OpcionGuardado As Integer)
         Cancelar = True
-        DevExpress.Xpf.Core.DXMessageBox.Show("La generación de apuntes de contado no está disponible.", "Atención")
+        Try
+            Dim recs As List(Of vf_recibosextendidos) = If(gc.ItemsSource Is Nothing, New List(Of vf_recibosextendidos), gc.ElementosSeleccionados.Cast(Of vf_recibosextendidos).ToList)
+            If recs.Count = 0 Then
+                DevExpress.Xpf.Core.DXMessageBox.Show("No se ha seleccionado ningún recibo")
+                Return
+            End If
+            If Not DevExpress.Xpf.Core.DXSplashScreen.IsActive Then DevExpress.Xpf.Core.DXSplashScreen.Show(Of SplashScreenJalberen)()
+            DevExpress.Xpf.Core.DXSplashScreen.SetState("Generando apuntes de contado ...")
+            ucFacturacionRecibos.GeneraAsientoFacturacion(bd, recs)
+            gc.ItemsSource = Nothing
+            If DevExpress.Xpf.Core.DXSplashScreen.IsActive Then DevExpress.Xpf.Core.DXSplashScreen.Close()
+        Catch ex As Exception
+            If DevExpress.Xpf.Core.DXSplashScreen.IsActive Then DevExpress.Xpf.Core.DXSplashScreen.Close()
+            ErrorNoControladoAp(Me, ex)
+            DevExpress.Xpf.Core.DXMessageBox.Show(ex.Message, "Error")
+        End Try
     End Sub
 
 
