@@ -20,12 +20,9 @@ Partial Public Class ucPolizaSG
             ra = bd.polizassg.First(Function(x) x.idPoliza = _idPoliza.Value)
             Resultado = EstadosAplicacion.Modificando
         ElseIf Not FuerzaNuevo AndAlso _idPolizaSuplemento.HasValue Then
-            ' The supplement copies the base's fields, as logs copies a row, and its people; the rest is its own.
+            ' The supplement copies the base's fields (logs.Copia) and its people; the rest is its own.
             Dim base As polizassg = bd.polizassg.First(Function(x) x.idPoliza = _idPolizaSuplemento.Value)
-            ra = New polizassg
-            For Each p In GetType(polizassg).GetProperties.Where(Function(x) x.CanWrite AndAlso x.GetIndexParameters.Length = 0 AndAlso Not x.IsDefined(GetType(System.Xml.Serialization.XmlIgnoreAttribute), True))
-                p.SetValue(ra, p.GetValue(base))
-            Next
+            ra = logs.Copia(base)
             With ra
                 .idPoliza = 0
                 .NumeroSuplemento = base.NumeroSuplemento + 1

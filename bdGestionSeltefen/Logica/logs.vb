@@ -35,18 +35,25 @@ Partial Public Class logs
         bd.SaveChanges()
     End Sub
 
+    ' A new row of the row's entity type (not the EF proxy) with its own fields, without its navigation properties.
+    Public Shared Function Copia(fila As Object) As Object
+        Dim tipo = ObjectContext.GetObjectType(fila.GetType())
+        Dim c = Activator.CreateInstance(tipo)
+        For Each p In tipo.GetProperties().Where(Function(x) x.CanWrite AndAlso x.GetIndexParameters().Length = 0 AndAlso Not x.IsDefined(GetType(XmlIgnoreAttribute), True))
+            p.SetValue(c, p.GetValue(fila))
+        Next
+        Return c
+    End Function
+
     ' Adds the log of a row; the row is serialized as its entity type (not the EF proxy) without its navigation properties.
     Private Shared Function Nuevo(bd As gestionseltefenEntities, fila As Object, fecha As Date, idRelacionado As Integer) As logs
         Dim e = bd.ObjectStateManager.GetObjectStateEntry(fila)
         Dim tipo = ObjectContext.GetObjectType(fila.GetType())
-        Dim copia = Activator.CreateInstance(tipo)
-        For Each p In tipo.GetProperties().Where(Function(x) x.CanWrite AndAlso x.GetIndexParameters().Length = 0 AndAlso Not x.IsDefined(GetType(XmlIgnoreAttribute), True))
-            p.SetValue(copia, p.GetValue(fila))
-        Next
+        Dim instantanea = Copia(fila)
         Dim l As New logs With {.Tabla = e.EntitySet.Name.ToUpper(), .id = CInt(e.EntityKey.EntityKeyValues(0).Value), .idRelacionado = idRelacionado, .Fecha = fecha, .Usuario = Utilidades.Usuario}
         Using ms As New MemoryStream
             Dim x As New XmlSerializer(tipo)
-            x.Serialize(ms, copia)
+            x.Serialize(ms, instantanea)
             l.LogXML = ms.ToArray()
         End Using
         bd.logs.AddObject(l)
