@@ -9,7 +9,11 @@ Public Class Informes
     End Function
 
     Public Shared Function GeneraPDF(bd As gestionseltefenEntities, idPlantilla As Integer, datos As IEnumerable) As IO.MemoryStream
-        Dim plantilla = ObtienePlantilla(bd, idPlantilla)
+        Return Genera(ObtienePlantilla(bd, idPlantilla), datos)
+    End Function
+
+    ' The PDF of a template over the data, through the program's engine.
+    Friend Shared Function Genera(plantilla As Byte(), datos As Object) As IO.MemoryStream
         If Generador Is Nothing Then Throw New InvalidOperationException("No hay generador de informes: el programa debe asignar bdGestionSeltefen.Informes.Generador.")
         Return Generador(plantilla, datos)
     End Function

@@ -1,9 +1,19 @@
 Namespace CombinacionCorrespondencia
     ' Merge fields of the mail-merge templates (plantillas.Plantilla).
     Public Class Utilidades
-        ' The merge itself (template + rows -> PDF) needs DevExpress's document engine, which only has a stand-in here.
+        ' The merge (template + rows -> PDF) goes through the program's document engine, as the reports do (Informes.Generador):
+        ' one document for all the rows, or with UnDocumentoPorFila one per row, joined in that order into one PDF.
         Public Shared Function FusionaPlantillaENPDF(plantilla As Byte(), datos As IEnumerable, UnDocumentoPorFila As Boolean) As Byte()
-            Throw New NotSupportedException("La combinación de correspondencia en PDF necesita el motor de documentos de DevExpress, que aquí es un sustituto sin él.")
+            Dim filas = datos.Cast(Of Object).ToList
+            If Not UnDocumentoPorFila OrElse filas.Count = 0 Then Return Informes.Genera(plantilla, datos).ToArray
+            Dim documentos = filas.Select(Function(f) CType(Informes.Genera(plantilla, New List(Of Object) From {f}), IO.Stream)).ToArray
+            Dim fichero = IO.Path.GetTempFileName()
+            Try
+                TSpdfUtils.pdf.UnePdfs(documentos, fichero, True, True, Nothing, False)
+                Return IO.File.ReadAllBytes(fichero)
+            Finally
+                IO.File.Delete(fichero)
+            End Try
         End Function
 
         Public Shared Function ObtieneCCFacturaAG(factura As liquidacionesagentes, IncluyeRecibos As Boolean) As List(Of CombinacionCorrespondenciaFacturaAG)

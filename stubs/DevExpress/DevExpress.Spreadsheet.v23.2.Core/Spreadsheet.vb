@@ -1,5 +1,6 @@
 ' Stand-in for the DevExpress spreadsheet document API (DevExpress.Spreadsheet.v23.2.Core + DevExpress.Docs.v23.2): only the members GestionSeltefen uses.
-' Work is handed on to ClosedXML: saved files are real xlsx workbooks, loaded xlsx workbooks give back their cells. No WPF types.
+' Work is handed on to ClosedXML: saved files are real xlsx workbooks (Xls too: there is no legacy xls writer), loaded xlsx
+' workbooks give back their cells. Formulas are read with the Spanish function names the program writes (=SUMA). No WPF types.
 ' Indices taken as numbers are zero-based, as in DevExpress; A1 references and row/column headings are as in Excel.
 Imports System.Drawing
 Imports System.IO
@@ -124,7 +125,8 @@ Namespace DevExpress.Spreadsheet
 
         Public Sub SaveDocument(stream As Stream, format As DocumentFormat) Implements IWorkbook.SaveDocument
             Select Case format
-                Case DocumentFormat.Xlsx, DocumentFormat.Xlsm, DocumentFormat.Undefined
+                Case DocumentFormat.Xlsx, DocumentFormat.Xlsm, DocumentFormat.Xls, DocumentFormat.Undefined
+                    ' There is no legacy xls writer: Xls is written as xlsx content.
                     ' ClosedXML keeps the stream it last saved to and reads it on the next save, so it gets a private one.
                     Dim ms As New MemoryStream
                     wb.SaveAs(ms)
@@ -362,9 +364,17 @@ Namespace DevExpress.Spreadsheet
                 Return "=" & R.FirstCell().FormulaA1
             End Get
             Set(value As String)
-                R.FormulaA1 = If(value IsNot Nothing AndAlso value.StartsWith("="), value.Substring(1), value)
+                R.FormulaA1 = EnIngles(If(value IsNot Nothing AndAlso value.StartsWith("="), value.Substring(1), value))
             End Set
         End Property
+        ' The program writes formulas in its culture (es-ES): the Spanish names of the functions it writes become the
+        ' English ones ClosedXML reads.
+        Private Shared ReadOnly Funciones As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {{"SUMA", "SUM"}}
+        Private Shared Function EnIngles(formula As String) As String
+            If formula Is Nothing Then Return Nothing
+            Return System.Text.RegularExpressions.Regex.Replace(formula, "\b([A-Za-zÀ-ÿ.]+)\s*\(",
+                Function(m) If(Funciones.ContainsKey(m.Groups(1).Value), Funciones(m.Groups(1).Value) & "(", m.Value))
+        End Function
         Public Property NumberFormat As String
             Get
                 Return R.FirstCell().Style.NumberFormat.Format

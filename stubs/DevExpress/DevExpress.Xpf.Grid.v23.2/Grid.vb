@@ -473,7 +473,7 @@ Namespace DevExpress.Xpf.Grid
         Public Sub SetCellValue(rowHandle As Integer, column As GridColumn, value As Object)
             SetCellValue(rowHandle, column.FieldName, value)
         End Sub
-        Private Shared Function GetPath(o As Object, path As String) As Object
+        Friend Shared Function GetPath(o As Object, path As String) As Object
             For Each p In path.Split("."c)
                 If o Is Nothing Then Return Nothing
                 o = o.GetType().GetProperty(p)?.GetValue(o)
@@ -561,14 +561,51 @@ Namespace DevExpress.Xpf.Grid
         End Sub
         Public Sub ShowSearchPanel(moveFocusToSearchPanel As Boolean)
         End Sub
+        ' The export: the visible columns (caption, or FieldName) over the rows' values; xlsx through ClosedXML, csv as
+        ' plain text. There is no legacy xls writer, so ExportToXls writes the xlsx content.
+        Private Function Tabla() As List(Of Object())
+            Dim g = TryCast(DataControl, GridControl)
+            Dim cols = Columns.Where(Function(c) c.Visible).OrderBy(Function(c) If(c.VisibleIndex < 0, Integer.MaxValue, c.VisibleIndex)).ToList()
+            Dim t As New List(Of Object()) From {cols.Select(Function(c) CObj(If(c.Header?.ToString(), c.FieldName))).ToArray()}
+            If g IsNot Nothing Then
+                For Each fila In g.Rows()
+                    t.Add(cols.Select(Function(c) If(String.IsNullOrEmpty(c.FieldName), Nothing, GridControl.GetPath(fila, c.FieldName))).ToArray())
+                Next
+            End If
+            Return t
+        End Function
         Public Sub ExportToXlsx(path As String)
-            Throw New NotSupportedException("Grid export renderer not available in this stand-in.")
+            Using wb As New ClosedXML.Excel.XLWorkbook()
+                Dim ws = wb.AddWorksheet("Hoja1")
+                Dim t = Tabla()
+                For f = 0 To t.Count - 1
+                    For c = 0 To t(f).Length - 1
+                        Dim v = t(f)(c)
+                        If v Is Nothing Then Continue For
+                        If TypeOf v Is Date Then
+                            ws.Cell(f + 1, c + 1).SetValue(CDate(v))
+                        ElseIf TypeOf v Is Boolean Then
+                            ws.Cell(f + 1, c + 1).SetValue(CBool(v))
+                        ElseIf TypeOf v Is IConvertible AndAlso Not TypeOf v Is String AndAlso Not TypeOf v Is Char AndAlso Not TypeOf v Is [Enum] Then
+                            ws.Cell(f + 1, c + 1).SetValue(Convert.ToDouble(v))
+                        Else
+                            ws.Cell(f + 1, c + 1).SetValue(v.ToString())
+                        End If
+                    Next
+                Next
+                wb.SaveAs(path)
+            End Using
         End Sub
         Public Sub ExportToXls(path As String)
-            Throw New NotSupportedException("Grid export renderer not available in this stand-in.")
+            ExportToXlsx(path)
         End Sub
         Public Sub ExportToCsv(path As String)
-            Throw New NotSupportedException("Grid export renderer not available in this stand-in.")
+            Dim sep = Globalization.CultureInfo.CurrentCulture.TextInfo.ListSeparator
+            Dim lineas = Tabla().Select(Function(f) String.Join(sep, f.Select(Function(v)
+                                                                                    Dim s = Convert.ToString(v, Globalization.CultureInfo.CurrentCulture)
+                                                                                    Return If(s.Contains(sep) OrElse s.Contains("""") OrElse s.Contains(vbLf), """" & s.Replace("""", """""") & """", s)
+                                                                                End Function)))
+            IO.File.WriteAllLines(path, lineas, New Text.UTF8Encoding(True))
         End Sub
         Protected Sub OnFocusedRowChanged(oldRow As Object, newRow As Object)
             RaiseEvent FocusedRowChanged(Me, New FocusedRowChangedEventArgs(oldRow, newRow))
