@@ -11,33 +11,43 @@ Namespace tsWPF
 
     ' Holds the application states of a screen and the main window's dock manager.
     Public Class Comun
+        ' A screen's loader (EstableceDCPrincipal) returns the state its record is in, and the screen tests it under
+        ' its own name for it: the names of one state are one value. Inicial: nothing loaded yet.
         Public Enum EstadosAplicacion
-            Inicial
+            Inicial = 0
+            ' A new record, not saved yet: Guardar adds it to the screen's table (NombreTablaBase).
+            Nuevo = 1
+            NuevoRegistro = Nuevo
+            CreacionNuevo = Nuevo
+            Insertar = Nuevo
+            Insertando = Nuevo
+            Adicion = Nuevo
+            Ins = Nuevo
+            ' A stored record (loaded, viewed or edited); a new record is in this state once saved.
+            Consulta = 2
+            Cargado = Consulta
+            Edicion = Consulta
+            Edición = Consulta
+            EdicionRegistro = Consulta
+            Editar = Consulta
+            Editando = Consulta
+            Modificar = Consulta
+            Modificando = Consulta
+            Modificacion = Consulta
+            Modificado = Consulta
+            Existe = Consulta
+            Existente = Consulta
+            Upd = Consulta
+            NORMAL = Consulta
+            NormalSinAyuda = Consulta
+            SoloVisualizar = Consulta
+            SoloLectura = Consulta
+            ' States that list and tool screens return and nothing tests.
             Inicio
-            Cargado
-            Nuevo
-            NuevoRegistro
-            Insertar
-            Insertando
-            Adicion
-            Consulta
             Ver
-            SoloLectura
-            SoloVisualizar
-            Edicion
-            Edición
             Estándar
-            EdicionRegistro
-            Editar
-            Editando
-            Modificar
-            Modificando
-            Modificacion
-            Modificado
             SinModificar
             PorGuardar
-            Existe
-            Existente
             Buscar
             Filtro
             Navegacion
@@ -55,7 +65,6 @@ Namespace tsWPF
             ConsultaLecturaEscritura
             ControlVisible
             Correcto
-            CreacionNuevo
             Datos
             Desconocido
             EN_MODIFICACION
@@ -64,22 +73,18 @@ Namespace tsWPF
             EnModoEdicion
             EnProceso
             Hecho
-            Ins
             Listando
             Manual
             ModificandoDatos
             ModoNormal
-            NORMAL
             Navegando
             NavegandoTabla
             Navegandolista
-            NormalSinAyuda
             OK
             Pendiente
             PreparadoSinCambios
             Seleccionando
             Terminado
-            Upd
             UsuarioModificando
             UsuarioPuedeTrabajar
             Vacio

@@ -1,5 +1,5 @@
 ' Stand-in for tsWPF (the maker's WPF framework): the layout item and editors of the framework, its attached
-' properties (tsControl, tsDocking, tsFocusHelper), UCIconFont, InvertirBooleano and Utiles.IDs, as the XAML sets them.
+' properties (tsControl, tsDocking, tsFocusHelper), the editors' search command (aControl), UCIconFont, InvertirBooleano and Utiles.IDs, as the XAML sets them.
 Imports System.Globalization
 Imports System.Windows
 Imports System.Windows.Controls
@@ -200,6 +200,22 @@ Namespace tsWPF
         End Function
         Public Shared Sub SettsIdDocking(o As DependencyObject, v As String)
             o.SetValue(tsIdDockingProperty, v)
+        End Sub
+    End Class
+
+    ' aControl.comandoBuscar: the command of an editor's search button (a ButtonInfo's Command). Run on the editor, it
+    ' is the editor's search key, F6, which the screens handle in the editor's PreviewKeyDown.
+    Public Class aControl
+        Public Shared ReadOnly Property comandoBuscar As New Input.RoutedUICommand("Buscar", "comandoBuscar", GetType(aControl))
+        Shared Sub New()
+            Input.CommandManager.RegisterClassCommandBinding(GetType(BaseEdit), New Input.CommandBinding(comandoBuscar, AddressOf Buscar))
+        End Sub
+        Private Shared Sub Buscar(sender As Object, e As Input.ExecutedRoutedEventArgs)
+            Dim be = TryCast(sender, BaseEdit)
+            Dim ps = If(be Is Nothing, Nothing, PresentationSource.FromVisual(be))
+            If ps Is Nothing Then Return
+            be.RaiseEvent(New Input.KeyEventArgs(Input.Keyboard.PrimaryDevice, ps, Environment.TickCount, Input.Key.F6) With {.RoutedEvent = Input.Keyboard.PreviewKeyDownEvent})
+            e.Handled = True
         End Sub
     End Class
 

@@ -19,12 +19,14 @@ Namespace tsWPF
         Eliminar
     End Enum
 
+    ' The header-lines screens' names for the states of Comun.EstadosAplicacion, with the same values: their
+    ' EstadoCambiado handlers take these for the ones the screen raises.
     Public Enum EstadosCablin
-        Inicial
-        Cargado
-        Consulta
-        Nuevo
-        Modificando
+        Inicial = Comun.EstadosAplicacion.Inicial
+        Nuevo = Comun.EstadosAplicacion.Nuevo
+        Consulta = Comun.EstadosAplicacion.Consulta
+        Cargado = Consulta
+        Modificando = Consulta
     End Enum
 
     ' An entry of a screen's action or print-template list (cbAcciones / cbPlantillaAImprimir).

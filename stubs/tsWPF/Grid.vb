@@ -62,10 +62,14 @@ Namespace tsWPF
         End Property
 
         ' The rows the user picked: the selected rows, or the focused row when none is selected.
-        Public ReadOnly Property ElementosSeleccionados As IList
+        Public ReadOnly Property ElementosSeleccionados As DevExpress.Xpf.Core.ObservableCollectionCore(Of Object)
             Get
-                Dim l As New ArrayList
-                If SelectedItems IsNot Nothing Then l.AddRange(SelectedItems)
+                Dim l As New DevExpress.Xpf.Core.ObservableCollectionCore(Of Object)
+                If SelectedItems IsNot Nothing Then
+                    For Each x In SelectedItems
+                        l.Add(x)
+                    Next
+                End If
                 If l.Count = 0 AndAlso CurrentItem IsNot Nothing Then l.Add(CurrentItem)
                 Return l
             End Get

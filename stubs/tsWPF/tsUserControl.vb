@@ -218,6 +218,8 @@ Namespace tsWPF
             End If
             Dim Cancelar As Boolean = False
             Dim MensajesError As New Hashtable
+            ' The entities are plain classes: the context finds the edited rows now, for the before-save code.
+            If Contexto IsNot Nothing Then Contexto.DetectChanges()
             RaiseEvent AntesGuardar(sender, e, Cancelar, MensajesError, OpcionGuardado)
             If MensajesError.Count > 0 Then
                 Cancelar = True
@@ -251,7 +253,7 @@ Namespace tsWPF
         ' A new record that the screen has not added itself goes into its table (NombreTablaBase) before saving.
         Private Sub AñadeRegistroNuevo()
             If String.IsNullOrEmpty(NombreTablaBase) OrElse DataContext Is Nothing Then Return
-            If Not {Comun.EstadosAplicacion.Nuevo, Comun.EstadosAplicacion.NuevoRegistro, Comun.EstadosAplicacion.CreacionNuevo, Comun.EstadosAplicacion.Insertar, Comun.EstadosAplicacion.Insertando, Comun.EstadosAplicacion.Adicion}.Contains(Estado) Then Return
+            If Estado <> Comun.EstadosAplicacion.Nuevo Then Return
             Dim entrada As Object = Nothing
             If Contexto.ObjectStateManager.TryGetObjectStateEntry(DataContext, entrada) Then Return
             CallByName(Contexto, NombreTablaBase, CallType.Get).AddObject(DataContext)

@@ -386,7 +386,10 @@ Namespace DevExpress.Xpf.Grid
             If TypeOf s Is IEnumerable Then Return CType(s, IEnumerable).Cast(Of Object)().ToList()
             Return New List(Of Object)
         End Function
+        ' The row AddNewRow put into the bound collection, reached through NewItemRowHandle.
+        Friend FilaNueva As Object
         Public Function GetRow(rowHandle As Integer) As Object
+            If rowHandle = NewItemRowHandle Then Return FilaNueva
             Dim l = Rows()
             Return If(rowHandle >= 0 AndAlso rowHandle < l.Count, l(rowHandle), Nothing)
         End Function
@@ -591,11 +594,15 @@ Namespace DevExpress.Xpf.Grid
         Public Property RowStyle As Style
         Public Sub AddNewRow(Optional focusNewRow As Boolean = True)
             Dim g = TryCast(DataControl, DataControlBase)
-            Dim l = If(g Is Nothing, Nothing, g.Rows())
-            If l IsNot Nothing AndAlso Not l.IsFixedSize Then
-                Dim t = l.GetType().GetInterfaces().FirstOrDefault(Function(i) i.IsGenericType AndAlso i.GetGenericTypeDefinition() Is GetType(IList(Of )))
-                If t IsNot Nothing Then
-                    l.Add(Activator.CreateInstance(t.GetGenericArguments()(0)))
+            ' The row goes into the bound collection itself: an entity's child collection is an ICollection(Of T).
+            Dim l = If(g Is Nothing, Nothing, g.ItemsSource)
+            If TypeOf l Is ComponentModel.IListSource Then l = CType(l, ComponentModel.IListSource).GetList()
+            If l IsNot Nothing Then
+                Dim t = CType(l, Object).GetType().GetInterfaces().FirstOrDefault(Function(i) i.IsGenericType AndAlso i.GetGenericTypeDefinition() Is GetType(ICollection(Of )))
+                If t IsNot Nothing AndAlso Not CBool(t.GetProperty("IsReadOnly").GetValue(l)) Then
+                    g.FilaNueva = Activator.CreateInstance(t.GetGenericArguments()(0))
+                    t.GetMethod("Add").Invoke(l, {g.FilaNueva})
+                    g.CurrentItem = g.FilaNueva
                     FocusedRowHandle = DataControlBase.NewItemRowHandle
                     RaiseEvent InitNewRow(Me, New InitNewRowEventArgs(DataControlBase.NewItemRowHandle))
                 End If
