@@ -63,6 +63,10 @@ Public Class ucConciliacionBancaria
     ''' <summary>
     ''' Passing no id opens a new reconciliation.
     ''' </summary>
+    Sub New()
+        Me.New(Nothing)
+    End Sub
+
     Sub New(Optional idConciliacion As Integer? = Nothing)
         MyBase.New()
 

@@ -1,6 +1,6 @@
 Partial Public Class menus
     <Key> Public Property idMenus As Integer
-    Public Property idGrupoMenu As Integer
+    Public Property idGrupoMenu As Integer?
     Public Property idMenuPadre As Integer?
     Public Property idPermiso As Integer?
     Public Property Texto As String
