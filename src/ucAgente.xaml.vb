@@ -99,7 +99,7 @@ Public Class ucAgente
         gcComisiones.ItemsSource = ra.comisionesagentes
         gcIncentivos.ItemsSource = ra.incentivos
         gcSubAgentes.ItemsSource = ra.subagentes
-        If ra.Direccion Is Nothing Then ra.direcciones = New direcciones
+        If ra.direcciones Is Nothing Then ra.direcciones = New direcciones
         Return ea
     End Function
 

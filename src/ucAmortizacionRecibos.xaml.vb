@@ -102,7 +102,12 @@ Public Class ucAmortizacionRecibos
                 Dim valoramortizado As Double = 0
                 ' Rows are renumbered in ascending Mes order. With fewer than twelve rows, no row
                 ' takes the remainder, so the last residual stays non-zero and AntesGuardar
-                ' refuses the save. A missing TotalRecibo throws here.
+                ' refuses the save. A missing TotalRecibo throws here. A new plan gets its twelve months.
+                If ra.detallesamortizacionrecibos.Count = 0 Then
+                    For i = 1 To 12
+                        ra.detallesamortizacionrecibos.Add(New bdGestionSeltefen.detallesamortizacionrecibos)
+                    Next
+                End If
                 For Each d In ra.detallesamortizacionrecibos.OrderBy(Function(x) x.Mes).ToList
                     ' Mes is stored as year*100+month, so numeric order matches calendar order.
                     ' RecalculaAmortizaciones splits it back with \ 100 and Mod 100.

@@ -125,7 +125,7 @@ Public Class ucCompania
         Me.gcExcepciones.ItemsSource = ra.excepcionesciasramos
         Me.gcComisionesLinea.ItemsSource = ra.comisionlineacompania
         Me.gcDepartamentosCompania.ItemsSource = ra.departamentoscontactocompanias
-        If ra.Direccion Is Nothing Then
+        If ra.direcciones Is Nothing Then
             ra.direcciones = New direcciones
         End If
         Return Estado
@@ -164,9 +164,8 @@ Public Class ucCompania
             ' Keeping the saved id means a later reload in EstableceDCPrincipal loads this company
             ' instead of starting a blank one.
             _idCompania = .idCompania
-            ' Accounts are created only when Codigo has no character outside 0-9. An empty Codigo
-            ' also passes this test, since Any over no characters is False.
-            If Not .Codigo.Any(Function(ch As Char) ch < "0"c OrElse ch > "9"c) Then
+            ' Accounts are created only when Codigo is given and has no character outside 0-9.
+            If .Codigo <> "" AndAlso Not .Codigo.Any(Function(ch As Char) ch < "0"c OrElse ch > "9"c) Then
                 ' Only fiscal years without a FechaCierre, meaning still open, get the accounts.
                 Dim ejercicios = (From x As ejercicioscontables In bd.ejercicioscontables Where x.FechaCierre Is Nothing).ToList
                 For Each ejercicio As ejercicioscontables In ejercicios

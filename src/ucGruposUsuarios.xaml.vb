@@ -37,6 +37,10 @@ Public Class ucGruposUsuarios
 	Public Overrides Sub Cargado()
 	End Sub
 
+	Private Sub ucGruposUsuarios_BotonNuevoPulsado() Handles Me.BotonNuevoPulsado
+		AbrirAp(New ucGrupoUsuarios, "")
+	End Sub
+
 	Private Sub ucGruposUsuarios_Enlazar(Celda As DevExpress.Xpf.Grid.EditGridCellData, Defecto As Boolean) Handles Me.Enlazar
 		' Uses the focused row (CurrentItem), not the selection.
 		Dim id As Integer = CType(gc.CurrentItem, gruposusuarios).idGrupo

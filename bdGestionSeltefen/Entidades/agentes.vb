@@ -2,8 +2,25 @@ Partial Public Class agentes
     <Key> Public Property idAgente As Integer
     Public Property CIF As String
     Public Property Codigo As String
+    Friend _CodigoPoblacionTmp As String, _CodigoPostalTmp As String
+    ' The town and postcode its screen edits: those of its address until others are set; the save takes them there
+    ' (gestionseltefenEntities.Direcciones.vb).
     <NotMapped> Public Property CodigoPoblacionTmp As String
+        Get
+            Return If(_CodigoPoblacionTmp, direcciones?.CodigoMunicipio)
+        End Get
+        Set(value As String)
+            _CodigoPoblacionTmp = value
+        End Set
+    End Property
     <NotMapped> Public Property CodigoPostalTmp As String
+        Get
+            Return If(_CodigoPostalTmp, direcciones?.CodigoPostal)
+        End Get
+        Set(value As String)
+            _CodigoPostalTmp = value
+        End Set
+    End Property
     Public Property codigoUsuarioAvant2 As String
     Public Property ComisionMayorLimiteCartera As Decimal
     Public Property ComisionMayorLimiteEmision As Double

@@ -4,8 +4,25 @@ Partial Public Class companias
     Public Property Codigo As String
     Public Property CodigoDGS As String
     Public Property CodigoNombre As String
+    Friend _CodigoPoblacionTmp As String, _CodigoPostalTmp As String
+    ' The town and postcode its screen edits: those of its address until others are set; the save takes them there
+    ' (gestionseltefenEntities.Direcciones.vb).
     <NotMapped> Public Property CodigoPoblacionTmp As String
+        Get
+            Return If(_CodigoPoblacionTmp, direcciones?.CodigoMunicipio)
+        End Get
+        Set(value As String)
+            _CodigoPoblacionTmp = value
+        End Set
+    End Property
     <NotMapped> Public Property CodigoPostalTmp As String
+        Get
+            Return If(_CodigoPostalTmp, direcciones?.CodigoPostal)
+        End Get
+        Set(value As String)
+            _CodigoPostalTmp = value
+        End Set
+    End Property
     Public Property Direccion As String
     Public Property emailLiquidacion As String
     Public Property FechaAlta As Date

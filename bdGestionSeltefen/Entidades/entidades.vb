@@ -5,8 +5,25 @@ Partial Public Class entidades
     Public Property Apellidos As String
     Public Property Avisos As String
     Public Property CIF As String
+    Friend _CodigoPoblacionTmp As String, _CodigoPostalTmp As String
+    ' The town and postcode its screen edits: those of its address until others are set; the save takes them there
+    ' (gestionseltefenEntities.Direcciones.vb).
     <NotMapped> Public Property CodigoPoblacionTmp As String
+        Get
+            Return If(_CodigoPoblacionTmp, direcciones1?.CodigoMunicipio)
+        End Get
+        Set(value As String)
+            _CodigoPoblacionTmp = value
+        End Set
+    End Property
     <NotMapped> Public Property CodigoPostalTmp As String
+        Get
+            Return If(_CodigoPostalTmp, direcciones1?.CodigoPostal)
+        End Get
+        Set(value As String)
+            _CodigoPostalTmp = value
+        End Set
+    End Property
     Public Property CuentaContable As String
     Public Property Email As String
     Public Property EsClienteSA As Boolean
