@@ -95,6 +95,10 @@ Public Class ucDepartamentos
     End Function
 
 
+    Private Sub ucDepartamentos_BotonNuevoPulsado() Handles Me.BotonNuevoPulsado
+        FuncionesDinamicas.AbrirAp(New ucDepartamento, "")
+    End Sub
+
     Private Sub ucDepartamentos_Enlazar(Celda As DevExpress.Xpf.Grid.EditGridCellData, Defecto As Boolean) Handles Me.Enlazar
         ' Opens the first selected row, so a row must be selected.
         Dim idDepartamento As Integer = CType(gc.SelectedItems(0), bdGestionSeltefen.departamentos).idDepartamentos

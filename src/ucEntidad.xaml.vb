@@ -173,6 +173,8 @@ Public Class ucEntidad
                 ' passed in.
                 _idEntidad = Nothing
                 ra.EsClienteSG = True
+                ' Its address is its principal address, there for the editors to bind.
+                ra.direcciones1 = New direcciones
                 EstadoResultante = EstadosAplicacion.Nuevo
             Else
                 ra = (From x In bd.entidades Where x.idEntidad = _idEntidad).First

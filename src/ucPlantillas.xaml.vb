@@ -625,10 +625,10 @@ Public Class ucPlantillas
         Me.PlantillaActual.idFichero = fic.idFichero
         Me.PlantillaActual.ficheros = fic
 
-        ' A template with no permission takes its group's ValorNumerico4.
+        ' A template with no permission takes its group's ValorNumerico4, when that names one.
         If Not Me.PlantillaActual.idPermiso.HasValue Then
             Dim plantillaGrupo = (From x In bd.enumeraciones Where x.idEnumeracion = PlantillaActual.idGrupo).First
-            Me.PlantillaActual.idPermiso = plantillaGrupo.ValorNumerico4
+            If plantillaGrupo.ValorNumerico4 > 0 Then Me.PlantillaActual.idPermiso = plantillaGrupo.ValorNumerico4
 
         End If
 

@@ -71,6 +71,7 @@ Public Class ucDepartamento
         End If
         ' The grid is bound to the entity's collection, so rows added there go into this
         ' department's members.
+        DataContext = departamentos
         gcMiembros.ItemsSource = departamentos.departamentosmiembros
         Return Resul
     End Function
