@@ -97,6 +97,9 @@ Public Class ucAmortizacionRecibos
         Dim p As PropiedadesTS = sender.parent.propiedadests
         If p Is Nothing Then Exit Sub
         Select Case p.NombreCampo.ToLower
+            Case "idrecibo"
+                ' The receipt whose total the plan spreads.
+                ra.recibos = bd.recibos.FirstOrDefault(Function(x) x.idRecibo = ra.idRecibo)
             Case "fechainicioamortizacion"
                 Dim mes As Integer = 0
                 Dim valoramortizado As Double = 0
