@@ -146,7 +146,10 @@ Public Class PolizaEIAC_Seltefen
     Public Property NombreFichero As String
     Public Property NumeroPoliza As String
     Public Property NumeroSuplemento As String
-    Public Property Ramo As String
+    ' The branch: the ramos of the file's code (CodigoRamo); the grid's combo of ramos sets it.
+    Public Property CodigoRamo As String
+    Public Property Ramo As ramos
+    Public Property Agente As String
     Public Property FaseP As String
     Public Property FormaPago As String
     Public Property FechaEfecto As Date?

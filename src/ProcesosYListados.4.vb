@@ -193,8 +193,14 @@ Partial Public Class ProcesosYListados
 
                End If
             Loop
+            finrec.Close()
+
+            ' The correct receipts are saved with the insurer's rates and the durations read above.
+            Dim correctos = lrec.Where(Function(x) x.Correcto).ToList
+            bdGestionSeltefen.recibos.GuardaRecibosEIAC(ct, correctos, New List(Of String), New List(Of bdGestionSeltefen.ReciboAIncorporar), New List(Of bdGestionSeltefen.ReciboAIncorporar), False, Nothing, lc, lca, lDuracionesDC)
 
             DevExpress.Xpf.Core.DXSplashScreen.Close()
+            DevExpress.Xpf.Core.DXMessageBox.Show("Se han incorporado " & correctos.Count.ToString & " de " & lrec.Count.ToString & " recibos.", "Recibos Patria Hispania")
          End If
       Catch ex As Exception
          FuncionesDinamicas.ErrorNoControladoAp("IncorporaRecibosPatriaHispana", ex)

@@ -1,13 +1,24 @@
 Partial Public Class ucPolizasAgrario
     Inherits tsWPF.tsUserControl
 
-    ' Actions 4 and 5 (CASER policy and commission files). Nothing in this program or its data layer gives the
-    ' layout of those files, so both refuse instead of reading them on a guess.
+    ' Actions 4 and 5: the CASER policy and commission files the user picks, read in the layout of
+    ' bdGestionSeltefen.RegistrosFicheros (it stands in for CASER's own) and written into bd, which they save.
     Private Sub IncorporaPolizaAgrarios(bd As bdGestionSeltefen.gestionseltefenEntities)
-        DevExpress.Xpf.Core.DXMessageBox.Show("La incorporación del fichero de pólizas de CASER no está disponible: no se conoce el formato del fichero.", "Atención")
+        Dim op As New Microsoft.Win32.OpenFileDialog
+        If op.ShowDialog <> True Then Exit Sub
+        Dim errores = bdGestionSeltefen.polizasagrario.IncorporaPolizasCaser(bd, IO.File.ReadAllText(op.FileName))
+        Informa("pólizas", errores)
     End Sub
 
     Private Sub IncorporaComisionAgrarios(bd As bdGestionSeltefen.gestionseltefenEntities)
-        DevExpress.Xpf.Core.DXMessageBox.Show("La incorporación del fichero de comisiones de CASER no está disponible: no se conoce el formato del fichero.", "Atención")
+        Dim op As New Microsoft.Win32.OpenFileDialog
+        If op.ShowDialog <> True Then Exit Sub
+        Dim errores = bdGestionSeltefen.polizasagrario.IncorporaComisionesCaser(bd, IO.Path.GetFileName(op.FileName), IO.File.ReadAllText(op.FileName))
+        Informa("comisiones", errores)
+    End Sub
+
+    Private Sub Informa(que As String, errores As List(Of String))
+        DevExpress.Xpf.Core.DXMessageBox.Show($"Fichero de {que} incorporado." & If(errores.Count = 0, "", $" Registros no incorporados ({errores.Count}):" & vbNewLine & String.Join(vbNewLine, errores)), "Incorporación")
+        ObtienePolizasAgrarioAsync(bd, False)
     End Sub
 End Class

@@ -1,0 +1,125 @@
+Imports bdGestionSeltefen
+
+' The imports of insurers' files (C12, D4, D5, H2) through the data layer's calls, on files written in the layout of
+' RegistrosFicheros. Each test adds its own insurer (code = suffix), agent, branch and policy.
+<Collection("BD")>
+Public Class ImportacionesTests
+    Private ReadOnly sufijo As String = Guid.NewGuid().ToString("N").Substring(0, 8)
+
+    Public Sub New(bd As BaseDatosPrueba)
+    End Sub
+
+    Private Shared Function Id(bd As gestionseltefenEntities, codigo As String) As Integer
+        Return bd.enumeraciones.First(Function(e) e.Codigo = codigo).idEnumeracion
+    End Function
+
+    ' Policy E+suffix of a new insurer, agent A+suffix and branch R+suffix, with a portfolio rate of 10% for the insurer.
+    Private Function NuevaPoliza(bd As gestionseltefenEntities) As polizassg
+        Dim p As New polizassg With {.NumeroPoliza = "E" & sufijo, .agentes = New agentes With {.Codigo = "A" & sufijo, .Nombre = "Agente"},
+            .companias = New companias With {.Codigo = sufijo, .Nombre = "Cía " & sufijo, .FechaAlta = Today}, .ramos = New ramos With {.Codigo = "R" & sufijo},
+            .FechaEfecto = #1/1/2030#, .FechaVencimiento = #1/1/2031#, .FechaIncorporacionPropuesta = Today, .FechaModificacion = Now, .idTipoCobro = Id(bd, "TCO.A")}
+        bd.polizassg.AddObject(p)
+        bd.comisionescompanias.AddObject(New comisionescompanias With {.companias = p.companias, .PorcentajeComisionCartera = 10})
+        bd.SaveChanges()
+        Return p
+    End Function
+
+    Private Function Fichero(bd As gestionseltefenEntities, p As polizassg, tipo As Integer, ParamArray lineas As String()) As ficheroscompanias
+        Dim f As New ficheroscompanias With {.idCompania = p.idCompania, .Tipo = tipo, .FechaCreacion = Now, .NombreFichero = "F" & sufijo, .Contenido = String.Join(vbLf, lineas)}
+        bd.ficheroscompanias.AddObject(f)
+        bd.SaveChanges()
+        Return f
+    End Function
+
+    <Fact>
+    Public Sub C12_las_polizas_EIAC_crean_la_nueva_con_su_tomador_una_vez_anulan_la_existente_y_rechazan_el_registro_mal_formado()
+        Using bd = gestionseltefenEntities.NuevoContexto()
+            Dim p = NuevaPoliza(bd)
+            Dim nueva = $"N{sufijo};0;R{sufijo};A;01/02/2030;01/02/2031;;12345678Z;Ana;Pérez;Calle 1;A{sufijo}"
+            Dim f = Fichero(bd, p, 1, nueva, nueva, $"E{sufijo};0;R{sufijo};A;;;15/03/2030;12345678Z", $"M{sufijo};0;R{sufijo};A;31/02/2030")
+            Dim vacio = Fichero(bd, p, 1)
+            Dim errs As List(Of ficheroscompanias) = Nothing
+            Dim filas = EIAC_Polizas.ImportaPolizasEIAC(bd, True, {f, vacio}.ToList, "F" & sufijo, errs)
+            Assert.Equal({True, True, True, False}, filas.Select(Function(x) x.Correcto))
+            Assert.StartsWith("REGISTRO MAL FORMADO", filas(3).Mensaje)
+            Assert.Equal(vacio, errs.Single)
+            EIAC_Polizas.GuardaPolizasEIAC(bd, filas, Id(bd, "CABA.CIE"))
+        End Using
+        Using bd = gestionseltefenEntities.NuevoContexto()
+            Dim n = bd.polizassg.Where(Function(x) x.NumeroPoliza = "N" & sufijo).ToList.Single
+            Assert.Equal({"R" & sufijo, "A" & sufijo, "12345678Z", "Pérez,Ana"}, {n.ramos.Codigo, n.agentes.Codigo, n.Tomador.CIF, n.Tomador.RazonSocial})
+            Assert.Equal(#2/1/2031#, n.FechaVencimiento)
+            Dim e = bd.polizassg.Single(Function(x) x.NumeroPoliza = "E" & sufijo)
+            Assert.Equal(#3/15/2030#, e.FechaBaja.Value)
+            Assert.Equal(Id(bd, "CABA.CIE"), e.idCausaBaja)
+            Assert.False(bd.polizassg.Any(Function(x) x.NumeroPoliza = "M" & sufijo))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub D4_los_recibos_EIAC_incorporan_el_nuevo_con_comision_anulan_el_anulado_y_separan_duplicados_y_mal_formados()
+        Using bd = gestionseltefenEntities.NuevoContexto()
+            Dim p = NuevaPoliza(bd)
+            For Each n In {"1", "2", "3"}
+                bd.recibos.AddObject(New recibos With {.CodigoRecibo = sufijo & "/" & n, .polizassg = p, .idTipo = Id(bd, "TRC.C"), .FechaEfecto = New Date(2030, CInt(n), 1),
+                    .FechaVencimiento = #1/1/2031#, .FechaInicio = #1/1/2030#, .FechaImpresionTalon = Today, .FechaModificacion = Now, .TotalRecibo = 50})
+            Next
+            Dim f = Fichero(bd, p, 2, $"5;E{sufijo};C;01/06/2030;01/01/2031;121;100;1;20", $"1;E{sufijo};Cartera;01/01/2030;01/01/2031;50",
+                $"2;E{sufijo};C;01/02/2030;01/01/2031;50;;;;;15/02/2030", $"4;E{sufijo};C;01/03/2030;01/01/2031;50", $"6;E{sufijo};C;01/13/2030")
+            Dim dup As New List(Of String), anu As New List(Of String)
+            Dim filas = recibos.ImportaRecibosFicsCias(bd, {f}.ToList, "2030", True, False, False, dup, anu)
+            Assert.Equal({True, False, False, False, False}, filas.Select(Function(x) x.Correcto))
+            Assert.Equal({"RECIBO CORRECTO", "RECIBO YA EXISTENTE", "RECIBO ANULADO EN LA COMPAÑÍA"}, filas.Take(3).Select(Function(x) x.Mensaje))
+            Assert.True(filas(3).Corregible)
+            Assert.StartsWith("REGISTRO MAL FORMADO", filas(4).Mensaje)
+            Assert.Equal({sufijo & "/3"}, dup)
+            Assert.Equal({sufijo & "/2"}, anu)
+            recibos.GuardaRecibosEIAC(bd, filas.Where(Function(x) x.Correcto).ToList, anu, New List(Of ReciboAIncorporar), New List(Of ReciboAIncorporar), True, {f}.ToList,
+                bd.comisionescompanias.ToList, bd.comisionesagentes.ToList, bd.enumeraciones.Where(Function(x) x.gruposenumeraciones.Grupo = "DUR").ToList)
+        End Using
+        Using bd = gestionseltefenEntities.NuevoContexto()
+            Dim r = bd.recibos.Single(Function(x) x.CodigoRecibo = sufijo & "/5")
+            Assert.Equal({121.0, 100.0, 10.0}, {r.TotalRecibo.Value, r.PrimaNeta.Value, r.TotalComision.Value})
+            Assert.Equal(111D, r.LiquidoCia)
+            Assert.Equal(Id(bd, "CABA.CIE"), bd.recibos.Single(Function(x) x.CodigoRecibo = sufijo & "/2").idCausaBaja)
+            Assert.True(bd.ficheroscompanias.Single(Function(x) x.NombreFichero = "F" & sufijo).FechaProcesado.HasValue)
+        End Using
+    End Sub
+
+    ' D5 hands GuardaRecibosEIAC the rows it reads (number only, type CARTERA, total, policy) with its rate lists.
+    <Fact>
+    Public Sub D5_los_recibos_de_Patria_Hispania_se_guardan_con_el_codigo_de_la_compania_y_sus_comisiones()
+        Using bd = gestionseltefenEntities.NuevoContexto()
+            Dim p = NuevaPoliza(bd)
+            Dim fila As New ReciboAIncorporar With {.Correcto = True, .Código_Recibo = "000000007", .Tipo = "CARTERA", .Poliza = p, .Total_Recibo = 200,
+                .Fecha_Efecto = #1/1/2030#, .Fecha_Vencimiento = #1/1/2031#, .Fecha_Fichero = Now}
+            recibos.GuardaRecibosEIAC(bd, {fila}.ToList, New List(Of String), New List(Of ReciboAIncorporar), New List(Of ReciboAIncorporar), False, Nothing,
+                bd.comisionescompanias.Where(Function(x) x.idCompania = p.idCompania).ToList, bd.comisionesagentes.ToList, bd.enumeraciones.Where(Function(x) x.gruposenumeraciones.Grupo = "DUR").ToList)
+        End Using
+        Using bd = gestionseltefenEntities.NuevoContexto()
+            Dim r = bd.recibos.Single(Function(x) x.CodigoRecibo = sufijo & "/000000007")
+            Assert.Equal({"TRC.C", "E" & sufijo}, {r.enumeraciones1.Codigo, r.polizassg.NumeroPoliza})
+            Assert.Equal(20.0, r.TotalComision)
+            Assert.Equal("DUR.A", r.polizassg.enumeraciones3.Codigo)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub H2_los_ficheros_de_CASER_crean_o_actualizan_la_poliza_y_suman_sus_comisiones_una_vez()
+        Using bd = gestionseltefenEntities.NuevoContexto()
+            Dim p = NuevaPoliza(bd)
+            Dim pol = $"G{sufijo};{sufijo};01/04/2030;2030;1;A{sufijo};;B12345674;Cooperativa;;1000;30;70"
+            Dim errores = polizasagrario.IncorporaPolizasCaser(bd, String.Join(vbLf, pol, pol.Replace(";1000;", ";1500;"), $"H{sufijo};{sufijo};2030-04-01"))
+            Assert.StartsWith($"H{sufijo}", errores.Single)
+            Dim com = $"G{sufijo};2030;5;10;1000;30;70;;;;;100;30"
+            errores = polizasagrario.IncorporaComisionesCaser(bd, "C" & sufijo, String.Join(vbLf, com, com, com.Replace(";30;70;", ";-10;-20;").Replace(";100;30", ";-30;-10"), $"X{sufijo};2030;5;10"))
+            Assert.Equal(2, errores.Count)
+        End Using
+        Using bd = gestionseltefenEntities.NuevoContexto()
+            Dim g = bd.polizasagrario.Where(Function(x) x.poliza = "G" & sufijo).ToList.Single
+            Assert.Equal({1500.0, 20.0, 50.0, 70.0}, {g.primaComercialNeta.Value, g.comisionesComisionAgente.Value, g.comisionesComisionSeltefen, g.totalComisiones.Value})
+            Assert.Equal({"A" & sufijo, "B12345674", sufijo}, {g.agentes.Codigo, g.entidades.CIF, g.companias.Codigo})
+            Assert.True(g.historicocomisiones.All(Function(x) x.nombreFichero = "C" & sufijo AndAlso x.idCodigoAgente = g.idAgente))
+        End Using
+    End Sub
+End Class
