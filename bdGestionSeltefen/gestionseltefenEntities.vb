@@ -84,11 +84,10 @@ Partial Public Class gestionseltefenEntities
         Return ctx
     End Function
 
-    ' Context for reports and exports: reads without tracking changes.
+    ' Context for reports and exports, and for the processes that update what they read (C15, C18, D5, D6): it saves
+    ' unless asked to be read-only.
     Public Shared Function NuevoContextoCN(Optional RegistraLogs As Boolean = False, Optional SoloLectura As Boolean = False, Optional Conjuntos As String = Nothing, Optional FuerzaSeleccion As Boolean = False, Optional Aplicacion As Object = Nothing) As gestionseltefenEntities
-        Dim ctx = NuevoContexto(RegistraLogs, True, True, Conjuntos, FuerzaSeleccion, Aplicacion)
-        ctx.SinSeguimiento = True
-        Return ctx
+        Return NuevoContexto(RegistraLogs, SoloLectura, True, Conjuntos, FuerzaSeleccion, Aplicacion)
     End Function
 
     ' Context for the given entity sets ("POLIZASSG|ENTIDADES"); the whole model is there anyway.
@@ -154,6 +153,7 @@ Partial Public Class gestionseltefenEntities
 
     Public Overrides Function SaveChanges(options As System.Data.Entity.Core.Objects.SaveOptions) As Integer
         If SoloLectura Then Throw New InvalidOperationException("Este contexto es de solo lectura.")
+        CalculaAlGuardar()
         Dim filas = If(RegistraLogs, bdGestionSeltefen.logs.Pendientes(Me), New List(Of Object))
         If filas.Count = 0 Then Return MyBase.SaveChanges(options)
         ' The rows and their logs are saved in one transaction.
@@ -170,6 +170,24 @@ Partial Public Class gestionseltefenEntities
             If Not abierta Then Connection.Close()
         End Try
     End Function
+
+    ' What the rows carry computed from others, set on each save: a receipt's IBAN check, and an insurer payment's
+    ' settlements total and amount to pay (of the payments changed and those whose settlements changed; the settlements
+    ' just linked to a payment are in its collection once the changes are detected).
+    Private Sub CalculaAlGuardar()
+        DetectChanges()
+        Dim filas = ObjectStateManager.GetObjectStateEntries(EntityState.Added Or EntityState.Modified).Where(Function(x) Not x.IsRelationship).Select(Function(x) x.Entity).ToList()
+        For Each r In filas.OfType(Of recibos)()
+            r.IBANCorrecto = tsl5.Bancos.Genericas.IBANCorrecto(r.IBAN)
+        Next
+        Dim pagos = filas.OfType(Of pagosliquidacionescias)().Concat(filas.OfType(Of liquidacionescompanias)().Select(Function(x) x.pagosliquidacionescias).Where(Function(x) x IsNot Nothing))
+        For Each p In pagos.Distinct().ToList()
+            Dim l = TryCast(p.liquidacionescompanias, Data.Entity.Core.Objects.DataClasses.EntityCollection(Of liquidacionescompanias))
+            If l IsNot Nothing AndAlso Not l.IsLoaded AndAlso ObjectStateManager.GetObjectStateEntry(p).State <> EntityState.Added Then l.Load()
+            p.ImporteLiquidaciones = Math.Round(p.liquidacionescompanias.Sum(Function(x) x.Importe), 2, MidpointRounding.AwayFromZero)
+            p.ActualizaImportePago()
+        Next
+    End Sub
 
     Protected Function Conjunto(Of T As Class)(nombre As String, ByRef campo As ObjectSet(Of T)) As ObjectSet(Of T)
         If campo Is Nothing Then campo = CreateObjectSet(Of T)(nombre)

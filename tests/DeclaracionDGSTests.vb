@@ -73,8 +73,6 @@ Public Class DeclaracionDGSTests
         Dim c As New companias With {.Codigo = nombre & sufijo.Substring(0, 4), .Nombre = "Compañía " & nombre & " " & sufijo, .CodigoDGS = "C" & nombre, .FechaAlta = Today}
         bd.companias.AddObject(c)
         bd.SaveChanges()
-        c.idCompañia = c.idCompania ' UtilidadesXMLCorredores finds the insurer by idCompañia (see the report)
-        bd.SaveChanges()
         Return c
     End Function
 

@@ -13,7 +13,7 @@ Public Class EjerciciosTests
         Dim idNuevo As Integer
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim anterior As New ejercicioscontables With {.Descripcion = "E" & sufijo, .FechaInicio = #1/1/2191#, .FechaFin = #12/31/2191#, .FechaApertura = Now, .FechaCierre = Now, .idEmpresa = 7}
-            anterior.cuentas.Add(New cuentas With {.NumeroCuenta = "4300000001", .Denominacion = "Clientes " & sufijo, .EsCuentaFinal = True, .Mote = "CLI", .Tipo = "CLIENTE", .TotalSaldo = 5D})
+            anterior.cuentas.Add(New cuentas With {.NumeroCuenta = "4300000001", .Denominacion = "Clientes " & sufijo, .EsCuentaFinal = True, .Mote = "CLI", .Tipo = "CLIENTE"})
             anterior.cuentas.Add(New cuentas With {.NumeroCuenta = "430", .Denominacion = "Grupo"})
             bd.ejercicioscontables.AddObject(anterior)
             bd.SaveChanges()

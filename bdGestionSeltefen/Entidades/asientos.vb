@@ -7,7 +7,7 @@ Partial Public Class asientos
     Public Property idEjercicio As Integer
     Public Property idUsuario As Integer
     Public Property Importe As Decimal
-    Public Property NumeroAsiento As Integer
+    Public Property NumeroAsiento As Integer?
     Public Property Punteado As Boolean
     Public Property Tipo As Integer
     <ForeignKey("idEjercicio")> Public Overridable Property ejercicioscontables As ejercicioscontables

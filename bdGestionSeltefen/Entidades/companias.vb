@@ -12,14 +12,11 @@ Partial Public Class companias
     Public Property FechaBaja As Date?
     Public Property FormaLiquidacion As Integer
     Public Property IBANLiquidacion As String
-    Public Property id As Integer
-    Public Property idCompañia As Integer
     Public Property LimiteRemesa As Integer
     Public Property Nombre As String
     Public Property Sufijo As String
     Public Property Clave As String
     Public Property Domicilio As String
-    Public Property idCia As Integer?
     Public Property Liquidacion As String
     Public Property Telefono As String
     Public Property Usuario As String

@@ -20,9 +20,6 @@ Partial Public Class cuentas
     Public Property PresupuestoNoviembre As Decimal
     Public Property PresupuestoOctubre As Decimal
     Public Property PresupuestoSeptiembre As Decimal
-    Public Property TotalPresupuestado As Decimal
-    Public Property TotalSaldo As Decimal
-    Public Property TotalSaldoAntesCierre As Decimal
     <ForeignKey("idEjercicio")> Public Overridable Property ejercicioscontables As ejercicioscontables
     <InverseProperty("cuentas")> Public Overridable Property apuntes As ICollection(Of apuntes) = New HashSet(Of apuntes)
 End Class

@@ -1,5 +1,7 @@
+' One detail per SEPA grouping: the E4 detail opens it by idAgrupacionRecibosSepa, and its receipts are those whose
+' recibos.idAgrupacionRecibosSepa is that grouping.
 Partial Public Class detallesagrupacionrecibossepa
-    <Key> Public Property idDetalleAgrupacion As Integer
-    Public Property idAgrupacionRecibosSepa As Integer
-    Public Overridable Property recibos As ICollection(Of recibos) = New HashSet(Of recibos)
+    Public Property idDetalleAgrupacion As Integer
+    <Key, DatabaseGenerated(DatabaseGeneratedOption.None)> Public Property idAgrupacionRecibosSepa As Integer
+    <InverseProperty("detallesagrupacionrecibossepa")> Public Overridable Property recibos As ICollection(Of recibos) = New HashSet(Of recibos)
 End Class

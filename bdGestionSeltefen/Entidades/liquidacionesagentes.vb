@@ -15,11 +15,6 @@ Partial Public Class liquidacionesagentes
     Public Property IVA As Double
     Public Property NumeroFactura As String
     Public Property NumeroGeneracion As String
-    <NotMapped> Public ReadOnly Property ObtieneNumeroFactura As String
-        Get
-            Return If(seriesfacturas Is Nothing, NumeroFactura, seriesfacturas.Serie & NumeroFactura)
-        End Get
-    End Property
     Public Property PorcentajeIRPF As Double
     Public Property PorcentajeIVA As Double
     Public Property RazonSocial As String

@@ -4,7 +4,7 @@ Partial Public Class mensajes
     Public Property Cuenta As String
     Public Property Destinatario As String
     Public Property FechaCreacion As Date
-    Public Property FechaEnvio As Date
+    Public Property FechaEnvio As Date?
     Public Property idAplicacion As Integer
     Public Property idUsuario As Integer
     Public Property Mensaje As String

@@ -5,12 +5,9 @@ Partial Public Class recibos
     Public Property BaseComisionAgente As Double?
     Public Property BloquearFacturacion As Boolean
     Public Property BonificacionORecargo As Decimal?
-    Public Property CausaBaja As String
     Public Property CodigoRecibo As String
     Public Property ComisionAgente As Double?
     Public Property Consorcio As Decimal?
-    Public Property DiferenciaComision As Decimal
-    Public Property Estado As Boolean
     Public Property FechaAsientoDevueltoBanco As Date?
     Public Property FechaAsientoDevueltoCia As Date?
     Public Property FechaAsientoLiquidacionCia As Date?
@@ -19,7 +16,7 @@ Partial Public Class recibos
     Public Property FechaEfecto As Date
     Public Property FechaFacturacion As Date?
     Public Property FechaFin As Date?
-    Public Property FechaImpresionTalon As Date
+    Public Property FechaImpresionTalon As Date?
     Public Property FechaInicio As Date
     Public Property FechaModificacion As Date
     Public Property FechaPago As Date?
@@ -39,7 +36,6 @@ Partial Public Class recibos
     Public Property idTipo As Integer
     Public Property idTipoPago As Integer?
     Public Property idUsuario As Integer?
-    Public Property Imploex As String
     Public Property Impuesto As Decimal?
     Public Property LiquidoCia As Decimal
     Public Property NumeroRecibo As String
@@ -51,13 +47,14 @@ Partial Public Class recibos
     Public Property TipoRecibo As String
     Public Property TotalComision As Double?
     Public Property TotalRecibo As Double?
-    Public Property vencord As String
     Public Property idAgrupacionRecibosSepa As Integer?
     Public Property idRecibosSEPA As Integer?
     Public Property NumeroSuplemento As String
     <XmlIgnore> <ForeignKey("idAgente")> Public Overridable Property agentes As agentes
     <XmlIgnore> <ForeignKey("idTipo")> Public Overridable Property enumeraciones1 As enumeraciones
     <XmlIgnore> <ForeignKey("idTipoPago")> Public Overridable Property enumeraciones2 As enumeraciones
+    <XmlIgnore> <ForeignKey("idCausaBaja")> Public Overridable Property enumeraciones3 As enumeraciones
+    <XmlIgnore> <ForeignKey("idAgrupacionRecibosSepa")> Public Overridable Property detallesagrupacionrecibossepa As detallesagrupacionrecibossepa
     <XmlIgnore> <ForeignKey("idPoliza")> Public Overridable Property polizassg As polizassg
     <XmlIgnore> <ForeignKey("idRemesa")> Public Overridable Property remesas As remesas
     <XmlIgnore> <ForeignKey("idSubagente")> Public Overridable Property subagentes As subagentes
@@ -65,4 +62,61 @@ Partial Public Class recibos
     <XmlIgnore> <InverseProperty("recibos")> Public Overridable Property liquidacionesagenterecibos As ICollection(Of liquidacionesagenterecibos) = New HashSet(Of liquidacionesagenterecibos)
     <XmlIgnore> <InverseProperty("recibos")> Public Overridable Property liquidacionescompaniasrecibos As ICollection(Of liquidacionescompaniasrecibos) = New HashSet(Of liquidacionescompaniasrecibos)
     <XmlIgnore> <InverseProperty("recibos")> Public Overridable Property regularizacionespagosagentes As ICollection(Of regularizacionespagosagentes) = New HashSet(Of regularizacionespagosagentes)
+
+    ' Values computed from the receipt's own fields (IBANCorrecto is set on each save: gestionseltefenEntities.SaveChanges).
+    Public Enum EstadoReciboEnum
+        Pendiente_de_cobro
+        Cobrado
+        Devuelto_por_el_banco
+        Anulado
+    End Enum
+
+    ' Cancelled, returned by the bank, paid, or still to collect, in that order.
+    <NotMapped> Public ReadOnly Property Estado As EstadoReciboEnum
+        Get
+            If FechaBaja.HasValue Then Return EstadoReciboEnum.Anulado
+            If FechaDevolucionBanco.HasValue Then Return EstadoReciboEnum.Devuelto_por_el_banco
+            Return If(FechaPago.HasValue, EstadoReciboEnum.Cobrado, EstadoReciboEnum.Pendiente_de_cobro)
+        End Get
+    End Property
+
+    <NotMapped> Public ReadOnly Property CausaBaja As String
+        Get
+            Return enumeraciones3?.Descripcion
+        End Get
+    End Property
+
+    ' F6: the agent's commission on the receipt less the one the agent's conditions give now. The conditions are those of
+    ' comisionesagentes for the insurer and line, else for the line, else for the insurer, else the agent's general ones;
+    ' the rate is the one up to the limit or above it by net premium. The base is the total commission when negative,
+    ' otherwise BaseComisionAgente (the total when 0) capped at the total.
+    <NotMapped> Public ReadOnly Property DiferenciaComision As Decimal
+        Get
+            Dim p = polizassg, ag = agentes
+            If p Is Nothing OrElse ag Is Nothing Then Return 0D
+            Dim l = ag.comisionesagentes
+            Dim c = l.FirstOrDefault(Function(x) x.idCompania.HasValue AndAlso x.idCompania.Value = p.idCompania AndAlso x.idRamo.HasValue AndAlso x.idRamo.Value = p.idRamo)
+            If c Is Nothing Then c = l.FirstOrDefault(Function(x) Not x.idCompania.HasValue AndAlso x.idRamo.HasValue AndAlso x.idRamo.Value = p.idRamo)
+            If c Is Nothing Then c = l.FirstOrDefault(Function(x) Not x.idRamo.HasValue AndAlso x.idCompania.HasValue AndAlso x.idCompania.Value = p.idCompania)
+            Dim prima = PrimaNeta.GetValueOrDefault()
+            Dim porcentaje = If(c IsNot Nothing, If(prima <= CDbl(c.Limite.GetValueOrDefault()), c.ComisionMenorIgualLimiteEmision, c.ComisionMayorLimiteEmision),
+                If(prima <= ag.LimiteCondicionesGenerales.GetValueOrDefault(), ag.ComisionMenorIgualLimiteEmision, ag.ComisionMayorLimiteEmision))
+            Dim total = TotalComision.GetValueOrDefault(), b = BaseComisionAgente.GetValueOrDefault()
+            Dim base = If(total < 0, total, Math.Min(If(b = 0, total, b), total))
+            Return CDec(ComisionAgente.GetValueOrDefault() - Math.Round(base * porcentaje / 100, 2, MidpointRounding.AwayFromZero))
+        End Get
+    End Property
+
+    ' K10 (duplicate plates): the due date as yyyyMMdd and the total with two decimals.
+    <NotMapped> Public ReadOnly Property vencord As String
+        Get
+            Return FechaVencimiento.ToString("yyyyMMdd")
+        End Get
+    End Property
+
+    <NotMapped> Public ReadOnly Property Imploex As String
+        Get
+            Return TotalRecibo.GetValueOrDefault().ToString("0.00", Globalization.CultureInfo.InvariantCulture)
+        End Get
+    End Property
 End Class

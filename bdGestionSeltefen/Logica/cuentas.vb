@@ -1,7 +1,33 @@
 Partial Public Class cuentas
     ' Digits of a final (postable) account; shorter numbers are the groups of the chart of accounts (levels 1 to 4).
-    Public Shared Property LongitudCuentaFinal As Integer = 10
+    Public Shared Property LongitudCuentaFinal As Integer = 8
     <NotMapped> Public Property ApuntesTemporales As List(Of apuntes)
+
+    ' Balances (Debe - Haber) from the entries: of the account, or for a group of the year's final accounts under its number.
+    <NotMapped> Public ReadOnly Property TotalSaldo As Decimal
+        Get
+            Return ApuntesDelSaldo().Sum(Function(a) a.Debe - a.Haber)
+        End Get
+    End Property
+
+    ' Without the year's closing entries (tipos de asiento CIERRE and REGULARIZACION).
+    <NotMapped> Public ReadOnly Property TotalSaldoAntesCierre As Decimal
+        Get
+            Return ApuntesDelSaldo().Where(Function(a) a.asientos.Tipo <> tiposasientos.Cierre AndAlso a.asientos.Tipo <> tiposasientos.Regularizacion).Sum(Function(a) a.Debe - a.Haber)
+        End Get
+    End Property
+
+    <NotMapped> Public ReadOnly Property TotalPresupuestado As Decimal
+        Get
+            Return PresupuestoEnero + PresupuestoFebrero + PresupuestoMarzo + PresupuestoAbril + PresupuestoMayo + PresupuestoJunio +
+                PresupuestoJulio + PresupuestoAgosto + PresupuestoSeptiembre + PresupuestoOctubre + PresupuestoNoviembre + PresupuestoDiciembre
+        End Get
+    End Property
+
+    Private Function ApuntesDelSaldo() As IEnumerable(Of apuntes)
+        If EsCuentaFinal OrElse ejercicioscontables Is Nothing Then Return apuntes
+        Return ejercicioscontables.cuentas.Where(Function(c) c.EsCuentaFinal AndAlso c.NumeroCuenta IsNot Nothing AndAlso c.NumeroCuenta.StartsWith(NumeroCuenta)).SelectMany(Function(c) c.apuntes)
+    End Function
 
     Public Shared Function ListadoGruposCuentas() As IEnumerable
         Return New List(Of Integer) From {1, 2, 3, 4, LongitudCuentaFinal}

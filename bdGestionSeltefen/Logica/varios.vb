@@ -5,6 +5,27 @@ Partial Public Class pagosliquidacionescias
     End Sub
 End Class
 
+Partial Public Class companias
+    ' The insurer's id under the names the lists and dialogs read (K1, K4, the DGS declaration).
+    <NotMapped> Public ReadOnly Property id As Integer
+        Get
+            Return idCompania
+        End Get
+    End Property
+
+    <NotMapped> Public ReadOnly Property idCia As Integer?
+        Get
+            Return idCompania
+        End Get
+    End Property
+
+    <NotMapped> Public ReadOnly Property idCompañia As Integer
+        Get
+            Return idCompania
+        End Get
+    End Property
+End Class
+
 Partial Public Class enumeraciones
     ' Row of the per-insurer commissions summary (ProcesosYListados).
     Public Class aq(Of T1, T2, T3, T4, T5, T6)
