@@ -53,9 +53,12 @@ Partial Public Class ProcesosYListados
                                       Total_comision = grupo.Sum(Function(y) y.TotalComision),
                                       comision_agente = grupo.Sum(Function(y) y.ComisionAgente),
                                       seltefen = grupo.Sum(Function(y) y.SeltefenComisionTotal)
-                                  Select New aq(Of String, Integer, Double, Double, Double, Double)(compnia, rec, total_recibos, Total_comision, comision_agente, seltefen)
+                                  Select compnia, rec, total_recibos, Total_comision, comision_agente, seltefen
 
-                Dim listaRetorno As List(Of aq(Of String, Integer, Double, Double, Double, Double)) = consulta.OrderBy(Function(x) x.Compañía).ToList
+                ' The totals are read first; aq, built with arguments, can only be made in memory.
+                Dim listaRetorno As List(Of aq(Of String, Integer, Double, Double, Double, Double)) = consulta.AsEnumerable().
+                    Select(Function(x) New aq(Of String, Integer, Double, Double, Double, Double)(x.compnia, x.rec, x.total_recibos, x.Total_comision, x.comision_agente, x.seltefen)).
+                    OrderBy(Function(x) x.Compañía).ToList
 
                 Dim bytesExcel As Byte() = tsWPF.Utilidades.Varias.IEnumerableAExcel(listaRetorno)
                 Dim libro As New Workbook

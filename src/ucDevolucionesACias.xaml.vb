@@ -286,10 +286,8 @@ Partial Public Class ucDevolucionesACias
                         .Fecha = FechDevLiq
                         .ReferenciaHP = "*NUEVO*"
                         .NumeroGeneracion = CType(numgen.ValorNumerico1, Integer?)
-                        ' Math.Round with no digit count rounds to a whole number and sends halves
-                        ' to the even neighbour, so 1234.5 becomes 1234. This differs from the
-                        ' two-decimal rounding used for the entry lines.
-                        .Importe = Math.Round(registroscia.Sum(Function(x) x.LiquidoCia))
+                        ' Rounded to cents, halves away from zero, as the entry lines are.
+                        .Importe = Math.Round(registroscia.Sum(Function(x) x.LiquidoCia), 2, MidpointRounding.AwayFromZero)
                         .idAsiento = asi.idAsiento
                     End With
                     bd.liquidacionescompanias.AddObject(LiqCia)

@@ -40,6 +40,7 @@ Public Class ContabilidadTests
             .FechaBaja = If(defecto = "Anulado", ayer, CType(Nothing, Date?))}
         bd.recibos.AddObject(r)
         bd.SaveChanges()
+        ejercicioscontables.AbreEjercicio(bd, ayer.AddDays(1))
         Return r
     End Function
 
@@ -57,7 +58,7 @@ Public Class ContabilidadTests
     End Function
 
     <Fact>
-    Public Sub El_recibo_pagado_al_agente_pasa_de_la_compania_a_la_cuenta_del_agente_y_toma_la_fecha_de_pago()
+    Public Sub El_recibo_pagado_al_agente_pasa_de_la_compania_a_la_cuenta_del_agente_y_deja_la_fecha_de_pago_a_la_remesa()
         Dim idRecibo, generacion As Integer
         Using bd = gestionseltefenEntities.NuevoContexto()
             idRecibo = NuevoRecibo(bd, "TIPP.AG").idRecibo
@@ -66,7 +67,7 @@ Public Class ContabilidadTests
         End Using
         Assert.True(recibos.ContabilizaRecibosPagoAG() >= 1)
         Using bd = gestionseltefenEntities.NuevoContexto()
-            Assert.Equal(bd.AhoraMysql().Date, bd.recibos.First(Function(x) x.idRecibo = idRecibo).FechaPago.Value.Date)
+            Assert.Null(bd.recibos.First(Function(x) x.idRecibo = idRecibo).FechaPago)
             Dim a = AsientosDe(bd, idRecibo).Single()
             Assert.Equal({("43" & sufijo, 100D, 0D), ("4400" & sufijo, 0D, 100D)}, Lineas(a))
             Assert.Equal(Utilidades.dsc.idUsuario, a.idUsuario)

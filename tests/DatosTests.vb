@@ -188,8 +188,8 @@ Public Class DatosTests
             Assert.False(ramos.EliminarRamo(bd, idAnt, idAnt))
             Assert.True(ramos.EliminarRamo(bd, idAnt, idNue))
         End Using
-        Assert.True(agentes.CambiaCarteraAgente(idAg1, idAg2))
-        Assert.False(agentes.CambiaCarteraAgente(idAg1, idAg2))
+        Assert.True(agentes.CambiaCarteraAgente("A1" & sufijo, "A2" & sufijo))
+        Assert.False(agentes.CambiaCarteraAgente("A1" & sufijo, "A2" & sufijo))
         Using bd = gestionseltefenEntities.NuevoContexto()
             Assert.False(bd.ramos.Any(Function(x) x.idRamo = idAnt))
             Dim p = bd.polizassg.First(Function(x) x.idPoliza = idPol)

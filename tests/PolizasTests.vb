@@ -54,12 +54,14 @@ Public Class PolizasTests
     End Sub
 
     <Fact>
-    Public Sub ListadoPolizasCIAsFechasInexistentes_da_las_que_vencen_al_empezar_o_empiezan_tras_la_baja()
+    Public Sub ListadoPolizasCIAsFechasInexistentes_da_las_pagadas_en_compania_que_vencen_al_empezar_o_empiezan_tras_la_baja()
         Using bd = gestionseltefenEntities.NuevoContexto()
-            Dim vence = NuevaPoliza(bd, "V")
-            vence.FechaVencimiento = vence.FechaEfecto
-            NuevaPoliza(bd, "B").FechaBaja = #12/31/2029#
-            NuevaPoliza(bd, "K").FechaBaja = #6/1/2030#
+            Dim cia = bd.enumeraciones.First(Function(x) x.Codigo = "TIPP.CIA").idEnumeracion, banco = bd.enumeraciones.First(Function(x) x.Codigo = "TIPP.BA").idEnumeracion
+            ' N has impossible dates but is paid through the bank.
+            For Each x In {("V", #1/1/2030#, CType(Nothing, Date?), cia), ("B", #1/1/2031#, #12/31/2029#, cia), ("K", #1/1/2031#, #6/1/2030#, cia), ("N", #1/1/2030#, Nothing, banco)}
+                Dim p = NuevaPoliza(bd, x.Item1)
+                p.FechaVencimiento = x.Item2 : p.FechaBaja = x.Item3 : p.idTipoPago = x.Item4
+            Next
             bd.SaveChanges()
             Dim l = polizassg.ListadoPolizasCIAsFechasInexistentes(bd).Cast(Of polizassg)().Select(Function(p) p.NumeroPoliza).Where(Function(n) n.EndsWith(sufijo))
             Assert.Equal({"B" & sufijo, "V" & sufijo}, l)

@@ -28,12 +28,13 @@ Partial Public Class recibos
 End Class
 
 Partial Public Class enumeraciones
+    ' asientos.Tipo of the automatic postings: each is an ordinary entry, the type the official renumbering numbers.
     Public Enum TS_SG_ASIENTOS_TIPO
-        facturacion = 1
-        liquidacionCompania = 2
-        liquidacionAgente = 3
-        remesa = 4
-        devueltosBanco = 5
-        devueltosCia = 6
+        facturacion = tiposasientos.Normal
+        liquidacionCompania = tiposasientos.Normal
+        liquidacionAgente = tiposasientos.Normal
+        remesa = tiposasientos.Normal
+        devueltosBanco = tiposasientos.Normal
+        devueltosCia = tiposasientos.Normal
     End Enum
 End Class

@@ -163,9 +163,11 @@ Partial Public Class polizassg
         End Using
     End Function
 
-    ' Live policies whose dates cannot be right: expiry not after the start, or start after the cancellation.
+    ' C8 (Pólizas pagadas en compañía): policies paid at the insurer (TIPP.CIA) whose dates cannot be right: expiry not
+    ' after the start, or start after the cancellation. The screen's grid shows the policies themselves.
     Public Shared Function ListadoPolizasCIAsFechasInexistentes(bd As gestionseltefenEntities) As IEnumerable
-        Return bd.polizassg.Where(Function(p) p.FechaVencimiento <= p.FechaEfecto OrElse (p.FechaBaja.HasValue AndAlso p.FechaBaja.Value < p.FechaEfecto)).
+        Dim idCia = bd.enumeraciones.Where(Function(x) x.Codigo = "TIPP.CIA").Select(Function(x) x.idEnumeracion).FirstOrDefault()
+        Return bd.polizassg.Where(Function(p) p.idTipoPago = idCia AndAlso (p.FechaVencimiento <= p.FechaEfecto OrElse (p.FechaBaja.HasValue AndAlso p.FechaBaja.Value < p.FechaEfecto))).
             OrderBy(Function(p) p.NumeroPoliza).ToList()
     End Function
 End Class

@@ -7,8 +7,9 @@ Partial Public Class ramos
         End Get
     End Property
 
-    ' Moves everything that points to the old branch (policies, agent and insurer commissions, documents to
-    ' request) to the new one, then deletes the old branch. False when either branch is missing or they are the same.
+    ' Moves what points to the old branch (policies, documents to request, the insurers' DGS branches) to the new
+    ' one, deletes the old branch's agent and insurer commissions (as dxwEliminarRamo tells the user), then deletes
+    ' the old branch. False when either branch is missing or they are the same.
     Public Shared Function EliminarRamo(bd As gestionseltefenEntities, idRamoAnterior As Integer, idRamoNuevo As Integer) As Boolean
         If idRamoAnterior = idRamoNuevo Then Return False
         Dim anterior = bd.ramos.FirstOrDefault(Function(x) x.idRamo = idRamoAnterior)
@@ -17,10 +18,13 @@ Partial Public Class ramos
             p.idRamo = idRamoNuevo
         Next
         For Each c In bd.comisionesagentes.Where(Function(x) x.idRamo = idRamoAnterior).ToList()
-            c.idRamo = idRamoNuevo
+            bd.comisionesagentes.DeleteObject(c)
         Next
         For Each c In bd.comisionescompanias.Where(Function(x) x.idRamo = idRamoAnterior).ToList()
-            c.idRamo = idRamoNuevo
+            bd.comisionescompanias.DeleteObject(c)
+        Next
+        For Each r In bd.CreateObjectSet(Of ramosdgscompania)().Where(Function(x) x.idRamoSeltefen = idRamoAnterior).ToList()
+            r.idRamoSeltefen = idRamoNuevo
         Next
         For Each d In bd.documentosasolicitar.Where(Function(x) x.idRamo = idRamoAnterior).ToList()
             d.idRamo = idRamoNuevo

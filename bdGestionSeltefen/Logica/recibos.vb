@@ -39,22 +39,24 @@ Partial Public Class recibos
             .TotalRecibo = TotalRecibo}
     End Function
 
-    ' Nightly job (ProcesosYListados.EstableceFechaPagoRecibosAG; the receipt screen leaves these payment dates to it):
-    ' each receipt paid to the agent (TIPP.AG) that is billed, live, due (FechaEfecto up to today), still without payment
-    ' date and without an entry applied passes from the insurer's receipts to collect to its agent: one entry, Debe the
-    ' agent's CuentaContableR / Haber 4400+cía for the total, applied to the receipt (aplicacionesasientos Recibos), and the
-    ' receipt gets the payment date. The agents' remittance (ucRemesaRecibosAgentes) later credits CuentaContableR against
-    ' the bank. Receipts whose agent has no CuentaContableR wait for it. Returns the number of entries.
+    ' Nightly job (ProcesosYListados.EstableceFechaPagoRecibosAG): each receipt paid to the agent (TIPP.AG) that is billed,
+    ' live, due (FechaEfecto up to today), still without payment date and without an entry applied passes from the
+    ' insurer's receipts to collect to its agent: one entry, Debe the agent's CuentaContableR / Haber 4400+cía for the
+    ' total, applied to the receipt (aplicacionesasientos Recibos). The receipt keeps no payment date: the agents'
+    ' remittance (ucRemesaRecibosAgentes) lists only receipts without one, and later credits CuentaContableR against the
+    ' bank. Receipts whose agent has no CuentaContableR wait for it. With no open year for today it throws, as the other
+    ' postings do. Returns the number of entries.
     Public Shared Function ContabilizaRecibosPagoAG() As Integer
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim idAG = bd.enumeraciones.First(Function(x) x.Codigo = "TIPP.AG").idEnumeracion
-            Dim ahora = Utilidades.AhoraMysql(bd), hoy = ahora.Date
+            Dim hoy = Utilidades.AhoraMysql(bd).Date
             Dim tipo = CInt(Enums.TipoAplicacionAsientoEnum.Recibos)
             Dim recs = bd.recibos.Where(Function(x) x.idTipoPago = idAG AndAlso x.FechaFacturacion.HasValue AndAlso Not x.FechaBaja.HasValue AndAlso Not x.FechaPago.HasValue AndAlso
                 x.FechaEfecto <= hoy AndAlso Not String.IsNullOrEmpty(x.agentes.CuentaContableR) AndAlso
                 Not bd.aplicacionesasientos.Any(Function(a) a.Tipo = tipo AndAlso a.idAplicacion = x.idRecibo)).OrderBy(Function(x) x.idRecibo).ToList()
             If recs.Count = 0 Then Return 0
-            Dim ej = ejercicioscontables.AbreEjercicio(bd, hoy)
+            Dim ej = bd.ejercicioscontables.FirstOrDefault(Function(x) x.FechaInicio <= hoy AndAlso x.FechaFin >= hoy AndAlso Not x.FechaCierre.HasValue)
+            If ej Is Nothing Then Throw New Exception("No existe ningún ejercicio contable abierto para la fecha " & hoy.ToString)
             Dim idConcepto = bd.conceptosapuntes.First(Function(x) x.Codigo = "001").idConcepto
             Dim numgen = asientos.AbreGeneracion(bd)
             For Each r In recs
@@ -68,7 +70,6 @@ Partial Public Class recibos
                 a.Apunta(cta4400, 0D, total, texto, idConcepto, r.CodigoRecibo)
                 a.Importe = total
                 a.AplicaARecibo(bd, r.idRecibo)
-                r.FechaPago = ahora
                 bd.SaveChanges()
             Next
             asientos.CierraGeneracion(bd, numgen)

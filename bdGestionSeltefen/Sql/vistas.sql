@@ -64,10 +64,12 @@ SELECT r.idRecibo, r.idPoliza, r.idAgente, IFNULL(r.idSubagente, 0) AS idSubAgen
        r.FechaEfecto, r.FechaVencimiento, r.FechaBaja, r.FechaPago, r.FechaFacturacion, r.FechaDevolucionBanco, r.FechaAsientoDevueltoBanco,
        r.FechaImpresionTalon, r.FechaRecepcionCia, p.FechaMandato, fl.FechaLiquidacionAgente, fl.FechaLiquidacionCia,
        r.TotalRecibo, r.PrimaNeta, IFNULL(r.PrimaNeta, 0) + IFNULL(r.BonificacionORecargo, 0) + 0e0 AS PrimaNetaBonificada,
-       r.TotalComision, r.TotalComision AS ComisionReciboPrimaNeta, 0e0 AS SeltefenComisionConsorcio, 0e0 AS SeltefenRecargoExterno,
+       r.TotalComision, IFNULL(r.TotalComision, 0) - IFNULL(r.RecargoExterno, 0) AS ComisionReciboPrimaNeta, 0e0 AS SeltefenComisionConsorcio,
+       IFNULL(r.RecargoExterno, 0) + 0e0 AS SeltefenRecargoExterno,
        r.SeltefenComisionTotal + 0e0 AS SeltefenComisionTotal, r.PorcentajeComisionAgente, r.ComisionAgente,
        IFNULL(r.TotalRecibo, 0) - IFNULL(r.TotalComision, 0) AS LiquidoCia,
-       IFNULL(r.ComisionAgente, 0) + 0e0 AS ImporteALiquidarAgente, 'COMISIÓN' AS TipoLiquidacionAgente, p.AvisosEntidades AS Observaciones
+       IFNULL(r.ComisionAgente, 0) + 0e0 AS ImporteALiquidarAgente,
+       CASE WHEN IFNULL(r.ComisionAgente, 0) < 0 THEN 'DESCUENTO' ELSE 'COMISIÓN' END AS TipoLiquidacionAgente, p.AvisosEntidades AS Observaciones
 FROM recibos r
 JOIN polizassg p ON p.idPoliza = r.idPoliza
 LEFT JOIN companias c ON c.idCompania = p.idCompania
@@ -88,8 +90,8 @@ SELECT r.idRecibo, r.idPoliza, p.idCompania, r.idCausaBaja, IFNULL(r.idTipoPago,
        c.Codigo AS CodigoCia, c.Nombre AS Compania, vt.Tomador, ecb.Descripcion AS MotivoBajaCia, ecd.Codigo AS CodigoDevolucionBanco,
        r.FechaEfecto, r.FechaVencimiento, r.FechaBaja, r.FechaPago, r.FechaFacturacion, r.FechaDevolucionBanco, rm.Fecha AS FechaRemesa,
        fl.FechaLiquidacionCia, fl.FechaDescobroCia,
-       r.TotalRecibo, r.TotalComision, r.TotalComision AS ComisionReciboPrimaNeta, 0e0 AS SeltefenComisionConsorcio, 0e0 AS SeltefenRecargoExterno,
-       IFNULL(r.TotalRecibo, 0) - IFNULL(r.TotalComision, 0) AS LiquidoCia
+       r.TotalRecibo, r.TotalComision, IFNULL(r.TotalComision, 0) - IFNULL(r.RecargoExterno, 0) AS ComisionReciboPrimaNeta, 0e0 AS SeltefenComisionConsorcio,
+       IFNULL(r.RecargoExterno, 0) + 0e0 AS SeltefenRecargoExterno, IFNULL(r.TotalRecibo, 0) - IFNULL(r.TotalComision, 0) AS LiquidoCia
 FROM recibos r
 JOIN polizassg p ON p.idPoliza = r.idPoliza
 LEFT JOIN companias c ON c.idCompania = p.idCompania
@@ -115,10 +117,11 @@ DROP TABLE IF EXISTS vf_recibos_estadisticas;
 CREATE OR REPLACE VIEW vf_recibos_estadisticas AS
 SELECT r.idRecibo, IFNULL(r.idAgente, p.idAgente) AS idAgente, r.idSubagente AS idSubAgente, p.idCompania, p.idRamo, a.Nombre AS Agente,
        CONCAT(IFNULL(c.Codigo, ''), '-', IFNULL(p.NumeroPoliza, '')) AS CiaNumeroPoliza,
-       CASE WHEN r.FechaEfecto < DATE_ADD(p.FechaEfecto, INTERVAL 1 YEAR) THEN 'EMISIÓN' ELSE 'CARTERA' END AS TipoProduccion,
+       CASE WHEN etr.Codigo IN ('TRC.E', 'TRC.ES', 'TRC.EX') THEN 'EMISIÓN' ELSE 'CARTERA' END AS TipoProduccion,
        r.FechaEfecto, r.FechaBaja, r.TotalRecibo, r.TotalComision, r.ComisionAgente, r.SeltefenComisionTotal + 0e0 AS SeltefenComisionTotal
 FROM recibos r
 JOIN polizassg p ON p.idPoliza = r.idPoliza
+LEFT JOIN enumeraciones etr ON etr.idEnumeracion = r.idTipo
 LEFT JOIN companias c ON c.idCompania = p.idCompania
 LEFT JOIN agentes a ON a.idAgente = IFNULL(r.idAgente, p.idAgente);
 
@@ -163,12 +166,12 @@ SELECT pa.idPolizaAgrario, pa.idAgente, pa.idSubagente, pa.idCia, pa.idPlanLinea
        LEFT(pl.planLinea, 4) AS Grupo, CAST(NULL AS CHAR) AS Colectivo, CAST(NULL AS CHAR) AS directorio,
        COALESCE(NULLIF(ea.RazonSocial, ''), TRIM(CONCAT_WS(' ', ea.Nombre, ea.Apellidos))) AS Asegurado, ea.CIF AS CIFAsegurado,
        COALESCE(NULLIF(et.RazonSocial, ''), TRIM(CONCAT_WS(' ', et.Nombre, et.Apellidos))) AS Tomador, et.CIF AS CIFTomador,
-       pa.fechaPoliza, pa.fechaPoliza AS fechaPropuesta, pa.anoContable, QUARTER(pa.fechaPoliza) AS trimestreContable,
-       pa.primaComercialNeta AS primaComercial, pa.primaComercialNeta, CAST(NULL AS DOUBLE) AS bonificacionRecargo, CAST(NULL AS DOUBLE) AS recargoPrima,
-       CAST(NULL AS DOUBLE) AS recargoFLCCS, CAST(NULL AS DOUBLE) AS subvencionENESA, CAST(NULL AS DOUBLE) AS subvencionCCAA,
-       pa.primaComercialNeta AS aCargoTomador,
-       CASE WHEN IFNULL(pa.primaComercialNeta, 0) = 0 THEN NULL ELSE IFNULL(h.comisionAgente, 0) * 100 / pa.primaComercialNeta END AS porcentajeAplicado,
-       h.comisionAgente AS comisionesComisionAgente, h.incentivoAgente AS comisionesIncentivoAgente,
+       pa.fechaPoliza, pa.fechaPoliza AS fechaPropuesta, IFNULL(pa.anoContable, YEAR(pa.fechaPoliza)) AS anoContable, QUARTER(pa.fechaPoliza) AS trimestreContable,
+       IFNULL(pa.primaComercialNeta, 0e0) AS primaComercial, IFNULL(pa.primaComercialNeta, 0e0) AS primaComercialNeta, 0e0 AS bonificacionRecargo, 0e0 AS recargoPrima,
+       0e0 AS recargoFLCCS, 0e0 AS subvencionENESA, 0e0 AS subvencionCCAA,
+       IFNULL(pa.primaComercialNeta, 0e0) AS aCargoTomador,
+       CASE WHEN IFNULL(pa.primaComercialNeta, 0) = 0 THEN 0e0 ELSE IFNULL(h.comisionAgente, 0) * 100 / pa.primaComercialNeta END AS porcentajeAplicado,
+       IFNULL(h.comisionAgente, 0e0) AS comisionesComisionAgente, IFNULL(h.incentivoAgente, 0e0) AS comisionesIncentivoAgente,
        pa.previstasComisionAgente, pa.previstasIncentivoAgente, IFNULL(h.totalComisiones, 0e0) AS totalComisiones, pa.totalPrevistas,
        IFNULL(h.totalComisiones, 0e0) - pa.totalPrevistas AS diferencia
 FROM polizasagrario pa
