@@ -114,6 +114,12 @@ Public Class ReglasYVistasTests
             Dim e = NuevoRecibo(bd, "M", "TRC.E", #1/1/2027#)
             e.ComisionAgente = -6 : e.FechaPago = Today
             bd.polizasagrario.AddObject(New polizasagrario With {.poliza = "AG" & sufijo, .idAgente = c.idAgente.Value, .fechaPoliza = #5/1/2024#})
+            ' Accounted in 2024 by the commission of May 2024 (the 2023 one is of another year).
+            Dim contada As New polizasagrario With {.poliza = "AC" & sufijo, .idAgente = c.idAgente.Value, .fechaPoliza = #12/1/2023#, .anoContable = 2024}
+            For Each f In {#5/1/2024#, #2/1/2023#}
+                contada.historicocomisiones.Add(New historicocomisiones With {.idCodigoAgente = c.idAgente.Value, .Ano = f.Year, .Mes = f.Month, .fechaIncorporacion = f})
+            Next
+            bd.polizasagrario.AddObject(contada)
             bd.SaveChanges()
             idCartera = c.idRecibo : idEmision = e.idRecibo
         End Using
@@ -123,8 +129,9 @@ Public Class ReglasYVistasTests
             Assert.Equal("DESCUENTO", bd.ObtieneRecibosPendientesLiquidacionAgentes().Single(Function(x) x.idRecibo = idEmision).TipoLiquidacionAgente)
             Assert.Equal({"CARTERA", "EMISIÓN"}, bd.vf_recibos_estadisticas.Where(Function(x) x.idRecibo = idCartera OrElse x.idRecibo = idEmision).
                 OrderBy(Function(x) x.idRecibo).Select(Function(x) x.TipoProduccion))
+            Assert.Equal(2, bd.vf_polagrextendidas.Single(Function(x) x.poliza = "AC" & sufijo).trimestreContable.Value)
             Dim a = bd.vf_polagrextendidas.Single(Function(x) x.poliza = "AG" & sufijo)
-            Assert.Equal(2024, a.anoContable.Value)
+            Assert.Equal({0, 0}, {a.anoContable.Value, a.trimestreContable.Value})
             Assert.All({a.primaComercialNeta, a.primaComercial, a.comisionesComisionAgente, a.comisionesIncentivoAgente, a.porcentajeAplicado, a.aCargoTomador,
                         a.bonificacionRecargo, a.recargoPrima, a.recargoFLCCS, a.subvencionENESA, a.subvencionCCAA, a.diferencia}, Sub(x) Assert.Equal(0.0, x.Value))
         End Using
