@@ -113,7 +113,8 @@ Public Class ReglasYVistasTests
             Dim c = NuevoRecibo(bd, "C", "TRC.C", #1/1/2024#)
             Dim e = NuevoRecibo(bd, "M", "TRC.E", #1/1/2027#)
             e.ComisionAgente = -6 : e.FechaPago = Today
-            bd.polizasagrario.AddObject(New polizasagrario With {.poliza = "AG" & sufijo, .idAgente = c.idAgente.Value, .fechaPoliza = #5/1/2024#})
+            bd.polizasagrario.AddObject(New polizasagrario With {.poliza = "AG" & sufijo, .idAgente = c.idAgente.Value, .fechaPoliza = #5/1/2024#,
+                .planeslineas = New planeslineas With {.planLinea = "2024-309", .Descripcion = "Cereales " & sufijo}})
             ' Accounted in 2024 by the commission of May 2024 (the 2023 one is of another year).
             Dim contada As New polizasagrario With {.poliza = "AC" & sufijo, .idAgente = c.idAgente.Value, .fechaPoliza = #12/1/2023#, .anoContable = 2024}
             For Each f In {#5/1/2024#, #2/1/2023#}
@@ -132,6 +133,7 @@ Public Class ReglasYVistasTests
             Assert.Equal(2, bd.vf_polagrextendidas.Single(Function(x) x.poliza = "AC" & sufijo).trimestreContable.Value)
             Dim a = bd.vf_polagrextendidas.Single(Function(x) x.poliza = "AG" & sufijo)
             Assert.Equal({0, 0}, {a.anoContable.Value, a.trimestreContable.Value})
+            Assert.Equal("Cereales " & sufijo, a.PlanLineaDescripcion)
             Assert.All({a.primaComercialNeta, a.primaComercial, a.comisionesComisionAgente, a.comisionesIncentivoAgente, a.porcentajeAplicado, a.aCargoTomador,
                         a.bonificacionRecargo, a.recargoPrima, a.recargoFLCCS, a.subvencionENESA, a.subvencionCCAA, a.diferencia}, Sub(x) Assert.Equal(0.0, x.Value))
         End Using

@@ -162,7 +162,7 @@ LEFT JOIN enumeraciones etp ON etp.idEnumeracion = p.idTipoPago;
 DROP TABLE IF EXISTS vf_polagrextendidas;
 CREATE OR REPLACE VIEW vf_polagrextendidas AS
 SELECT pa.idPolizaAgrario, pa.idAgente, pa.idSubagente, pa.idCia, pa.idPlanLinea, pa.poliza, h.referenciaHP,
-       a.Codigo AS CodigoAgente, a.Nombre AS Agente, c.Nombre AS Compania, pl.planLinea AS PlanLinea, pl.planLinea AS PlanLineaDescripcion,
+       a.Codigo AS CodigoAgente, a.Nombre AS Agente, c.Nombre AS Compania, pl.planLinea AS PlanLinea, pl.Descripcion AS PlanLineaDescripcion,
        LEFT(pl.planLinea, 4) AS Grupo, CAST(NULL AS CHAR) AS Colectivo, CAST(NULL AS CHAR) AS directorio,
        COALESCE(NULLIF(ea.RazonSocial, ''), TRIM(CONCAT_WS(' ', ea.Nombre, ea.Apellidos))) AS Asegurado, ea.CIF AS CIFAsegurado,
        COALESCE(NULLIF(et.RazonSocial, ''), TRIM(CONCAT_WS(' ', et.Nombre, et.Apellidos))) AS Tomador, et.CIF AS CIFTomador,
