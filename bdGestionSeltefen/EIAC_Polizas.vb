@@ -58,7 +58,7 @@ Public Class EIAC_Polizas
             Dim num = pe.NumeroPoliza, idCia = pe.idCompania, sup = CInt(If(pe.NumeroSuplemento, "0"))
             Dim p = bd.polizassg.Where(Function(x) x.NumeroPoliza = num AndAlso x.idCompania = idCia).OrderByDescending(Function(x) x.NumeroSuplemento).FirstOrDefault()
             If p Is Nothing OrElse sup > p.NumeroSuplemento Then p = NuevaPoliza(bd, pe, p, sup, ahora)
-            p.idRamo = pe.Ramo.idRamo
+            p.idRamo = If(pe.Ramo?.idRamo, p.idRamo)
             If pe.FechaEfecto.HasValue Then p.FechaEfecto = pe.FechaEfecto.Value
             If pe.FechavtoProx.HasValue Then p.FechaVencimiento = pe.FechavtoProx.Value
             If p.FechaEfecto = Date.MinValue Then p.FechaEfecto = ahora.Date

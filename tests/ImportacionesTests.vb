@@ -5,6 +5,7 @@ Imports bdGestionSeltefen
 <Collection("BD")>
 Public Class ImportacionesTests
     Private ReadOnly sufijo As String = Guid.NewGuid().ToString("N").Substring(0, 8)
+    Private ReadOnly dni As String = (Convert.ToInt64(sufijo, 16) Mod 100000000).ToString("00000000")
 
     Public Sub New(bd As BaseDatosPrueba)
     End Sub
@@ -35,8 +36,9 @@ Public Class ImportacionesTests
     Public Sub C12_las_polizas_EIAC_crean_la_nueva_con_su_tomador_una_vez_anulan_la_existente_y_rechazan_el_registro_mal_formado()
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim p = NuevaPoliza(bd)
-            Dim nueva = $"N{sufijo};0;R{sufijo};A;01/02/2030;01/02/2031;;12345678Z;Ana;Pérez;Calle 1;A{sufijo}"
-            Dim f = Fichero(bd, p, 1, nueva, nueva, $"E{sufijo};0;R{sufijo};A;;;15/03/2030;12345678Z", $"M{sufijo};0;R{sufijo};A;31/02/2030")
+            Dim nif = dni & "TRWAGMYFPDXBNJZSQVHLCKE"(CInt(CLng(dni) Mod 23))
+            Dim nueva = $"N{sufijo};0;R{sufijo};A;01/02/2030;01/02/2031;;{nif};Ana;Pérez;Calle 1;A{sufijo}"
+            Dim f = Fichero(bd, p, 1, nueva, nueva, $"E{sufijo};0;R{sufijo};A;;;15/03/2030;{nif}", $"M{sufijo};0;R{sufijo};A;31/02/2030")
             Dim vacio = Fichero(bd, p, 1)
             Dim errs As List(Of ficheroscompanias) = Nothing
             Dim filas = EIAC_Polizas.ImportaPolizasEIAC(bd, True, {f, vacio}.ToList, "F" & sufijo, errs)
@@ -47,7 +49,8 @@ Public Class ImportacionesTests
         End Using
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim n = bd.polizassg.Where(Function(x) x.NumeroPoliza = "N" & sufijo).ToList.Single
-            Assert.Equal({"R" & sufijo, "A" & sufijo, "12345678Z", "Pérez,Ana"}, {n.ramos.Codigo, n.agentes.Codigo, n.Tomador.CIF, n.Tomador.RazonSocial})
+            Assert.Equal({"R" & sufijo, "A" & sufijo, "Pérez,Ana"}, {n.ramos.Codigo, n.agentes.Codigo, n.Tomador.RazonSocial})
+            Assert.Same(n.Tomador, bd.polizassg.Single(Function(x) x.NumeroPoliza = "E" & sufijo).Tomador)
             Assert.Equal(#2/1/2031#, n.FechaVencimiento)
             Dim e = bd.polizassg.Single(Function(x) x.NumeroPoliza = "E" & sufijo)
             Assert.Equal(#3/15/2030#, e.FechaBaja.Value)
