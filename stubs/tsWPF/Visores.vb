@@ -20,7 +20,8 @@ Namespace tsWPF
         End Sub
     End Class
 
-    ' A report viewer to put in a document panel; Visualizador is the DevExpress document viewer.
+    ' A report viewer to put in a document panel; Visualizador is the DevExpress document viewer, which shows the
+    ' report's plain document (its name, parameters and rows) as text.
     Public Class ucVisualizadorInformes
         Inherits UserControl
         Public ReadOnly Property Visualizador As New DevExpress.Xpf.DocumentViewer.DocumentViewerControl
