@@ -120,8 +120,8 @@ Namespace DevExpress.Xpf.Accordion
     Public Class AccordionControl
         Inherits ItemsControl
         Private Shared ReadOnly Plantilla As ControlTemplate = CType(XamlReader.Parse(
-            "<ControlTemplate xmlns='http://schemas.microsoft.com/winfx/2006/xaml/presentation' TargetType='ItemsControl'>" &
-            "<DockPanel><TextBox x:Name='PART_Buscar' DockPanel.Dock='Top' Margin='2' xmlns:x='http://schemas.microsoft.com/winfx/2006/xaml'/>" &
+            "<ControlTemplate xmlns='http://schemas.microsoft.com/winfx/2006/xaml/presentation' xmlns:x='http://schemas.microsoft.com/winfx/2006/xaml' TargetType='ItemsControl'>" &
+            "<DockPanel><TextBox x:Name='PART_Buscar' DockPanel.Dock='Top' Margin='2'/>" &
             "<ScrollViewer VerticalScrollBarVisibility='Auto'><ItemsPresenter/></ScrollViewer></DockPanel></ControlTemplate>"), ControlTemplate)
         Public Shared ReadOnly SearchTextProperty As DependencyProperty = DependencyProperty.Register("SearchText", GetType(String), GetType(AccordionControl),
             New PropertyMetadata(Nothing, Sub(d, e) CType(d, AccordionControl).Filtra()))
