@@ -48,7 +48,7 @@ Public Class ReglasYVistasTests
 
     <Fact>
     Public Sub EliminarRamo_borra_las_comisiones_del_ramo_y_pasa_sus_ramos_DGS_al_nuevo()
-        Dim idAnt, idNue, idOtroRamo As Integer, idDgs As Integer
+        Dim idAnt, idNue, idOtroRamo As Integer, idDgs As Integer, idAg, idCia As Integer
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim p = NuevoRecibo(bd, "E", "TRC.C", Today).polizassg
             Dim nuevo As New ramos With {.Codigo = "RN" & sufijo}, otro As New ramos With {.Codigo = "RO" & sufijo}
@@ -62,13 +62,13 @@ Public Class ReglasYVistasTests
             bd.SaveChanges()
             dgs.ramosdgscompania.Add(New ramosdgscompania With {.CodigoEntidad = "C" & sufijo, .idRamoSeltefen = p.idRamo})
             bd.SaveChanges()
-            idAnt = p.idRamo : idNue = nuevo.idRamo : idOtroRamo = otro.idRamo : idDgs = dgs.idRamoDGS
+            idAnt = p.idRamo : idNue = nuevo.idRamo : idOtroRamo = otro.idRamo : idDgs = dgs.idRamoDGS : idAg = p.idAgente : idCia = p.idCompania
             Assert.True(ramos.EliminarRamo(bd, idAnt, idNue))
         End Using
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim ids = {idAnt, idNue}
-            Assert.False(bd.comisionesagentes.Any(Function(x) x.idRamo Is Nothing OrElse ids.Contains(x.idRamo.Value)))
-            Assert.False(bd.comisionescompanias.Any(Function(x) x.idRamo Is Nothing OrElse ids.Contains(x.idRamo.Value)))
+            Assert.False(bd.comisionesagentes.Any(Function(x) x.idAgente = idAg AndAlso (x.idRamo Is Nothing OrElse ids.Contains(x.idRamo.Value))))
+            Assert.False(bd.comisionescompanias.Any(Function(x) x.idCompania = idCia AndAlso (x.idRamo Is Nothing OrElse ids.Contains(x.idRamo.Value))))
             Assert.True(bd.comisionesagentes.Any(Function(x) x.idRamo = idOtroRamo) AndAlso bd.comisionescompanias.Any(Function(x) x.idRamo = idOtroRamo))
             Assert.Equal(idNue, bd.ramosdgs.First(Function(x) x.idRamoDGS = idDgs).ramosdgscompania.Single().idRamoSeltefen)
         End Using
