@@ -139,6 +139,8 @@ Public Class dxwInicio
 							Utilidades.dsc.idGrupoMenu = u.gruposusuarios.idGrupoMenu
 							Utilidades.dsc.idUsuario = u.idUsuario
 							Utilidades.dsc.IdSesion = 0
+							Utilidades.dsc.FasesPolizas = bd.enumeraciones.Where(Function(x) x.gruposenumeraciones.Grupo = "FASP" And Not x.Oculto).ToList.Select(Function(x) New tsl5.Datos.CodigoDescripcion With {.Codigo = x.Codigo.Substring(x.Codigo.IndexOf(".") + 1), .Descripcion = x.Descripcion}).ToList
+							Utilidades.dsc.FormasPago = bd.enumeraciones.Where(Function(x) x.gruposenumeraciones.Grupo = "TCO" And Not x.Oculto).ToList.Select(Function(x) New tsl5.Datos.CodigoDescripcion With {.Codigo = x.Codigo.Substring(x.Codigo.IndexOf(".") + 1), .Descripcion = x.Descripcion}).ToList
 
 							If gestionseltefenEntities.bdga.id.ToLower = "producción" Then
 								If Not u.idTema Is Nothing Then DevExpress.Xpf.Core.ApplicationThemeHelper.ApplicationThemeName = u.enumeraciones.ValorAlfabetico1

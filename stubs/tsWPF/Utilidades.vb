@@ -11,11 +11,13 @@ Namespace tsWPF.Utilidades
         ' Each word of Texto must match at least one field ("and"), or any word may match ("or"). Text fields match when
         ' they contain the word (case-insensitive), numeric fields when the word is that number, decimal fields that
         ' amount, date fields that date, exact fields when equal to the word. Values are written into the expression.
+        ' A blank field name is no field.
         Public Function GeneraExpresionBusqueda(Texto As String, Optional camposnum As String() = Nothing, Optional campostext As String() = Nothing, Optional camposfecha As String() = Nothing, Optional camposexactos As String() = Nothing, Optional Modo As String = Nothing) As String
             Return Genera(Texto, camposnum, Nothing, campostext, camposfecha, camposexactos, Modo, Nothing)
         End Function
 
-        ' The same with decimal fields, and the values as parameters @0, @1 ... returned in Valores.
+        ' The same with decimal fields, and the values as parameters @0, @1 ... returned in Valores; an amount stays written
+        ' into the expression, so it is read in the type of its field (Double?, Decimal ...).
         Public Function GeneraExpresionBusqueda(Texto As String, camposnum As String(), camposdecimales As String(), campostext As String(), camposfecha As String(), ByRef Valores As Object(), camposexactos As String(), Modo As String) As String
             Dim l As New List(Of Object)
             Dim r = Genera(Texto, camposnum, camposdecimales, campostext, camposfecha, camposexactos, Modo, l)
@@ -25,8 +27,10 @@ Namespace tsWPF.Utilidades
 
         Private Function Genera(Texto As String, num As String(), dec As String(), txt As String(), fec As String(), exa As String(), Modo As String, parametros As List(Of Object)) As String
             Dim palabras = If(Texto, "").Split({" "c, ControlChars.Tab}, StringSplitOptions.RemoveEmptyEntries)
+            Dim campos = Function(l As String()) If(l, {}).Where(Function(c) Not String.IsNullOrWhiteSpace(c)).ToArray
+            num = campos(num) : dec = campos(dec) : txt = campos(txt) : fec = campos(fec) : exa = campos(exa)
             If palabras.Length = 0 Then Return "true"
-            Dim union = If(String.IsNullOrEmpty(Modo), If(Configuracion.ModoBusquedaAND, "and", "or"), Modo.Trim.ToLower)
+            Dim union = If(String.IsNullOrEmpty(Modo), ModoConfigurado(), Modo.Trim.ToLower)
             Dim es = CultureInfo.GetCultureInfo("es-ES")
             Dim valor = Function(v As Object, literal As String) As String
                             If parametros Is Nothing Then Return literal
@@ -52,7 +56,7 @@ Namespace tsWPF.Utilidades
                 Dim d As Decimal
                 If dec IsNot Nothing AndAlso (Decimal.TryParse(p, NumberStyles.Number, es, d) OrElse Decimal.TryParse(p, NumberStyles.Number, CultureInfo.InvariantCulture, d)) Then
                     For Each c In dec
-                        o.Add(String.Format("{0} = {1}", c, valor(d, d.ToString(CultureInfo.InvariantCulture))))
+                        o.Add(String.Format("{0} = {1}", c, d.ToString(CultureInfo.InvariantCulture)))
                     Next
                 End If
                 Dim f As Date
@@ -64,6 +68,11 @@ Namespace tsWPF.Utilidades
                 porPalabra.Add(If(o.Count = 0, "false", "(" & String.Join(" or ", o) & ")"))
             Next
             Return String.Join(" " & If(union = "or", "or", "and") & " ", porPalabra)
+        End Function
+
+        ' Apart, so that only a search without a mode loads Configuracion (and WPF with it).
+        Private Function ModoConfigurado() As String
+            Return If(Configuracion.ModoBusquedaAND, "and", "or")
         End Function
 
         Private Function Cadena(s As String) As String

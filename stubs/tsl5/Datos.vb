@@ -19,5 +19,20 @@ Namespace tsl5.Datos
         Public Property idGrupoMenu As Integer
         Public Property idGruboBD As Integer
         Public Property IdSesion As Integer
+        ' Code lists read at log-in, offered by the policy import's grid (ucImportacionPolizas): the phases a policy
+        ' can be in and the forms of payment, each by the code an insurer's file writes.
+        Public Property FasesPolizas As New List(Of CodigoDescripcion)
+        Public Property FormasPago As New List(Of CodigoDescripcion)
+    End Class
+
+    ' One entry of a session code list.
+    Public Class CodigoDescripcion
+        Public Property Codigo As String
+        Public Property Descripcion As String
+        Public ReadOnly Property CodigoYDescripcion As String
+            Get
+                Return Codigo & " - " & Descripcion
+            End Get
+        End Property
     End Class
 End Namespace
