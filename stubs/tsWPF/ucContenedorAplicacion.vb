@@ -58,7 +58,8 @@ Namespace tsWPF
         End Sub
 
         Friend Sub MuestraEstado(e As Comun.EstadosAplicacion)
-            siEstado.Content = e.ToString
+            ' The names of one state share its value: Nuevo and Consulta are shown by these names.
+            siEstado.Content = If(e = Comun.EstadosAplicacion.Nuevo, "Nuevo", If(e = Comun.EstadosAplicacion.Consulta, "Consulta", e.ToString))
         End Sub
 
         Private Sub GuardarYBuscar(s As Object, e As ItemClickEventArgs)
