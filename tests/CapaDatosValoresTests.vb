@@ -72,7 +72,7 @@ Public Class CapaDatosValoresTests
             bd.recibos.AddObject(r)
             bd.SaveChanges()
             idRecibo = r.idRecibo
-            Assert.Equal(recibos.EstadoReciboEnum.Pendiente_de_cobro, r.Estado)
+            Assert.Equal("Pendiente_de_cobro", r.Estado.ToString())
             Assert.Equal({"20310305", "100.50"}, {r.vencord, r.Imploex})
             Assert.Equal(1.2D, r.DiferenciaComision)
         End Using
@@ -81,7 +81,7 @@ Public Class CapaDatosValoresTests
             Assert.True(r.IBANCorrecto)
             Assert.True(bd.vf_recibosextendidos.First(Function(x) x.idRecibo = idRecibo).IBANCorrecto)
             r.FechaPago = Today
-            Assert.Equal(recibos.EstadoReciboEnum.Cobrado, r.Estado)
+            Assert.Equal("Cobrado", r.Estado.ToString())
             r.IBAN = "ES00 2100 0418 4502 0005 1332"
             r.FechaBaja = Today
             r.idCausaBaja = Id(bd, "CABA.DUP")
@@ -101,7 +101,6 @@ Public Class CapaDatosValoresTests
         Dim idPago As Integer
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim cia = NuevaCompania(bd)
-            Assert.Equal({cia.idCompania, cia.idCompania}, {cia.id, cia.idCia.Value})
             Dim pc As New pagosliquidacionescias With {.idCia = cia.idCompania, .FechaCreacion = Now, .ImporteRegularizacion = 5}
             bd.pagosliquidacionescias.AddObject(pc)
             Dim lc As New liquidacionescompanias With {.idTipoLiquidacion = Id(bd, "TIPLIQ.LIQUIDACION"), .Fecha = Today, .ReferenciaHP = "*NUEVO*", .Importe = 100.25D}
@@ -121,6 +120,7 @@ Public Class CapaDatosValoresTests
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim pc = bd.pagosliquidacionescias.First(Function(x) x.idPago = idPago)
             Assert.Equal({50.15D, 55.15D}, {pc.ImporteLiquidaciones, CDec(pc.ImportePago)})
+            Assert.Equal({pc.idCia, pc.idCia}, {pc.companias.id, pc.companias.idCia.Value}) ' K1, K4
         End Using
     End Sub
 
