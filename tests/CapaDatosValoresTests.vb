@@ -152,6 +152,7 @@ Public Class CapaDatosValoresTests
             Dim c = l.First(Function(x) x.NumeroCuenta = "60000001"), grupo = l.First(Function(x) x.NumeroCuenta = "600")
             Assert.Equal({0D, 150D, 15D}, {c.TotalSaldo, c.TotalSaldoAntesCierre, c.TotalPresupuestado})
             Assert.Equal(150D, grupo.TotalSaldoAntesCierre)
+            Assert.Equal(150D, vf_cuentas.Obtiene_vf_cuentas(bd, idEjercicio, 3).First(Function(x) x.NumeroCuenta = "600").TotalSaldoAntesCierre)
             Assert.Equal({-150D, 150D}, l.First(Function(x) x.NumeroCuenta = "57200001").apuntes.OrderBy(Function(x) x.asientos.Tipo).Select(Function(x) x.Saldo))
         End Using
     End Sub

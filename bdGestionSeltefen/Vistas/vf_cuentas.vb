@@ -26,11 +26,13 @@ Partial Public Class vf_cuentas
         Dim ids = If(idsEjercicios, {}).ToList
         Dim cuentas = bd.cuentas.Where(Function(c) ids.Contains(c.idEjercicio)).ToList
         Dim sumas = (From a In bd.apuntes Where ids.Contains(a.cuentas.idEjercicio) Group a By a.idCuenta Into Debe = Sum(a.Debe), Haber = Sum(a.Haber)).ToList.ToDictionary(Function(x) x.idCuenta)
+        Dim antes = (From a In bd.apuntes Where ids.Contains(a.cuentas.idEjercicio) AndAlso a.asientos.Tipo <> tiposasientos.Cierre AndAlso a.asientos.Tipo <> tiposasientos.Regularizacion
+                     Group a By a.idCuenta Into Saldo = Sum(a.Debe - a.Haber)).ToList.ToDictionary(Function(x) x.idCuenta, Function(x) x.Saldo)
         Dim finales = cuentas.Select(Function(c)
                                          Dim s = If(sumas.ContainsKey(c.idCuenta), sumas(c.idCuenta), Nothing)
                                          Dim d = If(s Is Nothing, 0D, s.Debe), h = If(s Is Nothing, 0D, s.Haber)
                                          Return New vf_cuentas With {.idCuenta = c.idCuenta, .idEjercicio = c.idEjercicio, .NumeroCuenta = c.NumeroCuenta, .Denominacion = c.Denominacion, .Mote = c.Mote,
-                                             .TotalDebe = d, .TotalHaber = h, .TotalSaldo = d - h, .TotalSaldoAntesCierre = c.TotalSaldoAntesCierre}
+                                             .TotalDebe = d, .TotalHaber = h, .TotalSaldo = d - h, .TotalSaldoAntesCierre = If(antes.ContainsKey(c.idCuenta), antes(c.idCuenta), 0D)}
                                      End Function).ToList
         Dim r As List(Of vf_cuentas)
         If Nivel <= 0 OrElse finales.All(Function(c) (If(c.NumeroCuenta, "")).Length <= Nivel) Then
