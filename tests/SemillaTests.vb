@@ -1,0 +1,130 @@
+Imports bdGestionSeltefen
+Imports GestionSeltefen
+
+' The seed (Sql/datos.sql) of a database the program creates, read as the jobs read it: the README's first user logs
+' in and gets dxwInicio's menu, and the codes, rows and templates the jobs' non-WPF code looks up are there.
+<Collection("BD")>
+Public Class SemillaTests
+    Private ReadOnly sufijo As String = Guid.NewGuid().ToString("N").Substring(0, 8)
+
+    Public Sub New(bd As BaseDatosPrueba)
+    End Sub
+
+    ' README "First user": the INSERT it gives, then dxwInicio's log-in query and its hash of the password.
+    Private Function PrimerUsuario(bd As gestionseltefenEntities) As usuarios
+        bd.ExecuteStoreCommand("INSERT INTO usuarios (Usuario, Nombre, SHA1Passwd, idGrupobd, Escala) SELECT {0}, 'Administrador', SHA1(CONCAT('GarsaNor.', {1})), idGrupo, 1 FROM gruposusuarios WHERE Nombre = 'ADMINISTRADORES'", "admin" & sufijo, "clave" & sufijo)
+        Dim ha = "admin" & sufijo, ha1 = tsl5.crypt.SHA1("GarsaNor." & "clave" & sufijo)
+        Return bd.usuarios.Where(Function(u) u.Usuario = ha And u.SHA1Passwd = ha1 And u.FechaBaja = Nothing).ToList.Single
+    End Function
+
+    <Fact>
+    Public Sub El_primer_usuario_ve_las_areas_arriba_y_cada_opcion_abre_una_pantalla_o_un_proceso_del_programa()
+        Using bd = gestionseltefenEntities.NuevoContexto()
+            Dim u = PrimerUsuario(bd)
+            Dim idGrupoMenu = u.gruposusuarios.idGrupoMenu
+            ' dxwInicio.GeneraGruposNavegacion, then GeneraElementosNavegacion for each group.
+            Dim grupos = (From m In bd.menus Where m.idGrupoMenu = idGrupoMenu And m.MostrarEnPanel = True Order By m.Orden Select m).ToList
+            Assert.Equal(12, grupos.Count)
+            Assert.All(grupos, Sub(g) Assert.False(g.idMenuPadre.HasValue))
+            Dim opciones As New List(Of menus)
+            For Each g In grupos
+                Dim id = g.idMenus
+                opciones.AddRange((From m In bd.menus Where m.idMenuPadre = id And m.MostrarEnPanel = True Order By m.Orden Select m).ToList)
+            Next
+            Assert.Equal(bd.menus.Count(Function(m) m.idMenuPadre.HasValue), opciones.Count)
+            Assert.Contains(opciones, Function(m) m.Accion.Contains("<PAR>ucConciliacionBancaria</PAR>"))
+            Assert.Contains(opciones, Function(m) m.Accion.Contains("<SUB>GeneraExcelCarteraPerdidaEF</SUB>"))
+            Assert.Contains(opciones, Function(m) m.Accion.Contains("<SUB>GeneraExcelCarteraPerdidaEFAnt</SUB>"))
+            Dim programa = GetType(FuncionesDinamicas).Assembly
+            For Each m In opciones
+                Assert.True(Not m.idPermiso.HasValue OrElse Utilidades.ObtienePermisos(bd, m.idPermiso.ToString, u.idUsuario).Consultar, m.Texto)
+                ' Comando.Execute: the class and its Sub; AbrirAplicacion builds PAR with its parameterless constructor.
+                Dim clase = tsl5.Utilidades.FindType(tsl5.Utilidades.Ttagi(m.Accion, "CLASE"))
+                Assert.True(clase IsNot Nothing AndAlso clase.Assembly Is programa AndAlso clase.GetMethod(tsl5.Utilidades.Ttagi(m.Accion, "SUB")) IsNot Nothing, m.Accion)
+                Dim par = tsl5.Utilidades.Ttagi(m.Accion, "PAR")
+                If par <> "" Then
+                    ' Under Mono, which has no WPF, a screen may fail to load: it is there, but its constructors can't be read.
+                    Try
+                        Dim pantalla = programa.GetType("GestionSeltefen." & par, False)
+                        Assert.True(pantalla IsNot Nothing AndAlso pantalla.GetConstructor({}) IsNot Nothing, m.Accion)
+                    Catch ex As Exception When TypeOf ex Is TypeLoadException OrElse TypeOf ex Is IO.FileNotFoundException
+                    End Try
+                End If
+            Next
+            ' The options the screens convert: D10's generation type and I6's account level.
+            Dim tipo As recibos.TipoGeneracionEnum = tsl5.Utilidades.Ttagi(opciones.Single(Function(m) m.Accion.Contains("ucComunicacionesConAgentes")).Accion, "OPAR")
+            Assert.Equal(recibos.TipoGeneracionEnum.Correo_Solicitud_Datos_Asegurados, tipo)
+            Assert.All(opciones.Where(Function(m) m.Accion.Contains("ucBalanceSumasYSaldos")), Sub(m) Assert.True(CInt(tsWPF.Rutinas.Ttagi(m.Accion, "OPAR", "|")) > 0))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Los_codigos_que_leen_los_trabajos_tienen_sus_valores()
+        Using bd = gestionseltefenEntities.NuevoContexto()
+            Dim e = Function(c As String) bd.enumeraciones.First(Function(x) x.Codigo = c)
+            ' K2, K3, B5: new business (0) and portfolio (1); J1 and J2 take E, ES and EX as new business.
+            Assert.Equal({0R, 0R, 0R, 1R}, {"TRC.E", "TRC.ES", "TRC.EX", "TRC.C"}.Select(Function(c) e(c).ValorNumerico1.Value))
+            Assert.All(bd.enumeraciones.Where(Function(x) x.gruposenumeraciones.Grupo = "TEMAS").ToList, Sub(t) Assert.False(String.IsNullOrEmpty(t.ValorAlfabetico1)))
+            Assert.True(e("CONF.VERIFACTU").Fecha1.HasValue)
+            Assert.NotNull(e("DATEMP.CIF").ValorAlfabetico1)
+            ' B14: the recipients the screen switches on, each with its letter.
+            Dim destinos = bd.enumeraciones.Where(Function(x) x.gruposenumeraciones.Grupo = "TGS-DEST").Select(Function(x) x.Codigo).ToList
+            Assert.All(destinos, Sub(d) Assert.NotNull(bd.plantillas.First(Function(p) p.Codigo = d.Replace("TGS-DEST.", "TSG-DEST.")).Plantilla))
+            Assert.Equal(5, destinos.Count)
+            ' G1: the actions a claim records when it is opened, closed and reopened.
+            For Each c In {"FESTRO", "FIN", "REAPERTURA"}
+                Assert.True(bd.tiposgestionsiniestros.Any(Function(x) x.Codigo = c), c)
+            Next
+            ' C7, B8, B9.
+            Assert.True(bd.ramos.Any(Function(x) x.Codigo = "1") And bd.ramos.Any(Function(x) x.Codigo = "9999") And bd.agentes.Any(Function(x) x.Codigo = "3"))
+            ' J1: one family for each order the RAMOS sheet reads; J2 takes the life ones by their name.
+            Dim familias = bd.enumeraciones.Where(Function(x) x.gruposenumeraciones.Grupo = "FAMDGS").ToList
+            For Each orden In Enumerable.Range(1, 7).Concat(Enumerable.Range(12, 14))
+                Assert.Equal(1, familias.Where(Function(f) f.ValorNumerico1 = orden).Count)
+            Next
+            Assert.All(familias.Where(Function(f) f.ValorNumerico1 >= 24), Sub(f) Assert.StartsWith("VIDA", f.Descripcion))
+            ' J1, J2, addresses: every province, in a community with its DGS code.
+            Dim provincias = bd.provincias.ToList.Where(Function(p) p.CodigoProvincia.Length = 2 AndAlso IsNumeric(p.CodigoProvincia)).ToList
+            Assert.Equal(Enumerable.Range(1, 52).Select(Function(n) n.ToString("00")), provincias.Select(Function(p) p.CodigoProvincia).OrderBy(Function(c) c))
+            Dim sevilla = provincias.Single(Function(p) p.CodigoProvincia = "41")
+            Assert.Equal(1.0, bd.enumeraciones.First(Function(x) x.idEnumeracion = sevilla.idCCAA).ValorNumerico1)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Los_errores_y_los_ficheros_de_companias_se_avisan_por_correo_y_los_grupos_de_plantillas_se_editan()
+        Dim asunto = "Prueba " & sufijo
+        Utilidades.GeneraRegistroCorreoExcepcion(New Exception(asunto), "SemillaTests")
+        recibos.GeneraEmailRecibosIncorporados(New List(Of ReciboAIncorporar), Nothing, Nothing, Nothing, Nothing)
+        Using bd = gestionseltefenEntities.NuevoContexto()
+            Assert.Equal(bd.enumeraciones.First(Function(x) x.Codigo = "CONF.EMAILERR").ValorAlfabetico1, bd.correos.ToList.First(Function(c) c.Asunto.EndsWith(asunto)).Destinatario)
+            Dim eiac = bd.enumeraciones.First(Function(x) x.Codigo = "CONF.EMAILEIAC").ValorAlfabetico1
+            Assert.True(bd.correos.Any(Function(c) c.Destinatario = eiac))
+            ' A8 (ucPlantillas): the groups whose permission lets the user edit them.
+            Dim u = PrimerUsuario(bd)
+            Assert.All(bd.enumeraciones.Where(Function(x) x.gruposenumeraciones.Grupo = "GRUPLA").ToList, Sub(g) Assert.True(Utilidades.ObtienePermisos(bd, g.Codigo, u.idUsuario).Modificar, g.Codigo))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Cada_plantilla_que_imprime_o_rellena_un_trabajo_esta_y_los_libros_tienen_sus_hojas()
+        Using bd = gestionseltefenEntities.NuevoContexto()
+            For Each c In {"FACTURASIVA", "FACTURACIVA", "LIQ.CIAS", "PAG.EXTORNOS", "CARSEGGER2", "GUIVICRES18", "GUIVICRES18_2", "ETI8X3", "DIFSUPLPOL", "IMPREPOLGEN", "RECIBO"}
+                Assert.NotEmpty(bdGestionSeltefen.Informes.ObtienePlantilla(bd, bd.plantillas.First(Function(p) p.Codigo = c).idPlantilla))
+            Next
+            For Each c In {"CR.CB.CL", "CR.CD.CL", "CR.CPE.CL", "IMPRECGEN", "IMPRECGENC"}
+                Assert.NotEmpty(bd.plantillas.First(Function(p) p.Codigo = c).Plantilla)
+            Next
+            For Each libro In {("ESTDGS", {"VOLUMEN TOTAL", "COMPAÑÍAS V.T.", "COMPAÑÍAS N.P.", "RAMOS", "CC.AA."}), ("CMI", {"RECIBOS", "POLIZAS"}), ("POLAGEPLA", {"POLIZAS"})}
+                Dim wb As New DevExpress.Spreadsheet.Workbook
+                wb.LoadDocument(bd.plantillas.First(Function(p) p.Codigo = libro.Item1).ficheros.Fichero, DevExpress.Spreadsheet.DocumentFormat.Xlsx)
+                For Each hoja In libro.Item2
+                    wb.Worksheets(hoja).Cells("C5").Value = 1
+                Next
+            Next
+            Dim balance As New DevExpress.Spreadsheet.Workbook
+            balance.LoadDocument(New IO.MemoryStream(bd.informescontables.First(Function(x) x.Codigo = "BALSIT").ficheros.Fichero), DevExpress.Spreadsheet.DocumentFormat.Xlsx)
+            Assert.Equal(1, balance.Worksheets.Count)
+        End Using
+    End Sub
+End Class
