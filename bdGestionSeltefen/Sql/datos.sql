@@ -418,7 +418,8 @@ INSERT INTO gruposusuarios (idGrupo, Nombre, Descripcion, idGrupoMenu) VALUES (1
 INSERT INTO autorizacionesgrupos (idPermiso, idGrupo, PermitirConsultas, PermitirNuevos, PermitirModificaciones, PermitirEliminaciones, PermitirExportar, PermitirImpresiones, OtrosPermisos)
 SELECT idPermiso, 1, 1, 1, 1, 1, 1, 1, 1 FROM permisos;
 
--- Menu (dxwInicio.GeneraGruposNavegacion): one parent per area, one child per job the menu opens; Accion as Comando.vb parses it.
+-- Menu (dxwInicio.GeneraGruposNavegacion): one parent per area in the menu group; one child per job the menu opens, in no
+-- group, reached through its parent (GeneraElementosNavegacion); Accion as Comando.vb parses it.
 INSERT INTO menus (idMenus, idGrupoMenu, idMenuPadre, idPermiso, Texto, Accion, Orden, MostrarEnPanel) VALUES
   (1, 1, NULL, NULL, 'Administración', '', 1, 1),
   (2, 1, NULL, NULL, 'Datos maestros', '', 2, 1),
