@@ -110,7 +110,8 @@ Public Class SemillaTests
     Public Sub Cada_plantilla_que_imprime_o_rellena_un_trabajo_esta_y_los_libros_tienen_sus_hojas()
         Using bd = gestionseltefenEntities.NuevoContexto()
             For Each c In {"FACTURASIVA", "FACTURACIVA", "LIQ.CIAS", "PAG.EXTORNOS", "CARSEGGER2", "GUIVICRES18", "GUIVICRES18_2", "ETI8X3", "DIFSUPLPOL", "IMPREPOLGEN", "RECIBO"}
-                Assert.NotEmpty(bdGestionSeltefen.Informes.ObtienePlantilla(bd, bd.plantillas.First(Function(p) p.Codigo = c).idPlantilla))
+                Dim pl = bd.plantillas.First(Function(p) p.Codigo = c)
+                Assert.StartsWith(pl.Descripcion, Text.Encoding.UTF8.GetString(bdGestionSeltefen.Informes.ObtienePlantilla(bd, pl.idPlantilla)))
             Next
             For Each c In {"CR.CB.CL", "CR.CD.CL", "CR.CPE.CL", "IMPRECGEN", "IMPRECGENC"}
                 Assert.NotEmpty(bd.plantillas.First(Function(p) p.Codigo = c).Plantilla)
