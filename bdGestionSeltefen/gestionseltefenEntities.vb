@@ -155,13 +155,18 @@ Partial Public Class gestionseltefenEntities
         If SoloLectura Then Throw New InvalidOperationException("Este contexto es de solo lectura.")
         CalculaAlGuardar()
         Dim filas = If(RegistraLogs, bdGestionSeltefen.logs.Pendientes(Me), New List(Of Object))
-        If filas.Count = 0 Then Return MyBase.SaveChanges(options)
+        If filas.Count = 0 Then
+            Dim m = MyBase.SaveChanges(options)
+            EnlazaDireccionesPrincipales()
+            Return m
+        End If
         ' The rows and their logs are saved in one transaction.
         Dim abierta = Connection.State = Data.ConnectionState.Open
         If Not abierta Then Connection.Open()
         Try
             Using t = Connection.BeginTransaction()
                 Dim n = MyBase.SaveChanges(options)
+                EnlazaDireccionesPrincipales()
                 bdGestionSeltefen.logs.Registra(Me, filas)
                 t.Commit()
                 Return n

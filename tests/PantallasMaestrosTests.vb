@@ -32,6 +32,7 @@ Public Class PantallasMaestrosTests
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim e = bd.entidades.First(Function(x) x.idEntidad = idEntidad)
             Assert.Equal("Calle 1", e.DireccionPrincipal.Domicilio)
+            Assert.Equal(idEntidad, e.DireccionPrincipal.idEntidad)
             Assert.Equal({"46010", codMun, "P" & sufijo.Substring(0, 5)}, {e.DireccionPrincipal.CodigoPostal, e.DireccionPrincipal.CodigoMunicipio, e.DireccionPrincipal.CodigoProvincia})
             Assert.Equal("46010", e.CodigoPostalTmp)
         End Using

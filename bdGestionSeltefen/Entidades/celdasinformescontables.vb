@@ -1,6 +1,6 @@
 Partial Public Class celdasinformescontables
     <Key> Public Property idCelda As Integer
-    Public Property Columna As Integer
+    Public Property Columna As String
     Public Property Fila As Integer
     Public Property Hoja As Integer
     Public Property NombreCampo As String
