@@ -35,12 +35,12 @@ Public Class DeclaracionDGSTests
         Return e
     End Function
 
-    ' The agents the return looks up by code: "1" (Sevilla) and "2" (Antequera, the declarant) form the own network.
+    ' The agents the return looks up by code: "1" (Sevilla) and "2" (Antequera, the declarant) form the own network;
+    ' the seed holds them, and their tax ID and address are entered as the owner would.
     Private Shared Function AgentePropio(bd As gestionseltefenEntities, codigo As String) As agentes
-        Dim a = bd.agentes.FirstOrDefault(Function(x) x.Codigo = codigo)
-        If a Is Nothing Then
-            a = New agentes With {.Codigo = codigo, .Nombre = "Oficina " & codigo, .CIF = "B1234567" & codigo, .direcciones = New direcciones With {.Direccion = "Plaza " & codigo, .CodigoPostal = codigo & "1001"}}
-            bd.agentes.AddObject(a)
+        Dim a = bd.agentes.First(Function(x) x.Codigo = codigo)
+        If a.CIF Is Nothing Then
+            a.CIF = "B1234567" & codigo : a.direcciones = New direcciones With {.Direccion = "Plaza " & codigo, .CodigoPostal = codigo & "1001"}
             bd.SaveChanges()
         End If
         Return a

@@ -633,6 +633,10 @@ SELECT '1', 'Automóviles', '1 - Automóviles', f.idEnumeracion, d.idEnumeracion
 INSERT INTO ramos (Codigo, Descripcion, CodigoYDescripcion) VALUES ('9999', 'Ramo pendiente de asignar', '9999 - Ramo pendiente de asignar');
 INSERT INTO agentes (Codigo, Nombre, ComisionMayorLimiteCartera, ComisionMayorLimiteEmision, ComisionMenorIgualLimiteCartera, ComisionMenorIgualLimiteEmision, SinAcreditacion)
 VALUES ('3', 'Agente pendiente de asignar', 0, 0, 0, 0, 0);
+-- The broker's own offices, agents 1 (Sevilla) and 2 (Antequera, the declarant), that the DGS returns (J1, J2) take by
+-- code as the own network; their tax ID and address are the owner's to enter.
+INSERT INTO agentes (Codigo, Nombre, ComisionMayorLimiteCartera, ComisionMayorLimiteEmision, ComisionMenorIgualLimiteCartera, ComisionMenorIgualLimiteEmision, SinAcreditacion)
+VALUES ('1', 'Oficina de Sevilla', 0, 0, 0, 0, 0), ('2', 'Oficina de Antequera', 0, 0, 0, 0, 0);
 
 -- Claim actions the claim screen records itself: the claim's opening, closing and reopening.
 INSERT INTO tiposgestionsiniestros (Codigo, Descripcion, TienePlantilla, idClase)
