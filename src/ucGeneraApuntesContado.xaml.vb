@@ -76,8 +76,8 @@ Public Class ucGeneraApuntesContado
 
     End Sub
 
-    ' The entries of the selected cash receipts are generated as the billing screen generates its own
-    ' (ucFacturacionRecibos.GeneraAsientoFacturacion); the container's own save never runs.
+    ' The selected cash receipts get their cash entry and payment date (recibos.ContabilizaRecibosContado; E1 bills
+    ' them); the container's own save never runs.
     Private Sub ucFacturacionRecibos_AntesGuardar(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, OpcionGuardado As Integer)
         Cancelar = True
         Try
@@ -88,9 +88,10 @@ Public Class ucGeneraApuntesContado
             End If
             If Not DevExpress.Xpf.Core.DXSplashScreen.IsActive Then DevExpress.Xpf.Core.DXSplashScreen.Show(Of SplashScreenJalberen)()
             DevExpress.Xpf.Core.DXSplashScreen.SetState("Generando apuntes de contado ...")
-            ucFacturacionRecibos.GeneraAsientoFacturacion(bd, recs)
-            gc.ItemsSource = Nothing
+            Dim n = recibos.ContabilizaRecibosContado(bd, recs.Select(Function(x) x.idRecibo).ToList)
             If DevExpress.Xpf.Core.DXSplashScreen.IsActive Then DevExpress.Xpf.Core.DXSplashScreen.Close()
+            DevExpress.Xpf.Core.DXMessageBox.Show($"Se han generado {n} apuntes de contado de {recs.Count} recibos. Los no facturados, o cuyo tomador no tiene cuenta contable, quedan pendientes.")
+            ObtieneRecibosAsync(bd, False)
         Catch ex As Exception
             If DevExpress.Xpf.Core.DXSplashScreen.IsActive Then DevExpress.Xpf.Core.DXSplashScreen.Close()
             ErrorNoControladoAp(Me, ex)

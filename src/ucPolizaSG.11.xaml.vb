@@ -17,6 +17,13 @@ Partial Public Class ucPolizaSG
     End Sub
 
     Private Sub ucPolizaSG_DespuesGuardar(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, OpcionGuardado As Integer) Handles Me.DespuesGuardar
+        ' The next save in this tab runs AntesGuardar's updates (the policyholder written back) again.
+        GuardadoIniciado = False
+        ' A supplement just created (no _idPoliza yet) supersedes the one it replaces.
+        If Not _idPoliza.HasValue AndAlso _idLog Is Nothing Then
+            ra.MarcaSuplementoAnteriorSustituido(bd)
+            bd.SaveChanges()
+        End If
         ' Keeps the saved id so the refresh reloads this policy, a new one included.
         _idPoliza = ra.idPoliza
         RefrescaUC(False, False)

@@ -61,7 +61,7 @@ Partial Public Class ucPolizaSG
         End If
 
         Me.DataContext = ra
-        ' Recibos and Documentos are bound to the policy in the XAML.
+        ' Recibos, Documentos and Gestiones are bound to the policy in the XAML.
         gcAsegurados.ItemsSource = ra.entidadespolizas.Where(Function(x) Not x.EsTomador).ToList
         gcSiniestros.ItemsSource = bd.siniestros.Where(Function(x) x.idPoliza = ra.idPoliza).ToList
         gcSuplementos.ItemsSource = bd.vf_polizasextendidas.Where(Function(x) x.NumeroPoliza = ra.NumeroPoliza AndAlso x.idCompania = ra.idCompania).OrderBy(Function(x) x.NumeroSuplemento).ToList

@@ -266,12 +266,13 @@ Partial Public Class ucRecibo
             Dim idrecibopg As Integer = bd.enumeraciones.First(Function(x) x.Codigo = "TIPP.AG").idEnumeracion
 
             If vGZD IsNot Nothing Then
-                If vGZD.FechaFacturacion IsNot Nothing Then
+                If vGZD.FechaFacturacion IsNot Nothing AndAlso Not ModoSuperUsuario Then
                     Dim idFacCIA As Integer = bd.enumeraciones.First(Function(x) x.Codigo = "TIPP.CIA").idEnumeracion
                     Dim idFaE As Integer = bd.enumeraciones.First(Function(x) x.Codigo = "TIPP.FAE").idEnumeracion
-                    Dim ct As enumeraciones = bd.enumeraciones.FirstOrDefault(Function(x) x.idEnumeracion = CType(vGZD.idTipoPago, Integer?))
-                    ' This checks the stored payment type, not the one now on ra.
-                    If ct.idEnumeracion = idFacCIA Or ct.idEnumeracion = idFaE Then
+                    ' The payment type now on ra, when it differs from the stored one: a billed receipt already CIA or FAE
+                    ' can still be saved (its payment date then makes its entry, see DespuesGuardar). A superuser may
+                    ' move it, and the billing is then undone below.
+                    If vGZD.idTipoPago <> ra.idTipoPago AndAlso (ra.idTipoPago = idFacCIA Or ra.idTipoPago = idFaE) Then
                         msjint.Add("Almacenar-TipoPagoErroneo", "No se puede cambiar el tipo de pago a CIA o Factura Electrónica si ya está facturado")
                     End If
 

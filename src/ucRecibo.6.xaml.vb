@@ -89,6 +89,9 @@ Partial Public Class ucRecibo
         ' CIA/FAE receipt got its payment date; its entry is made now, silently if it already exists.
         If DXSplashScreen.IsActive Then DXSplashScreen.Close()
         If GenerarAsientoPagoCIA AndAlso ra.FechaFacturacion IsNot Nothing Then GeneraApunteCobradoEnCiaYaFacturado(False)
+        GenerarAsientoPagoCIA = False
+        ' Reloaded as the stored receipt (Edicion), the state AntesGuardar compares against on the next save.
+        RefrescaUC(False, False)
     End Sub
 
     Private Sub TbAlerta_Loaded(sender As Object, e As Windows.RoutedEventArgs)

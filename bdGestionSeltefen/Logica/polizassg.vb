@@ -136,6 +136,21 @@ Partial Public Class polizassg
         ProvinciaTomadorTmp = Nothing
     End Sub
 
+    ' After a new supplement is saved (C1), the one it replaces (the previous number of the same policy and insurer) is
+    ' superseded: TieneSuplementoPosterior, and unless already cancelled, FechaBaja on the new one's effect date with
+    ' cause CABA.SUPL (the cancellation a rejected supplement later offers to undo). Saved by the caller.
+    Public Sub MarcaSuplementoAnteriorSustituido(bd As gestionseltefenEntities)
+        If NumeroSuplemento = 0 OrElse RechazoSuplemento Then Return
+        Dim numero = NumeroPoliza, cia = idCompania, sup = NumeroSuplemento - 1
+        Dim anterior = bd.polizassg.FirstOrDefault(Function(x) x.NumeroPoliza = numero AndAlso x.idCompania = cia AndAlso x.NumeroSuplemento = sup)
+        If anterior Is Nothing Then Return
+        anterior.TieneSuplementoPosterior = True
+        If Not anterior.FechaBaja.HasValue Then
+            anterior.FechaBaja = FechaEfecto
+            anterior.idCausaBaja = bd.enumeraciones.First(Function(x) x.Codigo = "CABA.SUPL").idEnumeracion
+        End If
+    End Sub
+
     Public Function AListadoGenerico() As ListadoGenerico
         Dim t = Tomador
         Return New ListadoGenerico With {.NumeroPoliza = NumeroPoliza, .Compania = companias?.Nombre, .Ramo = ramos?.Descripcion, .Tomador = t?.RazonSocial,

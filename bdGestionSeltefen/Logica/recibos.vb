@@ -76,6 +76,40 @@ Partial Public Class recibos
         End Using
     End Function
 
+    ' E8 (ucGeneraApuntesContado): each chosen cash receipt that is billed (E1 bills it), still without payment date and
+    ' without an entry applied passes from the insurer's receipts to collect to the account of the policyholder who paid
+    ' it (entidades.CuentaContable, which the receipt screen demands for TIPP.PE): one entry, Debe that account / Haber
+    ' 4400+cía for the total, applied to the receipt, and the receipt gets the payment date, which takes it off the list.
+    ' The others are left as they are. Dated today in the open fiscal year, as the billing's. Returns the number of entries.
+    Public Shared Function ContabilizaRecibosContado(bd As gestionseltefenEntities, idsRecibos As List(Of Integer)) As Integer
+        Dim ahora = Utilidades.AhoraMysql(bd), hoy = ahora.Date
+        Dim ej = bd.ejercicioscontables.FirstOrDefault(Function(x) x.FechaInicio <= hoy AndAlso x.FechaFin >= hoy AndAlso Not x.FechaCierre.HasValue)
+        If ej Is Nothing Then Throw New InvalidOperationException("No existe ningún ejercicio contable abierto para la fecha " & hoy.ToShortDateString)
+        Dim tipo = CInt(Enums.TipoAplicacionAsientoEnum.Recibos)
+        Dim recs = bd.recibos.Where(Function(x) idsRecibos.Contains(x.idRecibo) AndAlso x.FechaFacturacion.HasValue AndAlso Not x.FechaPago.HasValue AndAlso
+            Not bd.aplicacionesasientos.Any(Function(a) a.Tipo = tipo AndAlso a.idAplicacion = x.idRecibo)).OrderBy(Function(x) x.idRecibo).ToList().
+            Where(Function(x) Not String.IsNullOrEmpty(x.polizassg.Tomador?.CuentaContable)).ToList()
+        If recs.Count = 0 Then Return 0
+        Dim idConcepto = bd.conceptosapuntes.First(Function(x) x.Codigo = "001").idConcepto
+        Dim numgen = asientos.AbreGeneracion(bd)
+        For Each r In recs
+            Dim t = r.polizassg.Tomador, cia = r.polizassg.companias
+            Dim ctaTomador = cuentas.CreaCuenta(bd, ej.idEjercicio, t.CuentaContable, t.RazonSocial, "")
+            Dim cta4400 = asientos.CuentaCompania(bd, ej.idEjercicio, "4400", cia?.Codigo, cia?.Nombre)
+            Dim total = asientos.Redondea(r.TotalRecibo.GetValueOrDefault())
+            Dim a = asientos.Nuevo(bd, ej.idEjercicio, hoy)
+            Dim texto = $"RECIBO {r.CodigoRecibo} COBRO CONTADO {t.RazonSocial}"
+            a.Apunta(ctaTomador, total, 0D, texto, idConcepto, r.CodigoRecibo)
+            a.Apunta(cta4400, 0D, total, texto, idConcepto, r.CodigoRecibo)
+            a.Importe = total
+            a.AplicaARecibo(bd, r.idRecibo)
+            r.FechaPago = ahora
+            bd.SaveChanges()
+        Next
+        asientos.CierraGeneracion(bd, numgen)
+        Return recs.Count
+    End Function
+
     ' The insurers' receipt files: their layouts (per insurer, and the EIAC receipt record) are not in this program.
     Public Shared Function ImportaRecibosFicsCias(bd As gestionseltefenEntities, ficheros As List(Of ficheroscompanias), criterioPeriodo As String, SoloNoProcesados As Boolean, IncluyeAnulados As Boolean, IncluyePagados As Boolean, ByRef duplicados As List(Of String), ByRef anulados As List(Of String), Optional Poliza As polizassg = Nothing) As List(Of ReciboAIncorporar)
         Throw New NotSupportedException("No se pueden leer los ficheros de recibos de las compañías: su formato (el de cada compañía y el registro de recibos EIAC) no está en este programa; lo leían las librerías ProcesosEIAC, que no se incluyen.")

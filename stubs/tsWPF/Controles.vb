@@ -114,7 +114,7 @@ Namespace tsWPF
         Public Shared ReadOnly tsFiltroBusquedaProperty As DependencyProperty = DependencyProperty.RegisterAttached("tsFiltroBusqueda", GetType(String), GetType(tsControl))
         Public Shared ReadOnly tsPrimeraColumnaProperty As DependencyProperty = DependencyProperty.RegisterAttached("tsPrimeraColumna", GetType(Boolean), GetType(tsControl))
         ' An editor with Propiedad (and no Desenlazar) edits that field of its DataContext: its EditValue is bound to
-        ' the property of that name, matched without regard to case.
+        ' the property of that name, matched without regard to case; a change the user makes raises CampoActualizado.
         Private Shared Sub PropiedadCambiada(d As DependencyObject, e As DependencyPropertyChangedEventArgs)
             Dim ed = TryCast(d, BaseEdit)
             If ed Is Nothing Then Return
@@ -128,7 +128,7 @@ Namespace tsWPF
             If GetDesenlazar(ed) OrElse ed.DataContext Is Nothing OrElse String.IsNullOrEmpty(nombre) Then Return
             Dim props = ed.DataContext.GetType.GetProperties
             Dim pi = If(props.FirstOrDefault(Function(x) x.Name = nombre), props.FirstOrDefault(Function(x) String.Equals(x.Name, nombre, StringComparison.OrdinalIgnoreCase)))
-            If pi IsNot Nothing Then BindingOperations.SetBinding(ed, BaseEdit.EditValueProperty, New Binding(pi.Name) With {.Mode = If(pi.CanWrite, BindingMode.TwoWay, BindingMode.OneWay)})
+            If pi IsNot Nothing Then BindingOperations.SetBinding(ed, BaseEdit.EditValueProperty, New Binding(pi.Name) With {.Mode = If(pi.CanWrite, BindingMode.TwoWay, BindingMode.OneWay), .NotifyOnSourceUpdated = True})
         End Sub
         Public Shared Function GetPropiedad(o As DependencyObject) As String
             Return o.GetValue(PropiedadProperty)
