@@ -111,7 +111,7 @@ Public Class ucConciliacionBancaria
         Try
             ' With no start date nothing is queried, and the grids keep whatever lists they
             ' already had.
-            If ra.FechaInicio <> Nothing Then
+            If ra.FechaInicio.HasValue Then
 
                 If Not DXSplashScreen.IsActive Then DXSplashScreen.Show(Of SplashScreenJalberen)(WindowStartupLocation.CenterScreen)
                 DXSplashScreen.SetState("Obteniendo Movimientos Bancarios y apuntes, por favor espere ...")
@@ -150,8 +150,14 @@ Public Class ucConciliacionBancaria
         If pr IsNot Nothing Then
             Dim ra As conciliacionesbancarias = DataContext
             Select Case pr.NombreCampo.ToLower
-                ' A change to year, month or box reloads both lists.
+                ' A change to year, month or box reloads both lists, for the period they give: the month chosen of
+                ' the year, or the whole year while no month is chosen.
                 Case "año", "mes", "idcaja"
+                    Dim año As Integer, mes = tsl5.Utilidades.Meses().IndexOf(If(ra.Mes, "")) + 1
+                    If Integer.TryParse(ra.Año, año) AndAlso año > 0 Then
+                        ra.FechaInicio = New Date(año, Math.Max(mes, 1), 1)
+                        ra.FechaFin = If(mes > 0, ra.FechaInicio.Value.AddMonths(1), ra.FechaInicio.Value.AddYears(1)).AddDays(-1)
+                    End If
                     ObtieneExtractosYApuntes(ra)
             End Select
         End If

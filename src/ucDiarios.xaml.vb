@@ -68,7 +68,7 @@ Public Class ucDiarios
             Dim TextoBusqueda As String = teBusqueda.Text.Trim
             If TextoBusqueda <> "" Then
                 Dim Parametros(0) As Object
-                q = q.Where(tsWPF.Utilidades.Varias.GeneraExpresionBusqueda(TextoBusqueda, {"idAsiento"}, Nothing, {"NumeroAsiento"}, {"Fecha"}, "and"), Parametros)
+                q = q.Where(tsWPF.Utilidades.Varias.GeneraExpresionBusqueda(TextoBusqueda, {"idAsiento", "NumeroAsiento"}, Nothing, {"Fecha"}, Nothing, "and"), Parametros)
             End If
             Dim FechaInicio As Date? = deFechaInicio.EditValue, FechaFin As Date? = deFechaFin.EditValue
             If FechaInicio.HasValue Then q = q.Where(Function(x) x.Fecha >= FechaInicio.Value)

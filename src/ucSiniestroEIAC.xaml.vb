@@ -88,7 +88,10 @@ Public Class ucSiniestroEIAC
 
     Private Sub ucSiniestro_DespuesGuardar(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, OpcionGuardado As Integer) Handles Me.DespuesGuardar
         Try
-            Dim sn = CType(DataContext, siniestros)
+            ' The screen shows the EIAC claim's view row; the claim it stands for is the one completed here.
+            Dim idSin = CType(DataContext, vf_siniestros_eiac_extendidos).idSiniestro
+            If Not idSin.HasValue Then Exit Sub
+            Dim sn = bd.siniestros.First(Function(x) x.idSiniestro = idSin.Value)
             _idSiniestro = sn.idSiniestro
             Dim eContrario As entidades = Nothing
             ' A new opposing party is created only when none is linked and a name was typed.
@@ -180,10 +183,11 @@ Public Class ucSiniestroEIAC
         End Try
     End Sub
     Private Sub ucSiniestro_EjecutarAccion(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, idAccion As Integer) Handles Me.EjecutarAccion
-        Dim sn As siniestros
-        sn = CType(DataContext, siniestros)
+        Dim vSE = CType(DataContext, vf_siniestros_eiac_extendidos)
         Select Case idAccion
             Case 1
+                ' The claim the row stands for, or a new claim of its policy when none is linked yet.
+                AbrirAp(New ucSiniestro(vSE.idSiniestro, If(vSE.idPoliza, _idPoliza)), "")
         End Select
     End Sub
 
