@@ -20,7 +20,7 @@ Partial Public Class ucRecibo
           ' In Consulta state the record is saved first, and nothing is printed if that save
           ' fails.
           If Me.Estado = tsWPF.Comun.EstadosAplicacion.Consulta Then
-            blnSalvado = Me.Guardar(Nothing, Nothing, False, True, 0)
+            blnSalvado = Not Me.Guardar(Nothing, Nothing, False, True, 0)
           End If
           If blnSalvado Then
             ' TIPP.BA payments use the CR.CB.CL template, TIPP.PE uses CR.CPE.CL, and any other

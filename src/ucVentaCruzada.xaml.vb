@@ -24,6 +24,8 @@ Public Class ucVentaCruzada
     ''' and read when counting earlier mails, so both sides must keep using it.
     ''' </summary>
     Private CodigoPlantilla As String
+    ' The template chosen when the screen opened, which the e-mail action merges.
+    Private idPlantillaElegida As Integer
 
     Private bd As gestionseltefenEntities
 
@@ -92,6 +94,7 @@ Public Class ucVentaCruzada
             ' without a template or campaign.
             If dov.ShowDialog = True Then
                 Dim p = ListaPlantillas.First(Function(x) x.idPlantilla = dov.idPlantilla)
+                idPlantillaElegida = p.idPlantilla
                 If p.Codigo.NothingAVacio = "" Then
                     CodigoPlantilla = p.Codigo
                 Else
@@ -432,7 +435,8 @@ Inicio:
 
             Select Case idAccion
                 Case 1
-                    Dim Plantilla = bd.plantillas.First(Function(x) x.idPlantilla = idAccion)
+                    Dim idp = idPlantillaElegida
+                    Dim Plantilla = bd.plantillas.First(Function(x) x.idPlantilla = idp)
 
                     ' Only clients with a non-blank, valid e-mail are kept. Seleccion is a
                     ' deferred Where, so each Count and loop re-evaluates it.
