@@ -74,7 +74,6 @@ Public Class ucAgente
         ' FuerzaNuevo starts a blank record even when an agent id was given.
         If FuerzaNuevo OrElse Not _idAgente.HasValue Then
             ra = New agentes
-            DataContext = ra
             ' A new agent starts with IRPF, limit and all four commission rates at zero.
             ra.IRPF = 0.0
             ra.LimiteCondicionesGenerales = 0
@@ -88,8 +87,6 @@ Public Class ucAgente
             ra = bd.agentes.First(Function(x) x.idAgente = _idAgente)
             ea = Comun.EstadosAplicacion.Modificar
         End If
-        DataContext = ra
-
         gcExpediente.ItemsSource = ra.expedientesagentes
         ' Ensures an address object exists so the address bindings have a target.
         If Not ra.idDireccion.HasValue Then
@@ -100,6 +97,8 @@ Public Class ucAgente
         gcIncentivos.ItemsSource = ra.incentivos
         gcSubAgentes.ItemsSource = ra.subagentes
         If ra.direcciones Is Nothing Then ra.direcciones = New direcciones
+        ' Set once the address exists: the entities don't notify changes, so the address editors bind to it now.
+        DataContext = ra
         Return ea
     End Function
 

@@ -100,11 +100,14 @@ Public Class ucAmortizacionesRecibos
 
         Dim p As tsWPF.Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", dsc.idUsuario)
 
-        ' Deleting and creating are turned off, so this screen only lists and opens records.
+        ' Deleting is turned off; Nuevo opens a new plan in the detail screen.
         p.Eliminar = False
-        p.Nuevos = False
         Return p
     End Function
+
+    Private Sub ucAmortizacionesRecibos_BotonNuevoPulsado() Handles Me.BotonNuevoPulsado
+        FuncionesDinamicas.AbrirAp(New ucAmortizacionRecibos(Nothing), "")
+    End Sub
 
     Public Function ObtieneAmortizacionesRecibos(ByVal BackGround As Boolean, ByVal FechaInicio As Date?, ByVal FechaFin As Date?, ByVal Todos As Boolean, ByVal TextoBusqueda As String) As List(Of bdGestionSeltefen.ve_amortizacionrecibos)
         Dim l As List(Of bdGestionSeltefen.ve_amortizacionrecibos) = Nothing

@@ -470,6 +470,8 @@ Namespace DevExpress.Xpf.Grid
                 If r Is Nothing Then Return
             Next
             Dim p = r.GetType().GetProperty(parts.Last())
+            ' A field the row doesn't have is left alone, as the grid does.
+            If p Is Nothing Then Return
             Dim t = If(Nullable.GetUnderlyingType(p.PropertyType), p.PropertyType)
             p.SetValue(r, If(value Is Nothing OrElse t.IsInstanceOfType(value), value, Convert.ChangeType(value, t)))
         End Sub
