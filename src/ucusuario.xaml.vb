@@ -89,7 +89,8 @@ Partial Public Class ucUsuario
             SHA1Contraseña = crypt.SHA1(SHA1Contraseña)
             usuario.SHA1Passwd = SHA1Contraseña
 
-            usuario.idGrupobd = 1
+            ' Group 1 when none was chosen in leGrupo.
+            If usuario.idGrupobd = 0 Then usuario.idGrupobd = 1
 
         End If
 
