@@ -214,15 +214,15 @@ Public Class ucFacturacionRecibos
             ' gives 4400015.
             cta4400 = "4400" + g.First.CodigoCia
             If ctas.Any(Function(x) x.NumeroCuenta = cta4400) = False Then
-                cuentas.CreaCuenta(bd, ejercicio.idEjercicio, cta4400, "RBOS A COBRAR " + g.First.Compania, "")
+                ctas.Add(cuentas.CreaCuenta(bd, ejercicio.idEjercicio, cta4400, "RBOS A COBRAR " + g.First.Compania, ""))
             End If
             cta7050 = "7050" + g.First.CodigoCia
             If ctas.Any(Function(x) x.NumeroCuenta = cta7050) = False Then
-                cuentas.CreaCuenta(bd, ejercicio.idEjercicio, cta7050, "COMISIONES " + g.First.Compania, "")
+                ctas.Add(cuentas.CreaCuenta(bd, ejercicio.idEjercicio, cta7050, "COMISIONES " + g.First.Compania, ""))
             End If
             cta4190 = "4190" + g.First.CodigoCia
             If ctas.Any(Function(x) x.NumeroCuenta = cta4190) = False Then
-                cuentas.CreaCuenta(bd, ejercicio.idEjercicio, cta4190, g.First.Compania, "")
+                ctas.Add(cuentas.CreaCuenta(bd, ejercicio.idEjercicio, cta4190, g.First.Compania, ""))
             End If
 
         Next

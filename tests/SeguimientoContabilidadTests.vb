@@ -1,0 +1,26 @@
+Imports bdGestionSeltefen
+
+' The accounting jobs followed from their menu rows: what they take from the seed with First.
+<Collection("BD")>
+Public Class SeguimientoContabilidadTests
+
+    Public Sub New(bd As BaseDatosPrueba)
+    End Sub
+
+    <Fact>
+    Public Sub Las_pantallas_de_contabilidad_encuentran_en_la_semilla_lo_que_toman_con_First()
+        Using bd = gestionseltefenEntities.NuevoContexto()
+            ' I1: a new fiscal year takes the first accounting company not dropped.
+            Assert.True(bd.empresascontables.Any(Function(x) x.FechaBaja.HasValue = False))
+            ' I2: both journal listings print the CONTA.DIACUEN template.
+            Assert.NotNull(bd.plantillas.First(Function(x) x.Codigo = "CONTA.DIACUEN").ficheros)
+            ' I6: the account level of each menu row is one the screen groups by (Substring fails on a longer one).
+            Dim niveles = bdGestionSeltefen.cuentas.ListadoGruposCuentas.Cast(Of Integer).ToList
+            Dim filas = bd.menus.Where(Function(m) m.Accion.Contains("<PAR>ucBalanceSumasYSaldos</PAR>")).ToList
+            Assert.NotEmpty(filas)
+            Assert.All(filas, Sub(m) Assert.Contains(CInt(tsWPF.Rutinas.Ttagi(m.Accion, "OPAR", "|")), niveles))
+            ' E2 and E6 post the bank side to the account in DATEMP.IBANR's ValorAlfabetico2.
+            Assert.False(String.IsNullOrEmpty(bd.enumeraciones.First(Function(x) x.Codigo = "DATEMP.IBANR").ValorAlfabetico2))
+        End Using
+    End Sub
+End Class
