@@ -132,6 +132,8 @@ Partial Public Class gestionseltefenEntities
         For Each p In PropiedadesConjuntos()
             mb.RegisterEntityType(p.PropertyType.GetGenericArguments(0))
         Next
+        ' An entry's lines go with it (I1 deletes the old closing and opening entries to generate them again).
+        mb.Entity(Of asientos)().HasMany(Function(a) a.apuntes).WithRequired(Function(p) p.asientos).HasForeignKey(Function(p) p.idAsiento).WillCascadeOnDelete(True)
         mb.Types().Configure(Sub(c) c.ToTable(c.ClrType.Name))
         mb.Properties(Of Decimal)().Configure(Sub(c) c.HasPrecision(18, 4))
         mb.Properties(Of String)().Configure(Sub(c) c.IsUnicode(False)) ' varchar in the database character set, not nvarchar (utf8mb3)

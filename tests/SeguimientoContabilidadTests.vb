@@ -23,4 +23,27 @@ Public Class SeguimientoContabilidadTests
             Assert.False(String.IsNullOrEmpty(bd.enumeraciones.First(Function(x) x.Codigo = "DATEMP.IBANR").ValorAlfabetico2))
         End Using
     End Sub
+
+    ' I1 "genera asiento de regularización y de apertura" run again: the old closing entry is deleted with DeleteObject, its
+    ' lines not loaded.
+    <Fact>
+    Public Sub Al_borrar_un_asiento_se_borran_sus_apuntes()
+        Dim id As Integer
+        Using bd = gestionseltefenEntities.NuevoContexto()
+            Dim u As New usuarios With {.Usuario = Guid.NewGuid().ToString("N"), .SHA1Passwd = "x", .gruposusuarios = New gruposusuarios With {.Nombre = "G"}}
+            bd.usuarios.AddObject(u)
+            Dim ej = ejercicioscontables.AbreEjercicio(bd, New Date(2031, 5, 5))
+            Dim c = cuentas.CreaCuenta(bd, ej.idEjercicio, "12900000", "Resultado del ejercicio", "")
+            Dim a As New asientos With {.idUsuario = u.idUsuario, .Fecha = ej.FechaFin, .FechaIntroduccion = Now, .idEjercicio = ej.idEjercicio, .Tipo = tiposasientos.Cierre}
+            a.apuntes.Add(New apuntes With {.idCuenta = c.idCuenta, .Debe = 1})
+            bd.asientos.AddObject(a)
+            bd.SaveChanges()
+            id = a.idAsiento
+        End Using
+        Using bd = gestionseltefenEntities.NuevoContexto()
+            bd.asientos.DeleteObject(bd.asientos.FirstOrDefault(Function(x) x.idAsiento = id))
+            bd.GuardarCambios()
+            Assert.False(bd.apuntes.Any(Function(x) x.idAsiento = id))
+        End Using
+    End Sub
 End Class
