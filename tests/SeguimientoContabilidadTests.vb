@@ -19,6 +19,17 @@ Public Class SeguimientoContabilidadTests
             Dim filas = bd.menus.Where(Function(m) m.Accion.Contains("<PAR>ucBalanceSumasYSaldos</PAR>")).ToList
             Assert.NotEmpty(filas)
             Assert.All(filas, Sub(m) Assert.Contains(CInt(tsWPF.Rutinas.Ttagi(m.Accion, "OPAR", "|")), niveles))
+            ' I1 action 3 (BALSIT): each cell names a field GeneraInformeContable fills, at an address of its workbook's sheet,
+            ' and each balance adds up accounts.
+            Dim balsit = bd.informescontables.First(Function(x) x.Codigo = "BALSIT")
+            Dim wb As New DevExpress.Spreadsheet.Workbook
+            wb.LoadDocument(New IO.MemoryStream(balsit.ficheros.Fichero), DevExpress.Spreadsheet.DocumentFormat.Xlsx)
+            Assert.NotEmpty(balsit.celdasinformescontables)
+            For Each ce In balsit.celdasinformescontables
+                Assert.Contains(ce.NombreCampo.ToLower, {"ejercicio", "ejercicioant", "totalsaldo", "totalsaldoejant"})
+                wb.Worksheets(ce.Hoja).Cells(ce.Columna & ce.Fila.ToString).Value = 1
+                If ce.NombreCampo.ToLower.StartsWith("totalsaldo") Then Assert.NotEmpty(ce.cuentasceldasinformescontables)
+            Next
             ' E2 and E6 post the bank side to the account in DATEMP.IBANR's ValorAlfabetico2.
             Assert.False(String.IsNullOrEmpty(bd.enumeraciones.First(Function(x) x.Codigo = "DATEMP.IBANR").ValorAlfabetico2))
         End Using
