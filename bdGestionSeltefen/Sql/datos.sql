@@ -721,15 +721,14 @@ INSERT INTO cuentascorreo (Codigo, Descripcion, UsaSSL) VALUES ('SEG.GENERALES',
 -- policy import); the codes are the owner's to enter (ucGruposEnumeraciones), as FASP.<code>.
 INSERT INTO gruposenumeraciones (Grupo, Descripcion, Oculto) VALUES ('FASP', 'Fases de pólizas (configurar)', 0);
 
--- r12: templates the jobs find by code or by group and the seed lacked: the chart of accounts listings (I2,
--- CONTA.DIACUEN), the travel expense claim (I12, group GRUPLA.LIQVIA) and a cross-selling letter (C13, group
+-- r12: templates the jobs find by group and the seed lacked: the travel expense claim (I12, group GRUPLA.LIQVIA) and
+-- a cross-selling letter (C13, group
 -- GRUPLA.VENCRU, merged from its file; the letter editor of A8 reads its Plantilla), in the plain layout.
 INSERT INTO ficheros (idTipo, NombreFichero, Descripcion, Fecha, Fichero)
 SELECT e.idEnumeracion, CONCAT(x.Codigo, '.txt'), x.Descripcion, NOW(), CONCAT(x.Descripcion, x.Parametros)
-FROM (SELECT 'CONTA.DIACUEN' AS Codigo, 'Listado de cuentas' AS Descripcion, CONCAT(CHAR(10), 'Parametro: Fecha') AS Parametros
-  UNION ALL SELECT 'LIQVIA', 'Liquidación de viajes', CONCAT(CHAR(10), 'Parametro: Fecha')
+FROM (SELECT 'LIQVIA' AS Codigo, 'Liquidación de viajes' AS Descripcion, CONCAT(CHAR(10), 'Parametro: Fecha') AS Parametros
   UNION ALL SELECT 'VENCRU', 'Oferta de seguros', '') x JOIN enumeraciones e ON e.Codigo = 'TIPFIC.PLANTILLA';
 INSERT INTO plantillas (Codigo, Descripcion, idFichero, idGrupo, Plantilla, TipoListado)
 SELECT x.Codigo, f.Descripcion, f.idFichero, g.idEnumeracion, IF(x.Codigo = 'VENCRU', f.Fichero, NULL), 0
-FROM (SELECT 'CONTA.DIACUEN' AS Codigo, NULL AS Grupo UNION ALL SELECT 'LIQVIA', 'GRUPLA.LIQVIA' UNION ALL SELECT 'VENCRU', 'GRUPLA.VENCRU') x
+FROM (SELECT 'LIQVIA' AS Codigo, 'GRUPLA.LIQVIA' AS Grupo UNION ALL SELECT 'VENCRU', 'GRUPLA.VENCRU') x
 JOIN ficheros f ON f.NombreFichero = CONCAT(x.Codigo, '.txt') LEFT JOIN enumeraciones g ON g.Codigo = x.Grupo;
