@@ -34,8 +34,9 @@ Partial Public Class ProcesosYListados
       For Each Grupo In listadofinal
         For Each Poliza In Grupo
           Dim lstRecibosPoliza = Poliza.recibos.Where(Function(z) z.FechaBaja.HasValue = False AndAlso z.FechaVencimiento >= fecha1).ToList
-          ' This query is deferred and is evaluated again on every Any call below.
-          Dim ListRecibosOtraPoliza = Grupo.SelectMany(Function(p) p.recibos).Where(Function(y) y.FechaBaja.HasValue = False AndAlso y.FechaVencimiento >= fecha1)
+          ' This query is deferred and is evaluated again on every Any call below. The policy's
+          ' own receipts are left out, or each of them would match itself.
+          Dim ListRecibosOtraPoliza = Grupo.Where(Function(p) p IsNot Poliza).SelectMany(Function(p) p.recibos).Where(Function(y) y.FechaBaja.HasValue = False AndAlso y.FechaVencimiento >= fecha1)
 
           'linq que busca en recibos de la poliza y recorre el grupo(listado de polizas matricula duplicada) y recibos de cada 
           'poliza para encontrar coincidencias
