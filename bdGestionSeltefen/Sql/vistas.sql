@@ -118,7 +118,8 @@ CREATE OR REPLACE VIEW vf_recibos_estadisticas AS
 SELECT r.idRecibo, IFNULL(r.idAgente, p.idAgente) AS idAgente, r.idSubagente AS idSubAgente, p.idCompania, p.idRamo, a.Nombre AS Agente,
        CONCAT(IFNULL(c.Codigo, ''), '-', IFNULL(p.NumeroPoliza, '')) AS CiaNumeroPoliza,
        CASE WHEN etr.Codigo IN ('TRC.E', 'TRC.ES', 'TRC.EX') THEN 'EMISIÓN' ELSE 'CARTERA' END AS TipoProduccion,
-       r.FechaEfecto, r.FechaBaja, r.TotalRecibo, r.TotalComision, r.ComisionAgente, r.SeltefenComisionTotal + 0e0 AS SeltefenComisionTotal
+       r.FechaEfecto, r.FechaBaja, IFNULL(r.TotalRecibo, 0e0) AS TotalRecibo, IFNULL(r.TotalComision, 0e0) AS TotalComision,
+       IFNULL(r.ComisionAgente, 0e0) AS ComisionAgente, IFNULL(r.SeltefenComisionTotal, 0) + 0e0 AS SeltefenComisionTotal
 FROM recibos r
 JOIN polizassg p ON p.idPoliza = r.idPoliza
 LEFT JOIN enumeraciones etr ON etr.idEnumeracion = r.idTipo
