@@ -304,12 +304,12 @@ Public Class ucEjercicioContable
             ' A new context drops any pending edits held by the screen's previous context.
             bd = bdGestionSeltefen.gestionseltefenEntities.NuevoContexto
             Dim efct As bdGestionSeltefen.ejercicioscontables = bd.ejercicioscontables.FirstOrDefault(Function(x) x.idEjercicio = ra.idEjercicio)
+            ' Every entry of the year loses its number first. Only types 0, 1 and 2 get a number
+            ' back, so entries of any other type stay without one. The entries are read after it, so
+            ' one that gets its old number back is still written.
+            bd.ExecuteStoreCommand("UPDATE ASIENTOS SET NumeroAsiento=null where idEjercicio={0};", efct.idEjercicio)
             Dim afcta As bdGestionSeltefen.asientos = bd.asientos.FirstOrDefault(Function(x) x.idEjercicio = efct.idEjercicio And x.Tipo = 1)
             Dim afctc As bdGestionSeltefen.asientos = bd.asientos.FirstOrDefault(Function(x) x.idEjercicio = efct.idEjercicio And x.Tipo = 2)
-
-            ' Every entry of the year loses its number first. Only types 0, 1 and 2 get a number
-            ' back, so entries of any other type stay without one.
-            bd.ExecuteStoreCommand("UPDATE ASIENTOS SET NumeroAsiento=null where idEjercicio={0};", efct.idEjercicio)
 
             Dim la As List(Of bdGestionSeltefen.asientos) = bd.asientos.Where(Function(x) x.idEjercicio = efct.idEjercicio And x.Tipo = 0).ToList
             Dim nA As Integer = 0
