@@ -133,6 +133,8 @@ Partial Public Class gestionseltefenEntities
             mb.RegisterEntityType(p.PropertyType.GetGenericArguments(0))
         Next
         mb.Types().Configure(Sub(c) c.ToTable(c.ClrType.Name))
+        ' An entry's lines go with it (I1 deletes the previous closing and opening entries to generate them again).
+        mb.Entity(Of apuntes)().HasRequired(Function(a) a.asientos).WithMany(Function(s) s.apuntes).HasForeignKey(Function(a) a.idAsiento).WillCascadeOnDelete(True)
         mb.Properties(Of Decimal)().Configure(Sub(c) c.HasPrecision(18, 4))
         mb.Properties(Of String)().Configure(Sub(c) c.IsUnicode(False)) ' varchar in the database character set, not nvarchar (utf8mb3)
         Return mb.Build(cn)

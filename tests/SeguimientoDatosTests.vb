@@ -26,4 +26,24 @@ Public Class SeguimientoDatosTests
                 l.Sum(Function(y) y.SeltefenComisionTotal.Value)})
         End Using
     End Sub
+
+    ' I1 generates the closing and opening entries again by deleting the previous ones (ucEjercicioContable), lines and all.
+    <Fact>
+    Public Sub I1_borra_el_asiento_de_cierre_anterior_con_sus_apuntes()
+        Dim idAsiento As Integer
+        Using bd = gestionseltefenEntities.NuevoContexto()
+            Dim e As New ejercicioscontables With {.Descripcion = "E" & sufijo, .FechaInicio = #1/1/2990#, .FechaFin = #12/31/2990#, .FechaApertura = Now}
+            Dim a As New asientos With {.ejercicioscontables = e, .Fecha = e.FechaFin, .FechaIntroduccion = Now, .Tipo = tiposasientos.Cierre,
+                .usuarios = New usuarios With {.Usuario = "u" & sufijo, .SHA1Passwd = "x", .gruposusuarios = New gruposusuarios With {.Nombre = "G" & sufijo}}}
+            a.apuntes.Add(New apuntes With {.cuentas = New cuentas With {.ejercicioscontables = e, .NumeroCuenta = "12900000", .EsCuentaFinal = True}, .Debe = 1, .Concepto = "C"})
+            bd.asientos.AddObject(a)
+            bd.SaveChanges()
+            idAsiento = a.idAsiento
+        End Using
+        Using bd = gestionseltefenEntities.NuevoContexto()
+            bd.asientos.DeleteObject(bd.asientos.First(Function(x) x.idAsiento = idAsiento))
+            bd.GuardarCambios()
+            Assert.False(bd.apuntes.Any(Function(x) x.idAsiento = idAsiento))
+        End Using
+    End Sub
 End Class
