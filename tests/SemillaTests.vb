@@ -77,6 +77,8 @@ Public Class SemillaTests
             Next
             ' C7, B8, B9.
             Assert.True(bd.ramos.Any(Function(x) x.Codigo = "1") And bd.ramos.Any(Function(x) x.Codigo = "9999") And bd.agentes.Any(Function(x) x.Codigo = "3"))
+            ' J1, J2 (the own offices), C17/C18 and D5 (the insurers they take by code).
+            Assert.Equal(4, bd.agentes.Count(Function(x) x.Codigo = "1" Or x.Codigo = "2") + bd.companias.Count(Function(x) x.Codigo = "0013" Or x.Codigo = "0037"))
             ' J1: one family for each order the RAMOS sheet reads; J2 takes the life ones by their name.
             Dim familias = bd.enumeraciones.Where(Function(x) x.gruposenumeraciones.Grupo = "FAMDGS").ToList
             For Each orden In Enumerable.Range(1, 7).Concat(Enumerable.Range(12, 14))

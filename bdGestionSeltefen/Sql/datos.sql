@@ -642,6 +642,9 @@ VALUES ('3', 'Agente pendiente de asignar', 0, 0, 0, 0, 0);
 -- code as the own network; their tax ID and address are the owner's to enter.
 INSERT INTO agentes (Codigo, Nombre, ComisionMayorLimiteCartera, ComisionMayorLimiteEmision, ComisionMenorIgualLimiteCartera, ComisionMenorIgualLimiteEmision, SinAcreditacion)
 VALUES ('1', 'Oficina de Sevilla', 0, 0, 0, 0, 0), ('2', 'Oficina de Antequera', 0, 0, 0, 0, 0);
+-- The insurers the jobs take by code: Zurich (0013: C17, C18, its documents service) and Patria Hispania (0037: D5).
+INSERT INTO companias (Codigo, Nombre, CodigoNombre, FechaAlta, FormaLiquidacion, LimiteRemesa)
+VALUES ('0013', 'Zurich', '0013 - Zurich', CURDATE(), 0, 0), ('0037', 'Patria Hispania', '0037 - Patria Hispania', CURDATE(), 0, 0);
 
 -- Claim actions the claim screen records itself: the claim's opening, closing and reopening.
 INSERT INTO tiposgestionsiniestros (Codigo, Descripcion, TienePlantilla, idClase)
