@@ -3,7 +3,7 @@ Partial Public Class gestionesrecibos
     Public Property Fecha As Date
     Public Property FormaComunicacion As FormaComunicacionEnum
     Public Property GestionesRealizadas As String
-    Public Property idFichero As Integer
+    Public Property idFichero As Integer?
     Public Property idRecibo As Integer
     Public Property idUsuario As Integer?
     Public Property Tipo As TipoGestionEnum
