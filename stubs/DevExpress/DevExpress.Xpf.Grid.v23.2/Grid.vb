@@ -598,7 +598,10 @@ Namespace DevExpress.Xpf.Grid
                         End If
                     Next
                 Next
-                wb.SaveAs(path)
+                ' Through a stream: ClosedXML refuses a file name ending other than .xlsx (ExportToXls passes a .xls one).
+                Using fs = IO.File.Create(path)
+                    wb.SaveAs(fs)
+                End Using
             End Using
         End Sub
         Public Sub ExportToXls(path As String)
