@@ -73,7 +73,7 @@ Public Module RegistrosFicheros
             If Date.TryParseExact(texto, "dd/MM/yyyy", CultureInfo.InvariantCulture, DateTimeStyles.None, d) Then Return d
         ElseIf t Is GetType(Boolean) Then
             If texto = "S" OrElse texto = "N" Then Return texto = "S"
-        ElseIf Decimal.TryParse(texto, NumberStyles.Number, CultureInfo.InvariantCulture, n) Then
+        ElseIf Decimal.TryParse(texto, NumberStyles.Float, CultureInfo.InvariantCulture, n) Then
             Return Convert.ChangeType(n, t, CultureInfo.InvariantCulture)
         End If
         Throw New FormatException($"{nombre} '{texto}' no es válido")

@@ -68,7 +68,7 @@ Public Class ImportacionesTests
                     .FechaVencimiento = #1/1/2031#, .FechaInicio = #1/1/2030#, .FechaImpresionTalon = Today, .FechaModificacion = Now, .TotalRecibo = 50})
             Next
             Dim f = Fichero(bd, p, 2, $"5;E{sufijo};C;01/06/2030;01/01/2031;121;100;1;20", $"1;E{sufijo};Cartera;01/01/2030;01/01/2031;50",
-                $"2;E{sufijo};C;01/02/2030;01/01/2031;50;;;;;15/02/2030", $"4;E{sufijo};C;01/03/2030;01/01/2031;50", $"6;E{sufijo};C;01/13/2030")
+                $"2;E{sufijo};C;01/02/2030;01/01/2031;50;;;;;15/02/2030", $"4;E{sufijo};C;01/03/2030;01/01/2031;50", $"6;E{sufijo};C;01/06/2030;01/01/2031;121,5")
             Dim dup As New List(Of String), anu As New List(Of String)
             Dim filas = recibos.ImportaRecibosFicsCias(bd, {f}.ToList, "2030", True, False, False, dup, anu)
             Assert.Equal({True, False, False, False, False}, filas.Select(Function(x) x.Correcto))
