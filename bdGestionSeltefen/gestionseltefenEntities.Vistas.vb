@@ -77,17 +77,14 @@ Partial Public Class gestionseltefenEntities
         End Get
     End Property
 
-    ' Regularisation types (regularizacionespagosagentes.Tipo) whose amount adds to the agent's settlement; every other
-    ' type (1 uncollected, 2 payment returned, 4 agent changed ...) is commission the agent gives back.
-    Public Const TipoRegularizacionDiferenciaComision As Integer = 3
-
     Private Function IdEnumeracion(codigo As String) As Integer
         Return enumeraciones.Where(Function(e) e.Codigo = codigo).Select(Function(e) e.idEnumeracion).FirstOrDefault
     End Function
 
     ' Agent commissions waiting to be settled: receipts with an agent and a commission that are collected (FechaPago),
     ' not cancelled nor returned by the bank and in no agent settlement yet; plus one row per regularisation not yet
-    ' settled (idLiquidacionAgente empty), marked EsRetornoComision_TMP, for the regularisation's agent and amount.
+    ' settled (idLiquidacionAgente empty), marked EsRetornoComision_TMP, for the regularisation's agent, and its amount given
+    ' back: of every type, F6's commission difference (what the agent holds over the recalculated commission) too.
     Public Function ObtieneRecibosPendientesLiquidacionAgentes() As List(Of vf_recibosextendidos)
         Dim vista = QueryableExtensions.AsNoTracking(vf_recibosextendidos)
         Dim pendientes = vista.Where(Function(r) r.idAgente.HasValue AndAlso r.ComisionAgente.HasValue AndAlso r.ComisionAgente <> 0 AndAlso r.FechaPago.HasValue AndAlso
@@ -104,7 +101,7 @@ Partial Public Class gestionseltefenEntities
                 Dim c = r.Copia
                 c.EsRetornoComision_TMP = True
                 c.idRegularizacion_TMP = g.idRegularizacion
-                c.ImporteALiquidarAgente = If(g.Tipo = TipoRegularizacionDiferenciaComision, g.Importe, -g.Importe)
+                c.ImporteALiquidarAgente = -g.Importe
                 c.TipoLiquidacionAgente = If(String.IsNullOrEmpty(g.Concepto), "REGULARIZACIÓN", g.Concepto)
                 Dim a As agentes = Nothing
                 If ags.TryGetValue(g.idAgente, a) Then

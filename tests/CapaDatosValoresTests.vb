@@ -55,7 +55,7 @@ Public Class CapaDatosValoresTests
     End Sub
 
     ' E2/E14 (IBANCorrecto, saved and in the view), C19 (Estado, CausaBaja), K10 (vencord, Imploex) and F6: the agent holds
-    ' 6.00 of a commission that the agent's 40% on the total commission of 12 makes 4.80.
+    ' 6.00 of a commission that the agent's 40% on the total commission of 12 makes 4.80, and gives back the 1.20.
     <Fact>
     Public Sub El_recibo_calcula_IBAN_correcto_estado_causa_de_baja_claves_y_diferencia_de_comision()
         Dim idRecibo As Integer
@@ -75,6 +75,10 @@ Public Class CapaDatosValoresTests
             Assert.Equal("Pendiente_de_cobro", r.Estado.ToString())
             Assert.Equal({"20310305", "100.50"}, {r.vencord, r.Imploex})
             Assert.Equal(1.2D, r.DiferenciaComision)
+            ' F6 keeps it for a settled receipt (type 3) and F1 takes it back from the agent.
+            bd.regularizacionespagosagentes.AddObject(New regularizacionespagosagentes With {.idRecibo = r.idRecibo, .idAgente = ag.idAgente, .Importe = CDbl(r.DiferenciaComision), .Tipo = 3, .FechaCreacion = Now})
+            bd.SaveChanges()
+            Assert.Equal(-1.2, bd.ObtieneRecibosPendientesLiquidacionAgentes().Single(Function(x) x.idRecibo = r.idRecibo AndAlso x.EsRetornoComision_TMP).ImporteALiquidarAgente, 6)
         End Using
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim r = bd.recibos.First(Function(x) x.idRecibo = idRecibo)
