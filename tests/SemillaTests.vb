@@ -71,9 +71,9 @@ Public Class SemillaTests
             Dim destinos = bd.enumeraciones.Where(Function(x) x.gruposenumeraciones.Grupo = "TGS-DEST").Select(Function(x) x.Codigo).ToList
             Assert.All(destinos, Sub(d) Assert.NotNull(bd.plantillas.First(Function(p) p.Codigo = d.Replace("TGS-DEST.", "TSG-DEST.")).Plantilla))
             Assert.Equal(5, destinos.Count)
-            ' G1: the actions a claim records when it is opened, closed and reopened.
+            ' G1: the actions a claim records when it is opened, closed and reopened, with the recipient its rows are checked by.
             For Each c In {"FESTRO", "FIN", "REAPERTURA"}
-                Assert.True(bd.tiposgestionsiniestros.Any(Function(x) x.Codigo = c), c)
+                Assert.True(bd.tiposgestionsiniestros.Any(Function(x) x.Codigo = c And x.idDestinatario.HasValue), c)
             Next
             ' C7, B8, B9.
             Assert.True(bd.ramos.Any(Function(x) x.Codigo = "1") And bd.ramos.Any(Function(x) x.Codigo = "9999") And bd.agentes.Any(Function(x) x.Codigo = "3"))

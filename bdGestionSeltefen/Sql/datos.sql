@@ -646,12 +646,14 @@ VALUES ('1', 'Oficina de Sevilla', 0, 0, 0, 0, 0), ('2', 'Oficina de Antequera',
 INSERT INTO companias (Codigo, Nombre, CodigoNombre, FechaAlta, FormaLiquidacion, LimiteRemesa)
 VALUES ('0013', 'Zurich', '0013 - Zurich', CURDATE(), 0, 0), ('0037', 'Patria Hispania', '0037 - Patria Hispania', CURDATE(), 0, 0);
 
--- Claim actions the claim screen records itself: the claim's opening, closing and reopening.
-INSERT INTO tiposgestionsiniestros (Codigo, Descripcion, TienePlantilla, idClase)
-SELECT x.Codigo, x.Descripcion, 0, e.idEnumeracion
+-- Claim actions the claim screen records itself: the claim's opening, closing and reopening, with the insurer (a
+-- claim's action rows are checked by their recipient, ucSiniestro.tvGestiones_ValidateRow).
+INSERT INTO tiposgestionsiniestros (Codigo, Descripcion, TienePlantilla, idClase, idDestinatario)
+SELECT x.Codigo, x.Descripcion, 0, e.idEnumeracion, d.idEnumeracion
 FROM (SELECT 'FESTRO' AS Codigo, 'Alta del siniestro' AS Descripcion
   UNION ALL SELECT 'FIN', 'Cierre del siniestro'
-  UNION ALL SELECT 'REAPERTURA', 'Reapertura del siniestro') x JOIN enumeraciones e ON e.Codigo = 'TGS-CLASE.NOTA';
+  UNION ALL SELECT 'REAPERTURA', 'Reapertura del siniestro') x JOIN enumeraciones e ON e.Codigo = 'TGS-CLASE.NOTA'
+JOIN enumeraciones d ON d.Codigo = 'TGS-DEST.compania';
 
 -- Templates the jobs print or fill, in their plainest form. Reports: a plain layout (ficheros.Fichero, UTF-8 text): the
 -- report's name, then the parameter Fecha the program fills in. Letters (mail merge, plantillas.Plantilla): their heading.
