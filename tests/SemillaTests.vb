@@ -75,8 +75,9 @@ Public Class SemillaTests
             For Each c In {"FESTRO", "FIN", "REAPERTURA"}
                 Assert.True(bd.tiposgestionsiniestros.Any(Function(x) x.Codigo = c And x.idDestinatario.HasValue), c)
             Next
-            ' C7, B8, B9.
+            ' C7, B8, B9; C3's SME branches.
             Assert.True(bd.ramos.Any(Function(x) x.Codigo = "1") And bd.ramos.Any(Function(x) x.Codigo = "9999") And bd.agentes.Any(Function(x) x.Codigo = "3"))
+            Assert.Equal(3, bd.ramos.Count(Function(x) x.Codigo = "3-3" Or x.Codigo = "3-3-1" Or x.Codigo = "3-3-2"))
             ' J1, J2 (the own offices), C17/C18 and D5 (the insurers they take by code).
             Assert.Equal(4, bd.agentes.Count(Function(x) x.Codigo = "1" Or x.Codigo = "2") + bd.companias.Count(Function(x) x.Codigo = "0013" Or x.Codigo = "0037"))
             ' J1: one family for each order the RAMOS sheet reads; J2 takes the life ones by their name.

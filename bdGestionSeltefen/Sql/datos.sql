@@ -632,10 +632,12 @@ FROM (SELECT '01' AS CodigoProvincia, 'Araba/Álava' AS Nombre, 'CCAA.16' AS CCA
   UNION ALL SELECT '52', 'Melilla', 'CCAA.19') x JOIN enumeraciones e ON e.Codigo = x.CCAA;
 
 -- Branches and agent the screens take by code: the auto branch 1 (clients without an auto policy), 9999 and agent 3
--- for policies whose branch or agent is still to be set (ucCorreccionPolizas, ucRamosDGS "Solo pendientes").
+-- for policies whose branch or agent is still to be set (ucCorreccionPolizas, ucRamosDGS "Solo pendientes"), and the
+-- SME branches 3-3, 3-3-1 and 3-3-2 (ucPolizasSG action 6, C3).
 INSERT INTO ramos (Codigo, Descripcion, CodigoYDescripcion, idFamilia, idFamiliaDGS)
 SELECT '1', 'Automóviles', '1 - Automóviles', f.idEnumeracion, d.idEnumeracion FROM enumeraciones f, enumeraciones d WHERE f.Codigo = 'FAMRAM.AU' AND d.Codigo = 'FAMDGS.18';
-INSERT INTO ramos (Codigo, Descripcion, CodigoYDescripcion) VALUES ('9999', 'Ramo pendiente de asignar', '9999 - Ramo pendiente de asignar');
+INSERT INTO ramos (Codigo, Descripcion, CodigoYDescripcion) VALUES ('9999', 'Ramo pendiente de asignar', '9999 - Ramo pendiente de asignar'),
+  ('3-3', 'Pymes (configurar)', '3-3 - Pymes (configurar)'), ('3-3-1', 'Pymes 1 (configurar)', '3-3-1 - Pymes 1 (configurar)'), ('3-3-2', 'Pymes 2 (configurar)', '3-3-2 - Pymes 2 (configurar)');
 INSERT INTO agentes (Codigo, Nombre, ComisionMayorLimiteCartera, ComisionMayorLimiteEmision, ComisionMenorIgualLimiteCartera, ComisionMenorIgualLimiteEmision, SinAcreditacion)
 VALUES ('3', 'Agente pendiente de asignar', 0, 0, 0, 0, 0);
 -- The broker's own offices, agents 1 (Sevilla) and 2 (Antequera, the declarant), that the DGS returns (J1, J2) take by
