@@ -632,10 +632,12 @@ FROM (SELECT '01' AS CodigoProvincia, 'Araba/Álava' AS Nombre, 'CCAA.16' AS CCA
   UNION ALL SELECT '52', 'Melilla', 'CCAA.19') x JOIN enumeraciones e ON e.Codigo = x.CCAA;
 
 -- Branches and agent the screens take by code: the auto branch 1 (clients without an auto policy), 9999 and agent 3
--- for policies whose branch or agent is still to be set (ucCorreccionPolizas, ucRamosDGS "Solo pendientes").
+-- for policies whose branch or agent is still to be set (ucCorreccionPolizas, ucRamosDGS "Solo pendientes"), and the
+-- SME branches 3-3, 3-3-1 and 3-3-2 (ucPolizasSG action 6, C3).
 INSERT INTO ramos (Codigo, Descripcion, CodigoYDescripcion, idFamilia, idFamiliaDGS)
 SELECT '1', 'Automóviles', '1 - Automóviles', f.idEnumeracion, d.idEnumeracion FROM enumeraciones f, enumeraciones d WHERE f.Codigo = 'FAMRAM.AU' AND d.Codigo = 'FAMDGS.18';
-INSERT INTO ramos (Codigo, Descripcion, CodigoYDescripcion) VALUES ('9999', 'Ramo pendiente de asignar', '9999 - Ramo pendiente de asignar');
+INSERT INTO ramos (Codigo, Descripcion, CodigoYDescripcion) VALUES ('9999', 'Ramo pendiente de asignar', '9999 - Ramo pendiente de asignar'),
+  ('3-3', 'Pymes (configurar)', '3-3 - Pymes (configurar)'), ('3-3-1', 'Pymes 1 (configurar)', '3-3-1 - Pymes 1 (configurar)'), ('3-3-2', 'Pymes 2 (configurar)', '3-3-2 - Pymes 2 (configurar)');
 INSERT INTO agentes (Codigo, Nombre, ComisionMayorLimiteCartera, ComisionMayorLimiteEmision, ComisionMenorIgualLimiteCartera, ComisionMenorIgualLimiteEmision, SinAcreditacion)
 VALUES ('3', 'Agente pendiente de asignar', 0, 0, 0, 0, 0);
 -- The broker's own offices, agents 1 (Sevilla) and 2 (Antequera, the declarant), that the DGS returns (J1, J2) take by
@@ -646,12 +648,14 @@ VALUES ('1', 'Oficina de Sevilla', 0, 0, 0, 0, 0), ('2', 'Oficina de Antequera',
 INSERT INTO companias (Codigo, Nombre, CodigoNombre, FechaAlta, FormaLiquidacion, LimiteRemesa)
 VALUES ('0013', 'Zurich', '0013 - Zurich', CURDATE(), 0, 0), ('0037', 'Patria Hispania', '0037 - Patria Hispania', CURDATE(), 0, 0);
 
--- Claim actions the claim screen records itself: the claim's opening, closing and reopening.
-INSERT INTO tiposgestionsiniestros (Codigo, Descripcion, TienePlantilla, idClase)
-SELECT x.Codigo, x.Descripcion, 0, e.idEnumeracion
+-- Claim actions the claim screen records itself: the claim's opening, closing and reopening, with the insurer (a
+-- claim's action rows are checked by their recipient, ucSiniestro.tvGestiones_ValidateRow).
+INSERT INTO tiposgestionsiniestros (Codigo, Descripcion, TienePlantilla, idClase, idDestinatario)
+SELECT x.Codigo, x.Descripcion, 0, e.idEnumeracion, d.idEnumeracion
 FROM (SELECT 'FESTRO' AS Codigo, 'Alta del siniestro' AS Descripcion
   UNION ALL SELECT 'FIN', 'Cierre del siniestro'
-  UNION ALL SELECT 'REAPERTURA', 'Reapertura del siniestro') x JOIN enumeraciones e ON e.Codigo = 'TGS-CLASE.NOTA';
+  UNION ALL SELECT 'REAPERTURA', 'Reapertura del siniestro') x JOIN enumeraciones e ON e.Codigo = 'TGS-CLASE.NOTA'
+JOIN enumeraciones d ON d.Codigo = 'TGS-DEST.compania';
 
 -- Templates the jobs print or fill, in their plainest form. Reports: a plain layout (ficheros.Fichero, UTF-8 text): the
 -- report's name, then the parameter Fecha the program fills in. Letters (mail merge, plantillas.Plantilla): their heading.
