@@ -8,26 +8,32 @@ Public Class StandInsUsoTests
     Public Sub New(bd As BaseDatosPrueba)
     End Sub
 
-    ' D1 (ucRecibos.ObtieneRecibos): an amount typed in the search box finds the receipts of that total (a Double? column).
+    ' D1 (ucRecibos.ObtieneRecibos), in the program's culture (es-ES): an amount typed in the search box finds the
+    ' receipts of that total (a Double? column) or Consorcio (a Decimal? one).
     <Fact>
     Public Sub Buscar_recibos_por_importe_compara_en_el_tipo_de_la_columna()
-        Using bd = gestionseltefenEntities.NuevoContexto()
-            Dim tco = bd.enumeraciones.First(Function(e) e.Codigo = "TCO.A").idEnumeracion
-            Dim p As New polizassg With {.NumeroPoliza = "P" & sufijo, .FechaEfecto = New Date(2024, 1, 1), .FechaVencimiento = New Date(2025, 1, 1), .FechaModificacion = Now, .idTipoCobro = tco,
-                .agentes = New agentes With {.Codigo = "A" & sufijo, .Nombre = "Agente", .CIF = "B" & sufijo, .IRPF = 15},
-                .companias = New companias With {.Codigo = "C" & sufijo.Substring(0, 4), .Nombre = "Compañía", .FechaAlta = Today},
-                .ramos = New ramos With {.Codigo = "R" & sufijo, .Descripcion = "Ramo"}}
-            Dim r As New recibos With {.CodigoRecibo = "R" & sufijo, .NumeroRecibo = "1", .polizassg = p, .agentes = p.agentes, .idTipo = bd.enumeraciones.First(Function(e) e.Codigo = "TRC.E").idEnumeracion,
-                .FechaEfecto = New Date(2024, 1, 1), .FechaVencimiento = New Date(2025, 1, 1), .FechaModificacion = Now, .TotalRecibo = 123.45}
-            bd.recibos.AddObject(r)
-            bd.SaveChanges()
-            For Each texto In {"123,45", "99"}
-                Dim vCriterios() As Object = Nothing
-                Dim CamposBusqueda = tsWPF.Utilidades.Varias.GeneraExpresionBusqueda(texto, Nothing, {"TotalRecibo"}, {"Tomador", "NumeroPoliza", "Matricula", "CodigoRecibo", "CIFTomador"}, Nothing, vCriterios, Nothing, "and")
-                Dim l = bd.Obtiene_ve_recibos(bd.recibos.Where(Function(x) x.idRecibo = r.idRecibo), CamposBusqueda, vCriterios)
-                Assert.Equal(If(texto = "99", 0, 1), l.Count)
-            Next
-        End Using
+        Dim cultura = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-ES")
+        Try
+            Using bd = gestionseltefenEntities.NuevoContexto()
+                Dim tco = bd.enumeraciones.First(Function(e) e.Codigo = "TCO.A").idEnumeracion
+                Dim p As New polizassg With {.NumeroPoliza = "P" & sufijo, .FechaEfecto = New Date(2024, 1, 1), .FechaVencimiento = New Date(2025, 1, 1), .FechaModificacion = Now, .idTipoCobro = tco,
+                    .agentes = New agentes With {.Codigo = "A" & sufijo, .Nombre = "Agente", .CIF = "B" & sufijo, .IRPF = 15},
+                    .companias = New companias With {.Codigo = "C" & sufijo.Substring(0, 4), .Nombre = "Compañía", .FechaAlta = Today},
+                    .ramos = New ramos With {.Codigo = "R" & sufijo, .Descripcion = "Ramo"}}
+                Dim r As New recibos With {.CodigoRecibo = "R" & sufijo, .NumeroRecibo = "1", .polizassg = p, .agentes = p.agentes, .idTipo = bd.enumeraciones.First(Function(e) e.Codigo = "TRC.E").idEnumeracion,
+                    .FechaEfecto = New Date(2024, 1, 1), .FechaVencimiento = New Date(2025, 1, 1), .FechaModificacion = Now, .TotalRecibo = 123.45, .Consorcio = 12.5}
+                bd.recibos.AddObject(r)
+                bd.SaveChanges()
+                For Each c In {({"123,45", "TotalRecibo", 1}), ({"99", "TotalRecibo", 0}), ({"12,5", "Consorcio", 1})}
+                    Dim vCriterios() As Object = Nothing
+                    Dim CamposBusqueda = tsWPF.Utilidades.Varias.GeneraExpresionBusqueda(c(0), Nothing, {c(1)}, {"Tomador", "NumeroPoliza", "Matricula", "CodigoRecibo", "CIFTomador"}, Nothing, vCriterios, Nothing, "and")
+                    Assert.Equal(CInt(c(2)), bd.Obtiene_ve_recibos(bd.recibos.Where(Function(x) x.idRecibo = r.idRecibo), CamposBusqueda, vCriterios).Count)
+                Next
+            End Using
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = cultura
+        End Try
     End Sub
 
     ' D13 (ucMensajes.ObtieneMensajes): its numeric search fields are one blank name, which is no field: a number typed

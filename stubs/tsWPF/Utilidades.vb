@@ -56,7 +56,7 @@ Namespace tsWPF.Utilidades
                 Dim d As Decimal
                 If dec IsNot Nothing AndAlso (Decimal.TryParse(p, NumberStyles.Number, es, d) OrElse Decimal.TryParse(p, NumberStyles.Number, CultureInfo.InvariantCulture, d)) Then
                     For Each c In dec
-                        o.Add(String.Format("{0} = {1}", c, d.ToString(CultureInfo.InvariantCulture)))
+                        o.Add(Igual(c, d))
                     Next
                 End If
                 Dim f As Date
@@ -73,6 +73,16 @@ Namespace tsWPF.Utilidades
         ' Apart, so that only a search without a mode loads Configuracion (and WPF with it).
         Private Function ModoConfigurado() As String
             Return If(Configuracion.ModoBusquedaAND, "and", "or")
+        End Function
+
+        ' The field equal to an amount, in words that Dynamic LINQ reads alike for a Double or a Decimal field and in any
+        ' culture (it parses a literal with decimals in the current one): whole numbers only, 123,45 -> field * 1000
+        ' between 123449 and 123451.
+        Private Function Igual(campo As String, d As Decimal) As String
+            Dim escala = (Decimal.GetBits(d)(3) >> 16) And &HFF
+            If escala = 0 Then Return String.Format(CultureInfo.InvariantCulture, "{0} = {1}", campo, d)
+            Dim factor = CLng(10 ^ (escala + 1)), m = CLng(d * factor)
+            Return String.Format(CultureInfo.InvariantCulture, "({0} * {1} > {2} and {0} * {1} < {3})", campo, factor, m - 1, m + 1)
         End Function
 
         Private Function Cadena(s As String) As String
