@@ -126,6 +126,9 @@ Public Class SemillaTests
                     wb.Worksheets(hoja).Cells("C5").Value = 1
                 Next
             Next
+            ' A8 (ucPlantillas) opens each template with the editor of its group.
+            Dim seeded = {"FACTURASIVA", "RECIBO", "CONTA.DIACUEN", "ESTDGS", "CR.CB.CL", "IMPRECGENC", "TSG-DEST.AGENTE", "TSG-DEST.compania"}
+            Assert.Equal(seeded.Length, bd.plantillas.Count(Function(p) seeded.Contains(p.Codigo) AndAlso p.idGrupo.HasValue))
             Dim balance As New DevExpress.Spreadsheet.Workbook
             balance.LoadDocument(New IO.MemoryStream(bd.informescontables.First(Function(x) x.Codigo = "BALSIT").ficheros.Fichero), DevExpress.Spreadsheet.DocumentFormat.Xlsx)
             Assert.Equal(1, balance.Worksheets.Count)
