@@ -377,7 +377,7 @@ Public Class ucPlantillas
                 ' The first format describes the stream passed in: stored files are read as
                 ' OpenXml and the built-in resources as OpenDocument. The second format is OpenXml
                 ' in both cases.
-                Case "TGS-DEST.AGENTE", "TGS-DEST.CONTRARIO", "TGS-DEST.TOMADOR", "TGS-DEST.COMPAÑIA", "TGS-DEST.TALLER"
+                Case "TGS-DEST.AGENTE", "TGS-DEST.CONTRARIO", "TGS-DEST.TOMADOR", "TGS-DEST.compania", "TGS-DEST.TALLER"
                     Dim vent As dxwEditor
                     If Not Plantilla.Plantilla Is Nothing Then
                         vent = New dxwEditor(New IO.MemoryStream(Plantilla.Plantilla), DevExpress.XtraRichEdit.DocumentFormat.OpenXml, DevExpress.XtraRichEdit.DocumentFormat.OpenXml, Sub(ms As IO.MemoryStream) GuardarFichero(ms), AddressOf CargarDatosMailMergeSiniestros, False)
@@ -391,7 +391,7 @@ Public Class ucPlantillas
                                 TipoDocumento = My.Resources.Contrario
                             Case "TGS-DEST.TOMADOR"
                                 TipoDocumento = My.Resources.Tomador
-                            Case "TGS-DEST.COMPAÑIA"
+                            Case "TGS-DEST.compania"
                                 TipoDocumento = My.Resources.compania
                             Case "TGS-DEST.TALLER"
                                 TipoDocumento = My.Resources.Taller
