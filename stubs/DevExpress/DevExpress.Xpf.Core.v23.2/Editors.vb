@@ -3,6 +3,7 @@ Imports System.Collections
 Imports System.Collections.ObjectModel
 Imports System.Windows.Controls
 Imports System.Windows.Controls.Primitives
+Imports System.Windows.Data
 Imports System.Windows.Input
 Imports System.Windows.Markup
 Imports System.Windows.Media
@@ -193,11 +194,32 @@ Namespace DevExpress.Xpf.Editors
             RaiseEvent Validate(Me, e)
             Return e.IsValid
         End Function
+        ' The focus given to the editor (Focus()) goes on to the control its template draws.
+        Protected Overrides Sub OnGotKeyboardFocus(e As KeyboardFocusChangedEventArgs)
+            MyBase.OnGotKeyboardFocus(e)
+            If e.NewFocus Is Me AndAlso VisualTreeHelper.GetChildrenCount(Me) > 0 Then TryCast(VisualTreeHelper.GetChild(Me, 0), UIElement)?.Focus()
+        End Sub
     End Class
 
     Public Class TextEditBase
         Inherits BaseEdit
         Public Shared ReadOnly TextProperty As DependencyProperty = R("Text", GetType(String), GetType(TextEditBase), twoWay:=True, changed:=Sub(d, e) CType(d, TextEditBase).SyncFromText())
+        ' Drawn as a TextBox on Text (which follows EditValue).
+        Private Shared ReadOnly PlantillaTexto As ControlTemplate = Plantilla(GetType(TextEditBase), Parte(GetType(TextBox), "PART_Texto",
+            TextBox.TextProperty, Enlace("Text", True), TextBox.IsReadOnlyProperty, Enlace("IsReadOnly")))
+        Public Sub New()
+            Template = PlantillaTexto
+            IsTabStop = False
+        End Sub
+        Public Overrides Sub OnApplyTemplate()
+            MyBase.OnApplyTemplate()
+            Dim tb = TryCast(GetTemplateChild("PART_Texto"), TextBox)
+            If tb Is Nothing Then Return
+            tb.MaxLength = MaxLength
+            tb.TextWrapping = TextWrapping
+            tb.AcceptsReturn = AcceptsReturn
+            If Not IsTextEditable Then tb.IsReadOnly = True
+        End Sub
         Private sync As Boolean
         Public Property Text As String
             Get
@@ -271,6 +293,23 @@ Namespace DevExpress.Xpf.Editors
         Public Shared ReadOnly ItemsSourceProperty As DependencyProperty = R("ItemsSource", GetType(Object), GetType(LookUpEditBase))
         Public Shared ReadOnly SelectedItemProperty As DependencyProperty = R("SelectedItem", GetType(Object), GetType(LookUpEditBase), twoWay:=True)
         Public Shared ReadOnly SelectedIndexProperty As DependencyProperty = R("SelectedIndex", GetType(Integer), GetType(LookUpEditBase), -1, True)
+        ' Drawn as a ComboBox on ItemsSource (Items when it has none), its choice two-way on EditValue (set in OnApplyTemplate).
+        Private Shared ReadOnly PlantillaLista As ControlTemplate = Plantilla(GetType(LookUpEditBase), Parte(GetType(ComboBox), "PART_Lista",
+            ItemsControl.ItemsSourceProperty, Elementos(), UIElement.IsEnabledProperty, Enlace("IsReadOnly", conversor:=New Niega)))
+        Private lista As Selector
+        Public Sub New()
+            Template = PlantillaLista
+            AddHandler Items.CollectionChanged, Sub() If lista IsNot Nothing Then BindingOperations.GetMultiBindingExpression(lista, ItemsControl.ItemsSourceProperty)?.UpdateTarget()
+        End Sub
+        Public Overrides Sub OnApplyTemplate()
+            MyBase.OnApplyTemplate()
+            lista = TryCast(GetTemplateChild("PART_Lista"), Selector)
+            If lista Is Nothing Then Return
+            ' An ItemsControl takes DisplayMemberPath or ItemTemplate, never both.
+            If ItemTemplate IsNot Nothing Then lista.ItemTemplate = ItemTemplate Else lista.DisplayMemberPath = DisplayMember
+            lista.SelectedValuePath = ValueMember
+            lista.SetBinding(If(String.IsNullOrEmpty(ValueMember), Selector.SelectedItemProperty, Selector.SelectedValueProperty), Enlace("EditValue", True))
+        End Sub
         Public Property ItemsSource As Object
             Get
                 Return GetValue(ItemsSourceProperty)
@@ -326,6 +365,12 @@ Namespace DevExpress.Xpf.Editors
     Public Class DateEdit
         Inherits PopupBaseEdit
         Public Shared ReadOnly DateTimeProperty As DependencyProperty = R("DateTime", GetType(DateTime), GetType(DateEdit), twoWay:=True, changed:=Sub(d, e) CType(d, DateEdit).EditValue = e.NewValue)
+        ' Drawn as a DatePicker on EditValue.
+        Private Shared ReadOnly PlantillaFecha As ControlTemplate = Plantilla(GetType(DateEdit), Parte(GetType(DatePicker), "PART_Fecha",
+            DatePicker.SelectedDateProperty, Enlace("EditValue", True), UIElement.IsEnabledProperty, Enlace("IsReadOnly", conversor:=New Niega)))
+        Public Sub New()
+            Template = PlantillaFecha
+        End Sub
         Public Property DateTime As DateTime
             Get
                 Return If(TypeOf EditValue Is DateTime, CType(EditValue, DateTime), GetValue(DateTimeProperty))
@@ -359,6 +404,27 @@ Namespace DevExpress.Xpf.Editors
     Public Class PasswordBoxEdit
         Inherits TextEditBase
         Public Property SelectAllOnGotFocus As Boolean
+        ' Drawn as a PasswordBox; its Password can't be bound, so each change is copied to Text (and so EditValue).
+        Private Shared ReadOnly PlantillaClave As ControlTemplate = Plantilla(GetType(PasswordBoxEdit), Parte(GetType(PasswordBox), "PART_Clave"))
+        Private clave As PasswordBox
+        Public Sub New()
+            Template = PlantillaClave
+        End Sub
+        Public Overrides Sub OnApplyTemplate()
+            MyBase.OnApplyTemplate()
+            If clave IsNot Nothing Then RemoveHandler clave.PasswordChanged, AddressOf ClaveCambiada
+            clave = TryCast(GetTemplateChild("PART_Clave"), PasswordBox)
+            If clave Is Nothing Then Return
+            clave.Password = If(Text, "")
+            AddHandler clave.PasswordChanged, AddressOf ClaveCambiada
+        End Sub
+        Private Sub ClaveCambiada(sender As Object, e As RoutedEventArgs)
+            If Text <> clave.Password Then Text = clave.Password
+        End Sub
+        Protected Overrides Sub OnEditValueChanged(oldValue As Object, newValue As Object)
+            MyBase.OnEditValueChanged(oldValue, newValue)
+            If clave IsNot Nothing AndAlso clave.Password <> If(Text, "") Then clave.Password = If(Text, "")
+        End Sub
     End Class
 
     Public Class CheckEdit
@@ -366,6 +432,20 @@ Namespace DevExpress.Xpf.Editors
         Public Shared ReadOnly IsCheckedProperty As DependencyProperty = R("IsChecked", GetType(Boolean?), GetType(CheckEdit), False, True, Sub(d, e) CType(d, CheckEdit).EditValue = e.NewValue)
         Public Shared ReadOnly CheckedEvent As RoutedEvent = EventManager.RegisterRoutedEvent("Checked", RoutingStrategy.Bubble, GetType(RoutedEventHandler), GetType(CheckEdit))
         Public Shared ReadOnly UncheckedEvent As RoutedEvent = EventManager.RegisterRoutedEvent("Unchecked", RoutingStrategy.Bubble, GetType(RoutedEventHandler), GetType(CheckEdit))
+        ' Drawn as a CheckBox on IsChecked (which follows EditValue).
+        Private Shared ReadOnly PlantillaCasilla As ControlTemplate = Plantilla(GetType(CheckEdit), Parte(GetType(CheckBox), "PART_Casilla",
+            ToggleButton.IsCheckedProperty, Enlace("IsChecked", True), UIElement.IsEnabledProperty, Enlace("IsReadOnly", conversor:=New Niega)))
+        Public Sub New()
+            Template = PlantillaCasilla
+            IsTabStop = False
+        End Sub
+        Public Overrides Sub OnApplyTemplate()
+            MyBase.OnApplyTemplate()
+            Dim cb = TryCast(GetTemplateChild("PART_Casilla"), CheckBox)
+            If cb Is Nothing Then Return
+            cb.Content = Content
+            cb.IsThreeState = IsThreeState
+        End Sub
         Public Custom Event Checked As RoutedEventHandler
             AddHandler(value As RoutedEventHandler)
                 [AddHandler](CheckedEvent, value)
@@ -408,6 +488,12 @@ Namespace DevExpress.Xpf.Editors
 
     Public Class ListBoxEdit
         Inherits LookUpEditBase
+        ' Drawn as a ListBox, as LookUpEditBase draws its ComboBox.
+        Private Shared ReadOnly PlantillaListBox As ControlTemplate = Plantilla(GetType(ListBoxEdit), Parte(GetType(ListBox), "PART_Lista",
+            ItemsControl.ItemsSourceProperty, Elementos(), UIElement.IsEnabledProperty, Enlace("IsReadOnly", conversor:=New Niega)))
+        Public Sub New()
+            Template = PlantillaListBox
+        End Sub
     End Class
 
     Public Class ButtonInfoCollection
@@ -479,6 +565,58 @@ Namespace DevExpress.Xpf.Editors
                 SetValue(ForegroundProperty, value)
             End Set
         End Property
+    End Class
+
+    ' The plain visuals of the editors, built in code: each template is one WPF control (the part) bound to the
+    ' editor's own properties.
+    Friend Module Plantillas
+        Function Enlace(ruta As String, Optional dosVias As Boolean = False, Optional conversor As IValueConverter = Nothing) As Binding
+            Return New Binding(ruta) With {.RelativeSource = RelativeSource.TemplatedParent, .Mode = If(dosVias, BindingMode.TwoWay, BindingMode.OneWay),
+                .UpdateSourceTrigger = UpdateSourceTrigger.PropertyChanged, .Converter = conversor}
+        End Function
+        ' A part of the given type and name; pares: a property, then the binding it takes, and so on.
+        Function Parte(tipo As Type, nombre As String, ParamArray pares() As Object) As FrameworkElementFactory
+            Dim f As New FrameworkElementFactory(tipo, nombre)
+            For i = 0 To pares.Length - 2 Step 2
+                f.SetBinding(CType(pares(i), DependencyProperty), CType(pares(i + 1), BindingBase))
+            Next
+            Return f
+        End Function
+        Function Plantilla(destino As Type, raiz As FrameworkElementFactory) As ControlTemplate
+            Return New ControlTemplate(destino) With {.VisualTree = raiz}
+        End Function
+        ' A list's items: ItemsSource (a DataTable's list for a DataTable), else the editor's Items, a ComboBoxEditItem
+        ' giving its Content.
+        Function Elementos() As MultiBinding
+            Dim m As New MultiBinding With {.Converter = New ListaDe}
+            m.Bindings.Add(Enlace("ItemsSource"))
+            m.Bindings.Add(Enlace("Items"))
+            Return m
+        End Function
+    End Module
+
+    Friend Class ListaDe
+        Implements IMultiValueConverter
+        Public Function Convert(values() As Object, targetType As Type, parameter As Object, culture As Globalization.CultureInfo) As Object Implements IMultiValueConverter.Convert
+            Dim s = values(0)
+            If TypeOf s Is ComponentModel.IListSource Then Return CType(s, ComponentModel.IListSource).GetList()
+            If TypeOf s Is IEnumerable Then Return s
+            If TypeOf values(1) Is IEnumerable Then Return CType(values(1), IEnumerable).Cast(Of Object)().Select(Function(i) If(TypeOf i Is ComboBoxEditItem, CType(i, ComboBoxEditItem).Content, i)).ToList()
+            Return Nothing
+        End Function
+        Public Function ConvertBack(value As Object, targetTypes() As Type, parameter As Object, culture As Globalization.CultureInfo) As Object() Implements IMultiValueConverter.ConvertBack
+            Return Nothing
+        End Function
+    End Class
+
+    Friend Class Niega
+        Implements IValueConverter
+        Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As Globalization.CultureInfo) As Object Implements IValueConverter.Convert
+            Return Not Equals(value, True)
+        End Function
+        Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As Globalization.CultureInfo) As Object Implements IValueConverter.ConvertBack
+            Return Not Equals(value, True)
+        End Function
     End Class
 End Namespace
 

@@ -3,6 +3,8 @@ Imports System.Collections
 Imports System.Collections.ObjectModel
 Imports System.Collections.Specialized
 Imports System.Windows.Controls
+Imports System.Windows.Controls.Primitives
+Imports System.Windows.Data
 Imports System.Windows.Markup
 Imports System.Windows.Media
 Imports DevExpress.Xpf.Editors
@@ -422,6 +424,89 @@ Namespace DevExpress.Xpf.Grid
         Public Sub New()
             AddHandler Columns.CollectionChanged, AddressOf ColumnsChanged
             View = New TableView()
+            Template = Plantilla
+        End Sub
+        ' Drawn as a WPF DataGrid on ItemsSource, its selected row two-way on CurrentItem, read-only when the view doesn't
+        ' allow editing; one text column per visible column (PonColumnas).
+        Private Shared ReadOnly Plantilla As ControlTemplate = HazPlantilla()
+        Private Shared Function HazPlantilla() As ControlTemplate
+            Dim f As New FrameworkElementFactory(GetType(DataGrid), "PART_Tabla")
+            f.SetValue(DataGrid.AutoGenerateColumnsProperty, False)
+            f.SetValue(DataGrid.CanUserAddRowsProperty, False)
+            f.SetValue(DataGrid.CanUserDeleteRowsProperty, False)
+            f.SetBinding(ItemsControl.ItemsSourceProperty, New Binding("ItemsSource") With {.RelativeSource = RelativeSource.TemplatedParent})
+            f.SetBinding(Selector.SelectedItemProperty, New Binding("CurrentItem") With {.RelativeSource = RelativeSource.TemplatedParent, .Mode = BindingMode.TwoWay})
+            f.SetBinding(DataGrid.IsReadOnlyProperty, New Binding("View.AllowEditing") With {.RelativeSource = RelativeSource.TemplatedParent, .Converter = New Niega})
+            Return New ControlTemplate(GetType(GridControl)) With {.VisualTree = f}
+        End Function
+        Private tabla As DataGrid
+        Public Overrides Sub OnApplyTemplate()
+            MyBase.OnApplyTemplate()
+            If tabla IsNot Nothing Then
+                RemoveHandler tabla.SelectionChanged, AddressOf FilaElegida
+                RemoveHandler tabla.BeginningEdit, AddressOf EmpiezaEdicion
+            End If
+            tabla = TryCast(GetTemplateChild("PART_Tabla"), DataGrid)
+            If tabla Is Nothing Then Return
+            tabla.SelectionMode = If(SelectionMode = MultiSelectMode.None, DataGridSelectionMode.Single, DataGridSelectionMode.Extended)
+            AddHandler tabla.SelectionChanged, AddressOf FilaElegida
+            AddHandler tabla.BeginningEdit, AddressOf EmpiezaEdicion
+            PonColumnas()
+        End Sub
+        Private Sub PonColumnas()
+            If tabla Is Nothing Then Return
+            tabla.Columns.Clear()
+            For Each c In Columns.Where(Function(x) x.Visible).OrderBy(Function(x) If(x.VisibleIndex < 0, Integer.MaxValue, x.VisibleIndex))
+                tabla.Columns.Add(New DataGridTextColumn With {
+                    .Header = If(c.Header, c.FieldName),
+                    .Binding = If(String.IsNullOrEmpty(c.FieldName), Nothing, New Binding(c.FieldName) With {.ConverterCulture = Globalization.CultureInfo.CurrentCulture}),
+                    .SortMemberPath = c.FieldName,
+                    .IsReadOnly = c.ReadOnly OrElse Not c.AllowEditing.GetValueOrDefault(True),
+                    .Width = If(Double.IsNaN(c.Width) OrElse c.Width <= 0, DataGridLength.Auto, New DataGridLength(c.Width))})
+            Next
+        End Sub
+        ' The row picked in the table becomes the view's focused row (FocusedRowChanged) and, with multiple selection,
+        ' the selected rows.
+        Private Sub FilaElegida(sender As Object, e As SelectionChangedEventArgs)
+            If e.OriginalSource IsNot tabla Then Return
+            Dim fila = tabla.SelectedItem
+            If View IsNot Nothing AndAlso Not Equals(GetRow(View.FocusedRowHandle), fila) Then
+                Dim i = If(fila Is Nothing, -1, Rows().IndexOf(fila))
+                View.Enfoca(If(i < 0, InvalidRowHandle, i))
+            End If
+            If SelectionMode <> MultiSelectMode.None AndAlso SelectedItems IsNot Nothing Then
+                SelectedItems.Clear()
+                For Each o In tabla.SelectedItems
+                    SelectedItems.Add(o)
+                Next
+            End If
+        End Sub
+        ' A cell edits only a field the row can take (a read-only one would make the cell's binding throw).
+        Private Sub EmpiezaEdicion(sender As Object, e As DataGridBeginningEditEventArgs)
+            Dim ruta = e.Column.SortMemberPath
+            If String.IsNullOrEmpty(ruta) Then e.Cancel = True : Return
+            Dim o = e.Row.Item
+            Dim partes = ruta.Split("."c)
+            For i = 0 To partes.Length - 2
+                o = ComponentModel.TypeDescriptor.GetProperties(o)(partes(i))?.GetValue(o)
+                If o Is Nothing Then e.Cancel = True : Return
+            Next
+            Dim p = ComponentModel.TypeDescriptor.GetProperties(o)(partes.Last())
+            If p Is Nothing OrElse p.IsReadOnly Then e.Cancel = True
+        End Sub
+        ' A row added to, or taken from, a collection that tells no one (an entity's child collection) shows once the
+        ' table refreshes: when it becomes the current row, and on RefreshData.
+        Private Sub Refresca()
+            Dim v = If(tabla Is Nothing, Nothing, CType(tabla.Items, ComponentModel.IEditableCollectionView))
+            If v IsNot Nothing AndAlso Not v.IsAddingNew AndAlso Not v.IsEditingItem Then tabla.Items.Refresh()
+        End Sub
+        Protected Overrides Sub OnPropertyChanged(e As DependencyPropertyChangedEventArgs)
+            MyBase.OnPropertyChanged(e)
+            If e.Property Is CurrentItemProperty AndAlso tabla IsNot Nothing AndAlso e.NewValue IsNot Nothing AndAlso Not tabla.Items.Contains(e.NewValue) Then Refresca()
+        End Sub
+        Public Overrides Sub RefreshData()
+            MyBase.RefreshData()
+            Refresca()
         End Sub
         Private Sub Attach(oldView As GridViewBase, newView As GridViewBase)
             If oldView IsNot Nothing Then RemoveLogicalChild(oldView) : oldView.DataControl = Nothing
@@ -440,6 +525,7 @@ Namespace DevExpress.Xpf.Grid
                     AddLogicalChild(c)
                 Next
             End If
+            PonColumnas()
         End Sub
         Public Property View As GridViewBase
             Get
@@ -618,6 +704,12 @@ Namespace DevExpress.Xpf.Grid
         Protected Sub OnFocusedRowChanged(oldRow As Object, newRow As Object)
             RaiseEvent FocusedRowChanged(Me, New FocusedRowChangedEventArgs(oldRow, newRow))
         End Sub
+        ' The row the user picks in the grid's table becomes the focused row.
+        Friend Sub Enfoca(rowHandle As Integer)
+            Dim antes = DataControl?.GetRow(FocusedRowHandle)
+            SetCurrentValue(FocusedRowHandleProperty, rowHandle)
+            OnFocusedRowChanged(antes, DataControl?.GetRow(rowHandle))
+        End Sub
         Protected Function OnShowingEditor(e As ShowingEditorEventArgs) As Boolean
             RaiseEvent ShowingEditor(Me, e)
             Return Not e.Cancel
@@ -688,6 +780,18 @@ Namespace DevExpress.Xpf.Grid
         Inherits ContentControl
     End Class
 
+End Namespace
+
+Namespace DevExpress.Xpf.Grid
+    Friend Class Niega
+        Implements IValueConverter
+        Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As Globalization.CultureInfo) As Object Implements IValueConverter.Convert
+            Return Not Equals(value, True)
+        End Function
+        Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As Globalization.CultureInfo) As Object Implements IValueConverter.ConvertBack
+            Return Not Equals(value, True)
+        End Function
+    End Class
 End Namespace
 
 Namespace DevExpress.Xpf.Grid.LookUp

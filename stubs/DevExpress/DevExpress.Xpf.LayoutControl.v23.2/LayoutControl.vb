@@ -1,5 +1,6 @@
 ' Stand-in for DevExpress WPF layout control (DevExpress.Xpf.LayoutControl.v23.2): only the members GestionSeltefen uses. Groups stack their children; no DevExpress renderer.
 Imports System.Windows.Controls
+Imports System.Windows.Data
 Imports System.Windows.Markup
 
 <Assembly: XmlnsDefinition("http://schemas.devexpress.com/winfx/2008/xaml/layoutcontrol", "DevExpress.Xpf.LayoutControl")>
@@ -88,6 +89,33 @@ Namespace DevExpress.Xpf.LayoutControl
         Public Property ShowLabel As Boolean = True
         Public Property ElementSpace As Double
         Public Property IsRequired As Boolean
+        ' Drawn as the Label (left, or on top with LabelPosition Top; hidden without ShowLabel) beside the content,
+        ' inside Padding.
+        Private Shared ReadOnly Plantilla As ControlTemplate = HazPlantilla()
+        Private Shared Function HazPlantilla() As ControlTemplate
+            Dim panel As New FrameworkElementFactory(GetType(DockPanel))
+            panel.SetBinding(FrameworkElement.MarginProperty, New Binding("Padding") With {.RelativeSource = RelativeSource.TemplatedParent})
+            Dim etiqueta As New FrameworkElementFactory(GetType(ContentPresenter), "PART_Etiqueta")
+            etiqueta.SetBinding(ContentPresenter.ContentProperty, New Binding("Label") With {.RelativeSource = RelativeSource.TemplatedParent})
+            etiqueta.SetValue(FrameworkElement.VerticalAlignmentProperty, VerticalAlignment.Center)
+            etiqueta.SetValue(FrameworkElement.MarginProperty, New Thickness(0, 0, 6, 2))
+            Dim contenido As New FrameworkElementFactory(GetType(ContentPresenter))
+            contenido.SetBinding(ContentPresenter.ContentProperty, New Binding("Content") With {.RelativeSource = RelativeSource.TemplatedParent})
+            contenido.SetBinding(ContentPresenter.ContentTemplateProperty, New Binding("ContentTemplate") With {.RelativeSource = RelativeSource.TemplatedParent})
+            panel.AppendChild(etiqueta)
+            panel.AppendChild(contenido)
+            Return New ControlTemplate(GetType(LayoutItem)) With {.VisualTree = panel}
+        End Function
+        Public Sub New()
+            Template = Plantilla
+        End Sub
+        Public Overrides Sub OnApplyTemplate()
+            MyBase.OnApplyTemplate()
+            Dim etiqueta = TryCast(GetTemplateChild("PART_Etiqueta"), FrameworkElement)
+            If etiqueta Is Nothing Then Return
+            etiqueta.Visibility = If(ShowLabel, Visibility.Visible, Visibility.Collapsed)
+            DockPanel.SetDock(etiqueta, If(LabelPosition = LayoutItemLabelPosition.Top, Dock.Top, Dock.Left))
+        End Sub
     End Class
 
     Public Class LayoutItemLabel
