@@ -197,7 +197,9 @@ Namespace DevExpress.Xpf.Editors
         ' The focus given to the editor (Focus()) goes on to the control its template draws.
         Protected Overrides Sub OnGotKeyboardFocus(e As KeyboardFocusChangedEventArgs)
             MyBase.OnGotKeyboardFocus(e)
-            If e.NewFocus Is Me AndAlso VisualTreeHelper.GetChildrenCount(Me) > 0 Then TryCast(VisualTreeHelper.GetChild(Me, 0), UIElement)?.Focus()
+            If e.NewFocus IsNot Me Then Return
+            Dim parte = {"PART_Texto", "PART_Clave", "PART_Lista", "PART_Fecha", "PART_Casilla"}.Select(Function(n) TryCast(GetTemplateChild(n), UIElement)).FirstOrDefault(Function(x) x IsNot Nothing)
+            parte?.Focus()
         End Sub
     End Class
 
@@ -268,6 +270,69 @@ Namespace DevExpress.Xpf.Editors
     Public Class TextEdit
         Inherits TextEditBase
         Public ReadOnly Property Buttons As New ButtonInfoCollection
+        ' Drawn as TextEditBase's TextBox with the Buttons on its right (PART_Botones, filled in OnApplyTemplate).
+        Private Shared ReadOnly PlantillaBotones As ControlTemplate = HazPlantilla()
+        Private Shared Function HazPlantilla() As ControlTemplate
+            Dim panel As New FrameworkElementFactory(GetType(DockPanel))
+            Dim botones = Parte(GetType(StackPanel), "PART_Botones")
+            botones.SetValue(StackPanel.OrientationProperty, Orientation.Horizontal)
+            botones.SetValue(DockPanel.DockProperty, Dock.Right)
+            panel.AppendChild(botones)
+            panel.AppendChild(Parte(GetType(TextBox), "PART_Texto", TextBox.TextProperty, Enlace("Text", True), TextBox.IsReadOnlyProperty, Enlace("IsReadOnly")))
+            Return Plantilla(GetType(TextEdit), panel)
+        End Function
+        Private botones As Panel
+        Public Sub New()
+            Template = PlantillaBotones
+        End Sub
+        ' Each ButtonInfo is a Button showing its Content (else a sign for its GlyphKind) that runs its Command and
+        ' raises its Click.
+        Public Overrides Sub OnApplyTemplate()
+            MyBase.OnApplyTemplate()
+            If botones IsNot Nothing Then
+                For Each b As UIElement In botones.Children
+                    BindingOperations.ClearAllBindings(b)
+                Next
+                botones.Children.Clear()
+            End If
+            botones = TryCast(GetTemplateChild("PART_Botones"), Panel)
+            If botones Is Nothing Then Return
+            For Each bi In Buttons
+                Dim i = TryCast(bi, ButtonInfo)
+                Dim b = Boton(Signo(bi.GlyphKind), If(i Is Nothing, Nothing, New Action(AddressOf i.Pulsa)))
+                b.Margin = bi.Margin
+                b.SetBinding(FrameworkElement.ToolTipProperty, New Binding("ToolTip") With {.Source = bi})
+                If i IsNot Nothing Then
+                    b.SetBinding(ContentControl.ContentProperty, New Binding("Content") With {.Source = i, .TargetNullValue = Signo(bi.GlyphKind)})
+                    b.SetBinding(ButtonBase.CommandProperty, New Binding("Command") With {.Source = i})
+                End If
+            Next
+        End Sub
+        Friend Function Boton(contenido As Object, pulsado As Action) As Button
+            Dim b As New Button With {.Content = contenido, .MinWidth = 20, .Focusable = False}
+            If pulsado IsNot Nothing Then AddHandler b.Click, Sub() pulsado()
+            botones?.Children.Add(b)
+            Return b
+        End Function
+        Friend ReadOnly Property TieneBotones As Boolean
+            Get
+                Return botones IsNot Nothing
+            End Get
+        End Property
+        Private Shared Function Signo(g As GlyphKind) As String
+            Select Case g
+                Case GlyphKind.Cancel : Return "X"
+                Case GlyphKind.Plus : Return "+"
+                Case GlyphKind.Minus : Return "-"
+                Case GlyphKind.Search : Return "?"
+                Case GlyphKind.Info : Return "i"
+                Case GlyphKind.Up : Return "^"
+                Case GlyphKind.Down, GlyphKind.DropDown : Return "v"
+                Case GlyphKind.Left, GlyphKind.PrevPage : Return "<"
+                Case GlyphKind.Right, GlyphKind.NextPage : Return ">"
+                Case Else : Return "..."
+            End Select
+        End Function
     End Class
 
     <ContentProperty("Buttons")>
@@ -281,6 +346,11 @@ Namespace DevExpress.Xpf.Editors
         Public Property PopupContentTemplate As ControlTemplate
         Protected Sub RaiseDefaultButtonClick()
             RaiseEvent DefaultButtonClick(Me, New RoutedEventArgs())
+        End Sub
+        ' With AllowDefaultButton, a last button (...) raises DefaultButtonClick; a SpinEdit has none.
+        Public Overrides Sub OnApplyTemplate()
+            MyBase.OnApplyTemplate()
+            If TieneBotones AndAlso AllowDefaultButton AndAlso Not TypeOf Me Is SpinEdit Then Boton("...", AddressOf RaiseDefaultButtonClick)
         End Sub
     End Class
 
@@ -532,6 +602,9 @@ Namespace DevExpress.Xpf.Editors
         End Property
         Public Property Image As ImageSource
         Public Property IsTabStop As Boolean = True
+        Friend Sub Pulsa()
+            RaiseEvent Click(Me, New RoutedEventArgs())
+        End Sub
     End Class
 
     Public Class CommandButtonInfo

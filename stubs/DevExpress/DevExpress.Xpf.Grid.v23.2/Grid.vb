@@ -453,16 +453,30 @@ Namespace DevExpress.Xpf.Grid
             AddHandler tabla.BeginningEdit, AddressOf EmpiezaEdicion
             PonColumnas()
         End Sub
+        ' A check box column for CheckEditSettings, a combo box column on the settings' list for a lookup's settings,
+        ' else a text column, each on the column's FieldName.
         Private Sub PonColumnas()
             If tabla Is Nothing Then Return
             tabla.Columns.Clear()
             For Each c In Columns.Where(Function(x) x.Visible).OrderBy(Function(x) If(x.VisibleIndex < 0, Integer.MaxValue, x.VisibleIndex))
-                tabla.Columns.Add(New DataGridTextColumn With {
-                    .Header = If(c.Header, c.FieldName),
-                    .Binding = If(String.IsNullOrEmpty(c.FieldName), Nothing, New Binding(c.FieldName) With {.ConverterCulture = Globalization.CultureInfo.CurrentCulture}),
-                    .SortMemberPath = c.FieldName,
-                    .IsReadOnly = c.ReadOnly OrElse Not c.AllowEditing.GetValueOrDefault(True),
-                    .Width = If(Double.IsNaN(c.Width) OrElse c.Width <= 0, DataGridLength.Auto, New DataGridLength(c.Width))})
+                Dim enlace = If(String.IsNullOrEmpty(c.FieldName), Nothing, New Binding(c.FieldName) With {.ConverterCulture = Globalization.CultureInfo.CurrentCulture})
+                Dim lookup = TryCast(c.EditSettings, LookUpEditSettingsBase)
+                Dim col As DataGridColumn
+                If TypeOf c.EditSettings Is CheckEditSettings Then
+                    col = New DataGridCheckBoxColumn With {.Binding = enlace}
+                ElseIf lookup IsNot Nothing Then
+                    Dim cc As New DataGridComboBoxColumn With {.DisplayMemberPath = lookup.DisplayMember, .SelectedValuePath = lookup.ValueMember}
+                    If String.IsNullOrEmpty(lookup.ValueMember) Then cc.SelectedItemBinding = enlace Else cc.SelectedValueBinding = enlace
+                    BindingOperations.SetBinding(cc, DataGridComboBoxColumn.ItemsSourceProperty, New Binding("ItemsSource") With {.Source = lookup})
+                    col = cc
+                Else
+                    col = New DataGridTextColumn With {.Binding = enlace}
+                End If
+                col.Header = If(c.Header, c.FieldName)
+                col.SortMemberPath = c.FieldName
+                col.IsReadOnly = c.ReadOnly OrElse Not c.AllowEditing.GetValueOrDefault(True)
+                col.Width = If(Double.IsNaN(c.Width) OrElse c.Width <= 0, DataGridLength.Auto, New DataGridLength(c.Width))
+                tabla.Columns.Add(col)
             Next
         End Sub
         ' The row picked in the table becomes the view's focused row (FocusedRowChanged) and, with multiple selection,
