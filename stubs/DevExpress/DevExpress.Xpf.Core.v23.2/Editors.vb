@@ -662,8 +662,8 @@ Namespace DevExpress.Xpf.Editors
         ' giving its Content.
         Function Elementos() As MultiBinding
             Dim m As New MultiBinding With {.Converter = New ListaDe}
-            m.Bindings.Add(Enlace("ItemsSource"))
-            m.Bindings.Add(Enlace("Items"))
+            m.Bindings.Add(New Binding("ItemsSource") With {.RelativeSource = RelativeSource.TemplatedParent})
+            m.Bindings.Add(New Binding("Items") With {.RelativeSource = RelativeSource.TemplatedParent})
             Return m
         End Function
     End Module

@@ -427,7 +427,7 @@ Namespace DevExpress.Xpf.Grid
             Template = Plantilla
         End Sub
         ' Drawn as a WPF DataGrid on ItemsSource, its selected row two-way on CurrentItem, read-only when the view doesn't
-        ' allow editing; one text column per visible column (PonColumnas).
+        ' allow editing; one column per visible column (PonColumnas).
         Private Shared ReadOnly Plantilla As ControlTemplate = HazPlantilla()
         Private Shared Function HazPlantilla() As ControlTemplate
             Dim f As New FrameworkElementFactory(GetType(DataGrid), "PART_Tabla")
