@@ -194,6 +194,11 @@ Namespace DevExpress.Xpf.Editors
             RaiseEvent Validate(Me, e)
             Return e.IsValid
         End Function
+        ' The editor works in the program's culture, as Text shows EditValue: the bindings on it convert typed numbers and
+        ' dates in that culture (WPF would take en-US).
+        Public Sub New()
+            Language = XmlLanguage.GetLanguage(Globalization.CultureInfo.CurrentCulture.IetfLanguageTag)
+        End Sub
         ' The focus given to the editor (Focus()) goes on to the control its template draws.
         Protected Overrides Sub OnGotKeyboardFocus(e As KeyboardFocusChangedEventArgs)
             MyBase.OnGotKeyboardFocus(e)
