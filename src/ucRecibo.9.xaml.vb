@@ -12,43 +12,15 @@ Partial Public Class ucRecibo
     Private Sub RecalculaDatosEconomicos(RecalculaComision As Boolean)
         If ra Is Nothing Then Exit Sub
         Dim poliza As polizassg = bd.polizassg.First(Function(x) x.idPoliza = ra.idPoliza)
-        Dim prima As Double = If(ra.PrimaNeta, 0)
-        Dim sobrecomision As Double = If(ra.Sobrecomision, 0)
         Dim recargo As Double = If(ra.RecargoExterno, 0)
-        ra.TotalRecibo = Math.Round(prima + If(ra.BonificacionORecargo, 0) + If(ra.Consorcio, 0) + If(ra.Impuesto, 0) + recargo, 2, MidpointRounding.AwayFromZero)
+        ra.TotalRecibo = Math.Round(If(ra.PrimaNeta, 0) + If(ra.BonificacionORecargo, 0) + If(ra.Consorcio, 0) + If(ra.Impuesto, 0) + recargo, 2, MidpointRounding.AwayFromZero)
 
-        If RecalculaComision Then
-            Dim comisiones As List(Of comisionescompanias) = bd.comisionescompanias.Where(Function(x) x.idCompania = poliza.idCompania AndAlso (x.FechaInicioCampana Is Nothing OrElse x.FechaInicioCampana <= ra.FechaEfecto) AndAlso (x.FechaFinCampana Is Nothing OrElse x.FechaFinCampana >= ra.FechaEfecto)).ToList
-            Dim comcia As comisionescompanias = If(comisiones.FirstOrDefault(Function(x) x.idRamo.HasValue AndAlso x.idRamo = poliza.idRamo), comisiones.FirstOrDefault(Function(x) x.idRamo Is Nothing))
-            If comcia IsNot Nothing Then
-                Dim emision As List(Of Integer) = bd.enumeraciones.Where(Function(x) x.Codigo = "TRC.E" OrElse x.Codigo = "TRC.ES" OrElse x.Codigo = "TRC.EX").Select(Function(x) x.idEnumeracion).ToList
-                Dim porcentaje As Double = If(emision.Contains(ra.idTipo), comcia.PorcentajeComisionEmision, comcia.PorcentajeComisionCartera)
-                ra.TotalComision = Math.Round(prima * porcentaje / 100 + sobrecomision + recargo, 2, MidpointRounding.AwayFromZero)
-            End If
-        End If
-
-        ' The agent's rate, looked up as ucRecalculaComisionAgentes does: agent with company and line, with line only,
-        ' with company only, else the agent's general conditions; the limit is compared with the net premium.
-        Dim porcentajeAgente As Double = 0
-        If ra.idAgente.HasValue Then
-            Dim agente As agentes = bd.agentes.First(Function(x) x.idAgente = ra.idAgente.Value)
-            Dim ca As List(Of comisionesagentes) = bd.comisionesagentes.Where(Function(x) x.idAgente = agente.idAgente).ToList
-            Dim comagente As comisionesagentes = If(ca.FirstOrDefault(Function(x) x.idCompania.HasValue AndAlso x.idCompania = poliza.idCompania AndAlso x.idRamo.HasValue AndAlso x.idRamo = poliza.idRamo),
-                If(ca.FirstOrDefault(Function(x) x.idCompania Is Nothing AndAlso x.idRamo.HasValue AndAlso x.idRamo = poliza.idRamo),
-                   ca.FirstOrDefault(Function(x) x.idRamo Is Nothing AndAlso x.idCompania.HasValue AndAlso x.idCompania = poliza.idCompania)))
-            If comagente IsNot Nothing Then
-                porcentajeAgente = If(prima <= If(comagente.Limite, 0), comagente.ComisionMenorIgualLimiteEmision, comagente.ComisionMayorLimiteEmision)
-            Else
-                porcentajeAgente = If(prima <= If(agente.LimiteCondicionesGenerales, 0), agente.ComisionMenorIgualLimiteEmision, agente.ComisionMayorLimiteEmision)
-            End If
-        End If
-
-        Dim totalComision As Double = If(ra.TotalComision, 0)
-        ra.BaseComisionAgente = Math.Round(totalComision - sobrecomision - recargo, 2, MidpointRounding.AwayFromZero)
-        ra.PorcentajeComisionAgente = porcentajeAgente
-        ra.ComisionAgente = Math.Round(ra.BaseComisionAgente.Value * porcentajeAgente / 100, 2, MidpointRounding.AwayFromZero)
-        ra.SeltefenComisionTotal = Math.Round(totalComision - ra.ComisionAgente.Value, 2, MidpointRounding.AwayFromZero)
-        ra.LiquidoCia = Math.Round(ra.TotalRecibo.Value - totalComision, 2, MidpointRounding.AwayFromZero)
+        ' The commissions by the data layer's rule (the insurer's rates only with RecalculaComision), with the receipt's
+        ' agent; the agent's rate is looked up as ucRecalculaComisionAgentes does.
+        Dim agente As agentes = If(ra.idAgente.HasValue, bd.agentes.First(Function(x) x.idAgente = ra.idAgente.Value), Nothing)
+        Dim emision As List(Of Integer) = bd.enumeraciones.Where(Function(x) x.Codigo = "TRC.E" OrElse x.Codigo = "TRC.ES" OrElse x.Codigo = "TRC.EX").Select(Function(x) x.idEnumeracion).ToList
+        bdGestionSeltefen.recibos.CalculaComisiones(ra, poliza, agente, If(RecalculaComision, bd.comisionescompanias.Where(Function(x) x.idCompania = poliza.idCompania).ToList, Nothing),
+            If(agente Is Nothing, New List(Of comisionesagentes), bd.comisionesagentes.Where(Function(x) x.idAgente = agente.idAgente).ToList), emision)
     End Sub
 
 End Class

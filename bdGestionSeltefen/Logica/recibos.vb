@@ -225,7 +225,7 @@ Partial Public Class recibos
             rec.TotalRecibo = r.Total_Recibo
             rec.idUsuario = Utilidades.dsc?.idUsuario
             If rec.FechaBaja.HasValue Then rec.idCausaBaja = idCie
-            CalculaComisiones(rec, p, comisiones, comisionesAgentes, emision)
+            CalculaComisiones(rec, p, p.agentes, comisiones, comisionesAgentes, emision)
             If Not p.idDuracion.HasValue AndAlso rec.FechaVencimiento >= rec.FechaEfecto.AddYears(1) Then p.idDuracion = periodicidades.FirstOrDefault(Function(x) x.Codigo = "DUR.A")?.idEnumeracion
             bd.recibos.AddObject(rec)
         Next
@@ -248,7 +248,7 @@ Partial Public Class recibos
                 rec.Impuesto = r.Recibo.Impuesto
             End If
             rec.FechaModificacion = ahora
-            CalculaComisiones(rec, rec.polizassg, comisiones, comisionesAgentes, emision)
+            CalculaComisiones(rec, rec.polizassg, rec.polizassg.agentes, comisiones, comisionesAgentes, emision)
         Next
         bd.SaveChanges()
         Dim idCia = bd.enumeraciones.First(Function(x) x.Codigo = "TIPP.CIA").idEnumeracion
@@ -271,20 +271,23 @@ Partial Public Class recibos
         bd.SaveChanges()
     End Sub
 
-    ' The commissions of the receipt by the rule of ucRecibo.RecalculaDatosEconomicos, from the given rate lists: the
-    ' insurer's rate of the line before its company-wide one, within campaign dates (emission or portfolio rate by type;
-    ' without a rate the receipt's commission stays), and the agent's rate with company and line, with line, with company,
-    ' else the agent's general conditions, by the net premium against the limit.
-    Private Shared Sub CalculaComisiones(rec As recibos, p As polizassg, comisiones As List(Of comisionescompanias), comisionesAgentes As List(Of comisionesagentes), emision As List(Of Integer))
+    ' The commissions of the receipt (the receipt screen's RecalculaDatosEconomicos and the imports), from the given rate
+    ' lists: the insurer's rate of the line before its company-wide one, within campaign dates (emission or portfolio rate
+    ' by type; without a rate, or without the insurer's list, the receipt's commission stays), and the agent's rate with
+    ' company and line, with line, with company, else the agent's general conditions, by the net premium against the limit.
+    ' The over-commission and the external surcharge are the broker's alone: both count in its commission but not in the
+    ' agent's base.
+    Public Shared Sub CalculaComisiones(rec As recibos, p As polizassg, agente As agentes, comisiones As List(Of comisionescompanias), comisionesAgentes As List(Of comisionesagentes), emision As List(Of Integer))
         Dim prima As Double = If(rec.PrimaNeta, 0), sobrecomision As Double = If(rec.Sobrecomision, 0), recargo As Double = If(rec.RecargoExterno, 0)
-        Dim cc = comisiones.Where(Function(x) x.idCompania = p.idCompania AndAlso (x.FechaInicioCampana Is Nothing OrElse x.FechaInicioCampana <= rec.FechaEfecto) AndAlso (x.FechaFinCampana Is Nothing OrElse x.FechaFinCampana >= rec.FechaEfecto)).ToList()
-        Dim comcia = If(cc.FirstOrDefault(Function(x) x.idRamo.HasValue AndAlso x.idRamo = p.idRamo), cc.FirstOrDefault(Function(x) x.idRamo Is Nothing))
-        If comcia IsNot Nothing Then
-            Dim porcentaje = If(emision.Contains(rec.idTipo), comcia.PorcentajeComisionEmision, comcia.PorcentajeComisionCartera)
-            rec.TotalComision = Math.Round(prima * porcentaje / 100 + sobrecomision + recargo, 2, MidpointRounding.AwayFromZero)
+        If comisiones IsNot Nothing Then
+            Dim cc = comisiones.Where(Function(x) x.idCompania = p.idCompania AndAlso (x.FechaInicioCampana Is Nothing OrElse x.FechaInicioCampana <= rec.FechaEfecto) AndAlso (x.FechaFinCampana Is Nothing OrElse x.FechaFinCampana >= rec.FechaEfecto)).ToList()
+            Dim comcia = If(cc.FirstOrDefault(Function(x) x.idRamo.HasValue AndAlso x.idRamo = p.idRamo), cc.FirstOrDefault(Function(x) x.idRamo Is Nothing))
+            If comcia IsNot Nothing Then
+                Dim porcentaje = If(emision.Contains(rec.idTipo), comcia.PorcentajeComisionEmision, comcia.PorcentajeComisionCartera)
+                rec.TotalComision = Math.Round(prima * porcentaje / 100 + sobrecomision + recargo, 2, MidpointRounding.AwayFromZero)
+            End If
         End If
         Dim porcentajeAgente As Double = 0
-        Dim agente = p.agentes
         If agente IsNot Nothing Then
             Dim ca = comisionesAgentes.Where(Function(x) x.idAgente = agente.idAgente).ToList()
             Dim comagente = If(ca.FirstOrDefault(Function(x) x.idCompania.HasValue AndAlso x.idCompania = p.idCompania AndAlso x.idRamo.HasValue AndAlso x.idRamo = p.idRamo),
