@@ -69,11 +69,13 @@ Partial Public Class ProcesosYListados
                 ' First throws if the enumeration code is absent; the Catch below reports it.
                 Dim idTipoLiquidacion = BD.enumeraciones.First(Function(x) x.Codigo = "TIPLIQAG.LIQUIDACION").idEnumeracion
 
-                Dim LiquidacionesPeriodo = From x In BD.liquidacionesagenterecibos Where x.liquidacionesagentes.Fecha >= Inicio And x.liquidacionesagentes.Fecha <= Fin And x.liquidacionesagentes.idTipoLiquidacion = idTipoLiquidacion
+                ' MySQL's provider cannot run this grouping with its FirstOrDefault navigations (unknown column), so
+                ' the rows come with their receipt, agent and settlement and are grouped in memory.
+                Dim LiquidacionesPeriodo = From x In BD.liquidacionesagenterecibos.Include("recibos.agentes").Include("liquidacionesagentes") Where x.liquidacionesagentes.Fecha >= Inicio And x.liquidacionesagentes.Fecha <= Fin And x.liquidacionesagentes.idTipoLiquidacion = idTipoLiquidacion
 
                 ' Grouping uses agent and month only, so the same month from different years falls
                 ' in one group when the range spans years.
-                Dim Liquidadas = LiquidacionesPeriodo.GroupBy(Function(x) New With {Key x.recibos.idAgente, Key .Mes = x.liquidacionesagentes.Fecha.Month}).Select(Function(m) New ResumenLiquidadoAgente With {.CIF = m.FirstOrDefault.recibos.agentes.CIF, .Agente = m.FirstOrDefault.recibos.agentes.Nombre, .Mes = m.FirstOrDefault.liquidacionesagentes.Fecha.Month, .TotalComision = CDbl(m.Sum(Function(y) y.recibos.ComisionAgente))}).OrderBy(Function(X) X.Agente).ToList
+                Dim Liquidadas = LiquidacionesPeriodo.AsEnumerable.GroupBy(Function(x) New With {Key x.recibos.idAgente, Key .Mes = x.liquidacionesagentes.Fecha.Month}).Select(Function(m) New ResumenLiquidadoAgente With {.CIF = m.FirstOrDefault.recibos.agentes.CIF, .Agente = m.FirstOrDefault.recibos.agentes.Nombre, .Mes = m.FirstOrDefault.liquidacionesagentes.Fecha.Month, .TotalComision = CDbl(m.Sum(Function(y) y.recibos.ComisionAgente))}).OrderBy(Function(X) X.Agente).ToList
 
                 ' Unlike settlements, regularizations are not filtered by settlement type.
                 Dim RegularizacionesPeriodo = From x In BD.regularizacionespagosagentes Where x.liquidacionesagentes.Fecha >= Inicio And x.liquidacionesagentes.Fecha <= Fin
