@@ -102,7 +102,11 @@ Partial Public Class ProcesosYListados
             Dim ePendRecibo = gc.enumeraciones.First(Function(x) x.Codigo = "CABA.SUPL").idEnumeracion
 
             Dim rutaFicheroTmp = tsl5.Utilidades.ObtieneFicheroNoExistente(RutaTemporal, "PolizasUltRecBajSUPL", "xlsx")
-            Dim lBajas = gc.vf_polizasextendidas.ToList.GroupBy(Function(x) x.CiaNumeroPoliza).Where(Function(x) x.Key = gc.vf_polizasextendidas.First(Function(y) y.NumeroSuplemento = x.Max(Function(z) z.NumeroSuplemento)).CiaNumeroPoliza).Select(Function(x) x.OrderByDescending(Function(y) y.NumeroSuplemento).First).ToList
+            Dim lBajas = gc.vf_polizasextendidas.ToList.GroupBy(Function(x) x.CiaNumeroPoliza).Where(Function(x)
+                             ' The group's highest supplement is taken first: EF cannot put the group itself into its query.
+                             Dim maxSupl = x.Max(Function(z) z.NumeroSuplemento)
+                             Return x.Key = gc.vf_polizasextendidas.First(Function(y) y.NumeroSuplemento = maxSupl).CiaNumeroPoliza
+                         End Function).Select(Function(x) x.OrderByDescending(Function(y) y.NumeroSuplemento).First).ToList
 
             If lBajas.Count > 0 Then
                 Dim lstLBajas = lBajas.Select(Function(x) x.AListadoReducido).ToList

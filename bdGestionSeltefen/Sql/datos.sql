@@ -744,3 +744,6 @@ INSERT INTO plantillas (Codigo, Descripcion, idFichero, idGrupo, Plantilla, Tipo
 SELECT x.Codigo, f.Descripcion, f.idFichero, g.idEnumeracion, IF(x.Codigo = 'VENCRU', f.Fichero, NULL), 0
 FROM (SELECT 'LIQVIA' AS Codigo, 'GRUPLA.LIQVIA' AS Grupo UNION ALL SELECT 'VENCRU', 'GRUPLA.VENCRU') x
 JOIN ficheros f ON f.NombreFichero = CONCAT(x.Codigo, '.txt') LEFT JOIN enumeraciones g ON g.Codigo = x.Grupo;
+-- w3: the placeholder agent 3 gets a tax ID (a person's NIF, so it is no external collaborator), as the agent screen
+-- requires of every agent: the DGS return (J2) reads the first character of every active agent's tax ID.
+UPDATE agentes SET CIF = '00000000T' WHERE Codigo = '3' AND CIF IS NULL;
