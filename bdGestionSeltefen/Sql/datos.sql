@@ -639,8 +639,10 @@ INSERT INTO ramos (Codigo, Descripcion, CodigoYDescripcion, idFamilia, idFamilia
 SELECT '1', 'Automóviles', '1 - Automóviles', f.idEnumeracion, d.idEnumeracion FROM enumeraciones f, enumeraciones d WHERE f.Codigo = 'FAMRAM.AU' AND d.Codigo = 'FAMDGS.18';
 INSERT INTO ramos (Codigo, Descripcion, CodigoYDescripcion) VALUES ('9999', 'Ramo pendiente de asignar', '9999 - Ramo pendiente de asignar'),
   ('3-3', 'Pymes (configurar)', '3-3 - Pymes (configurar)'), ('3-3-1', 'Pymes 1 (configurar)', '3-3-1 - Pymes 1 (configurar)'), ('3-3-2', 'Pymes 2 (configurar)', '3-3-2 - Pymes 2 (configurar)');
-INSERT INTO agentes (Codigo, Nombre, ComisionMayorLimiteCartera, ComisionMayorLimiteEmision, ComisionMenorIgualLimiteCartera, ComisionMenorIgualLimiteEmision, SinAcreditacion)
-VALUES ('3', 'Agente pendiente de asignar', 0, 0, 0, 0, 0);
+-- Agent 3 has a tax ID, as the agent screen requires of every agent (J2 reads the first character of every active
+-- agent's): a person's NIF, so that it is no external collaborator.
+INSERT INTO agentes (Codigo, Nombre, CIF, ComisionMayorLimiteCartera, ComisionMayorLimiteEmision, ComisionMenorIgualLimiteCartera, ComisionMenorIgualLimiteEmision, SinAcreditacion)
+VALUES ('3', 'Agente pendiente de asignar', '00000000T', 0, 0, 0, 0, 0);
 -- The broker's own offices, agents 1 (Sevilla) and 2 (Antequera, the declarant), that the DGS returns (J1, J2) take by
 -- code as the own network; their tax ID and address are the owner's to enter.
 INSERT INTO agentes (Codigo, Nombre, ComisionMayorLimiteCartera, ComisionMayorLimiteEmision, ComisionMenorIgualLimiteCartera, ComisionMenorIgualLimiteEmision, SinAcreditacion)
@@ -744,6 +746,3 @@ INSERT INTO plantillas (Codigo, Descripcion, idFichero, idGrupo, Plantilla, Tipo
 SELECT x.Codigo, f.Descripcion, f.idFichero, g.idEnumeracion, IF(x.Codigo = 'VENCRU', f.Fichero, NULL), 0
 FROM (SELECT 'LIQVIA' AS Codigo, 'GRUPLA.LIQVIA' AS Grupo UNION ALL SELECT 'VENCRU', 'GRUPLA.VENCRU') x
 JOIN ficheros f ON f.NombreFichero = CONCAT(x.Codigo, '.txt') LEFT JOIN enumeraciones g ON g.Codigo = x.Grupo;
--- w3: the placeholder agent 3 gets a tax ID (a person's NIF, so it is no external collaborator), as the agent screen
--- requires of every agent: the DGS return (J2) reads the first character of every active agent's tax ID.
-UPDATE agentes SET CIF = '00000000T' WHERE Codigo = '3' AND CIF IS NULL;
