@@ -212,11 +212,11 @@ reintento:
                 ' The account number is the prefix followed by the company code, so code 015 gives
                 ' 4400015.
                 Dim cta4400 As String = "4400" & cia.First.CodigoCia
-                If Not CuentasCompanias.Any(Function(x) x.NumeroCuenta = cta4400) Then bdGestionSeltefen.cuentas.CreaCuenta(bd, eje.idEjercicio, cta4400, "RBOS A COBRAR " & cia.First.Compania, "")
+                If Not CuentasCompanias.Any(Function(x) x.NumeroCuenta = cta4400) Then CuentasCompanias.Add(bdGestionSeltefen.cuentas.CreaCuenta(bd, eje.idEjercicio, cta4400, "RBOS A COBRAR " & cia.First.Compania, ""))
                 Dim cta70501 As String = "7050" & cia.First.CodigoCia
-                If Not CuentasCompanias.Any(Function(x) x.NumeroCuenta = cta70501) Then bdGestionSeltefen.cuentas.CreaCuenta(bd, eje.idEjercicio, cta70501, "COMISIONES " & cia.First.Compania, "")
+                If Not CuentasCompanias.Any(Function(x) x.NumeroCuenta = cta70501) Then CuentasCompanias.Add(bdGestionSeltefen.cuentas.CreaCuenta(bd, eje.idEjercicio, cta70501, "COMISIONES " & cia.First.Compania, ""))
                 Dim cta41901 As String = "4190" & cia.First.CodigoCia
-                If Not CuentasCompanias.Any(Function(x) x.NumeroCuenta = cta41901) Then bdGestionSeltefen.cuentas.CreaCuenta(bd, eje.idEjercicio, cta41901, cia.First.Compania, "")
+                If Not CuentasCompanias.Any(Function(x) x.NumeroCuenta = cta41901) Then CuentasCompanias.Add(bdGestionSeltefen.cuentas.CreaCuenta(bd, eje.idEjercicio, cta41901, cia.First.Compania, ""))
             Next
 
             Dim ConceptosApunte As List(Of bd.conceptosapuntes) = bd.conceptosapuntes.ToList

@@ -19,7 +19,7 @@ Public Class ucDetallesAgrupacionesRecibosSEPA
             If Estado = Comun.EstadosAplicacion.Nuevo Then
                 Return "AgrupacionRecibo.Nuevo"
             Else
-                Return "AgrupacionRecibo." & DirectCast(DataContext, agrupacionrecibossepa).idagrupacionrecibossepa.ToString
+                Return "AgrupacionRecibo." & DirectCast(DataContext, detallesagrupacionrecibossepa).idAgrupacionRecibosSepa.ToString
             End If
         End Get
     End Property
@@ -81,9 +81,9 @@ Public Class ucDetallesAgrupacionesRecibosSEPA
     End Function
 
     Private Sub ucDetalleAgrupacion_DespuesGuardar(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, OpcionGuardado As Integer) Handles Me.DespuesGuardar
-        Dim ra As agrupacionrecibossepa = DirectCast(DataContext, agrupacionrecibossepa)
+        Dim ra As detallesagrupacionrecibossepa = DirectCast(DataContext, detallesagrupacionrecibossepa)
         ' Keeping the saved id makes a later EstableceDCPrincipal reload this grouping, unless
         ' FuerzaNuevo is set.
-        _idAgrupacionRecibosSEPA = ra.idagrupacionrecibossepa
+        _idAgrupacionRecibosSEPA = ra.idAgrupacionRecibosSepa
     End Sub
 End Class

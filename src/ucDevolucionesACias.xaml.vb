@@ -185,11 +185,11 @@ Partial Public Class ucDevolucionesACias
                 Dim ctasbd As List(Of cuentas) = (From x As cuentas In bd.cuentas Where x.idEjercicio = ejcActual.idEjercicio And (x.NumeroCuenta.StartsWith("4190") Or x.NumeroCuenta.StartsWith("7050") Or x.NumeroCuenta.StartsWith("4400"))).ToList
                 For Each registroscia In listcompanias
                     Dim numfic As String = "4400" & registroscia.First.CodigoCia
-                    If Not ctasbd.Any(Function(x) x.NumeroCuenta = numfic) Then cuentas.CreaCuenta(bd, ejcActual.idEjercicio, numfic, "RBOS A COBRAR " & registroscia.First.Compania, "")
+                    If Not ctasbd.Any(Function(x) x.NumeroCuenta = numfic) Then ctasbd.Add(cuentas.CreaCuenta(bd, ejcActual.idEjercicio, numfic, "RBOS A COBRAR " & registroscia.First.Compania, ""))
                     numfic = "7050" & registroscia.First.CodigoCia
-                    If Not ctasbd.Any(Function(x) x.NumeroCuenta = numfic) Then cuentas.CreaCuenta(bd, ejcActual.idEjercicio, numfic, "COMISIONES " & registroscia.First.Compania, "")
+                    If Not ctasbd.Any(Function(x) x.NumeroCuenta = numfic) Then ctasbd.Add(cuentas.CreaCuenta(bd, ejcActual.idEjercicio, numfic, "COMISIONES " & registroscia.First.Compania, ""))
                     numfic = "4190" & registroscia.First.CodigoCia
-                    If Not ctasbd.Any(Function(x) x.NumeroCuenta = numfic) Then cuentas.CreaCuenta(bd, ejcActual.idEjercicio, numfic, registroscia.First.Compania, "")
+                    If Not ctasbd.Any(Function(x) x.NumeroCuenta = numfic) Then ctasbd.Add(cuentas.CreaCuenta(bd, ejcActual.idEjercicio, numfic, registroscia.First.Compania, ""))
                 Next
 
                 Dim lconceptos As List(Of conceptosapuntes) = bd.conceptosapuntes.ToList
