@@ -200,7 +200,7 @@ Public Class ucSiniestrosEiac
 #Region "Búsquedas"
 
     Private _CamposBusquedaNumericos As String() = New String() {"idSiniestro"}
-    Private _CamposBusquedaAlfabeticos As String() = New String() {"NumeroPoliza", "Descripción Siniestro"}
+    Private _CamposBusquedaAlfabeticos As String() = New String() {"NumeroPoliza", "descripcionActividad"}
 
 
 #End Region
