@@ -744,3 +744,6 @@ INSERT INTO plantillas (Codigo, Descripcion, idFichero, idGrupo, Plantilla, Tipo
 SELECT x.Codigo, f.Descripcion, f.idFichero, g.idEnumeracion, IF(x.Codigo = 'VENCRU', f.Fichero, NULL), 0
 FROM (SELECT 'LIQVIA' AS Codigo, 'GRUPLA.LIQVIA' AS Grupo UNION ALL SELECT 'VENCRU', 'GRUPLA.VENCRU') x
 JOIN ficheros f ON f.NombreFichero = CONCAT(x.Codigo, '.txt') LEFT JOIN enumeraciones g ON g.Codigo = x.Grupo;
+
+-- w2: the VAT rates the supplier invoice (I11, ucFacturaRecibida) offers read as numbers (ValorNumerico1), 21 % first.
+UPDATE enumeraciones SET ValorNumerico1 = CAST(SUBSTRING(Codigo, 6) AS DECIMAL(5,2)), ValorNumerico2 = Orden WHERE Codigo LIKE 'PIVA.%';
