@@ -24,8 +24,11 @@ Namespace tsWPF
         End Class
         Public ReadOnly Property Contenido As ContenidoGrid
 
+        ' The screens' grids show the fields of their rows that no column names (AutoGenerateColumns AddNew) unless
+        ' their XAML says otherwise.
         Public Sub New()
             Contenido = New ContenidoGrid(Me)
+            AutoGenerateColumns = DevExpress.Xpf.Grid.AutoGenerateColumnsMode.AddNew
         End Sub
 
         Public Shared ReadOnly MainViewProperty As DependencyProperty = DependencyProperty.Register("MainView", GetType(Object), GetType(tsGridControl))

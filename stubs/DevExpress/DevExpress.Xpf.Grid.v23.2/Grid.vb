@@ -478,7 +478,30 @@ Namespace DevExpress.Xpf.Grid
                 col.Width = If(Double.IsNaN(c.Width) OrElse c.Width <= 0, DataGridLength.Auto, New DataGridLength(c.Width))
                 tabla.Columns.Add(col)
             Next
+            ' With AutoGenerateColumns, the rows' simple fields that no column names get a column each (a check box for a
+            ' Boolean), as they come.
+            If AutoGenerateColumns = AutoGenerateColumnsMode.None Then Return
+            Dim nombradas = Columns.Select(Function(x) x.FieldName).ToList()
+            For Each p As ComponentModel.PropertyDescriptor In CamposFila(ItemsSource)
+                Dim t = If(Nullable.GetUnderlyingType(p.PropertyType), p.PropertyType)
+                If nombradas.Contains(p.Name) OrElse Not (t.IsPrimitive OrElse t.IsEnum OrElse t Is GetType(String) OrElse t Is GetType(Decimal) OrElse t Is GetType(Date)) Then Continue For
+                Dim enlace As New Binding(p.Name) With {.ConverterCulture = Globalization.CultureInfo.CurrentCulture}
+                Dim col As DataGridBoundColumn = If(t Is GetType(Boolean), New DataGridCheckBoxColumn, CType(New DataGridTextColumn, DataGridBoundColumn))
+                col.Binding = enlace
+                col.Header = p.Name
+                col.SortMemberPath = p.Name
+                col.IsReadOnly = p.IsReadOnly
+                tabla.Columns.Add(col)
+            Next
         End Sub
+        ' The fields of the rows: of the first row (a DataRowView gives its table's columns), else of the list's item type.
+        Private Shared Function CamposFila(fuente As Object) As ComponentModel.PropertyDescriptorCollection
+            Dim primero = TryCast(fuente, IEnumerable)?.Cast(Of Object)().FirstOrDefault()
+            If primero IsNot Nothing Then Return ComponentModel.TypeDescriptor.GetProperties(primero)
+            Dim lista = fuente?.GetType().GetInterfaces().FirstOrDefault(Function(i) i.IsGenericType AndAlso i.GetGenericTypeDefinition() Is GetType(IEnumerable(Of )))
+            If lista Is Nothing Then Return ComponentModel.PropertyDescriptorCollection.Empty
+            Return ComponentModel.TypeDescriptor.GetProperties(lista.GetGenericArguments(0))
+        End Function
         ' The row picked in the table becomes the view's focused row (FocusedRowChanged) and, with multiple selection,
         ' the selected rows.
         Private Sub FilaElegida(sender As Object, e As SelectionChangedEventArgs)
@@ -517,6 +540,7 @@ Namespace DevExpress.Xpf.Grid
         Protected Overrides Sub OnPropertyChanged(e As DependencyPropertyChangedEventArgs)
             MyBase.OnPropertyChanged(e)
             If e.Property Is CurrentItemProperty AndAlso tabla IsNot Nothing AndAlso e.NewValue IsNot Nothing AndAlso Not tabla.Items.Contains(e.NewValue) Then Refresca()
+            If e.Property Is ItemsSourceProperty AndAlso AutoGenerateColumns <> AutoGenerateColumnsMode.None Then PonColumnas()
         End Sub
         Public Overrides Sub RefreshData()
             MyBase.RefreshData()
