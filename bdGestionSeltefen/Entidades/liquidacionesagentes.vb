@@ -5,7 +5,7 @@ Partial Public Class liquidacionesagentes
     Public Property CIF As String
     Public Property Fecha As Date
     Public Property FechaFactura As Date?
-    Public Property idAgente As Integer
+    Public Property idAgente As Integer?
     Public Property idAsiento As Integer?
     Public Property IdCorreo As Integer?
     Public Property idSerieFactura As Integer?

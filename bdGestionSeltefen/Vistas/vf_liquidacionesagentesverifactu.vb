@@ -1,7 +1,7 @@
 ' View vf_liquidacionesagentesverifactu: agent settlements (invoices) with the state of their latest Verifactu record.
 Partial Public Class vf_liquidacionesagentesverifactu
     <Key> Public Property idLiquidacionAgente As Integer
-    Public Property idAgente As Integer
+    Public Property idAgente As Integer?
     Public Property idFactura As Integer?
     Public Property idTipoLiquidacion As Integer
     Public Property AgenteCodigo As String
