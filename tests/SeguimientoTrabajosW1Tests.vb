@@ -28,4 +28,21 @@ Public Class SeguimientoTrabajosW1Tests
             Assert.Null(bd.vf_liquidacionesagentesverifactu.First(Function(x) x.idLiquidacionAgente = liq.idLiquidacionAgente).idAgente)
         End Using
     End Sub
+
+    ' H1 (ucPolizaAgrario): the Gestiones tab lists the policy's gestionespolizasagrario; a row added there is kept.
+    <Fact>
+    Public Sub H1_las_gestiones_de_la_poliza_agraria_se_guardan_con_ella()
+        Dim id As Integer
+        Using bd = gestionseltefenEntities.NuevoContexto()
+            Dim p As New polizasagrario With {.poliza = "H" & sufijo, .agentes = New agentes With {.Codigo = "H" & sufijo},
+                .companias = New companias With {.Codigo = sufijo, .Nombre = "Cía", .FechaAlta = Today}}
+            p.gestionespolizasagrario.Add(New gestionespolizasagrario With {.Fecha = Today})
+            bd.polizasagrario.AddObject(p)
+            bd.SaveChanges()
+            id = p.idPolizaAgrario
+        End Using
+        Using bd = gestionseltefenEntities.NuevoContexto()
+            Assert.Equal(1, bd.polizasagrario.First(Function(x) x.idPolizaAgrario = id).gestionespolizasagrario.Count)
+        End Using
+    End Sub
 End Class

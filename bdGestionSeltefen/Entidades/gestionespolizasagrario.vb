@@ -3,4 +3,6 @@ Partial Public Class gestionespolizasagrario
     Public Property idUsuario As Integer?
     Public Property Fecha As Date?
     Public Property idTipoGestion As Integer?
+    Public Property idPolizaAgrario As Integer?
+    <ForeignKey("idPolizaAgrario")> Public Overridable Property polizasagrario As polizasagrario
 End Class

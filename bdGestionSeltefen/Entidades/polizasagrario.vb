@@ -35,4 +35,5 @@ Partial Public Class polizasagrario
     <InverseProperty("polizasagrario")> Public Overridable Property historicocomisiones As ICollection(Of historicocomisiones) = New HashSet(Of historicocomisiones)
     Public Overridable Property modificacionespolizasagrario As ICollection(Of modificacionespolizasagrario) = New HashSet(Of modificacionespolizasagrario)
     Public Overridable Property regularizacion As ICollection(Of regularizacion) = New HashSet(Of regularizacion)
+    <InverseProperty("polizasagrario")> Public Overridable Property gestionespolizasagrario As ICollection(Of gestionespolizasagrario) = New HashSet(Of gestionespolizasagrario)
 End Class
