@@ -347,13 +347,13 @@ Public Class ucRecibos
 								linea &= r.FechaVencimiento.ToString("yyyyMMdd")
 								' Amounts are written in cents, rounded half away from zero and
 								' right-aligned in 12 characters, so 123.455 becomes "
-								' 12346". Each value must be present, since .Value is read.
-								linea &= Math.Round((r.PrimaNeta.Value + r.BonificacionORecargo.Value) * 100, 0, MidpointRounding.AwayFromZero).ToString.PadLeft(12, " ")
+								' 12346". A missing surcharge or commission counts 0; the rest must be present.
+								linea &= Math.Round((r.PrimaNeta.Value + r.BonificacionORecargo.GetValueOrDefault) * 100, 0, MidpointRounding.AwayFromZero).ToString.PadLeft(12, " ")
 								linea &= Math.Round((r.Consorcio.Value) * 100, 0, MidpointRounding.AwayFromZero).ToString.PadLeft(12, " ")
 								linea &= Math.Round((r.Impuesto.Value) * 100, 0, MidpointRounding.AwayFromZero).ToString.PadLeft(12, " ")
 								linea &= Math.Round((r.TotalRecibo.Value) * 100, 0, MidpointRounding.AwayFromZero).ToString.PadLeft(12, " ")
-								linea &= Math.Round((r.TotalRecibo.Value - r.TotalComision.Value) * 100, 0, MidpointRounding.AwayFromZero).ToString.PadLeft(12, " ")
-								linea &= Math.Round((r.ComisionAgente.Value) * 100, 0, MidpointRounding.AwayFromZero).ToString.PadLeft(12, " ")
+								linea &= Math.Round((r.TotalRecibo.Value - r.TotalComision.GetValueOrDefault) * 100, 0, MidpointRounding.AwayFromZero).ToString.PadLeft(12, " ")
+								linea &= Math.Round((r.ComisionAgente.GetValueOrDefault) * 100, 0, MidpointRounding.AwayFromZero).ToString.PadLeft(12, " ")
 								tw.WriteLine(linea)
 							Next
 							tw.Close()
