@@ -304,6 +304,16 @@ Public Class ucDocumentosPolizasBaja
         Cancelar = True
     End Sub
 
+    ' C10: marks the current document's file for deletion on Guardar (AntesGuardar above deletes it).
+    Private Sub QuitarDocumento(sender As Object, e As RoutedEventArgs)
+        Dim d = TryCast(gcDocumentos.CurrentItem, vf_documentospolizassgextendidas)
+        If d Is Nothing OrElse d.idFichero Is Nothing Then Exit Sub
+        d.Fichero_TMP = Nothing
+        d.NombreFichero = Nothing
+        d.FicheroModificado_TMP = True
+        gcDocumentos.RefreshData()
+    End Sub
+
     Private Sub VerDocumento(sender As Object, e As RoutedEventArgs)
         Try
             If gcDocumentos.CurrentItem IsNot Nothing Then
