@@ -324,7 +324,7 @@ Namespace DevExpress.Xpf.Editors
                 Return botones IsNot Nothing
             End Get
         End Property
-        Private Shared Function Signo(g As GlyphKind) As String
+        Friend Shared Function Signo(g As GlyphKind) As String
             Select Case g
                 Case GlyphKind.Cancel : Return "X"
                 Case GlyphKind.Plus : Return "+"

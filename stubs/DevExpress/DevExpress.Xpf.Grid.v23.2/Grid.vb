@@ -458,6 +458,7 @@ Namespace DevExpress.Xpf.Grid
         Private Sub PonColumnas()
             If tabla Is Nothing Then Return
             tabla.Columns.Clear()
+            botonesColumnas.Clear()
             For Each c In Columns.Where(Function(x) x.Visible).OrderBy(Function(x) If(x.VisibleIndex < 0, Integer.MaxValue, x.VisibleIndex))
                 Dim enlace = If(String.IsNullOrEmpty(c.FieldName), Nothing, New Binding(c.FieldName) With {.ConverterCulture = Globalization.CultureInfo.CurrentCulture})
                 Dim lookup = TryCast(c.EditSettings, LookUpEditSettingsBase)
@@ -469,6 +470,8 @@ Namespace DevExpress.Xpf.Grid
                     If String.IsNullOrEmpty(lookup.ValueMember) Then cc.SelectedItemBinding = enlace Else cc.SelectedValueBinding = enlace
                     BindingOperations.SetBinding(cc, DataGridComboBoxColumn.ItemsSourceProperty, New Binding("ItemsSource") With {.Source = lookup})
                     col = cc
+                ElseIf TypeOf c.EditSettings Is ButtonEditSettings AndAlso CType(c.EditSettings, ButtonEditSettings).Buttons.Count > 0 Then
+                    col = ColumnaBotones(c.FieldName, CType(c.EditSettings, ButtonEditSettings))
                 Else
                     col = New DataGridTextColumn With {.Binding = enlace}
                 End If
@@ -493,6 +496,46 @@ Namespace DevExpress.Xpf.Grid
                 col.IsReadOnly = p.IsReadOnly
                 tabla.Columns.Add(col)
             Next
+        End Sub
+        ' A column whose settings have buttons: the field's text with the buttons on its right, each as a text editor draws
+        ' it; a click makes its row the focused one, then raises the button's Click and runs its Command.
+        Private Function ColumnaBotones(campo As String, ajustes As ButtonEditSettings) As DataGridColumn
+            Dim panel As New FrameworkElementFactory(GetType(DockPanel))
+            Dim botones As New FrameworkElementFactory(GetType(StackPanel))
+            botones.SetValue(StackPanel.OrientationProperty, Orientation.Horizontal)
+            botones.SetValue(DockPanel.DockProperty, Dock.Right)
+            Dim lista = ajustes.Buttons.OfType(Of ButtonInfo)().ToList()
+            For i = 0 To lista.Count - 1
+                Dim b As New FrameworkElementFactory(GetType(Button))
+                b.SetValue(ContentControl.ContentProperty, If(TryCast(lista(i).Content, String), TextEdit.Signo(lista(i).GlyphKind)))
+                b.SetValue(FrameworkElement.MinWidthProperty, 20.0)
+                b.SetValue(FrameworkElement.TagProperty, i)
+                b.AddHandler(ButtonBase.ClickEvent, New RoutedEventHandler(AddressOf BotonCelda))
+                botones.AppendChild(b)
+            Next
+            panel.AppendChild(botones)
+            If Not String.IsNullOrEmpty(campo) Then
+                Dim texto As New FrameworkElementFactory(GetType(TextBlock))
+                texto.SetBinding(TextBlock.TextProperty, New Binding(campo) With {.Mode = BindingMode.OneWay})
+                panel.AppendChild(texto)
+            End If
+            Dim col As New DataGridTemplateColumn With {.CellTemplate = New DataTemplate With {.VisualTree = panel}}
+            botonesColumnas(col) = lista
+            Return col
+        End Function
+        Private ReadOnly botonesColumnas As New Dictionary(Of DataGridColumn, List(Of ButtonInfo))
+        Private Sub BotonCelda(sender As Object, e As RoutedEventArgs)
+            Dim b = CType(sender, Button)
+            Dim celda As DependencyObject = b
+            Do While celda IsNot Nothing AndAlso Not TypeOf celda Is DataGridCell
+                celda = VisualTreeHelper.GetParent(celda)
+            Loop
+            Dim lista As List(Of ButtonInfo) = Nothing
+            If celda Is Nothing OrElse Not botonesColumnas.TryGetValue(CType(celda, DataGridCell).Column, lista) Then Return
+            Dim bi = lista(CInt(b.Tag))
+            If tabla IsNot Nothing Then tabla.SelectedItem = b.DataContext
+            bi.Pulsa()
+            If bi.Command IsNot Nothing AndAlso bi.Command.CanExecute(Nothing) Then bi.Command.Execute(Nothing)
         End Sub
         ' The fields of the rows: of the first row (a DataRowView gives its table's columns), else of the list's item type.
         Private Shared Function CamposFila(fuente As Object) As ComponentModel.PropertyDescriptorCollection
