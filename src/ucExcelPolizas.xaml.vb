@@ -220,10 +220,11 @@ Public Class ucExcelPolizas
                                 ' leaving the cells as they were.
                                 workbook.Worksheets(nHoja).Rows(fila.ToString).Font.Color = System.Drawing.Color.Red
                             End If
-                            fila = fila + 1
                         Catch ex As Exception
                             errores = errores + 1
                         End Try
+                        ' A row that fails is counted and passed over like the others.
+                        fila = fila + 1
 
                     Loop Until workbook.Worksheets(nHoja).Cells(letraColumnaPoliza & fila.ToString).Value.ToString = ""
 
