@@ -1,6 +1,7 @@
 ' Stand-in for the XmlnsDefinition mappings of the DevExpress WPF assemblies folded into DevExpress.Xpf.Core.v23.2.
 Imports System.Windows.Markup
-' The grid draws an editor's buttons in its cells as the text editors draw them (TextEdit.Signo, ButtonInfo.Pulsa).
+' The grid draws an editor's buttons in its cells as the text editors draw them (TextEdit.Signo, ButtonInfo.Pulsa) and
+' reads its view's AllowEditing through the editors' Niega.
 <Assembly: Runtime.CompilerServices.InternalsVisibleTo("DevExpress.Xpf.Grid.v23.2")>
 <Assembly: XmlnsDefinition("http://schemas.devexpress.com/winfx/2008/xaml/core", "DevExpress.Xpf.Core")>
 <Assembly: XmlnsDefinition("http://schemas.devexpress.com/winfx/2008/xaml/core", "DevExpress.Xpf.Editors")>

@@ -863,18 +863,6 @@ Namespace DevExpress.Xpf.Grid
 
 End Namespace
 
-Namespace DevExpress.Xpf.Grid
-    Friend Class Niega
-        Implements IValueConverter
-        Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As Globalization.CultureInfo) As Object Implements IValueConverter.Convert
-            Return Not Equals(value, True)
-        End Function
-        Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As Globalization.CultureInfo) As Object Implements IValueConverter.ConvertBack
-            Return Not Equals(value, True)
-        End Function
-    End Class
-End Namespace
-
 Namespace DevExpress.Xpf.Grid.LookUp
     Public Class LookUpEdit
         Inherits LookUpEditBase
