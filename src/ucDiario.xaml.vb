@@ -452,7 +452,7 @@ Public Class ucDiario
 	Friend Shared Sub VerDocumentoApunte(bd As gestionseltefenEntities, ap As apuntes)
 		' Nothing happens without both a document number and a type. Only receipts can be
 		' opened.
-		If NothingAVacio(ap.NumeroDocumento) <> "" AndAlso ap.TipoDocumento.HasValue Then
+		If NothingAVacio(ap.NumeroDocumento) <> "" AndAlso ap.TipoDocumento <> 0 Then
 			If ap.TipoDocumento = tipoDocumentoApunte.Recibo Then
 				Dim r = bd.recibos.FirstOrDefault(Function(x) x.CodigoRecibo = ap.NumeroDocumento)
 				If r IsNot Nothing Then
@@ -497,7 +497,7 @@ Public Class ucDiario
 								ap.Haber = apm.Haber
 								ap.idConcepto = apm.idConcepto
 								ap.NumeroDocumento = apm.NumeroDocumento
-								ap.TipoDocumento = apm.TipoDocumento
+								ap.TipoDocumento = If(apm.TipoDocumento, 0)
 							Else
 								DXMessageBox.Show("Cuenta " & apm.NumeroCuenta & " no existente.", "Atención")
 							End If
@@ -559,7 +559,7 @@ Public Class ucDiario
 						tvApuntes.AddNewRow(False)
 					End If
 					Dim ac As apuntes = gcApuntes.CurrentItem
-					Dim ap As apuntes = ra.apuntes.LastOrDefault(Function(x) x.TipoDocumento.HasValue)
+					Dim ap As apuntes = ra.apuntes.LastOrDefault(Function(x) x.TipoDocumento <> 0)
 					If ap IsNot Nothing Then
 						ac.TipoDocumento = ap.TipoDocumento
 					End If

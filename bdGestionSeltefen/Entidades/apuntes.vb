@@ -21,7 +21,7 @@ Partial Public Class apuntes
             _Saldo = value
         End Set
     End Property
-    Public Property TipoDocumento As Integer?
+    Public Property TipoDocumento As Integer
     <ForeignKey("idAsiento")> Public Overridable Property asientos As asientos
     <ForeignKey("idCuenta")> Public Overridable Property cuentas As cuentas
     <ForeignKey("idConciliacion")> Public Overridable Property conciliacionesbancarias As conciliacionesbancarias

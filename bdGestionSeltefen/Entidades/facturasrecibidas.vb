@@ -7,7 +7,7 @@ Partial Public Class facturasrecibidas
     Public Property CuotaIVA2 As Decimal?
     Public Property CuotaIVA3 As Decimal?
     Public Property FechaFactura As Date
-    Public Property FechaPago As Date
+    Public Property FechaPago As Date?
     Public Property FechaRegistro As Date
     <NotMapped> Public Property FicheroAdjuntoTMP As String
     Public Property idProveedor As Integer

@@ -4,10 +4,10 @@ Partial Public Class liquidacionesviajes
     Public Property FechaIntroduccion As Date
     Public Property FechaLlegada As Date
     Public Property FechaSalida As Date
-    Public Property GastosKilometros As String
+    Public Property GastosKilometros As Decimal
     Public Property idUsuario As Integer
     Public Property ImporteDieta As Decimal
-    Public Property OtrosGastos As String
+    Public Property OtrosGastos As Decimal
     Public Property TotalJustificado As Decimal
     Public Overridable Property destinos As ICollection(Of destinos) = New HashSet(Of destinos)
 End Class

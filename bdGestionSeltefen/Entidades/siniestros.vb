@@ -18,7 +18,7 @@ Partial Public Class siniestros
     Public Property FechaAlta As Date
     Public Property FechaCierre As Date?
     Public Property FechaModificacion As Date
-    Public Property FechaProximoRecordatorio As Date
+    Public Property FechaProximoRecordatorio As Date?
     Public Property idCulpa As Integer?
     Public Property idEntidadContrario As Integer?
     Public Property idEntidadTaller As Integer?

@@ -1,7 +1,8 @@
 Partial Public Class polizasagrario
     ' H2: CASER's agrarian policy file (RegistrosFicheros.CamposPolizaCaser). Each record adds the policy or, when its number
     ' (poliza) is already there, updates it; its company, agent, sub-agent and plan line by code, its policyholder by CIF
-    ' (added when missing). Saves, and returns the messages of the records left out.
+    ' (added when missing); a new policy has no collected commissions yet (0). A record left out changes nothing. Saves,
+    ' and returns the messages of the records left out.
     Public Shared Function IncorporaPolizasCaser(bd As gestionseltefenEntities, contenido As String) As List(Of String)
         Dim errores As New List(Of String)
         For Each linea In RegistrosFicheros.Lineas(contenido)
@@ -11,9 +12,10 @@ Partial Public Class polizasagrario
                 If num = "" Then Throw New FormatException("falta poliza")
                 Dim agente = bd.agentes.FirstOrDefault(Function(x) x.Codigo = ag)
                 If agente Is Nothing Then Throw New FormatException("agente no existe: " & ag)
+                RegistrosFicheros.Asigna(New polizasagrario, linea, RegistrosFicheros.CamposPolizaCaser) ' checked before it touches the tracked policy
                 Dim p = bd.polizasagrario.FirstOrDefault(Function(x) x.poliza = num)
                 Dim nueva = p Is Nothing
-                If nueva Then p = New polizasagrario
+                If nueva Then p = New polizasagrario With {.comisionesComisionAgente = 0, .totalComisiones = 0}
                 RegistrosFicheros.Asigna(p, linea, RegistrosFicheros.CamposPolizaCaser)
                 p.idAgente = agente.idAgente
                 p.idCia = bd.companias.Where(Function(x) x.Codigo = cia).Select(Function(x) CType(x.idCompania, Integer?)).FirstOrDefault()

@@ -193,7 +193,8 @@ Partial Public Class recibos
     End Function
 
     ' Saves what the import screens (D4) and IncorporaRecibosPatriaHispania (D5) read: the new receipts (of their policy,
-    ' code insurer/number, with the record's amounts, or its total as net premium when it brings none, and the commissions
+    ' code insurer/number, with the record's amounts, its total as net premium when it brings none and 0 for the other
+    ' amounts it lacks, and the commissions
     ' of the rate lists as ucRecibo applies them; a policy without duration gets the annual one, of periodicidades, from a
     ' receipt of a year), the cancelled codes (CABA.CIE), the updated ones (dates and amounts), and the ones paid at the
     ' insurer (TIPP.CIA, with payment date; when GeneraAsientos, a billed one without entry gets the entry of a receipt
@@ -207,7 +208,9 @@ Partial Public Class recibos
             Dim idPoliza = r.Poliza.idPoliza
             Dim p = bd.polizassg.First(Function(x) x.idPoliza = idPoliza)
             Dim num = r.Código_Recibo.Substring(r.Código_Recibo.IndexOf("/"c) + 1)
-            Dim rec = If(r.Recibo, New recibos With {.PrimaNeta = r.Total_Recibo})
+            Dim rec = If(r.Recibo, New recibos)
+            rec.PrimaNeta = If(rec.PrimaNeta, r.Total_Recibo)
+            rec.BonificacionORecargo = If(rec.BonificacionORecargo, 0D) : rec.Consorcio = If(rec.Consorcio, 0D) : rec.Impuesto = If(rec.Impuesto, 0D) : rec.TotalComision = If(rec.TotalComision, 0)
             rec.CodigoRecibo = p.companias.Codigo & "/" & num
             rec.NumeroRecibo = num
             rec.idPoliza = p.idPoliza
@@ -243,9 +246,9 @@ Partial Public Class recibos
             rec.FechaVencimiento = r.Fecha_Vencimiento
             rec.TotalRecibo = r.Total_Recibo
             If r.Recibo IsNot Nothing Then
-                rec.PrimaNeta = r.Recibo.PrimaNeta
-                rec.Consorcio = r.Recibo.Consorcio
-                rec.Impuesto = r.Recibo.Impuesto
+                rec.PrimaNeta = If(r.Recibo.PrimaNeta, r.Total_Recibo)
+                rec.Consorcio = If(r.Recibo.Consorcio, 0D)
+                rec.Impuesto = If(r.Recibo.Impuesto, 0D)
             End If
             rec.FechaModificacion = ahora
             CalculaComisiones(rec, rec.polizassg, rec.polizassg.agentes, comisiones, comisionesAgentes, emision)
@@ -276,7 +279,7 @@ Partial Public Class recibos
     ' by type; without a rate, or without the insurer's list, the receipt's commission stays), and the agent's rate with
     ' company and line, with line, with company, else the agent's general conditions, by the net premium against the limit.
     ' The over-commission and the external surcharge are the broker's alone: both count in its commission but not in the
-    ' agent's base.
+    ' agent's base. The over-commission is stored (0 when the receipt has none).
     Public Shared Sub CalculaComisiones(rec As recibos, p As polizassg, agente As agentes, comisiones As List(Of comisionescompanias), comisionesAgentes As List(Of comisionesagentes), emision As List(Of Integer))
         Dim prima As Double = If(rec.PrimaNeta, 0), sobrecomision As Double = If(rec.Sobrecomision, 0), recargo As Double = If(rec.RecargoExterno, 0)
         If comisiones IsNot Nothing Then
@@ -300,6 +303,7 @@ Partial Public Class recibos
             End If
         End If
         Dim totalComision As Double = If(rec.TotalComision, 0)
+        rec.Sobrecomision = If(rec.Sobrecomision, 0D)
         rec.BaseComisionAgente = Math.Round(totalComision - sobrecomision - recargo, 2, MidpointRounding.AwayFromZero)
         rec.PorcentajeComisionAgente = porcentajeAgente
         rec.ComisionAgente = Math.Round(rec.BaseComisionAgente.Value * porcentajeAgente / 100, 2, MidpointRounding.AwayFromZero)
