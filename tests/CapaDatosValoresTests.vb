@@ -54,6 +54,31 @@ Public Class CapaDatosValoresTests
         End Using
     End Sub
 
+    ' D11's letter reprints and B5's portfolio workbook (ProcesosYListados.7) open New gestionseltefenEntities() and query it:
+    ' the letters of a type and dates with their receipt's policy, and the agent's portfolio receipts of a period.
+    <Fact>
+    Public Sub New_gestionseltefenEntities_consulta_las_cartas_de_D11_y_la_cartera_de_B5()
+        Dim idRecibo, idAgente As Integer
+        Using bd = gestionseltefenEntities.NuevoContexto()
+            Dim p As New polizassg With {.NumeroPoliza = "P" & sufijo, .agentes = New agentes With {.Codigo = "A" & sufijo, .Nombre = "Agente"}, .companias = NuevaCompania(bd),
+                .ramos = New ramos With {.Codigo = "R" & sufijo}, .FechaEfecto = #1/1/2030#, .FechaVencimiento = #1/1/2031#, .FechaModificacion = Now, .idTipoCobro = Id(bd, "TCO.A")}
+            Dim r As New recibos With {.CodigoRecibo = "R" & sufijo, .polizassg = p, .agentes = p.agentes, .idTipo = Id(bd, "TRC.C"), .FechaEfecto = #1/1/2030#, .FechaVencimiento = #1/1/2031#,
+                .FechaInicio = #1/1/2030#, .FechaModificacion = Now, .TotalRecibo = 100, .PrimaNeta = 80, .BonificacionORecargo = 0, .Consorcio = 1, .Impuesto = 5, .BaseComisionAgente = 10, .ComisionAgente = 4}
+            bd.gestionesrecibos.AddObject(New gestionesrecibos With {.recibos = r, .Fecha = #3/2/2030 10:00:00 AM#, .Tipo = TipoGestionEnum.Imperativo})
+            bd.SaveChanges()
+            idRecibo = r.idRecibo : idAgente = p.idAgente
+        End Using
+        Using gea As New gestionseltefenEntities
+            Dim finicial As Date? = #3/2/2030#, ffinal As Date? = #3/3/2030#
+            Dim g = (From x In gea.gestionesrecibos Where x.Fecha >= finicial AndAlso x.Fecha < ffinal AndAlso x.Tipo = TipoGestionEnum.Imperativo).ToList.Single(Function(x) x.idRecibo = idRecibo)
+            Assert.Equal("P" & sufijo, g.recibos.polizassg.NumeroPoliza)
+            Dim desde As Date? = #1/1/2030#, hasta As Date? = #12/31/2030#
+            Dim c = (From x In gea.recibos Where x.idAgente = idAgente AndAlso (x.FechaEfecto >= desde AndAlso x.FechaEfecto <= hasta) AndAlso x.enumeraciones1.ValorNumerico1 = 1
+                     Select New With {.PrimaNeta = x.PrimaNeta.Value, .ComisionAgente = x.ComisionAgente.Value}).ToList
+            Assert.Equal({80.0, 4.0}, {c.Single.PrimaNeta, c.Single.ComisionAgente})
+        End Using
+    End Sub
+
     ' E2/E14 (IBANCorrecto, saved and in the view), C19 (Estado, CausaBaja), K10 (vencord, Imploex) and F6: the agent holds
     ' 6.00 of a commission that the agent's 40% on the total commission of 12 makes 4.80, and gives back the 1.20.
     <Fact>

@@ -83,37 +83,51 @@ Public Class ImportacionesTests
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim r = bd.recibos.Single(Function(x) x.CodigoRecibo = sufijo & "/5")
             Assert.Equal({121.0, 100.0, 10.0}, {r.TotalRecibo.Value, r.PrimaNeta.Value, r.TotalComision.Value})
+            Assert.Equal({0D, 1D, 20D, 0D}, {r.BonificacionORecargo.Value, r.Consorcio.Value, r.Impuesto.Value, r.Sobrecomision.Value}) ' D3, B5, K4 read them with .Value
             Assert.Equal(111D, r.LiquidoCia)
             Assert.Equal(Id(bd, "CABA.CIE"), bd.recibos.Single(Function(x) x.CodigoRecibo = sufijo & "/2").idCausaBaja)
             Assert.True(bd.ficheroscompanias.Single(Function(x) x.NombreFichero = "F" & sufijo).FechaProcesado.HasValue)
         End Using
     End Sub
 
-    ' D5 hands GuardaRecibosEIAC the rows it reads (number only, type CARTERA, total, policy) with its rate lists.
+    ' D5 hands GuardaRecibosEIAC the rows it reads (number only, type CARTERA, total, policy) with its rate lists: the total is
+    ' the net premium and the amounts the row lacks are 0 (D3, B5, K4 and F6 read them with .Value), also without a rate.
     <Fact>
     Public Sub D5_los_recibos_de_Patria_Hispania_se_guardan_con_el_codigo_de_la_compania_y_sus_comisiones()
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim p = NuevaPoliza(bd)
             Dim fila As New ReciboAIncorporar With {.Correcto = True, .Código_Recibo = "000000007", .Tipo = "CARTERA", .Poliza = p, .Total_Recibo = 200,
                 .Fecha_Efecto = #1/1/2030#, .Fecha_Vencimiento = #1/1/2031#, .Fecha_Fichero = Now}
-            recibos.GuardaRecibosEIAC(bd, {fila}.ToList, New List(Of String), New List(Of ReciboAIncorporar), New List(Of ReciboAIncorporar), False, Nothing,
-                bd.comisionescompanias.Where(Function(x) x.idCompania = p.idCompania).ToList, bd.comisionesagentes.ToList, bd.enumeraciones.Where(Function(x) x.gruposenumeraciones.Grupo = "DUR").ToList)
+            Dim sinTarifa As New ReciboAIncorporar With {.Correcto = True, .Código_Recibo = "000000008", .Tipo = "CARTERA", .Poliza = p, .Total_Recibo = 50,
+                .Fecha_Efecto = #1/1/2030#, .Fecha_Vencimiento = #1/1/2031#, .Fecha_Fichero = Now}
+            For Each c In {(fila, bd.comisionescompanias.Where(Function(x) x.idCompania = p.idCompania).ToList), (sinTarifa, New List(Of comisionescompanias))}
+                recibos.GuardaRecibosEIAC(bd, {c.Item1}.ToList, New List(Of String), New List(Of ReciboAIncorporar), New List(Of ReciboAIncorporar), False, Nothing,
+                    c.Item2, bd.comisionesagentes.ToList, bd.enumeraciones.Where(Function(x) x.gruposenumeraciones.Grupo = "DUR").ToList)
+            Next
         End Using
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim r = bd.recibos.Single(Function(x) x.CodigoRecibo = sufijo & "/000000007")
             Assert.Equal({"TRC.C", "E" & sufijo}, {r.enumeraciones1.Codigo, r.polizassg.NumeroPoliza})
             Assert.Equal(20.0, r.TotalComision)
+            Assert.Equal({200D, 0D, 0D, 0D, 0D}, {CDec(r.PrimaNeta.Value), r.BonificacionORecargo.Value, r.Consorcio.Value, r.Impuesto.Value, r.Sobrecomision.Value})
+            Dim s = bd.recibos.Single(Function(x) x.CodigoRecibo = sufijo & "/000000008")
+            Assert.Equal({50.0, 0.0, 0.0, 0.0}, {s.PrimaNeta.Value, s.TotalComision.Value, s.BaseComisionAgente.Value, s.ComisionAgente.Value})
             Assert.Equal("DUR.A", r.polizassg.enumeraciones3.Codigo)
         End Using
     End Sub
 
+    ' A refused record (G's with a bad year) leaves the policy as it was when the next one (N) is saved; a new policy has
+    ' 0 collected commissions until its commissions arrive (H1 shows their percentages).
     <Fact>
     Public Sub H2_los_ficheros_de_CASER_crean_o_actualizan_la_poliza_y_suman_sus_comisiones_una_vez()
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim p = NuevaPoliza(bd)
             Dim pol = $"G{sufijo};{sufijo};01/04/2030;2030;1;A{sufijo};;B12345674;Cooperativa;;1000;30;70"
-            Dim errores = polizasagrario.IncorporaPolizasCaser(bd, String.Join(vbLf, pol, pol.Replace(";1000;", ";1500;"), $"H{sufijo};{sufijo};2030-04-01"))
-            Assert.StartsWith($"H{sufijo}", errores.Single)
+            Dim errores = polizasagrario.IncorporaPolizasCaser(bd, String.Join(vbLf, pol, pol.Replace(";1000;", ";1500;"), pol.Replace("01/04/2030;2030", "01/05/2030;X"),
+                pol.Replace("G" & sufijo, "N" & sufijo), $"H{sufijo};{sufijo};2030-04-01"))
+            Assert.Equal({"G" & sufijo, "H" & sufijo}, errores.Select(Function(x) x.Substring(0, 9)))
+            Dim n = bd.polizasagrario.Where(Function(x) x.poliza = "N" & sufijo).ToList.Single
+            Assert.Equal({0.0, 0.0}, {n.comisionesComisionAgente.Value, n.totalComisiones.Value})
             Dim com = $"G{sufijo};2030;5;10;1000;30;70;;;;;100;30"
             errores = polizasagrario.IncorporaComisionesCaser(bd, "C" & sufijo, String.Join(vbLf, com, com, com.Replace(";30;70;", ";-10;-20;").Replace(";100;30", ";-30;-10"), $"X{sufijo};2030;5;10"))
             Assert.Equal(2, errores.Count)
@@ -121,6 +135,7 @@ Public Class ImportacionesTests
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim g = bd.polizasagrario.Where(Function(x) x.poliza = "G" & sufijo).ToList.Single
             Assert.Equal({1500.0, 20.0, 50.0, 70.0}, {g.primaComercialNeta.Value, g.comisionesComisionAgente.Value, g.comisionesComisionSeltefen, g.totalComisiones.Value})
+            Assert.Equal(#4/1/2030#, g.fechaPoliza)
             Assert.Equal({"A" & sufijo, "B12345674", sufijo}, {g.agentes.Codigo, g.entidades.CIF, g.companias.Codigo})
             Assert.True(g.historicocomisiones.All(Function(x) x.nombreFichero = "C" & sufijo AndAlso x.idCodigoAgente = g.idAgente))
         End Using
