@@ -194,11 +194,11 @@ Partial Public Class recibos
 
     ' Saves what the import screens (D4) and IncorporaRecibosPatriaHispania (D5) read: the new receipts (of their policy,
     ' code insurer/number, with the record's amounts, its total as net premium when it brings none and 0 for the other
-    ' amounts it lacks, and the commissions
-    ' of the rate lists as ucRecibo applies them; a policy without duration gets the annual one, of periodicidades, from a
-    ' receipt of a year), the cancelled codes (CABA.CIE), the updated ones (dates and amounts), and the ones paid at the
-    ' insurer (TIPP.CIA, with payment date; when GeneraAsientos, a billed one without entry gets the entry of a receipt
-    ' paid at the insurer). Stamps FechaProcesado on ficheros when they are given.
+    ' amounts it lacks, and the commissions of the rate lists as ucRecibo applies them; a policy without duration gets the
+    ' annual one, of periodicidades, from a receipt of a year), the cancelled codes (CABA.CIE), the updated ones (dates and
+    ' amounts, as the new ones), and the ones paid at the insurer (TIPP.CIA, with payment date; when GeneraAsientos, a
+    ' billed one without entry gets the entry of a receipt paid at the insurer). Stamps FechaProcesado on ficheros when
+    ' they are given.
     Public Shared Sub GuardaRecibosEIAC(bd As gestionseltefenEntities, nuevos As List(Of ReciboAIncorporar), anulados As List(Of String), actualizados As List(Of ReciboAIncorporar), parcialmentePagados As List(Of ReciboAIncorporar), GeneraAsientos As Boolean, ficheros As List(Of ficheroscompanias), comisiones As List(Of comisionescompanias), comisionesAgentes As List(Of comisionesagentes), periodicidades As List(Of enumeraciones))
         Dim ahora = Utilidades.AhoraMysql(bd)
         Dim tipos = bd.enumeraciones.Where(Function(x) x.gruposenumeraciones.Grupo = "TRC").ToList()
