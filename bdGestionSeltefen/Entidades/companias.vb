@@ -3,7 +3,14 @@ Partial Public Class companias
     Public Property CIF As String
     Public Property Codigo As String
     Public Property CodigoDGS As String
+    ' Code and name, as lists show them; stored, so that a query can sort by it.
     Public Property CodigoNombre As String
+        Get
+            Return Codigo & " - " & Nombre
+        End Get
+        Set(value As String)
+        End Set
+    End Property
     Friend _CodigoPoblacionTmp As String, _CodigoPostalTmp As String
     ' The town and postcode its screen edits: those of its address until others are set; the save takes them there
     ' (gestionseltefenEntities.Direcciones.vb).

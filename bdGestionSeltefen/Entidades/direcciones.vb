@@ -7,7 +7,12 @@ Partial Public Class direcciones
     Public Property Direccion As String
     Public Property idEntidad As Integer
     Public Property idTipo As Integer
-    <NotMapped> Public Property ProvinciaTmp As String
+    ' The province of its town.
+    <NotMapped> Public ReadOnly Property ProvinciaTmp As String
+        Get
+            Return municipios?.provincias?.Nombre
+        End Get
+    End Property
     <NotMapped> Public Property CodigoPostalTmp As String
     Public Property Domicilio As String
     <XmlIgnore> <ForeignKey("CodigoMunicipio")> Public Overridable Property municipios As municipios

@@ -31,10 +31,19 @@ Partial Public Class entidades
     Public Property EsContrarioSiniestro As Boolean
     Public Property EsProveedor As Boolean
     Public Property EsTaller As Boolean
-    Public Property FechaExpCarnetSinHora As Date
+    ' The dates without their time, as the supplement differences (C11) print them.
+    <NotMapped> Public ReadOnly Property FechaExpCarnetSinHora As String
+        Get
+            Return If(FechaExpedicionCarnet.HasValue, FechaExpedicionCarnet.Value.ToShortDateString(), "")
+        End Get
+    End Property
     Public Property FechaExpedicionCarnet As Date?
     Public Property FechaNacimiento As Date?
-    Public Property FechaNacimientoSinHora As Date
+    <NotMapped> Public ReadOnly Property FechaNacimientoSinHora As String
+        Get
+            Return If(FechaNacimiento.HasValue, FechaNacimiento.Value.ToShortDateString(), "")
+        End Get
+    End Property
     Public Property IBAN As String
     Public Property idDireccionPrincipal As Integer
     Public Property idSexo As Integer

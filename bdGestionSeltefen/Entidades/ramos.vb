@@ -1,7 +1,14 @@
 Partial Public Class ramos
     <Key> Public Property idRamo As Integer
     Public Property Codigo As String
+    ' Code and description, as lists show them.
     Public Property CodigoYDescripcion As String
+        Get
+            Return Codigo & " - " & Descripcion
+        End Get
+        Set(value As String)
+        End Set
+    End Property
     Public Property Descripcion As String
     Public Property Id As Integer?
     Public Property idFamilia As Integer?

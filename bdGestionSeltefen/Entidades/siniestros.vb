@@ -1,19 +1,77 @@
 Partial Public Class siniestros
     <Key> Public Property idSiniestro As Integer
     Public Property CiaContrario As String
+    ' The screen's other party and garage (*Tmp, read by the save) are the stored columns its editors bind; the town
+    ' code has no column.
     <NotMapped> Public Property CifContrarioTmp As String
+        Get
+            Return CIFContrario
+        End Get
+        Set(value As String)
+            CIFContrario = value
+        End Set
+    End Property
     <NotMapped> Public Property CifTallerTmp As String
+        Get
+            Return CIFTaller
+        End Get
+        Set(value As String)
+            CIFTaller = value
+        End Set
+    End Property
     <NotMapped> Public Property CodigoPoblacionContrarioTmp As String
     <NotMapped> Public Property CodigoPoblacionTallerTmp As String
     <NotMapped> Public Property CodigoPostalContrarioTmp As String
+        Get
+            Return CodigoPostalContrario
+        End Get
+        Set(value As String)
+            CodigoPostalContrario = value
+        End Set
+    End Property
     <NotMapped> Public Property CodigoPostalTallerTmp As String
+        Get
+            Return CodigoPostalTaller
+        End Get
+        Set(value As String)
+            CodigoPostalTaller = value
+        End Set
+    End Property
     Public Property DanosCliente As String
     Public Property DanosContrario As String
     Public Property DescripcionSiniestro As String
     <NotMapped> Public Property DomicilioContrarioTmp As String
+        Get
+            Return DomicilioContrario
+        End Get
+        Set(value As String)
+            DomicilioContrario = value
+        End Set
+    End Property
     <NotMapped> Public Property DomicilioTallerTmp As String
+        Get
+            Return DomicilioTaller
+        End Get
+        Set(value As String)
+            DomicilioTaller = value
+        End Set
+    End Property
     <NotMapped> Public Property EmailContrarioTmp As String
+        Get
+            Return EmailContrario
+        End Get
+        Set(value As String)
+            EmailContrario = value
+        End Set
+    End Property
     <NotMapped> Public Property EmailTallerTmp As String
+        Get
+            Return EmailTaller
+        End Get
+        Set(value As String)
+            EmailTaller = value
+        End Set
+    End Property
     Public Property FechaAccidente As Date?
     Public Property FechaAlta As Date
     Public Property FechaCierre As Date?
@@ -27,11 +85,46 @@ Partial Public Class siniestros
     Public Property idUsuarioCreador As Integer
     Public Property idUsuarioModificador As Integer
     <NotMapped> Public Property RazonSocialContrarioTmp As String
+        Get
+            Return RazonSocialContrario
+        End Get
+        Set(value As String)
+            RazonSocialContrario = value
+        End Set
+    End Property
     <NotMapped> Public Property RazonSocialTallerTmp As String
+        Get
+            Return RazonSocialTaller
+        End Get
+        Set(value As String)
+            RazonSocialTaller = value
+        End Set
+    End Property
     Public Property ReferenciaCompania As String
     <NotMapped> Public Property TelefonoContrario1Tmp As String
+        Get
+            Return TelefonoContrario1
+        End Get
+        Set(value As String)
+            TelefonoContrario1 = value
+        End Set
+    End Property
     <NotMapped> Public Property TelefonoContrario2Tmp As String
+        Get
+            Return TelefonoContrario2
+        End Get
+        Set(value As String)
+            TelefonoContrario2 = value
+        End Set
+    End Property
     <NotMapped> Public Property TelefonoTallerTmp As String
+        Get
+            Return TelefonoTaller
+        End Get
+        Set(value As String)
+            TelefonoTaller = value
+        End Set
+    End Property
     Public Property BienAsegurado As String
     Public Property BienAseguradoContrario As String
     Public Property CantidadPagada As String
