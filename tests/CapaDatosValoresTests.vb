@@ -142,6 +142,7 @@ Public Class CapaDatosValoresTests
             Dim c = cuentas.CreaCuenta(bd, e.idEjercicio, "60000001", "Compras de servicios", "")
             c.PresupuestoEnero = 10 : c.PresupuestoDiciembre = 5
             Dim banco = cuentas.CreaCuenta(bd, e.idEjercicio, "57200001", "Banco", "")
+            cuentas.CreaCuenta(bd, e.idEjercicio, "4300000001", "Agente", "") ' an agent's 10-digit CuentaContableR
             For Each t In {(tiposasientos.Normal, 150D), (tiposasientos.Cierre, -150D)}
                 Dim a As New asientos With {.idEjercicio = e.idEjercicio, .Fecha = e.FechaFin, .FechaIntroduccion = Now, .usuarios = u, .Tipo = t.Item1, .NumeroAsiento = t.Item1 + 1}
                 a.apuntes.Add(New apuntes With {.cuentas = c, .Debe = Math.Max(t.Item2, 0), .Haber = Math.Max(-t.Item2, 0), .Concepto = "C"})
@@ -157,6 +158,8 @@ Public Class CapaDatosValoresTests
             Assert.Equal({0D, 150D, 15D}, {c.TotalSaldo, c.TotalSaldoAntesCierre, c.TotalPresupuestado})
             Assert.Equal(150D, grupo.TotalSaldoAntesCierre)
             Assert.Equal(150D, vf_cuentas.Obtiene_vf_cuentas(bd, idEjercicio, 3).First(Function(x) x.NumeroCuenta = "600").TotalSaldoAntesCierre)
+            ' I1's opening reads level 8: the 8-digit accounts beside a longer one.
+            Assert.Equal({"43000000", "57200001", "60000001"}, vf_cuentas.Obtiene_vf_cuentas(bd, idEjercicio, 8).Select(Function(x) x.NumeroCuenta))
             Assert.Equal({-150D, 150D}, l.First(Function(x) x.NumeroCuenta = "57200001").apuntes.OrderBy(Function(x) x.asientos.Tipo).Select(Function(x) x.Saldo))
         End Using
     End Sub

@@ -113,6 +113,38 @@ Public Class VistasTests
         End Using
     End Sub
 
+    ' D10 asks each agent, and each sub-agent apart, for the data its live receipts' policyholders lack (its query compares
+    ' them with ""); E12 lists a settlement without payment (E11's DEVUELTO) with the insurer of its receipts' policy.
+    <Fact>
+    Public Sub D10_y_E12_leen_en_las_vistas_los_datos_que_faltan_el_subagente_del_recibo_y_la_compania_sin_pago()
+        Dim idSub, idLiq, idCia As Integer
+        Dim ids As New List(Of Integer)
+        Using bd = gestionseltefenEntities.NuevoContexto()
+            Dim c = NuevaCartera(bd)
+            c.Tomador.Email = Nothing
+            Dim s As New subagentes With {.Codigo = "S" & sufijo, .Nombre = "Subagente " & sufijo, .idAgente = c.Agente.idAgente}
+            bd.subagentes.AddObject(s)
+            For Each conSub In {False, True}
+                Dim r = NuevoRecibo(bd, c, If(conSub, "SUB", "AGE"))
+                r.FechaVencimiento = Today.AddYears(1)
+                If conSub Then r.subagentes = s
+                bd.SaveChanges()
+                ids.Add(r.idRecibo)
+            Next
+            idSub = s.idSubagente : idCia = c.Compania.idCompania
+            LiquidaACompania(bd, bd.recibos.First(Function(x) x.CodigoRecibo = "AGE" & sufijo), "TIPLIQ.DEVUELTO")
+            idLiq = bd.liquidacionescompanias.OrderByDescending(Function(x) x.idLiquidacionCia).First().idLiquidacionCia
+        End Using
+        Using bd = gestionseltefenEntities.NuevoContexto()
+            Dim lr = bd.vf_recibosextendidos.Where(Function(x) x.FechaVencimiento >= Today And x.FechaBaja.HasValue = False And
+                (x.Telefono1Tomador = "" And x.Telefono2Tomador = "" Or x.EmailTomador = "")).Where(Function(x) ids.Contains(x.idRecibo)).ToList
+            Assert.Equal(ids, lr.Select(Function(x) x.idRecibo).OrderBy(Function(x) x))
+            Assert.Equal({Nothing, CType(idSub, Integer?)}, lr.OrderBy(Function(x) x.idRecibo).Select(Function(x) x.idSubAgente_Especial))
+            Dim l = bd.vf_liquidacionesciasextendidas.Single(Function(x) x.idliquidacioncia = idLiq)
+            Assert.Equal({CObj(idCia), "Compañía " & sufijo}, {CObj(l.idCompania), l.Compania})
+        End Using
+    End Sub
+
     <Fact>
     Public Sub Pendientes_de_liquidar_a_agentes_son_los_cobrados_sin_liquidar_y_las_regularizaciones_abiertas()
         Dim ids As New Dictionary(Of String, Integer)

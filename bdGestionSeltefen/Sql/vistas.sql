@@ -51,13 +51,14 @@ FROM recibos r;
 
 DROP TABLE IF EXISTS vf_recibosextendidos;
 CREATE OR REPLACE VIEW vf_recibosextendidos AS
-SELECT r.idRecibo, r.idPoliza, r.idAgente, IFNULL(r.idSubagente, 0) AS idSubAgente_Especial, p.idCompania, p.idRamo, r.idCausaBaja, r.idSituacion,
+SELECT r.idRecibo, r.idPoliza, r.idAgente, r.idSubagente AS idSubAgente_Especial, p.idCompania, p.idRamo, r.idCausaBaja, r.idSituacion,
        r.idTipo, r.idTipoPago, r.idRemesa, r.idAsientoDevueltoBanco, da.CodigoProvincia AS idProvincia,
        r.CodigoRecibo, r.NumeroRecibo, COALESCE(NULLIF(r.TipoRecibo, ''), etr.Descripcion) AS TipoRecibo,
        p.NumeroPoliza, CONCAT(IFNULL(c.Codigo, ''), '-', IFNULL(p.NumeroPoliza, '')) AS CiaNumeroPoliza, p.BienesAsegurados, p.Matricula,
        c.Codigo AS CodigoCia, c.Nombre AS Compania, ra.Descripcion AS Ramo, a.Codigo AS CodigoAgente, a.Nombre AS Agente, s.Nombre AS SubAgente,
        da.Poblacion AS Oficina, da.CodigoProvincia AS ProvinciaAgente,
-       vt.Tomador, vt.CIF AS CIFTomador, vt.Email AS EmailTomador, vt.Telefono1 AS Telefono1Tomador, vt.Telefono2 AS Telefono2Tomador,
+       vt.Tomador, vt.CIF AS CIFTomador, IFNULL(vt.Email, '') AS EmailTomador, IFNULL(vt.Telefono1, '') AS Telefono1Tomador,
+       IFNULL(vt.Telefono2, '') AS Telefono2Tomador,
        IFNULL(vt.TelefonoMovilValido, '') AS TelefonoMovilValido,
        ecb.Descripcion AS CausaBaja, etp.Descripcion AS TipoPago, r.IBAN, r.IBANCorrecto,
        CASE WHEN IFNULL(r.IBAN, '') <> '' THEN r.IBAN ELSE etp.Descripcion END AS IBANoTipoPago,
@@ -216,12 +217,14 @@ LEFT JOIN enumeraciones e ON e.idEnumeracion = l.idTipoLiquidacion;
 
 DROP TABLE IF EXISTS vf_liquidacionesciasextendidas;
 CREATE OR REPLACE VIEW vf_liquidacionesciasextendidas AS
-SELECT l.idLiquidacionCia AS idliquidacioncia, l.idPagoLiquidacionCia, pg.idCia AS idCompania, l.idTipoLiquidacion, e.Descripcion AS TipoLiquidacion,
+SELECT l.idLiquidacionCia AS idliquidacioncia, l.idPagoLiquidacionCia, c.idCompania, l.idTipoLiquidacion, e.Descripcion AS TipoLiquidacion,
        c.Codigo AS CodigoCia, c.Nombre AS Compania, l.Fecha, pg.FechaPago, l.NumeroGeneracion, l.ReferenciaHP, l.Importe,
        (SELECT COUNT(*) FROM liquidacionescompaniasrecibos lr WHERE lr.idLiquidacionCia = l.idLiquidacionCia) AS NumeroRecibos
 FROM liquidacionescompanias l
 LEFT JOIN pagosliquidacionescias pg ON pg.idPago = l.idPagoLiquidacionCia
-LEFT JOIN companias c ON c.idCompania = pg.idCia
+-- The insurer of its payment, else (a settlement without payment, such as E11's DEVUELTO) that of its receipts' policy.
+LEFT JOIN companias c ON c.idCompania = COALESCE(pg.idCia, (SELECT MIN(p.idCompania) FROM liquidacionescompaniasrecibos lr
+  JOIN recibos r ON r.idRecibo = lr.idRecibo JOIN polizassg p ON p.idPoliza = r.idPoliza WHERE lr.idLiquidacionCia = l.idLiquidacionCia))
 LEFT JOIN enumeraciones e ON e.idEnumeracion = l.idTipoLiquidacion;
 
 DROP TABLE IF EXISTS vf_liquidacionesrecibosextendidas;

@@ -38,7 +38,7 @@ Partial Public Class vf_cuentas
         If Nivel <= 0 OrElse finales.All(Function(c) (If(c.NumeroCuenta, "")).Length <= Nivel) Then
             r = finales.Where(Function(c) (If(c.NumeroCuenta, "")).Length = Nivel OrElse Nivel <= 0).ToList
         Else
-            r = finales.Where(Function(c) (If(c.NumeroCuenta, "")).Length > Nivel).GroupBy(Function(c) New With {Key c.idEjercicio, Key .Prefijo = c.NumeroCuenta.Substring(0, Nivel)}).Select(Function(g)
+            r = finales.Where(Function(c) (If(c.NumeroCuenta, "")).Length >= Nivel).GroupBy(Function(c) New With {Key c.idEjercicio, Key .Prefijo = c.NumeroCuenta.Substring(0, Nivel)}).Select(Function(g)
                     Dim propia = cuentas.FirstOrDefault(Function(c) c.idEjercicio = g.Key.idEjercicio AndAlso c.NumeroCuenta = g.Key.Prefijo)
                     Return New vf_cuentas With {.idCuenta = If(propia Is Nothing, 0, propia.idCuenta), .idEjercicio = g.Key.idEjercicio, .NumeroCuenta = g.Key.Prefijo,
                         .Denominacion = If(propia Is Nothing, "", propia.Denominacion), .Mote = If(propia Is Nothing, "", propia.Mote),

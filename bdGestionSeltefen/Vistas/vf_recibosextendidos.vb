@@ -5,7 +5,7 @@ Partial Public Class vf_recibosextendidos
     <Key> Public Property idRecibo As Integer
     Public Property idPoliza As Integer
     Public Property idAgente As Integer?
-    Public Property idSubAgente_Especial As Integer
+    Public Property idSubAgente_Especial As Integer?
     Public Property idCompania As Integer?
     Public Property idRamo As Integer?
     Public Property idCausaBaja As Integer?
