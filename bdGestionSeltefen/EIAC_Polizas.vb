@@ -38,7 +38,9 @@ Public Class EIAC_Polizas
         pe.Poliza = bd.polizassg.Where(Function(x) x.NumeroPoliza = num AndAlso x.idCompania = idCia).OrderByDescending(Function(x) x.NumeroSuplemento).FirstOrDefault()
         If pe.Poliza Is Nothing AndAlso Not bd.agentes.Any(Function(x) x.Codigo = pe.Agente) Then Return "PÓLIZA NUEVA SIN AGENTE CONOCIDO: " & pe.Agente
         If String.IsNullOrEmpty(pe.TomadorNif) Then Return "TOMADOR SIN NIF"
-        pe.Ramo = bd.ramos.FirstOrDefault(Function(x) x.Codigo = codigo)
+        ' The branch of the insurer's own code for it (ramosdgscompania, as B8 maps it), else the branch of that code.
+        Dim rc = bd.ramosdgscompania.FirstOrDefault(Function(x) x.CodigoEntidad = codigo AndAlso x.idCompania = idCia)
+        pe.Ramo = If(rc Is Nothing, bd.ramos.FirstOrDefault(Function(x) x.Codigo = codigo), bd.ramos.FirstOrDefault(Function(x) x.idRamo = rc.idRamoSeltefen))
         pe.Corregible = True
         If pe.Ramo Is Nothing Then Return "RAMO NO EXISTE: " & codigo
         If Not (tsl5.Extensiones.StringExtensions.EsCIFValido(pe.TomadorNif) OrElse tsl5.Extensiones.StringExtensions.EsDNIValido(pe.TomadorNif)) Then Return "NIF DEL TOMADOR NO VÁLIDO: " & pe.TomadorNif
@@ -48,21 +50,27 @@ Public Class EIAC_Polizas
         Return If(pe.FechaBaja.HasValue, "PÓLIZA ANULADA POR LA COMPAÑÍA", "PÓLIZA EXISTENTE")
     End Function
 
-    ' Each correct row: a new policy, or a new supplement (copied from the latest one with its people, as ucPolizaSG does)
-    ' when its number is higher, else the latest supplement; then its branch, dates, payment form and policyholder (found
-    ' by NIF or added, linked EsTomador) from the row. Rows with FechaBaja cancel the live policy with cause idCausaBaja;
+    ' Each correct row: a new policy, or a new supplement (copied from the latest one with its people, as ucPolizaSG does,
+    ' and superseding the one it replaces by its rule) when its number is higher, else the latest supplement; then its
+    ' branch (and the insurer's code row, idRamoDGSCia), dates, payment form and policyholder (found by NIF or added,
+    ' linked EsTomador) from the row. Rows with FechaBaja cancel the live policy with cause idCausaBaja;
     ' every row stamps the received date.
     Public Shared Sub GuardaPolizasEIAC(bd As gestionseltefenEntities, polizas As List(Of PolizaEIAC_Seltefen), idCausaBaja As Integer)
         Dim ahora = Utilidades.AhoraMysql(bd)
         For Each pe In polizas.Where(Function(x) x.Correcto)
             Dim num = pe.NumeroPoliza, idCia = pe.idCompania, sup = CInt(If(pe.NumeroSuplemento, "0"))
             Dim p = bd.polizassg.Where(Function(x) x.NumeroPoliza = num AndAlso x.idCompania = idCia).OrderByDescending(Function(x) x.NumeroSuplemento).FirstOrDefault()
-            If p Is Nothing OrElse sup > p.NumeroSuplemento Then p = NuevaPoliza(bd, pe, p, sup, ahora)
+            Dim nueva = p Is Nothing OrElse sup > p.NumeroSuplemento
+            If nueva Then p = NuevaPoliza(bd, pe, p, sup, ahora)
             p.idRamo = If(pe.Ramo?.idRamo, p.idRamo)
+            Dim codigo = pe.CodigoRamo
+            Dim rc = bd.ramosdgscompania.FirstOrDefault(Function(x) x.CodigoEntidad = codigo AndAlso x.idCompania = idCia)
+            If rc IsNot Nothing Then p.idRamoDGSCia = rc.idRamoDGSCompania
             If pe.FechaEfecto.HasValue Then p.FechaEfecto = pe.FechaEfecto.Value
             If pe.FechavtoProx.HasValue Then p.FechaVencimiento = pe.FechavtoProx.Value
             If p.FechaEfecto = Date.MinValue Then p.FechaEfecto = ahora.Date
             If p.FechaVencimiento = Date.MinValue Then p.FechaVencimiento = p.FechaEfecto.AddYears(1)
+            If nueva Then p.MarcaSuplementoAnteriorSustituido(bd)
             Dim fp = pe.FormaPago
             Dim tco = bd.enumeraciones.FirstOrDefault(Function(x) x.gruposenumeraciones.Grupo = "TCO" AndAlso (x.Codigo = "TCO." & fp OrElse x.Descripcion = fp))
             If tco IsNot Nothing Then p.idTipoCobro = tco.idEnumeracion

@@ -146,7 +146,8 @@ Public Class PolizaEIAC_Seltefen
     Public Property NombreFichero As String
     Public Property NumeroPoliza As String
     Public Property NumeroSuplemento As String
-    ' The branch: the ramos of the file's code (CodigoRamo); the grid's combo of ramos sets it.
+    ' The branch: that of the insurer's code CodigoRamo (ramosdgscompania), else the ramos of that code; the grid's combo
+    ' of ramos sets it.
     Public Property CodigoRamo As String
     Public Property Ramo As ramos
     Public Property Agente As String

@@ -426,6 +426,12 @@ Partial Public Class gestionseltefenEntities
             Return Conjunto("ramosdgs", _ramosdgs)
         End Get
     End Property
+    Private _ramosdgscompania As ObjectSet(Of ramosdgscompania)
+    Public ReadOnly Property ramosdgscompania As ObjectSet(Of ramosdgscompania)
+        Get
+            Return Conjunto("ramosdgscompania", _ramosdgscompania)
+        End Get
+    End Property
     Private _recibos As ObjectSet(Of recibos)
     Public ReadOnly Property recibos As ObjectSet(Of recibos)
         Get

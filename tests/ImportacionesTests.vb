@@ -33,23 +33,38 @@ Public Class ImportacionesTests
     End Function
 
     <Fact>
-    Public Sub C12_las_polizas_EIAC_crean_la_nueva_con_su_tomador_una_vez_anulan_la_existente_y_rechazan_el_registro_mal_formado()
+    Public Sub C12_las_polizas_EIAC_crean_la_nueva_con_su_tomador_una_vez_su_suplemento_por_el_codigo_de_la_compania_anulan_la_existente_y_rechazan_el_registro_mal_formado()
+        Dim idRamoCia As Integer
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim p = NuevaPoliza(bd)
+            ' The insurer's branch code X (B8's row) stands for branch Q.
+            Dim q As New ramos With {.Codigo = "Q" & sufijo}
+            bd.ramos.AddObject(q)
+            bd.SaveChanges()
+            Dim rc As New ramosdgscompania With {.CodigoEntidad = "X" & sufijo, .idCompania = p.idCompania, .idRamoSeltefen = q.idRamo}
+            bd.ramosdgscompania.AddObject(rc)
+            bd.SaveChanges()
+            idRamoCia = rc.idRamoDGSCompania
             Dim nif = dni & "TRWAGMYFPDXBNJZSQVHLCKE"(CInt(CLng(dni) Mod 23))
             Dim nueva = $"N{sufijo};0;R{sufijo};A;01/02/2030;01/02/2031;;{nif};Ana;Pérez;Calle 1;A{sufijo}"
-            Dim f = Fichero(bd, p, 1, nueva, nueva, $"E{sufijo};0;R{sufijo};A;;;15/03/2030;{nif}", $"M{sufijo};0;R{sufijo};A;31/02/2030")
+            Dim f = Fichero(bd, p, 1, nueva, nueva, $"E{sufijo};0;R{sufijo};A;;;15/03/2030;{nif}", $"M{sufijo};0;R{sufijo};A;31/02/2030",
+                $"N{sufijo};1;X{sufijo};A;01/08/2030;01/02/2031;;{nif};Ana;Pérez;Calle 1;A{sufijo}")
             Dim vacio = Fichero(bd, p, 1)
             Dim errs As List(Of ficheroscompanias) = Nothing
             Dim filas = EIAC_Polizas.ImportaPolizasEIAC(bd, True, {f, vacio}.ToList, "F" & sufijo, errs)
-            Assert.Equal({True, True, True, False}, filas.Select(Function(x) x.Correcto))
+            Assert.Equal({True, True, True, False, True}, filas.Select(Function(x) x.Correcto))
             Assert.StartsWith("REGISTRO MAL FORMADO", filas(3).Mensaje)
             Assert.Equal(vacio, errs.Single)
             EIAC_Polizas.GuardaPolizasEIAC(bd, filas, Id(bd, "CABA.CIE"))
         End Using
         Using bd = gestionseltefenEntities.NuevoContexto()
-            Dim n = bd.polizassg.Where(Function(x) x.NumeroPoliza = "N" & sufijo).ToList.Single
+            Dim l = bd.polizassg.Where(Function(x) x.NumeroPoliza = "N" & sufijo).OrderBy(Function(x) x.NumeroSuplemento).ToList
+            Assert.Equal(2, l.Count)
+            Dim n = l(0), s = l(1)
             Assert.Equal({"R" & sufijo, "A" & sufijo, "Pérez,Ana"}, {n.ramos.Codigo, n.agentes.Codigo, n.Tomador.RazonSocial})
+            ' The supplement supersedes the policy by the program's rule, and takes the branch of the insurer's code.
+            Assert.Equal({CObj(True), #8/1/2030#, Id(bd, "CABA.SUPL")}, {CObj(n.TieneSuplementoPosterior), n.FechaBaja.Value, n.idCausaBaja.Value})
+            Assert.Equal({CObj("Q" & sufijo), idRamoCia}, {CObj(s.ramos.Codigo), s.idRamoDGSCia})
             Assert.Same(n.Tomador, bd.polizassg.Single(Function(x) x.NumeroPoliza = "E" & sufijo).Tomador)
             Assert.Equal(#2/1/2031#, n.FechaVencimiento)
             Dim e = bd.polizassg.Single(Function(x) x.NumeroPoliza = "E" & sufijo)
