@@ -78,6 +78,10 @@ Public Class SemillaTests
             ' C7, B8, B9; C3's SME branches.
             Assert.True(bd.ramos.Any(Function(x) x.Codigo = "1") And bd.ramos.Any(Function(x) x.Codigo = "9999") And bd.agentes.Any(Function(x) x.Codigo = "3"))
             Assert.Equal(3, bd.ramos.Count(Function(x) x.Codigo = "3-3" Or x.Codigo = "3-3-1" Or x.Codigo = "3-3-2"))
+            ' C1's save of a policy reads its branch's family.
+            Assert.All(bd.ramos.Where(Function(x) x.Codigo = "9999" Or x.Codigo.StartsWith("3-3")).ToList, Sub(r) Assert.StartsWith("FAMRAM.", r.enumeraciones.Codigo))
+            ' J2's declarant section: the company's name.
+            Assert.NotNull(e("DATEMP.RAZONSOCIAL").ValorAlfabeticoLargo)
             ' J1, J2 (the own offices), C17/C18 and D5 (the insurers they take by code).
             Assert.Equal(4, bd.agentes.Count(Function(x) x.Codigo = "1" Or x.Codigo = "2") + bd.companias.Count(Function(x) x.Codigo = "0013" Or x.Codigo = "0037"))
             ' J1: one family for each order the RAMOS sheet reads; J2 takes the life ones by their name.

@@ -366,8 +366,11 @@ FROM (SELECT 'DATEMP.CIF' AS Codigo, 'CIF de la empresa (configurar)' AS Descrip
   UNION ALL SELECT 'DATEMP.CPO' AS Codigo, 'Código postal (configurar)' AS Descripcion, 2 AS Orden, NULL AS V1
   UNION ALL SELECT 'DATEMP.DOMICILIO' AS Codigo, 'Domicilio (configurar)' AS Descripcion, 3 AS Orden, NULL AS V1
   UNION ALL SELECT 'DATEMP.IBANR' AS Codigo, 'IBAN de la empresa (configurar)' AS Descripcion, 4 AS Orden, NULL AS V1
-  UNION ALL SELECT 'DATEMP.POBLACION' AS Codigo, 'Población (configurar)' AS Descripcion, 5 AS Orden, NULL AS V1) x JOIN gruposenumeraciones g ON g.Grupo = 'DATEMP';
+  UNION ALL SELECT 'DATEMP.POBLACION' AS Codigo, 'Población (configurar)' AS Descripcion, 5 AS Orden, NULL AS V1
+  UNION ALL SELECT 'DATEMP.RAZONSOCIAL' AS Codigo, 'Razón social de la empresa (configurar)' AS Descripcion, 6 AS Orden, NULL AS V1) x JOIN gruposenumeraciones g ON g.Grupo = 'DATEMP';
 UPDATE enumeraciones SET ValorAlfabetico1 = '' WHERE Codigo = 'DATEMP.CIF';
+-- ValorAlfabeticoLargo: the company's name, which J2's declarant section writes.
+UPDATE enumeraciones SET ValorAlfabeticoLargo = '(configurar)' WHERE Codigo = 'DATEMP.RAZONSOCIAL';
 -- ValorAlfabetico2: the ledger account of that bank (E2 remittance and E6 returns post to it), to be opened in each year.
 UPDATE enumeraciones SET ValorAlfabetico2 = '57200000' WHERE Codigo = 'DATEMP.IBANR';
 
@@ -639,6 +642,8 @@ INSERT INTO ramos (Codigo, Descripcion, CodigoYDescripcion, idFamilia, idFamilia
 SELECT '1', 'Automóviles', '1 - Automóviles', f.idEnumeracion, d.idEnumeracion FROM enumeraciones f, enumeraciones d WHERE f.Codigo = 'FAMRAM.AU' AND d.Codigo = 'FAMDGS.18';
 INSERT INTO ramos (Codigo, Descripcion, CodigoYDescripcion) VALUES ('9999', 'Ramo pendiente de asignar', '9999 - Ramo pendiente de asignar'),
   ('3-3', 'Pymes (configurar)', '3-3 - Pymes (configurar)'), ('3-3-1', 'Pymes 1 (configurar)', '3-3-1 - Pymes 1 (configurar)'), ('3-3-2', 'Pymes 2 (configurar)', '3-3-2 - Pymes 2 (configurar)');
+-- A policy's save reads its branch's family (ucPolizaSG.5): these are of the family Diversos.
+UPDATE ramos SET idFamilia = (SELECT idEnumeracion FROM enumeraciones WHERE Codigo = 'FAMRAM.DI') WHERE Codigo IN ('9999', '3-3', '3-3-1', '3-3-2');
 -- Agent 3 has a tax ID, as the agent screen requires of every agent (J2 reads the first character of every active
 -- agent's): a person's NIF, so that it is no external collaborator.
 INSERT INTO agentes (Codigo, Nombre, CIF, ComisionMayorLimiteCartera, ComisionMayorLimiteEmision, ComisionMenorIgualLimiteCartera, ComisionMenorIgualLimiteEmision, SinAcreditacion)
