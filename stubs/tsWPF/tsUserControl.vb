@@ -422,18 +422,20 @@ Namespace tsWPF
             If e.Key >= Key.F1 AndAlso e.Key <= Key.F12 Then RaiseEvent TeclaFuncionPulsada(Me, e)
         End Sub
 
-        ' A double click on a grid row follows its link: Enlazar with the clicked cell.
+        ' A double click on a grid cell follows its link: Enlazar with the grid's current column (the clicked cell's).
         Private Sub DobleClic(sender As Object, e As MouseButtonEventArgs)
             If _Cargando Then Return
             Dim d = TryCast(e.OriginalSource, DependencyObject)
             Dim gc As GridControl = Nothing
+            Dim enCelda As Boolean = False
             While d IsNot Nothing AndAlso gc Is Nothing
+                If TypeOf d Is DataGridCell Then enCelda = True
                 gc = TryCast(d, GridControl)
                 d = VisualOrLogicalParent(d)
             End While
-            If gc Is Nothing OrElse gc.View Is Nothing Then Return
+            If gc Is Nothing OrElse gc.View Is Nothing OrElse Not enCelda OrElse gc.CurrentColumn Is Nothing Then Return
             Dim tv = TryCast(gc.View, TableView)
-            Dim celda As New EditGridCellData(gc.View) With {.Column = If(gc.CurrentColumn, gc.Columns.FirstOrDefault)}
+            Dim celda As New EditGridCellData(gc.View) With {.Column = gc.CurrentColumn}
             Try
                 RaiseEvent Enlazar(celda, True)
             Catch ex As Exception

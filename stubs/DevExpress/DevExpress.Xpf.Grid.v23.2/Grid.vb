@@ -186,6 +186,13 @@ Namespace DevExpress.Xpf.Grid
         Public Property Column As GridColumn
         Public Property Value As Object
         Public Property Row As Object
+        ' What a column's CellTemplate binds: Data (the row) and DisplayText (the value as text).
+        Public ReadOnly Property Data As Object
+            Get
+                Return Row
+            End Get
+        End Property
+        Public Property DisplayText As String
     End Class
 
     Public Class GridCellData
@@ -426,15 +433,14 @@ Namespace DevExpress.Xpf.Grid
             View = New TableView()
             Template = Plantilla
         End Sub
-        ' Drawn as a WPF DataGrid on ItemsSource, its selected row two-way on CurrentItem, read-only when the view doesn't
-        ' allow editing; one column per visible column (PonColumnas).
+        ' Drawn as a WPF DataGrid on ItemsSource (PonFuente), its selected row two-way on CurrentItem, read-only when the
+        ' view doesn't allow editing; one column per visible column (PonColumnas).
         Private Shared ReadOnly Plantilla As ControlTemplate = HazPlantilla()
         Private Shared Function HazPlantilla() As ControlTemplate
             Dim f As New FrameworkElementFactory(GetType(DataGrid), "PART_Tabla")
             f.SetValue(DataGrid.AutoGenerateColumnsProperty, False)
             f.SetValue(DataGrid.CanUserAddRowsProperty, False)
             f.SetValue(DataGrid.CanUserDeleteRowsProperty, False)
-            f.SetBinding(ItemsControl.ItemsSourceProperty, New Binding("ItemsSource") With {.RelativeSource = RelativeSource.TemplatedParent})
             f.SetBinding(Selector.SelectedItemProperty, New Binding("CurrentItem") With {.RelativeSource = RelativeSource.TemplatedParent, .Mode = BindingMode.TwoWay})
             f.SetBinding(DataGrid.IsReadOnlyProperty, New Binding("View.AllowEditing") With {.RelativeSource = RelativeSource.TemplatedParent, .Converter = New Niega})
             Return New ControlTemplate(GetType(GridControl)) With {.VisualTree = f}
@@ -445,25 +451,72 @@ Namespace DevExpress.Xpf.Grid
             If tabla IsNot Nothing Then
                 RemoveHandler tabla.SelectionChanged, AddressOf FilaElegida
                 RemoveHandler tabla.BeginningEdit, AddressOf EmpiezaEdicion
+                RemoveHandler tabla.CellEditEnding, AddressOf AcabaCelda
+                RemoveHandler tabla.RowEditEnding, AddressOf AcabaFila
+                RemoveHandler tabla.InitializingNewItem, AddressOf FilaIniciada
+                RemoveHandler tabla.CurrentCellChanged, AddressOf CeldaActual
+                RemoveHandler tabla.PreviewMouseLeftButtonDown, AddressOf PulsaCelda
             End If
             tabla = TryCast(GetTemplateChild("PART_Tabla"), DataGrid)
             If tabla Is Nothing Then Return
             tabla.SelectionMode = If(SelectionMode = MultiSelectMode.None, DataGridSelectionMode.Single, DataGridSelectionMode.Extended)
             AddHandler tabla.SelectionChanged, AddressOf FilaElegida
             AddHandler tabla.BeginningEdit, AddressOf EmpiezaEdicion
+            AddHandler tabla.CellEditEnding, AddressOf AcabaCelda
+            AddHandler tabla.RowEditEnding, AddressOf AcabaFila
+            AddHandler tabla.InitializingNewItem, AddressOf FilaIniciada
+            AddHandler tabla.CurrentCellChanged, AddressOf CeldaActual
+            AddHandler tabla.PreviewMouseLeftButtonDown, AddressOf PulsaCelda
+            PonFuente()
             PonColumnas()
         End Sub
-        ' A check box column for CheckEditSettings, a combo box column on the settings' list for a lookup's settings,
-        ' else a text column, each on the column's FieldName.
-        Private Sub PonColumnas()
+        ' What the table shows: the bound rows. Where the view has a new-item row and the rows are a collection the table
+        ' can't add to (an entity's child collection, no IList), a list kept in step with it (Espejo), so that a row
+        ' the user adds lands in the bound collection.
+        Friend Sub PonFuente()
             If tabla Is Nothing Then Return
+            Dim s = ItemsSource
+            Dim pos = If(TryCast(View, TableView)?.NewItemRowPosition, NewItemRowPosition.None)
+            Dim t = If(s Is Nothing OrElse TypeOf s Is IList OrElse TypeOf s Is ComponentModel.IListSource, Nothing, CType(s, Object).GetType().GetInterfaces().FirstOrDefault(Function(i) i.IsGenericType AndAlso i.GetGenericTypeDefinition() Is GetType(ICollection(Of ))))
+            If pos <> NewItemRowPosition.None AndAlso t IsNot Nothing Then s = Activator.CreateInstance(GetType(Espejo(Of )).MakeGenericType(t.GetGenericArguments()(0)), s)
+            tabla.CanUserAddRows = pos <> NewItemRowPosition.None
+            If tabla.ItemsSource IsNot s Then tabla.ItemsSource = s
+        End Sub
+        ' The column's CellTemplate as a template column, a check box column for CheckEditSettings, a combo box column on
+        ' the settings' list for a lookup's settings, else a text column, each on the column's FieldName.
+        Private Sub PonColumnas()
+            If tabla Is Nothing OrElse poniendo Then Return
+            ' With AutoGenerateColumns, the rows' simple fields that no column names become columns of the grid, each a
+            ' GridColumn with the field's FieldName (check box settings for a Boolean), made again with each ItemsSource.
+            poniendo = True
+            Try
+                For Each c In generadas
+                    Columns.Remove(c)
+                Next
+                generadas.Clear()
+                If AutoGenerateColumns <> AutoGenerateColumnsMode.None Then
+                    Dim nombradas = Columns.Select(Function(x) x.FieldName).ToList()
+                    For Each p As ComponentModel.PropertyDescriptor In CamposFila(ItemsSource)
+                        Dim t = If(Nullable.GetUnderlyingType(p.PropertyType), p.PropertyType)
+                        If nombradas.Contains(p.Name) OrElse Not (t.IsPrimitive OrElse t.IsEnum OrElse t Is GetType(String) OrElse t Is GetType(Decimal) OrElse t Is GetType(Date)) Then Continue For
+                        Dim c As New GridColumn With {.FieldName = p.Name, .ReadOnly = p.IsReadOnly, .EditSettings = If(t Is GetType(Boolean), New CheckEditSettings, Nothing)}
+                        generadas.Add(c)
+                        Columns.Add(c)
+                    Next
+                End If
+            Finally
+                poniendo = False
+            End Try
             tabla.Columns.Clear()
             botonesColumnas.Clear()
+            columnasTabla.Clear()
             For Each c In Columns.Where(Function(x) x.Visible).OrderBy(Function(x) If(x.VisibleIndex < 0, Integer.MaxValue, x.VisibleIndex))
                 Dim enlace = If(String.IsNullOrEmpty(c.FieldName), Nothing, New Binding(c.FieldName) With {.ConverterCulture = Globalization.CultureInfo.CurrentCulture})
                 Dim lookup = TryCast(c.EditSettings, LookUpEditSettingsBase)
                 Dim col As DataGridColumn
-                If TypeOf c.EditSettings Is CheckEditSettings Then
+                If c.CellTemplate IsNot Nothing Then
+                    col = ColumnaPlantilla(c)
+                ElseIf TypeOf c.EditSettings Is CheckEditSettings Then
                     col = New DataGridCheckBoxColumn With {.Binding = enlace}
                 ElseIf lookup IsNot Nothing Then
                     Dim cc As New DataGridComboBoxColumn With {.DisplayMemberPath = lookup.DisplayMember, .SelectedValuePath = lookup.ValueMember}
@@ -480,23 +533,36 @@ Namespace DevExpress.Xpf.Grid
                 col.IsReadOnly = c.ReadOnly OrElse Not c.AllowEditing.GetValueOrDefault(True)
                 col.Width = If(Double.IsNaN(c.Width) OrElse c.Width <= 0, DataGridLength.Auto, New DataGridLength(c.Width))
                 tabla.Columns.Add(col)
-            Next
-            ' With AutoGenerateColumns, the rows' simple fields that no column names get a column each (a check box for a
-            ' Boolean), as they come.
-            If AutoGenerateColumns = AutoGenerateColumnsMode.None Then Return
-            Dim nombradas = Columns.Select(Function(x) x.FieldName).ToList()
-            For Each p As ComponentModel.PropertyDescriptor In CamposFila(ItemsSource)
-                Dim t = If(Nullable.GetUnderlyingType(p.PropertyType), p.PropertyType)
-                If nombradas.Contains(p.Name) OrElse Not (t.IsPrimitive OrElse t.IsEnum OrElse t Is GetType(String) OrElse t Is GetType(Decimal) OrElse t Is GetType(Date)) Then Continue For
-                Dim enlace As New Binding(p.Name) With {.ConverterCulture = Globalization.CultureInfo.CurrentCulture}
-                Dim col As DataGridBoundColumn = If(t Is GetType(Boolean), New DataGridCheckBoxColumn, CType(New DataGridTextColumn, DataGridBoundColumn))
-                col.Binding = enlace
-                col.Header = p.Name
-                col.SortMemberPath = p.Name
-                col.IsReadOnly = p.IsReadOnly
-                tabla.Columns.Add(col)
+                columnasTabla(col) = c
             Next
         End Sub
+        Private poniendo As Boolean
+        Private ReadOnly generadas As New List(Of GridColumn)
+        ' The grid's column each drawn column stands for.
+        Private ReadOnly columnasTabla As New Dictionary(Of DataGridColumn, GridColumn)
+        ' A column with a CellTemplate: the template drawn in a GridCellContentPresenter whose content is the cell's data
+        ' (Data, Value, DisplayText, Column) and whose EditValue is the row's field.
+        Private Function ColumnaPlantilla(c As GridColumn) As DataGridColumn
+            Dim p As New FrameworkElementFactory(GetType(GridCellContentPresenter))
+            p.SetValue(ContentControl.ContentTemplateProperty, c.CellTemplate)
+            p.SetBinding(ContentControl.ContentProperty, New Binding With {.Converter = New DatosCelda(Me, c), .ConverterCulture = Globalization.CultureInfo.CurrentCulture})
+            If Not String.IsNullOrEmpty(c.FieldName) Then p.SetBinding(GridCellContentPresenter.EditValueProperty, New Binding(c.FieldName) With {.Mode = BindingMode.OneWay})
+            Return New DataGridTemplateColumn With {.CellTemplate = New DataTemplate With {.VisualTree = p}}
+        End Function
+        Private Class DatosCelda
+            Implements IValueConverter
+            Private ReadOnly g As GridControl, c As GridColumn
+            Public Sub New(g As GridControl, c As GridColumn)
+                Me.g = g : Me.c = c
+            End Sub
+            Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As Globalization.CultureInfo) As Object Implements IValueConverter.Convert
+                Dim v = If(value Is Nothing OrElse String.IsNullOrEmpty(c.FieldName), Nothing, GetPath(value, c.FieldName))
+                Return New EditGridCellData(g.View) With {.Row = value, .Column = c, .Value = v, .DisplayText = System.Convert.ToString(v, culture)}
+            End Function
+            Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As Globalization.CultureInfo) As Object Implements IValueConverter.ConvertBack
+                Return Binding.DoNothing
+            End Function
+        End Class
         ' A column whose settings have buttons: the field's text with the buttons on its right, each as a text editor draws
         ' it; a click makes its row the focused one, then raises the button's Click and runs its Command.
         Private Function ColumnaBotones(campo As String, ajustes As ButtonEditSettings) As DataGridColumn
@@ -550,10 +616,7 @@ Namespace DevExpress.Xpf.Grid
         Private Sub FilaElegida(sender As Object, e As SelectionChangedEventArgs)
             If e.OriginalSource IsNot tabla Then Return
             Dim fila = tabla.SelectedItem
-            If View IsNot Nothing AndAlso Not Equals(GetRow(View.FocusedRowHandle), fila) Then
-                Dim i = If(fila Is Nothing, -1, Rows().IndexOf(fila))
-                View.Enfoca(If(i < 0, InvalidRowHandle, i))
-            End If
+            If View IsNot Nothing AndAlso Not Equals(GetRow(View.FocusedRowHandle), fila) Then View.Enfoca(Asa(fila))
             If SelectionMode <> MultiSelectMode.None AndAlso SelectedItems IsNot Nothing Then
                 SelectedItems.Clear()
                 For Each o In tabla.SelectedItems
@@ -561,28 +624,124 @@ Namespace DevExpress.Xpf.Grid
                 Next
             End If
         End Sub
-        ' A cell edits only a field the row can take (a read-only one would make the cell's binding throw).
+        ' A cell edits only a field the row can take (a read-only one would make the cell's binding throw), and only when
+        ' the view's ShowingEditor lets it; the value it had is kept for CellValueChanged.
         Private Sub EmpiezaEdicion(sender As Object, e As DataGridBeginningEditEventArgs)
             Dim ruta = e.Column.SortMemberPath
             If String.IsNullOrEmpty(ruta) Then e.Cancel = True : Return
             Dim o = e.Row.Item
+            If o Is CollectionView.NewItemPlaceholder Then Return
             Dim partes = ruta.Split("."c)
             For i = 0 To partes.Length - 2
                 o = ComponentModel.TypeDescriptor.GetProperties(o)(partes(i))?.GetValue(o)
                 If o Is Nothing Then e.Cancel = True : Return
             Next
             Dim p = ComponentModel.TypeDescriptor.GetProperties(o)(partes.Last())
-            If p Is Nothing OrElse p.IsReadOnly Then e.Cancel = True
+            If p Is Nothing OrElse p.IsReadOnly Then e.Cancel = True : Return
+            Dim c As GridColumn = Nothing
+            columnasTabla.TryGetValue(e.Column, c)
+            If c IsNot Nothing Then SetCurrentValue(CurrentColumnProperty, c)
+            valorAntes = p.GetValue(o)
+            If View IsNot Nothing AndAlso Not View.OnShowingEditor(New ShowingEditorEventArgs(Asa(e.Row.Item), c, valorAntes)) Then e.Cancel = True
         End Sub
+        Private valorAntes As Object
+        Private enEventos As Boolean
+        ' A committed cell: its value goes to the row now, then CellValueChanging and CellValueChanged when it changed;
+        ' the editor then shows what the handlers left in the row (the table writes the editor's value once more).
+        Private Sub AcabaCelda(sender As Object, e As DataGridCellEditEndingEventArgs)
+            Dim tv = TryCast(View, GridViewBase)
+            Dim c As GridColumn = Nothing
+            If e.Cancel OrElse e.EditAction <> DataGridEditAction.Commit OrElse tv Is Nothing OrElse Not columnasTabla.TryGetValue(e.Column, c) OrElse String.IsNullOrEmpty(c.FieldName) Then Return
+            Dim enlaces As New List(Of BindingExpression)
+            Dim lv = e.EditingElement.GetLocalValueEnumerator()
+            While lv.MoveNext()
+                Dim b = BindingOperations.GetBindingExpression(e.EditingElement, lv.Current.Property)
+                If b IsNot Nothing AndAlso b.ParentBinding.Path?.Path = c.FieldName Then enlaces.Add(b)
+            End While
+            For Each b In enlaces
+                b.UpdateSource()
+                If b.HasError Then Return
+            Next
+            Dim fila = e.Row.Item
+            Dim valor = GetPath(fila, c.FieldName)
+            If Equals(valor, valorAntes) Then Return
+            enEventos = True
+            Try
+                tv.CambiaCelda(New CellValueChangedEventArgs(Asa(fila), fila, c, valor, valorAntes))
+            Finally
+                enEventos = False
+            End Try
+            For Each b In enlaces
+                b.UpdateTarget()
+            Next
+        End Sub
+        ' A committed row: ValidateRow (an invalid row stays in edit), then RowUpdated once the table has taken it.
+        Private Sub AcabaFila(sender As Object, e As DataGridRowEditEndingEventArgs)
+            Dim tv = TryCast(View, GridViewBase)
+            If e.Cancel OrElse e.EditAction <> DataGridEditAction.Commit OrElse tv Is Nothing Then Return
+            Dim fila = e.Row.Item, h = Asa(fila)
+            enEventos = True
+            Try
+                If Not tv.ValidaFila(New GridRowValidationEventArgs(fila, h, fila)) Then e.Cancel = True : Return
+            Finally
+                enEventos = False
+            End Try
+            Dispatcher.BeginInvoke(New Action(Sub() tv.FilaActualizada(New RowEventArgs(h, fila))))
+        End Sub
+        ' A row the user starts in the new-item row is already in the bound collection: it is the new row (InitNewRow).
+        Private Sub FilaIniciada(sender As Object, e As InitializingNewItemEventArgs)
+            TryCast(View, GridViewBase)?.Nueva(e.NewItem, False)
+        End Sub
+        ' The table's current cell gives the grid's CurrentColumn.
+        Private Sub CeldaActual(sender As Object, e As EventArgs)
+            Dim c As GridColumn = Nothing
+            If tabla.CurrentColumn IsNot Nothing AndAlso columnasTabla.TryGetValue(tabla.CurrentColumn, c) Then SetCurrentValue(CurrentColumnProperty, c)
+        End Sub
+        ' A press on a button inside a cell (a CellTemplate's) first makes that cell the current one, its row the current
+        ' row, as a press on the cell itself does, so the button's Click finds them.
+        Private Sub PulsaCelda(sender As Object, e As Input.MouseButtonEventArgs)
+            Dim d = TryCast(e.OriginalSource, DependencyObject)
+            Dim boton = False
+            Do While d IsNot Nothing AndAlso Not TypeOf d Is DataGridCell
+                If TypeOf d Is ButtonBase Then boton = True
+                d = If(TypeOf d Is Visual OrElse TypeOf d Is Media3D.Visual3D, VisualTreeHelper.GetParent(d), LogicalTreeHelper.GetParent(d))
+            Loop
+            Dim celda = TryCast(d, DataGridCell)
+            If Not boton OrElse celda Is Nothing OrElse celda.DataContext Is CollectionView.NewItemPlaceholder Then Return
+            tabla.SelectedItem = celda.DataContext
+            tabla.CurrentCell = New DataGridCellInfo(celda.DataContext, celda.Column)
+        End Sub
+        ' The row handle of a row of the table: NewItemRowHandle for the row being added (or added and not among the
+        ' rows a query gives again), else its place in the rows.
+        Friend Function Asa(fila As Object) As Integer
+            Dim i = If(fila Is Nothing, -1, Rows().IndexOf(fila))
+            Dim v = TryCast(tabla?.Items, ComponentModel.IEditableCollectionView)
+            If fila IsNot Nothing AndAlso fila Is FilaNueva AndAlso (i < 0 OrElse (v IsNot Nothing AndAlso v.CurrentAddItem Is fila)) Then Return NewItemRowHandle
+            Return If(i < 0, InvalidRowHandle, i)
+        End Function
+        ' Ends the table's edit (the row's, with its events); asked from inside those events, once they are over.
+        Friend Function Confirma() As Boolean
+            If tabla Is Nothing Then Return True
+            If enEventos Then
+                Dispatcher.BeginInvoke(New Action(Sub() tabla.CommitEdit(DataGridEditingUnit.Row, True)))
+                Return True
+            End If
+            Return tabla.CommitEdit(DataGridEditingUnit.Row, True)
+        End Function
         ' A row added to, or taken from, a collection that tells no one (an entity's child collection) shows once the
         ' table refreshes: when it becomes the current row, and on RefreshData.
         Private Sub Refresca()
             Dim v = If(tabla Is Nothing, Nothing, CType(tabla.Items, ComponentModel.IEditableCollectionView))
-            If v IsNot Nothing AndAlso Not v.IsAddingNew AndAlso Not v.IsEditingItem Then tabla.Items.Refresh()
+            If v Is Nothing OrElse v.IsAddingNew OrElse v.IsEditingItem Then Return
+            If TypeOf tabla.ItemsSource Is IEspejo Then CType(tabla.ItemsSource, IEspejo).Copia() Else tabla.Items.Refresh()
         End Sub
         Protected Overrides Sub OnPropertyChanged(e As DependencyPropertyChangedEventArgs)
             MyBase.OnPropertyChanged(e)
-            If e.Property Is CurrentItemProperty AndAlso tabla IsNot Nothing AndAlso e.NewValue IsNot Nothing AndAlso Not tabla.Items.Contains(e.NewValue) Then Refresca()
+            If e.Property Is CurrentItemProperty AndAlso tabla IsNot Nothing AndAlso e.NewValue IsNot Nothing AndAlso Not tabla.Items.Contains(e.NewValue) Then
+                Refresca()
+                If tabla.Items.Contains(e.NewValue) Then tabla.SelectedItem = e.NewValue
+            End If
+            If e.Property Is ItemsSourceProperty Then PonFuente()
             If e.Property Is ItemsSourceProperty AndAlso AutoGenerateColumns <> AutoGenerateColumnsMode.None Then PonColumnas()
         End Sub
         Public Overrides Sub RefreshData()
@@ -599,8 +758,14 @@ Namespace DevExpress.Xpf.Grid
                 Next
                 newView.PendingColumns.Clear()
             End If
+            PonFuente()
         End Sub
         Private Sub ColumnsChanged(sender As Object, e As NotifyCollectionChangedEventArgs)
+            If e.OldItems IsNot Nothing Then
+                For Each c As GridColumn In e.OldItems
+                    RemoveLogicalChild(c)
+                Next
+            End If
             If e.NewItems IsNot Nothing Then
                 For Each c As GridColumn In e.NewItems
                     AddLogicalChild(c)
@@ -655,6 +820,45 @@ Namespace DevExpress.Xpf.Grid
         Public Sub ExpandAllGroups()
         End Sub
         Public Sub CollapseAllGroups()
+        End Sub
+    End Class
+
+    ' A list kept in step with a collection that is no IList (an entity's child collection), for the drawn table to add
+    ' rows to: what is added to it or taken from it is added to or taken from that collection.
+    Friend Interface IEspejo
+        Sub Copia()
+    End Interface
+    Friend Class Espejo(Of T)
+        Inherits ObservableCollection(Of T)
+        Implements IEspejo
+        Private ReadOnly fuente As ICollection(Of T)
+        Private copiando As Boolean
+        Public Sub New(fuente As ICollection(Of T))
+            Me.fuente = fuente
+            Copia()
+        End Sub
+        ' Takes in what the collection gained or lost meanwhile.
+        Public Sub Copia() Implements IEspejo.Copia
+            copiando = True
+            Try
+                For Each x In Me.Except(fuente).ToList()
+                    Remove(x)
+                Next
+                For Each x In fuente.Except(Me).ToList()
+                    Add(x)
+                Next
+            Finally
+                copiando = False
+            End Try
+        End Sub
+        Protected Overrides Sub InsertItem(index As Integer, item As T)
+            MyBase.InsertItem(index, item)
+            If Not copiando Then fuente.Add(item)
+        End Sub
+        Protected Overrides Sub RemoveItem(index As Integer)
+            Dim item = Me(index)
+            MyBase.RemoveItem(index)
+            If Not copiando Then fuente.Remove(item)
         End Sub
     End Class
 
@@ -718,8 +922,10 @@ Namespace DevExpress.Xpf.Grid
         Public Property ShowGroupPanel As Boolean = True
         Public Property DetailDescriptor As DataControlDetailDescriptor
         Public Property AllowConditionalFormattingMenu As Boolean
+        ' Ends the drawn table's edit, with the grid's cell and row events.
         Public Function CommitEditing(Optional forceCommit As Boolean = False, Optional cleanHasValidationErrors As Boolean = False) As Boolean
-            Return True
+            Dim g = TryCast(DataControl, GridControl)
+            Return g Is Nothing OrElse g.Confirma()
         End Function
         Public Sub PostEditor()
         End Sub
@@ -791,7 +997,7 @@ Namespace DevExpress.Xpf.Grid
             SetCurrentValue(FocusedRowHandleProperty, rowHandle)
             OnFocusedRowChanged(antes, DataControl?.GetRow(rowHandle))
         End Sub
-        Protected Function OnShowingEditor(e As ShowingEditorEventArgs) As Boolean
+        Protected Friend Function OnShowingEditor(e As ShowingEditorEventArgs) As Boolean
             RaiseEvent ShowingEditor(Me, e)
             Return Not e.Cancel
         End Function
@@ -811,17 +1017,43 @@ Namespace DevExpress.Xpf.Grid
             Dim g = TryCast(DataControl, DataControlBase)
             ' The row goes into the bound collection itself: an entity's child collection is an ICollection(Of T).
             Dim l = If(g Is Nothing, Nothing, g.ItemsSource)
-            If TypeOf l Is ComponentModel.IListSource Then l = CType(l, ComponentModel.IListSource).GetList()
+            If TypeOf l Is ComponentModel.IListSource Then
+                ' A query result: added through the list its view shows (an IBindingList, e.g. EF's ObjectView).
+                Dim v = TryCast(CollectionViewSource.GetDefaultView(l), ComponentModel.IEditableCollectionView)
+                If v IsNot Nothing AndAlso v.CanAddNew Then
+                    Nueva(v.AddNew(), True)
+                    v.CommitNew()
+                    Return
+                End If
+                l = CType(l, ComponentModel.IListSource).GetList()
+            End If
             If l IsNot Nothing Then
                 Dim t = CType(l, Object).GetType().GetInterfaces().FirstOrDefault(Function(i) i.IsGenericType AndAlso i.GetGenericTypeDefinition() Is GetType(ICollection(Of )))
                 If t IsNot Nothing AndAlso Not CBool(t.GetProperty("IsReadOnly").GetValue(l)) Then
-                    g.FilaNueva = Activator.CreateInstance(t.GetGenericArguments()(0))
-                    t.GetMethod("Add").Invoke(l, {g.FilaNueva})
-                    g.CurrentItem = g.FilaNueva
-                    FocusedRowHandle = DataControlBase.NewItemRowHandle
-                    RaiseEvent InitNewRow(Me, New InitNewRowEventArgs(DataControlBase.NewItemRowHandle))
+                    Dim fila = Activator.CreateInstance(t.GetGenericArguments()(0))
+                    t.GetMethod("Add").Invoke(l, {fila})
+                    Nueva(fila, True)
                 End If
             End If
+        End Sub
+        ' A row just put into the bound collection (by AddNewRow, or by the table's new-item row): reached through
+        ' NewItemRowHandle and focused, then InitNewRow.
+        Friend Sub Nueva(fila As Object, actual As Boolean)
+            DataControl.FilaNueva = fila
+            If actual Then DataControl.CurrentItem = fila
+            FocusedRowHandle = DataControlBase.NewItemRowHandle
+            RaiseEvent InitNewRow(Me, New InitNewRowEventArgs(DataControlBase.NewItemRowHandle))
+        End Sub
+        Friend Sub CambiaCelda(e As CellValueChangedEventArgs)
+            RaiseEvent CellValueChanging(Me, e)
+            RaiseEvent CellValueChanged(Me, e)
+        End Sub
+        Friend Function ValidaFila(e As GridRowValidationEventArgs) As Boolean
+            RaiseEvent ValidateRow(Me, e)
+            Return e.IsValid
+        End Function
+        Friend Sub FilaActualizada(e As RowEventArgs)
+            RaiseEvent RowUpdated(Me, e)
         End Sub
     End Class
 
@@ -831,7 +1063,16 @@ Namespace DevExpress.Xpf.Grid
         Public Property AutoWidth As Boolean
         Public Property AllowPerPixelScrolling As Boolean
         Public Property BestFitMaxRowCount As Integer = -1
+        ' Where set, the drawn table has a new-item row (GridControl.PonFuente).
+        Public Shared ReadOnly NewItemRowPositionProperty As DependencyProperty = R("NewItemRowPosition", GetType(NewItemRowPosition), GetType(TableView), changed:=Sub(d, e) TryCast(CType(d, TableView).DataControl, GridControl)?.PonFuente())
         Public Property NewItemRowPosition As NewItemRowPosition
+            Get
+                Return GetValue(NewItemRowPositionProperty)
+            End Get
+            Set(value As NewItemRowPosition)
+                SetValue(NewItemRowPositionProperty, value)
+            End Set
+        End Property
         Public Property ShowAutoFilterRow As Boolean
         Public Property FixedLineWidth As Double
         Public Shared ReadOnly FixedLineColorProperty As DependencyProperty = R("FixedLineColor", GetType(Brush), GetType(TableView))
@@ -851,8 +1092,18 @@ Namespace DevExpress.Xpf.Grid
         Public Property ShowTotalSummaryInFixedColumns As Boolean
     End Class
 
+    ' The cell a column's CellTemplate is drawn in: its content is the cell's data, EditValue the row's field.
     Public Class GridCellContentPresenter
         Inherits ContentControl
+        Public Shared ReadOnly EditValueProperty As DependencyProperty = R("EditValue", GetType(Object), GetType(GridCellContentPresenter))
+        Public Property EditValue As Object
+            Get
+                Return GetValue(EditValueProperty)
+            End Get
+            Set(value As Object)
+                SetValue(EditValueProperty, value)
+            End Set
+        End Property
     End Class
     Public Class GridRowContent
         Inherits ContentControl
