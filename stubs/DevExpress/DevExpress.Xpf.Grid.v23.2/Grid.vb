@@ -441,11 +441,21 @@ Namespace DevExpress.Xpf.Grid
             f.SetValue(DataGrid.AutoGenerateColumnsProperty, False)
             f.SetValue(DataGrid.CanUserAddRowsProperty, False)
             f.SetValue(DataGrid.CanUserDeleteRowsProperty, False)
-            f.SetBinding(Selector.SelectedItemProperty, New Binding("CurrentItem") With {.RelativeSource = RelativeSource.TemplatedParent, .Mode = BindingMode.TwoWay})
+            f.SetBinding(Selector.SelectedItemProperty, New Binding("CurrentItem") With {.RelativeSource = RelativeSource.TemplatedParent, .Mode = BindingMode.TwoWay, .Converter = New SinMarcador})
             f.SetBinding(DataGrid.IsReadOnlyProperty, New Binding("View.AllowEditing") With {.RelativeSource = RelativeSource.TemplatedParent, .Converter = New Niega})
             Return New ControlTemplate(GetType(GridControl)) With {.VisualTree = f}
         End Function
         Private tabla As DataGrid
+        ' The table's new-item row, picked, is no row: CurrentItem is then Nothing.
+        Private Class SinMarcador
+            Implements IValueConverter
+            Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As Globalization.CultureInfo) As Object Implements IValueConverter.Convert
+                Return value
+            End Function
+            Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As Globalization.CultureInfo) As Object Implements IValueConverter.ConvertBack
+                Return If(value Is CollectionView.NewItemPlaceholder, Nothing, value)
+            End Function
+        End Class
         Public Overrides Sub OnApplyTemplate()
             MyBase.OnApplyTemplate()
             If tabla IsNot Nothing Then
@@ -478,16 +488,18 @@ Namespace DevExpress.Xpf.Grid
             Dim s = ItemsSource
             Dim pos = If(TryCast(View, TableView)?.NewItemRowPosition, NewItemRowPosition.None)
             Dim t = If(s Is Nothing OrElse TypeOf s Is IList OrElse TypeOf s Is ComponentModel.IListSource, Nothing, CType(s, Object).GetType().GetInterfaces().FirstOrDefault(Function(i) i.IsGenericType AndAlso i.GetGenericTypeDefinition() Is GetType(ICollection(Of ))))
-            If pos <> NewItemRowPosition.None AndAlso t IsNot Nothing Then s = Activator.CreateInstance(GetType(Espejo(Of )).MakeGenericType(t.GetGenericArguments()(0)), s)
+            If pos <> NewItemRowPosition.None AndAlso t IsNot Nothing Then s = Activator.CreateInstance(GetType(Espejo(Of )).MakeGenericType(t.GetGenericArguments()(0)), New Object() {s})
             tabla.CanUserAddRows = pos <> NewItemRowPosition.None
             If tabla.ItemsSource IsNot s Then tabla.ItemsSource = s
         End Sub
-        ' The column's CellTemplate as a template column, a check box column for CheckEditSettings, a combo box column on
-        ' the settings' list for a lookup's settings, else a text column, each on the column's FieldName.
+        ' The column's CellTemplate as a template column, a check box column for CheckEditSettings (or a Boolean field
+        ' without settings), a combo box column on the settings' list for a lookup's settings, else a text column, each
+        ' on the column's FieldName.
         Private Sub PonColumnas()
             If tabla Is Nothing OrElse poniendo Then Return
             ' With AutoGenerateColumns, the rows' simple fields that no column names become columns of the grid, each a
             ' GridColumn with the field's FieldName (check box settings for a Boolean), made again with each ItemsSource.
+            Dim campos = CamposFila(ItemsSource)
             poniendo = True
             Try
                 For Each c In generadas
@@ -496,7 +508,7 @@ Namespace DevExpress.Xpf.Grid
                 generadas.Clear()
                 If AutoGenerateColumns <> AutoGenerateColumnsMode.None Then
                     Dim nombradas = Columns.Select(Function(x) x.FieldName).ToList()
-                    For Each p As ComponentModel.PropertyDescriptor In CamposFila(ItemsSource)
+                    For Each p As ComponentModel.PropertyDescriptor In campos
                         Dim t = If(Nullable.GetUnderlyingType(p.PropertyType), p.PropertyType)
                         If nombradas.Contains(p.Name) OrElse Not (t.IsPrimitive OrElse t.IsEnum OrElse t Is GetType(String) OrElse t Is GetType(Decimal) OrElse t Is GetType(Date)) Then Continue For
                         Dim c As New GridColumn With {.FieldName = p.Name, .ReadOnly = p.IsReadOnly, .EditSettings = If(t Is GetType(Boolean), New CheckEditSettings, Nothing)}
@@ -514,9 +526,11 @@ Namespace DevExpress.Xpf.Grid
                 Dim enlace = If(String.IsNullOrEmpty(c.FieldName), Nothing, New Binding(c.FieldName) With {.ConverterCulture = Globalization.CultureInfo.CurrentCulture})
                 Dim lookup = TryCast(c.EditSettings, LookUpEditSettingsBase)
                 Dim col As DataGridColumn
+                ' A Boolean field with no settings is a check box, as the grid picks its editor by the field's type.
+                Dim tipo = campos(If(c.FieldName, ""))?.PropertyType
                 If c.CellTemplate IsNot Nothing Then
                     col = ColumnaPlantilla(c)
-                ElseIf TypeOf c.EditSettings Is CheckEditSettings Then
+                ElseIf TypeOf c.EditSettings Is CheckEditSettings OrElse (c.EditSettings Is Nothing AndAlso (tipo Is GetType(Boolean) OrElse tipo Is GetType(Boolean?))) Then
                     col = New DataGridCheckBoxColumn With {.Binding = enlace}
                 ElseIf lookup IsNot Nothing Then
                     Dim cc As New DataGridComboBoxColumn With {.DisplayMemberPath = lookup.DisplayMember, .SelectedValuePath = lookup.ValueMember}
@@ -556,7 +570,7 @@ Namespace DevExpress.Xpf.Grid
                 Me.g = g : Me.c = c
             End Sub
             Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As Globalization.CultureInfo) As Object Implements IValueConverter.Convert
-                Dim v = If(value Is Nothing OrElse String.IsNullOrEmpty(c.FieldName), Nothing, GetPath(value, c.FieldName))
+                Dim v = If(value Is Nothing OrElse String.IsNullOrEmpty(c.FieldName), Nothing, LeeCampo(value, c.FieldName))
                 Return New EditGridCellData(g.View) With {.Row = value, .Column = c, .Value = v, .DisplayText = System.Convert.ToString(v, culture)}
             End Function
             Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As Globalization.CultureInfo) As Object Implements IValueConverter.ConvertBack
@@ -620,7 +634,7 @@ Namespace DevExpress.Xpf.Grid
             If SelectionMode <> MultiSelectMode.None AndAlso SelectedItems IsNot Nothing Then
                 SelectedItems.Clear()
                 For Each o In tabla.SelectedItems
-                    SelectedItems.Add(o)
+                    If o IsNot CollectionView.NewItemPlaceholder Then SelectedItems.Add(o)
                 Next
             End If
         End Sub
@@ -641,13 +655,22 @@ Namespace DevExpress.Xpf.Grid
             Dim c As GridColumn = Nothing
             columnasTabla.TryGetValue(e.Column, c)
             If c IsNot Nothing Then SetCurrentValue(CurrentColumnProperty, c)
-            valorAntes = p.GetValue(o)
+            valorAntes = p.GetValue(o) : campoAntes = p : dueñoAntes = o
             If View IsNot Nothing AndAlso Not View.OnShowingEditor(New ShowingEditorEventArgs(Asa(e.Row.Item), c, valorAntes)) Then e.Cancel = True
         End Sub
-        Private valorAntes As Object
+        Private valorAntes As Object, campoAntes As ComponentModel.PropertyDescriptor, dueñoAntes As Object
         Private enEventos As Boolean
-        ' A committed cell: its value goes to the row now, then CellValueChanging and CellValueChanged when it changed;
-        ' the editor then shows what the handlers left in the row (the table writes the editor's value once more).
+        ' A field of a row by its path, as the table's bindings read it (a DataRowView's columns too).
+        Private Shared Function LeeCampo(o As Object, ruta As String) As Object
+            For Each p In ruta.Split("."c)
+                If o Is Nothing Then Return Nothing
+                o = ComponentModel.TypeDescriptor.GetProperties(o)(p)?.GetValue(o)
+            Next
+            Return o
+        End Function
+        ' A committed cell: its value goes to the row now; when it changed, the column's Validate (refused, the row keeps
+        ' the value it had and the cell stays in edit), then CellValueChanging and CellValueChanged; the editor then
+        ' shows what the handlers left in the row (the table writes the editor's value once more).
         Private Sub AcabaCelda(sender As Object, e As DataGridCellEditEndingEventArgs)
             Dim tv = TryCast(View, GridViewBase)
             Dim c As GridColumn = Nothing
@@ -663,11 +686,17 @@ Namespace DevExpress.Xpf.Grid
                 If b.HasError Then Return
             Next
             Dim fila = e.Row.Item
-            Dim valor = GetPath(fila, c.FieldName)
+            Dim valor = LeeCampo(fila, c.FieldName)
             If Equals(valor, valorAntes) Then Return
+            Dim h = Asa(fila)
             enEventos = True
             Try
-                tv.CambiaCelda(New CellValueChangedEventArgs(Asa(fila), fila, c, valor, valorAntes))
+                If Not c.OnValidate(New GridCellValidationEventArgs(valor, h, fila, c, valorAntes)) Then
+                    campoAntes?.SetValue(dueñoAntes, valorAntes)
+                    e.Cancel = True
+                    Return
+                End If
+                tv.CambiaCelda(New CellValueChangedEventArgs(h, fila, c, valor, valorAntes))
             Finally
                 enEventos = False
             End Try
@@ -708,7 +737,7 @@ Namespace DevExpress.Xpf.Grid
             Loop
             Dim celda = TryCast(d, DataGridCell)
             If Not boton OrElse celda Is Nothing OrElse celda.DataContext Is CollectionView.NewItemPlaceholder Then Return
-            tabla.SelectedItem = celda.DataContext
+            tabla.SetCurrentValue(Selector.SelectedItemProperty, celda.DataContext)
             tabla.CurrentCell = New DataGridCellInfo(celda.DataContext, celda.Column)
         End Sub
         ' The row handle of a row of the table: NewItemRowHandle for the row being added (or added and not among the
@@ -739,7 +768,7 @@ Namespace DevExpress.Xpf.Grid
             MyBase.OnPropertyChanged(e)
             If e.Property Is CurrentItemProperty AndAlso tabla IsNot Nothing AndAlso e.NewValue IsNot Nothing AndAlso Not tabla.Items.Contains(e.NewValue) Then
                 Refresca()
-                If tabla.Items.Contains(e.NewValue) Then tabla.SelectedItem = e.NewValue
+                If tabla.Items.Contains(e.NewValue) Then tabla.SetCurrentValue(Selector.SelectedItemProperty, e.NewValue)
             End If
             If e.Property Is ItemsSourceProperty Then PonFuente()
             If e.Property Is ItemsSourceProperty AndAlso AutoGenerateColumns <> AutoGenerateColumnsMode.None Then PonColumnas()
