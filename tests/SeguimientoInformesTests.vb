@@ -15,14 +15,25 @@ Public Class SeguimientoInformesTests
     <Fact>
     Public Sub El_listado_de_cuentas_la_liquidacion_de_viajes_y_la_carta_de_venta_cruzada_tienen_plantilla()
         Using bd = gestionseltefenEntities.NuevoContexto()
-            ' I2, ucCuentas actions 1 and 2 (Informes.MuestraImpresos): the listing of the chosen accounts.
+            ' I2, ucCuentas actions 1 and 2 (Informes.MuestraImpresos): the listing of the chosen accounts, each with its
+            ' entry lines and running balance (RellenaApuntesTemporales).
             Dim listado = bd.plantillas.First(Function(p) p.Codigo = "CONTA.DIACUEN")
             Dim cuentas As New List(Of cuentas) From {New cuentas With {.NumeroCuenta = "57200001", .Denominacion = "Banco"}}
-            Assert.Contains("(NumeroCuenta: 57200001)", Texto(GestionSeltefen.Informes.GeneraPDF(listado, cuentas).ToArray))
-            ' I12 offers the templates of its group to print (Comun.ObtienePlantillas, without listings).
+            cuentas(0).apuntes.Add(New apuntes With {.Concepto = "Cobro recibo", .Debe = 30, .asientos = New asientos With {.Fecha = Today}})
+            cuentas(0).RellenaApuntesTemporales(True)
+            Dim doc = Texto(GestionSeltefen.Informes.GeneraPDF(listado, cuentas).ToArray)
+            Assert.Contains("(NumeroCuenta: 57200001)", doc)
+            Assert.Contains("(ApuntesTemporales:)", doc)
+            Assert.Contains("(  Concepto: Cobro recibo)", doc)
+            Assert.Contains("(  Saldo: " & 30.ToString() & ")", doc)
+            ' I12 offers the templates of its group to print (Comun.ObtienePlantillas, without listings); the claim lists its
+            ' destinations.
             Dim viajes = bd.plantillas.First(Function(p) p.enumeraciones.Codigo = "GRUPLA.LIQVIA" AndAlso Not p.TipoListado)
             Dim liquidacion As New List(Of liquidacionesviajes) From {New liquidacionesviajes With {.GastosKilometros = "120"}}
-            Assert.Contains("(GastosKilometros: 120)", Texto(GestionSeltefen.Informes.GeneraPDF(viajes, liquidacion).ToArray))
+            liquidacion(0).destinos.Add(New destinos With {.Concepto = "Jaén"})
+            doc = Texto(GestionSeltefen.Informes.GeneraPDF(viajes, liquidacion).ToArray)
+            Assert.Contains("(GastosKilometros: 120)", doc)
+            Assert.Contains("(  Concepto: Jaén)", doc)
             ' C13 merges the letter chosen from its group, read from its file, once per client.
             Dim carta = bd.plantillas.First(Function(p) p.enumeraciones.Codigo = "GRUPLA.VENCRU")
             Dim cliente As New List(Of ve_entidades_venta_cruzada) From {New ve_entidades_venta_cruzada With {.RazonSocial = "Ana Pérez"}}

@@ -2,7 +2,7 @@
 ' XtraReports (DevExpress.XtraReports.v23.2 + Extensions), DevExpress.RichEdit.v23.2.Core and DevExpress.Data (DXErrorProvider): only the members GestionSeltefen uses.
 ' Renderers are not rebuilt: reports and mail merges go through one plain renderer (DocumentoPlano below): the document is
 ' its name, its parameters ("name: value") and one block per data row, each public property of a simple type as
-' "name: value". PDF is written with PDFsharp, a merged letter as docx (DocumentFormat.OpenXml) or plain text; the
+' "name: value", a property holding a list of rows as "name:" and an indented block per element (two levels down). PDF is written with PDFsharp, a merged letter as docx (DocumentFormat.OpenXml) or plain text; the
 ' document viewer shows the same text. There is no printer: printing prints nothing and returns; the report designer
 ' opens nothing and leaves the report as it was.
 '
@@ -275,7 +275,8 @@ Namespace DevExpress.XtraReports.UI
             Return r
         End Function
 
-        ' The document's lines: its name, each parameter "name: value", then per row each public property of a simple type.
+        ' The document's lines: its name, each parameter "name: value", then per row each public property of a simple type
+        ' and each property holding a list of rows (Campos).
         Friend Function Lineas(nombre As String, parametros As IEnumerable(Of Parameters.Parameter), datos As Object) As List(Of String)
             Dim l As New List(Of String)
             If Not String.IsNullOrEmpty(nombre) Then l.Add(nombre)
@@ -287,11 +288,38 @@ Namespace DevExpress.XtraReports.UI
             For Each fila In filas
                 l.Add("")
                 If fila Is Nothing OrElse EsSimple(fila.GetType()) Then l.Add(Valor(fila)) : Continue For
-                For Each p In fila.GetType().GetProperties().Where(Function(x) x.CanRead AndAlso x.GetIndexParameters().Length = 0 AndAlso EsSimple(x.PropertyType))
-                    l.Add(p.Name & ": " & Valor(p.GetValue(fila)))
-                Next
+                Campos(fila, "", 0, l)
             Next
             Return l
+        End Function
+
+        ' A row's simple properties as "name: value"; then each property holding a list of rows as "name:" and, indented, a
+        ' block per element in the same form. Lists are followed two levels down, no further (a navigation collection can
+        ' lead back to its parent); a collection its context can no longer load is left out.
+        Private Sub Campos(fila As Object, sangria As String, nivel As Integer, l As List(Of String))
+            For Each p In fila.GetType().GetProperties().Where(Function(x) x.CanRead AndAlso x.GetIndexParameters().Length = 0 AndAlso EsSimple(x.PropertyType))
+                l.Add(sangria & p.Name & ": " & Valor(p.GetValue(fila)))
+            Next
+            If nivel = 2 Then Return
+            For Each p In fila.GetType().GetProperties(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance).Where(Function(x) x.CanRead AndAlso x.GetIndexParameters().Length = 0 AndAlso EsLista(x.PropertyType))
+                Dim elementos As List(Of Object)
+                Try
+                    elementos = If(CType(p.GetValue(fila), IEnumerable)?.Cast(Of Object)().ToList(), New List(Of Object))
+                Catch ex As Exception
+                    Continue For
+                End Try
+                l.Add(sangria & p.Name & ":")
+                For Each e In elementos
+                    l.Add("")
+                    If e Is Nothing OrElse EsSimple(e.GetType()) Then l.Add(sangria & "  " & Valor(e)) Else Campos(e, sangria & "  ", nivel + 1, l)
+                Next
+            Next
+        End Sub
+
+        ' A list of rows: an IEnumerable(Of T) whose T is not a simple type.
+        Private Function EsLista(t As Type) As Boolean
+            Dim i = If(t.IsGenericType AndAlso t.GetGenericTypeDefinition() Is GetType(IEnumerable(Of )), t, t.GetInterfaces().FirstOrDefault(Function(x) x.IsGenericType AndAlso x.GetGenericTypeDefinition() Is GetType(IEnumerable(Of ))))
+            Return i IsNot Nothing AndAlso Not EsSimple(i.GetGenericArguments()(0))
         End Function
 
         Private Function EsSimple(t As Type) As Boolean
