@@ -189,11 +189,66 @@ Namespace DevExpress.Xpf.Editors
         Public Property IsFloatingRootItem As Boolean
         Public Property UpdateSourceTrigger As System.Windows.Data.UpdateSourceTrigger
         Public Property StyleSettings As Object
+        ' Validate runs on the value being edited (a text editor's typed text is not in EditValue yet), then that value is
+        ' posted. A handler that changes the bound field meanwhile (a computed value, another record) wins over it; an
+        ' invalid value is not posted and the binding is marked invalid (WPF's red border) until a valid one is.
+        Private validando As Boolean, alEntrar As Object
         Public Function DoValidate() As Boolean
-            Dim e As New ValidationEventArgs(EditValue)
-            RaiseEvent Validate(Me, e)
-            Return e.IsValid
+            If validando Then Return True
+            validando = True
+            Try
+                Dim b = BindingOperations.GetBindingExpression(Me, EditValueProperty)
+                Dim origen = b?.ResolvedSource, antes = Fuente(b)
+                Dim e As New ValidationEventArgs(ValorEditado)
+                RaiseEvent Validate(Me, e)
+                If b IsNot Nothing AndAlso (b.ResolvedSource IsNot origen OrElse Not Equals(Fuente(b), antes)) Then
+                    If Not b.IsDirty Then b.UpdateTarget()
+                    Descarta()
+                ElseIf e.IsValid Then
+                    Publica()
+                End If
+                If b IsNot Nothing AndAlso e.IsValid Then System.Windows.Controls.Validation.ClearInvalid(b)
+                If b IsNot Nothing AndAlso Not e.IsValid Then System.Windows.Controls.Validation.MarkInvalid(b, New ValidationError(New ExceptionValidationRule, b, e.ErrorContent, Nothing))
+                alEntrar = EditValue
+                Return e.IsValid
+            Finally
+                validando = False
+            End Try
         End Function
+        ' The bound field's value as it stands (Nothing when it can't be read).
+        Private Shared Function Fuente(b As BindingExpression) As Object
+            If b?.ResolvedSource Is Nothing OrElse String.IsNullOrEmpty(b.ResolvedSourcePropertyName) Then Return Nothing
+            Return ComponentModel.TypeDescriptor.GetProperties(b.ResolvedSource)(b.ResolvedSourcePropertyName)?.GetValue(b.ResolvedSource)
+        End Function
+        Friend Overridable ReadOnly Property ValorEditado As Object
+            Get
+                Return EditValue
+            End Get
+        End Property
+        Friend Overridable ReadOnly Property Editado As Boolean
+            Get
+                Return False
+            End Get
+        End Property
+        Friend Overridable Sub Publica()
+        End Sub
+        Friend Overridable Sub Descarta()
+        End Sub
+        ' The value is committed, and validated, when the focus leaves the editor or Enter is pressed in it, if it was
+        ' edited since the editor got the focus. On leaving, just after the focus has moved (a handler may open a dialog),
+        ' still before the next input (the click on the button that took the focus).
+        Protected Overrides Sub OnIsKeyboardFocusWithinChanged(e As DependencyPropertyChangedEventArgs)
+            MyBase.OnIsKeyboardFocusWithinChanged(e)
+            If CBool(e.NewValue) Then
+                alEntrar = EditValue
+            ElseIf Editado OrElse Not Equals(EditValue, alEntrar) Then
+                Dispatcher.BeginInvoke(New Action(Sub() DoValidate()))
+            End If
+        End Sub
+        Protected Overrides Sub OnKeyDown(e As KeyEventArgs)
+            MyBase.OnKeyDown(e)
+            If e.Key = Key.Enter AndAlso (Editado OrElse Not Equals(EditValue, alEntrar)) Then DoValidate()
+        End Sub
         ' The editor works in the program's culture, as Text shows EditValue: the bindings on it convert typed numbers and
         ' dates in that culture (WPF would take en-US).
         Public Sub New()
@@ -236,8 +291,12 @@ Namespace DevExpress.Xpf.Editors
                 SetValue(TextProperty, value)
             End Set
         End Property
+        ' Text typed in the editor (it has the focus) waits in Text for the commit (BaseEdit.DoValidate); other changes
+        ' go to EditValue at once.
+        Private pendiente As Boolean
         Private Sub SyncFromText()
             If sync Then Return
+            If IsKeyboardFocusWithin Then pendiente = True : Return
             sync = True
             Try
                 EditValue = Text
@@ -245,8 +304,39 @@ Namespace DevExpress.Xpf.Editors
                 sync = False
             End Try
         End Sub
+        Friend Overrides ReadOnly Property ValorEditado As Object
+            Get
+                Return If(pendiente, Text, EditValue)
+            End Get
+        End Property
+        Friend Overrides ReadOnly Property Editado As Boolean
+            Get
+                Return pendiente
+            End Get
+        End Property
+        Friend Overrides Sub Publica()
+            If Not pendiente Then Return
+            pendiente = False
+            sync = True
+            Try
+                EditValue = Text
+            Finally
+                sync = False
+            End Try
+        End Sub
+        Friend Overrides Sub Descarta()
+            If Not pendiente Then Return
+            pendiente = False
+            sync = True
+            Try
+                Text = If(EditValue Is Nothing, "", Convert.ToString(EditValue))
+            Finally
+                sync = False
+            End Try
+        End Sub
         Protected Overrides Sub OnEditValueChanged(oldValue As Object, newValue As Object)
             If Not sync Then
+                pendiente = False
                 sync = True
                 Try
                     Text = If(newValue Is Nothing, "", Convert.ToString(newValue))
@@ -366,9 +456,10 @@ Namespace DevExpress.Xpf.Editors
     Public Class LookUpEditBase
         Inherits PopupBaseEdit
         Public Shared ReadOnly ItemsSourceProperty As DependencyProperty = R("ItemsSource", GetType(Object), GetType(LookUpEditBase))
-        Public Shared ReadOnly SelectedItemProperty As DependencyProperty = R("SelectedItem", GetType(Object), GetType(LookUpEditBase), twoWay:=True)
+        Public Shared ReadOnly SelectedItemProperty As DependencyProperty = R("SelectedItem", GetType(Object), GetType(LookUpEditBase), twoWay:=True, changed:=Sub(d, e) CType(d, LookUpEditBase).Elige(True))
         Public Shared ReadOnly SelectedIndexProperty As DependencyProperty = R("SelectedIndex", GetType(Integer), GetType(LookUpEditBase), -1, True)
-        ' Drawn as a ComboBox on ItemsSource (Items when it has none), its choice two-way on EditValue (set in OnApplyTemplate).
+        ' Drawn as a ComboBox on ItemsSource (Items when it has none), its choice two-way on EditValue (set in OnApplyTemplate)
+        ' and kept in step with SelectedItem both ways (Elige, and the list's SelectionChanged).
         Private Shared ReadOnly PlantillaLista As ControlTemplate = Plantilla(GetType(LookUpEditBase), Parte(GetType(ComboBox), "PART_Lista",
             ItemsControl.ItemsSourceProperty, Elementos(), UIElement.IsEnabledProperty, Enlace("IsReadOnly", conversor:=New Niega)))
         Private lista As Selector
@@ -384,6 +475,15 @@ Namespace DevExpress.Xpf.Editors
             If ItemTemplate IsNot Nothing Then lista.ItemTemplate = ItemTemplate Else lista.DisplayMemberPath = DisplayMember
             lista.SelectedValuePath = ValueMember
             lista.SetBinding(If(String.IsNullOrEmpty(ValueMember), Selector.SelectedItemProperty, Selector.SelectedValueProperty), Enlace("EditValue", True))
+            Elige()
+            AddHandler lista.SelectionChanged, Sub() If Not Equals(SelectedItem, lista.SelectedItem) Then SetCurrentValue(SelectedItemProperty, lista.SelectedItem)
+            AddHandler CType(lista.Items, Specialized.INotifyCollectionChanged).CollectionChanged, Sub() Elige()
+        End Sub
+        ' The list shows SelectedItem as chosen (once it holds it); an empty SelectedItem clears the choice only when it was
+        ' set so (vacia), not when the list is drawn or filled.
+        Private Sub Elige(Optional vacia As Boolean = False)
+            If lista Is Nothing OrElse Equals(lista.SelectedItem, SelectedItem) Then Return
+            If SelectedItem IsNot Nothing OrElse vacia Then lista.SetCurrentValue(Selector.SelectedItemProperty, SelectedItem)
         End Sub
         Public Property ItemsSource As Object
             Get
