@@ -40,6 +40,12 @@ Partial Public Class ucRecibo
         gcLiquidacionesAgente.ItemsSource = ra.liquidacionesagenterecibos
         gcRegularizacionesAgente.ItemsSource = ra.regularizacionespagosagentes
         gcLogs.ItemsSource = bd.logs.Where(Function(x) x.id = ra.idRecibo AndAlso x.Tabla = "RECIBOS").ToList
+        ' The insurer's rates for the policy's line (or company-wide) in force at the receipt's effect date, from which
+        ' RecalculaDatosEconomicos takes its commission, and the policy's claims.
+        Dim p As polizassg = ra.polizassg
+        gcComisiones.ItemsSource = If(p Is Nothing, Nothing, bd.comisionescompanias.Where(Function(x) x.idCompania = p.idCompania AndAlso (x.idRamo Is Nothing OrElse x.idRamo = p.idRamo) AndAlso
+            (x.FechaInicioCampana Is Nothing OrElse x.FechaInicioCampana <= ra.FechaEfecto) AndAlso (x.FechaFinCampana Is Nothing OrElse x.FechaFinCampana >= ra.FechaEfecto)).ToList)
+        gcSiniestro.ItemsSource = bd.siniestros.Where(Function(x) x.idPoliza = ra.idPoliza).ToList
         Return Resultado
     End Function
 

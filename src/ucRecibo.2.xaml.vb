@@ -33,6 +33,8 @@ Partial Public Class ucRecibo
 
         'Montamos el desplegable de sexo
         cbSexo.ItemsSource = bd.enumeraciones.Where(Function(x) x.gruposenumeraciones.Grupo = "SEXO").OrderBy(Function(x) x.Descripcion).ToList
+        cbSexoConductorHabitual.ItemsSource = cbSexo.ItemsSource
+        cbSexoConductorOcasional.ItemsSource = cbSexo.ItemsSource
         ' The action list is only built when the container's combo is empty. A list already there
         ' is kept as is.
         If Me.ContenedorAplicacion.cbAcciones.ItemsSource Is Nothing Then
