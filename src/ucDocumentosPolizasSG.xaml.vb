@@ -298,6 +298,18 @@ Public Class ucDocumentosPolizasSG
         Cancelar = True
     End Sub
 
+    ' C9: attaches or replaces the current document's file on Guardar (AntesGuardar above stores it).
+    Private Sub AdjuntarDocumento(sender As Object, e As RoutedEventArgs)
+        Dim d = TryCast(gcDocumentos.CurrentItem, vf_documentospolizassgextendidas)
+        Dim ofd As New Microsoft.Win32.OpenFileDialog
+        If d Is Nothing OrElse Not ofd.ShowDialog().GetValueOrDefault Then Exit Sub
+        d.Fichero_TMP = IO.File.ReadAllBytes(ofd.FileName)
+        d.NombreFichero = IO.Path.GetFileName(ofd.FileName)
+        d.idUsuarioAdjuntaFichero = bdGestionSeltefen.Utilidades.dsc.idUsuario
+        d.FicheroModificado_TMP = True
+        gcDocumentos.RefreshData()
+    End Sub
+
     Private Sub VerDocumento(sender As Object, e As RoutedEventArgs)
         Try
             If gcDocumentos.CurrentItem IsNot Nothing Then

@@ -60,6 +60,7 @@ Partial Public Class ucPolizaAgrario
         cbSubAgente.ItemsSource = bd.subagentes.Where(Function(x) x.FechaBaja Is Nothing Or x.idSubagente = pol.idSubagente)
         cbCausaSiniestro.ItemsSource = bd.enumeraciones.Where(Function(x) x.gruposenumeraciones.Grupo = "CAUSIN").ToList
         cbTipoModificacion.ItemsSource = bd.enumeraciones.Where(Function(x) x.gruposenumeraciones.Grupo = "MODPOLAGRA").ToList
+        cbTipoGestion.ItemsSource = bd.enumeraciones.Where(Function(x) x.gruposenumeraciones.Grupo = "TGP").ToList
         cbPlanLineasAgrario.ItemsSource = bd.planeslineas.ToList
         ' The history combo lists every agent, including inactive ones, because history rows may
         ' point to former agents.

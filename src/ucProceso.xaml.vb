@@ -39,6 +39,8 @@ Public Class ucProceso
     End Property
 
     Public Overrides Sub EstableceDataContextSecundarios(Optional Background As Boolean = False)
+        cbGrupo.ItemsSource = bd.enumeraciones.OrderBy(Function(x) x.Descripcion).ToList
+        cbPermiso.ItemsSource = bd.permisos.ToList
     End Sub
 
     Public Overrides Sub EstableceTitulo()

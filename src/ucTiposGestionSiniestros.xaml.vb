@@ -64,6 +64,10 @@ Public Class ucTiposGestionSiniestros
 
     End Sub
 
+    Private Sub ucTiposGestionSiniestros_BotonNuevoPulsado() Handles Me.BotonNuevoPulsado
+        FuncionesDinamicas.AbrirAp(New ucTipoGestionSiniestro(Nothing), "")
+    End Sub
+
     Public Overrides Function EstableceDCPrincipal(Optional Background As Boolean = False, Optional FuerzaNuevo As Boolean = False, Optional Refrescar As Boolean = False) As EstadosAplicacion
 
         ' Nothing is loaded unless a background load or a refresh is requested.
