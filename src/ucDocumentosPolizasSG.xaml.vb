@@ -177,7 +177,7 @@ Public Class ucDocumentosPolizasSG
         gcDocumentos.AgregaTodosCampos(TipoVista, False, True)
 
         HabilitarRefresco = True
-        ' The file column is read-only, and files are opened through its search button instead.
+        ' The file column is read-only, and files are opened and attached through its buttons instead.
         gcFichero.ReadOnly = True
 
         ' The default start is 90 days before today. On 1 March, for example, that is about 2
@@ -307,6 +307,8 @@ Public Class ucDocumentosPolizasSG
         d.NombreFichero = IO.Path.GetFileName(ofd.FileName)
         d.idUsuarioAdjuntaFichero = bdGestionSeltefen.Utilidades.dsc.idUsuario
         d.FicheroModificado_TMP = True
+        ' Marked as edited even when the new file keeps the old name and user, so AntesGuardar finds the row.
+        bd.ObjectStateManager.ChangeObjectState(d, EntityState.Modified)
         gcDocumentos.RefreshData()
     End Sub
 
