@@ -177,7 +177,7 @@ Public Class ucDocumentosPolizasSG
         gcDocumentos.AgregaTodosCampos(TipoVista, False, True)
 
         HabilitarRefresco = True
-        ' The file column is read-only, and files are opened through its search button instead.
+        ' The file column is read-only, and files are opened and attached through its buttons instead.
         gcFichero.ReadOnly = True
 
         ' The default start is 90 days before today. On 1 March, for example, that is about 2
@@ -296,6 +296,20 @@ Public Class ucDocumentosPolizasSG
         ' the view vf_documentospolizassgextendidas, and their changes are written only through
         ' bdDocumentos into documentospolizassg.
         Cancelar = True
+    End Sub
+
+    ' C9: attaches or replaces the current document's file on Guardar (AntesGuardar above stores it).
+    Private Sub AdjuntarDocumento(sender As Object, e As RoutedEventArgs)
+        Dim d = TryCast(gcDocumentos.CurrentItem, vf_documentospolizassgextendidas)
+        Dim ofd As New Microsoft.Win32.OpenFileDialog
+        If d Is Nothing OrElse Not ofd.ShowDialog().GetValueOrDefault Then Exit Sub
+        d.Fichero_TMP = IO.File.ReadAllBytes(ofd.FileName)
+        d.NombreFichero = IO.Path.GetFileName(ofd.FileName)
+        d.idUsuarioAdjuntaFichero = bdGestionSeltefen.Utilidades.dsc.idUsuario
+        d.FicheroModificado_TMP = True
+        ' Marked as edited even when the new file keeps the old name and user, so AntesGuardar finds the row.
+        bd.ObjectStateManager.ChangeObjectState(d, EntityState.Modified)
+        gcDocumentos.RefreshData()
     End Sub
 
     Private Sub VerDocumento(sender As Object, e As RoutedEventArgs)
