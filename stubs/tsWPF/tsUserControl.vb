@@ -313,8 +313,8 @@ Namespace tsWPF
             While fe IsNot Nothing
                 Dim be = TryCast(fe, BaseEdit)
                 If be IsNot Nothing Then
-                    Dim b = BindingOperations.GetBindingExpression(be, BaseEdit.EditValueProperty)
-                    If b IsNot Nothing Then b.UpdateSource()
+                    ' Typed text reaches EditValue when the editor commits it (validated first).
+                    be.DoValidate()
                     Return
                 End If
                 fe = VisualOrLogicalParent(fe)
