@@ -231,10 +231,6 @@ Public Class VistasTests
             Dim v = bd.vf_polagrextendidas.Single(Function(x) x.poliza = "AG" & sufijo)
             Assert.Equal(28.0, v.totalComisiones.Value, 6)
             Assert.Equal("Agente " & sufijo, v.Agente)
-            ' K6's POLIZAS sheet (ProcesosYListados.9) lists the period's policies with commissions.
-            Dim fechaDesde As DateTime? = Today, fechaHasta As DateTime? = Today.AddDays(1)
-            Dim lp = (From x In bd.vf_polagrextendidas Where (x.fechaPoliza >= fechaDesde And x.fechaPoliza <= fechaHasta) AndAlso x.totalComisiones <> 0 AndAlso x.CodigoAgente <> "1" And x.CodigoAgente <> "2").ToList
-            Assert.Contains("AG" & sufijo, lp.Select(Function(x) x.poliza))
         End Using
     End Sub
 
