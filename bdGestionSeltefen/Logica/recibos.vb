@@ -210,7 +210,6 @@ Partial Public Class recibos
             Dim num = r.Código_Recibo.Substring(r.Código_Recibo.IndexOf("/"c) + 1)
             Dim rec = If(r.Recibo, New recibos)
             rec.PrimaNeta = If(rec.PrimaNeta, r.Total_Recibo)
-            rec.BonificacionORecargo = If(rec.BonificacionORecargo, 0D) : rec.Consorcio = If(rec.Consorcio, 0D) : rec.Impuesto = If(rec.Impuesto, 0D) : rec.TotalComision = If(rec.TotalComision, 0)
             rec.CodigoRecibo = p.companias.Codigo & "/" & num
             rec.NumeroRecibo = num
             rec.idPoliza = p.idPoliza
@@ -279,7 +278,7 @@ Partial Public Class recibos
     ' by type; without a rate, or without the insurer's list, the receipt's commission stays), and the agent's rate with
     ' company and line, with line, with company, else the agent's general conditions, by the net premium against the limit.
     ' The over-commission and the external surcharge are the broker's alone: both count in its commission but not in the
-    ' agent's base. The over-commission is stored (0 when the receipt has none).
+    ' agent's base. The amounts it reads are stored, 0 when the receipt has none (an import's record or the receipt screen).
     Public Shared Sub CalculaComisiones(rec As recibos, p As polizassg, agente As agentes, comisiones As List(Of comisionescompanias), comisionesAgentes As List(Of comisionesagentes), emision As List(Of Integer))
         Dim prima As Double = If(rec.PrimaNeta, 0), sobrecomision As Double = If(rec.Sobrecomision, 0), recargo As Double = If(rec.RecargoExterno, 0)
         If comisiones IsNot Nothing Then
@@ -303,7 +302,8 @@ Partial Public Class recibos
             End If
         End If
         Dim totalComision As Double = If(rec.TotalComision, 0)
-        rec.Sobrecomision = If(rec.Sobrecomision, 0D)
+        rec.PrimaNeta = prima : rec.TotalComision = totalComision : rec.Sobrecomision = If(rec.Sobrecomision, 0D)
+        rec.BonificacionORecargo = If(rec.BonificacionORecargo, 0D) : rec.Consorcio = If(rec.Consorcio, 0D) : rec.Impuesto = If(rec.Impuesto, 0D)
         rec.BaseComisionAgente = Math.Round(totalComision - sobrecomision - recargo, 2, MidpointRounding.AwayFromZero)
         rec.PorcentajeComisionAgente = porcentajeAgente
         rec.ComisionAgente = Math.Round(rec.BaseComisionAgente.Value * porcentajeAgente / 100, 2, MidpointRounding.AwayFromZero)
