@@ -78,6 +78,7 @@ Public Class SemillaTests
             ' C7, B8, B9; C3's SME branches.
             Assert.True(bd.ramos.Any(Function(x) x.Codigo = "1") And bd.ramos.Any(Function(x) x.Codigo = "9999") And bd.agentes.Any(Function(x) x.Codigo = "3"))
             Assert.Equal(3, bd.ramos.Count(Function(x) x.Codigo = "3-3" Or x.Codigo = "3-3-1" Or x.Codigo = "3-3-2"))
+            Assert.Equal(0, bd.agentes.First(Function(x) x.Codigo = "3").LimiteCondicionesGenerales.Value) ' F6 reads it with .Value
             ' C1's save of a policy reads its branch's family.
             Assert.All(bd.ramos.Where(Function(x) x.Codigo = "9999" Or x.Codigo.StartsWith("3-3")).ToList, Sub(r) Assert.StartsWith("FAMRAM.", r.enumeraciones.Codigo))
             ' J2's declarant section: the company's name.

@@ -645,9 +645,10 @@ INSERT INTO ramos (Codigo, Descripcion, CodigoYDescripcion) VALUES ('9999', 'Ram
 -- A policy's save reads its branch's family (ucPolizaSG.5): these are of the family Diversos.
 UPDATE ramos SET idFamilia = (SELECT idEnumeracion FROM enumeraciones WHERE Codigo = 'FAMRAM.DI') WHERE Codigo IN ('9999', '3-3', '3-3-1', '3-3-2');
 -- Agent 3 has a tax ID, as the agent screen requires of every agent (J2 reads the first character of every active
--- agent's): a person's NIF, so that it is no external collaborator.
-INSERT INTO agentes (Codigo, Nombre, CIF, ComisionMayorLimiteCartera, ComisionMayorLimiteEmision, ComisionMenorIgualLimiteCartera, ComisionMenorIgualLimiteEmision, SinAcreditacion)
-VALUES ('3', 'Agente pendiente de asignar', '00000000T', 0, 0, 0, 0, 0);
+-- agent's): a person's NIF, so that it is no external collaborator. Its limit is 0, as the agent screen starts an agent
+-- (F6 reads it for the receipts of its provisional policies).
+INSERT INTO agentes (Codigo, Nombre, CIF, LimiteCondicionesGenerales, ComisionMayorLimiteCartera, ComisionMayorLimiteEmision, ComisionMenorIgualLimiteCartera, ComisionMenorIgualLimiteEmision, SinAcreditacion)
+VALUES ('3', 'Agente pendiente de asignar', '00000000T', 0, 0, 0, 0, 0, 0);
 -- The broker's own offices, agents 1 (Sevilla) and 2 (Antequera, the declarant), that the DGS returns (J1, J2) take by
 -- code as the own network; their tax ID and address are the owner's to enter.
 INSERT INTO agentes (Codigo, Nombre, ComisionMayorLimiteCartera, ComisionMayorLimiteEmision, ComisionMenorIgualLimiteCartera, ComisionMenorIgualLimiteEmision, SinAcreditacion)
