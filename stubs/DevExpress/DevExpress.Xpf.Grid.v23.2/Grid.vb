@@ -717,9 +717,10 @@ Namespace DevExpress.Xpf.Grid
             End Try
             Dispatcher.BeginInvoke(New Action(Sub() tv.FilaActualizada(New RowEventArgs(h, fila))))
         End Sub
-        ' A row the user starts in the new-item row is already in the bound collection: it is the new row (InitNewRow).
+        ' A row the user starts in the new-item row is already in the bound collection: it is the new row (InitNewRow)
+        ' and the current one, which the handlers of its cells and row read.
         Private Sub FilaIniciada(sender As Object, e As InitializingNewItemEventArgs)
-            TryCast(View, GridViewBase)?.Nueva(e.NewItem, False)
+            TryCast(View, GridViewBase)?.Nueva(e.NewItem, True)
         End Sub
         ' The table's current cell gives the grid's CurrentColumn.
         Private Sub CeldaActual(sender As Object, e As EventArgs)
