@@ -295,10 +295,16 @@ Namespace DevExpress.XtraReports.UI
 
         ' A row's simple properties as "name: value"; then each property holding a list of rows as "name:" and, indented, a
         ' block per element in the same form. Lists are followed two levels down, no further (a navigation collection can
-        ' lead back to its parent); a collection its context can no longer load is left out.
+        ' lead back to its parent); a collection, or a listed row's field, its context can no longer load is left out.
         Private Sub Campos(fila As Object, sangria As String, nivel As Integer, l As List(Of String))
             For Each p In fila.GetType().GetProperties().Where(Function(x) x.CanRead AndAlso x.GetIndexParameters().Length = 0 AndAlso EsSimple(x.PropertyType))
-                l.Add(sangria & p.Name & ": " & Valor(p.GetValue(fila)))
+                Dim v As Object
+                Try
+                    v = p.GetValue(fila)
+                Catch ex As Exception When nivel > 0
+                    Continue For
+                End Try
+                l.Add(sangria & p.Name & ": " & Valor(v))
             Next
             If nivel = 2 Then Return
             For Each p In fila.GetType().GetProperties(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance).Where(Function(x) x.CanRead AndAlso x.GetIndexParameters().Length = 0 AndAlso EsLista(x.PropertyType))
