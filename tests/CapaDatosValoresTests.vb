@@ -20,9 +20,9 @@ Public Class CapaDatosValoresTests
         Return c
     End Function
 
-    ' Year 2100 + a number of the suffix, so that each test has a year of its own.
+    ' Year 3000 + a number of the suffix, so that each test has a year of its own (other classes use fixed years below 3000).
     Private Function NuevoEjercicio(bd As gestionseltefenEntities) As ejercicioscontables
-        Dim año = 2100 + Convert.ToInt32(sufijo.Substring(0, 4), 16) Mod 800
+        Dim año = 3000 + Convert.ToInt32(sufijo.Substring(0, 4), 16) Mod 800
         Dim e As New ejercicioscontables With {.Descripcion = "E" & sufijo, .FechaInicio = New Date(año, 1, 1), .FechaFin = New Date(año, 12, 31), .FechaApertura = Now}
         bd.ejercicioscontables.AddObject(e)
         bd.SaveChanges()

@@ -14,7 +14,15 @@ Partial Public Class direcciones
         End Get
     End Property
     <NotMapped> Public Property CodigoPostalTmp As String
-    Public Property Domicilio As String
+    ' The entity and agent screens bind the address as Domicilio; it is the stored Direccion the program reads.
+    <NotMapped> Public Property Domicilio As String
+        Get
+            Return Direccion
+        End Get
+        Set(value As String)
+            Direccion = value
+        End Set
+    End Property
     <XmlIgnore> <ForeignKey("CodigoMunicipio")> Public Overridable Property municipios As municipios
     <StringLength(10)> Public Property CodigoProvincia As String
     <XmlIgnore> <ForeignKey("CodigoProvincia")> Public Overridable Property provincias2 As provincias
