@@ -352,6 +352,10 @@ Namespace tsWPF
             Else
                 ErroresValidacion.EliminaError(clave)
             End If
+            ' The entities raise no PropertyChanged: the other editors show what the handler set on their fields.
+            For Each otro In Descendientes(Of BaseEdit)(Me)
+                If otro IsNot sender Then BindingOperations.GetBindingExpression(otro, BaseEdit.EditValueProperty)?.UpdateTarget()
+            Next
         End Sub
 
         ' Row errors of a grid, kept as "TSGC-<object>:<row>:<key>" and shown on the row.

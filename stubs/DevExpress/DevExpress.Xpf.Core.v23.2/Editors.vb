@@ -190,8 +190,8 @@ Namespace DevExpress.Xpf.Editors
         Public Property UpdateSourceTrigger As System.Windows.Data.UpdateSourceTrigger
         Public Property StyleSettings As Object
         ' Validate runs on the value being edited (a text editor's typed text is not in EditValue yet), then that value is
-        ' posted. A handler that changes the bound field meanwhile (a computed value, another record) wins over it; an
-        ' invalid value is not posted and the binding is marked invalid (WPF's red border) until a valid one is.
+        ' posted. A handler that sets the bound field meanwhile (a computed value, another record) wins over it, one that
+        ' only clears it (resetting the values that go with it) does not; an invalid value is not posted and the binding is marked invalid (WPF's red border) until a valid one is.
         Private validando As Boolean, alEntrar As Object
         Public Function DoValidate() As Boolean
             If validando Then Return True
@@ -201,7 +201,7 @@ Namespace DevExpress.Xpf.Editors
                 Dim origen = b?.ResolvedSource, antes = Fuente(b)
                 Dim e As New ValidationEventArgs(ValorEditado)
                 RaiseEvent Validate(Me, e)
-                If b IsNot Nothing AndAlso (b.ResolvedSource IsNot origen OrElse Not Equals(Fuente(b), antes)) Then
+                If b IsNot Nothing AndAlso (b.ResolvedSource IsNot origen OrElse Fuente(b) IsNot Nothing AndAlso Not Equals(Fuente(b), antes)) Then
                     If Not b.IsDirty Then b.UpdateTarget()
                     Descarta()
                 ElseIf e.IsValid Then
