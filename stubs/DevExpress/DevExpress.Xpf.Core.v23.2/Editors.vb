@@ -462,6 +462,11 @@ Namespace DevExpress.Xpf.Editors
         ' and kept in step with SelectedItem both ways (Elige, and the list's SelectionChanged).
         Private Shared ReadOnly PlantillaLista As ControlTemplate = Plantilla(GetType(LookUpEditBase), Parte(GetType(ComboBox), "PART_Lista",
             ItemsControl.ItemsSourceProperty, Elementos(), UIElement.IsEnabledProperty, Enlace("IsReadOnly", conversor:=New Niega)))
+        ' A checked combo (StyleSettings CheckedComboBoxStyleSettings) is drawn as a ListBox whose items are ticked (several
+        ' at once); its EditValue is the List(Of Object) of the ticked items' values (ValueMember), as the checked combo gives.
+        Private Shared ReadOnly PlantillaMarcas As ControlTemplate = Plantilla(GetType(LookUpEditBase), Parte(GetType(ListBox), "PART_Lista",
+            ItemsControl.ItemsSourceProperty, Elementos(), UIElement.IsEnabledProperty, Enlace("IsReadOnly", conversor:=New Niega)))
+        Private marcando As Boolean
         Private lista As Selector
         Public Sub New()
             Template = PlantillaLista
@@ -471,6 +476,16 @@ Namespace DevExpress.Xpf.Editors
             MyBase.OnApplyTemplate()
             lista = TryCast(GetTemplateChild("PART_Lista"), Selector)
             If lista Is Nothing Then Return
+            If TypeOf StyleSettings Is CheckedComboBoxStyleSettings Then
+                If TypeOf lista Is ComboBox Then Template = PlantillaMarcas : Return
+                CType(lista, ListBox).SelectionMode = SelectionMode.Multiple
+                lista.DisplayMemberPath = DisplayMember
+                Marca()
+                AddHandler lista.SelectionChanged, Sub() If Not marcando Then marcando = True : EditValue = CType(lista, ListBox).SelectedItems.Cast(Of Object).Select(AddressOf Valor).ToList : marcando = False
+                AddHandler CType(lista.Items, Specialized.INotifyCollectionChanged).CollectionChanged, Sub() Marca()
+                AddHandler EditValueChanged, Sub() Marca()
+                Return
+            End If
             ' An ItemsControl takes DisplayMemberPath or ItemTemplate, never both.
             If ItemTemplate IsNot Nothing Then lista.ItemTemplate = ItemTemplate Else lista.DisplayMemberPath = DisplayMember
             lista.SelectedValuePath = ValueMember
@@ -479,6 +494,21 @@ Namespace DevExpress.Xpf.Editors
             AddHandler lista.SelectionChanged, Sub() If Not Equals(SelectedItem, lista.SelectedItem) Then SetCurrentValue(SelectedItemProperty, lista.SelectedItem)
             AddHandler CType(lista.Items, Specialized.INotifyCollectionChanged).CollectionChanged, Sub() Elige()
         End Sub
+        Private Sub Marca()
+            Dim lb = TryCast(lista, ListBox), valores = TryCast(EditValue, IEnumerable)
+            If lb Is Nothing OrElse marcando Then Return
+            marcando = True
+            lb.SelectedItems.Clear()
+            If valores IsNot Nothing Then
+                For Each i In lb.Items
+                    If valores.Cast(Of Object).Any(Function(v) Equals(v, Valor(i))) Then lb.SelectedItems.Add(i)
+                Next
+            End If
+            marcando = False
+        End Sub
+        Private Function Valor(i As Object) As Object
+            Return If(String.IsNullOrEmpty(ValueMember) OrElse i Is Nothing, i, i.GetType.GetProperty(ValueMember)?.GetValue(i))
+        End Function
         ' The list shows SelectedItem as chosen (once it holds it); an empty SelectedItem clears the choice only when it was
         ' set so (vacia), not when the list is drawn or filled.
         Private Sub Elige(Optional vacia As Boolean = False)
