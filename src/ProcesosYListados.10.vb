@@ -44,6 +44,7 @@ Partial Public Class ProcesosYListados
                 ' last day. For example, a range ending 31/01 gives FinMes 01/02, and the filter
                 ' keeps FechaEfecto < 01/02.
                 FinMes = ventana.FechaFinal.Value.AddDays(1)
+                Dim idCia = ventana.idCia
                 Dim LRamosSeleccionados = ventana.RamosSeleccionados.Select(Function(x) x.idRamo).ToArray
                 DXSplashScreen.Show(Of tsWPF.SplashScreenJalberen)(WindowStartupLocation.CenterScreen, Nothing, SplashScreenClosingMode.Default)
                 DXSplashScreen.SetState("Generando Listado ...")
@@ -52,7 +53,7 @@ Partial Public Class ProcesosYListados
 
                 ' The grouping happens in memory after ToList. If no lines of business are
                 ' selected, Contains matches nothing and the report has no agent rows.
-                Dim ListadoAños = db.vf_recibos_estadisticas.Where(Function(x) x.FechaBaja Is Nothing AndAlso x.FechaEfecto >= InicioMes AndAlso x.FechaEfecto < FinMes AndAlso LRamosSeleccionados.Contains(x.idRamo)).GroupBy(Function(x) x.idAgente).ToList
+                Dim ListadoAños = db.vf_recibos_estadisticas.Where(Function(x) x.FechaBaja Is Nothing AndAlso x.FechaEfecto >= InicioMes AndAlso x.FechaEfecto < FinMes AndAlso LRamosSeleccionados.Contains(x.idRamo) AndAlso (Not idCia.HasValue OrElse x.idCompania = idCia.Value)).GroupBy(Function(x) x.idAgente).ToList
 
                 Dim ListadoData = ListadoAños.Select(Function(x)
                                                           ' A group always holds at least one row, so
