@@ -105,7 +105,7 @@ Partial Public Class ProcesosYListados
             Dim lBajas = gc.vf_polizasextendidas.ToList.GroupBy(Function(x) x.CiaNumeroPoliza).Where(Function(x)
                              ' The group's highest supplement is taken first: EF cannot put the group itself into its query.
                              Dim maxSupl = x.Max(Function(z) z.NumeroSuplemento)
-                             Return x.Key = gc.vf_polizasextendidas.First(Function(y) y.NumeroSuplemento = maxSupl).CiaNumeroPoliza
+                             Return x.Key = x.First(Function(y) y.NumeroSuplemento = maxSupl).CiaNumeroPoliza
                          End Function).Select(Function(x) x.OrderByDescending(Function(y) y.NumeroSuplemento).First).ToList
 
             If lBajas.Count > 0 Then
