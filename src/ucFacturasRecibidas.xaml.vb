@@ -133,7 +133,7 @@ Public Class ucFacturasRecibidas: Inherits tsWPF.tsUserControl
     ''' built.
     ''' </summary>
     Private _CamposBusquedaNumericos() As String = {"idFactura"}
-    Private _CamposBusquedaAlfabeticos() As String = {"entidades.RazonSocial", "entidades.NIF", "NumeroFactura"}
+    Private _CamposBusquedaAlfabeticos() As String = {"entidades.RazonSocial", "entidades.CIF", "NumeroFactura"}
 
     Public Function ObtieneFacturasRecibidas(ByRef DataContext As Object, TextoBusqueda As String) As List(Of facturasrecibidas)
 

@@ -16,12 +16,12 @@ Public Class ucLiquidacionesViajes
     Dim bd As gestionseltefenEntities
 
     '------------------ AUTOMÁTICO ---------------------------------------’
-    Dim _CamposBusquedaNumericos() As String = {"idLiquidacion"}
+    Dim _CamposBusquedaNumericos() As String = {"idLiquidacionesViajes"}
     ''' <summary>
     ''' These are entity property paths for the Dynamic LINQ filter, so a typo only shows up at run
     ''' time.
     ''' </summary>
-    Dim _CamposBusquedaAlfabeticos() As String = {"usuarios.Nombre", "Informe"}
+    Dim _CamposBusquedaAlfabeticos() As String = {"usuarios.Nombre"}
 
     Public Sub New()
 

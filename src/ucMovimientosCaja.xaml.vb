@@ -18,7 +18,7 @@ Public Class ucMovimientosCaja
     ''' at compile time.
     ''' </summary>
     Dim _CamposBusquedaNumericos As String() = {"idAlbaranEntrega", "idMovimiento", "Importe"}
-    Dim _CamposBusquedaAlfabeticos As String() = {"movimientos.entidades.RazonSocial", "movimientos.entidades.NIF", "movimientos.NumeroFactura", "movimientosrecibidas.entidades.RazonSocial", "movimientosrecibidas.entidades.NIF", "movimientosrecibidas.NumeroFactura"}
+    Dim _CamposBusquedaAlfabeticos As String() = {"facturas.entidades.RazonSocial", "facturas.entidades.CIF", "facturasrecibidas.entidades.RazonSocial", "facturasrecibidas.entidades.CIF", "facturasrecibidas.NumeroFactura"}
 
 #Region "Eventos y carga"
 

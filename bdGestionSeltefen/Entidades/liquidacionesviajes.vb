@@ -6,6 +6,7 @@ Partial Public Class liquidacionesviajes
     Public Property FechaSalida As Date
     Public Property GastosKilometros As Decimal
     Public Property idUsuario As Integer
+    <ForeignKey("idUsuario")> Public Overridable Property usuarios As usuarios
     Public Property ImporteDieta As Decimal
     Public Property OtrosGastos As Decimal
     Public Property TotalJustificado As Decimal
