@@ -424,7 +424,7 @@ Public Class ucFacturaRecibida
 
     Private Sub tvDetalle_InitNewRow(sender As Object, e As dx.Grid.InitNewRowEventArgs) Handles tvDetalle.InitNewRow
         ' ivas must not be empty here; First throws on an empty list.
-        gcDetalle.SetCellValue(e.RowHandle, "PorcentajeIva", ivas.First)
+        gcDetalle.SetCellValue(e.RowHandle, "PorcentajeIVA", ivas.First)
     End Sub
 
     Private Sub BeDocumentoAdjunto_DefaultButtonClick(sender As Object, e As RoutedEventArgs)
