@@ -133,6 +133,7 @@ Public Class ImportacionesTests
 
     ' A refused record (G's with a bad year) leaves the policy as it was when the next one (N) is saved; a new policy has
     ' 0 collected commissions until its commissions arrive (H1 shows their percentages).
+    ' The policyholder is also the insured, whose CIF the DGS returns (J1, J2) read.
     <Fact>
     Public Sub H2_los_ficheros_de_CASER_crean_o_actualizan_la_poliza_y_suman_sus_comisiones_una_vez()
         Using bd = gestionseltefenEntities.NuevoContexto()
@@ -151,7 +152,7 @@ Public Class ImportacionesTests
             Dim g = bd.polizasagrario.Where(Function(x) x.poliza = "G" & sufijo).ToList.Single
             Assert.Equal({1500.0, 20.0, 50.0, 70.0}, {g.primaComercialNeta.Value, g.comisionesComisionAgente.Value, g.comisionesComisionSeltefen, g.totalComisiones.Value})
             Assert.Equal(#4/1/2030#, g.fechaPoliza)
-            Assert.Equal({"A" & sufijo, "B12345674", sufijo}, {g.agentes.Codigo, g.entidades.CIF, g.companias.Codigo})
+            Assert.Equal({"A" & sufijo, "B12345674", "B12345674", sufijo}, {g.agentes.Codigo, g.entidades.CIF, g.entidades1?.CIF, g.companias.Codigo})
             Assert.True(g.historicocomisiones.All(Function(x) x.nombreFichero = "C" & sufijo AndAlso x.idCodigoAgente = g.idAgente))
         End Using
     End Sub

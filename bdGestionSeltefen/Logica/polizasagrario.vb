@@ -1,8 +1,9 @@
 Partial Public Class polizasagrario
     ' H2: CASER's agrarian policy file (RegistrosFicheros.CamposPolizaCaser). Each record adds the policy or, when its number
     ' (poliza) is already there, updates it; its company, agent, sub-agent and plan line by code, its policyholder by CIF
-    ' (added when missing); a new policy has no collected commissions yet (0). A record left out changes nothing. Saves,
-    ' and returns the messages of the records left out.
+    ' (added when missing), who is also its insured (entidades1, whose CIF J1 and J2 read) while it has none; a new policy
+    ' has no collected commissions yet (0). A record left out changes nothing. Saves, and returns the messages of the
+    ' records left out.
     Public Shared Function IncorporaPolizasCaser(bd As gestionseltefenEntities, contenido As String) As List(Of String)
         Dim errores As New List(Of String)
         For Each linea In RegistrosFicheros.Lineas(contenido)
@@ -24,6 +25,7 @@ Partial Public Class polizasagrario
                 If cif <> "" Then
                     p.entidades = bd.entidades.FirstOrDefault(Function(x) x.CIF = cif)
                     If p.entidades Is Nothing Then p.entidades = New entidades With {.CIF = cif, .Nombre = d("NombreTomador"), .RazonSocial = d("NombreTomador"), .direcciones1 = New direcciones}
+                    If p.entidades1 Is Nothing Then p.entidades1 = p.entidades
                 End If
                 If nueva Then bd.polizasagrario.AddObject(p)
                 bd.SaveChanges()
