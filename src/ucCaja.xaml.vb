@@ -162,6 +162,15 @@ Public Class ucCaja
             Case 1 'CERRAR CAJA
                 Dim mRegistro As cajas = DataContext
                 If DevExpress.Xpf.Core.DXMessageBox.Show("¿Está seguro de querer cerrar la caja " & mRegistro.Descripcion & "?", "Atención", MessageBoxButton.YesNo) = MessageBoxResult.Yes Then
+                    ' The box's open movements are closed by a closing movement (Cierre) that carries their balance on, open.
+                    Dim abiertos = bd.movimientoscaja.Where(Function(x) x.idCaja = mRegistro.idCaja AndAlso x.idMovimientoCierre Is Nothing).ToList
+                    Dim cierre As New movimientoscaja With {.idCaja = mRegistro.idCaja, .Tipo = TipoMovimientoEnum.Cierre, .Fecha = bbdd.AhoraMysql(bd), .idUsuario = dsc.idUsuario,
+                        .Importe = abiertos.Sum(Function(x) x.Importe), .Observaciones = "CIERRE DE CAJA " & mRegistro.Descripcion}
+                    cierre.FechaCreacion = cierre.Fecha.Value
+                    bd.movimientoscaja.AddObject(cierre)
+                    abiertos.ForEach(Sub(x) x.movimientoscaja2 = cierre)
+                    bd.SaveChanges()
+                    ObtieneMovimientos()
                 End If
         End Select
     End Sub
