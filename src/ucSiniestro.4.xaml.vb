@@ -202,7 +202,7 @@ Partial Public Class ucSiniestro
         ' Field names are matched in lower case.
         Select Case Celda.Column.FieldName.ToLower
             Case "idpoliza"
-                Dim idPoliza As Integer = CType(gcRecibos.CurrentItem, polizassg).idPoliza
+                Dim idPoliza As Integer = CType(gcRecibos.CurrentItem, recibos).idPoliza
                 Dim u As New ucPolizaSG(idPoliza, Nothing, Nothing)
                 AbrirAp(u, "")
             Case "numerorecibo"

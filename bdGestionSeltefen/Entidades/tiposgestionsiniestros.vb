@@ -2,7 +2,14 @@ Partial Public Class tiposgestionsiniestros
     <Key> Public Property idTipoGestionSiniestro As Integer
     Public Property Codigo As String
     Public Property Descripcion As String
+    ' Code and description, as the claim's action list and combo show them.
     Public Property DescripcionDetallada As String
+        Get
+            Return Codigo & " - " & Descripcion
+        End Get
+        Set(value As String)
+        End Set
+    End Property
     Public Property idFichero As Integer?
     Public Property TienePlantilla As Boolean
     Public Property idClase As Integer?

@@ -755,3 +755,10 @@ JOIN ficheros f ON f.NombreFichero = CONCAT(x.Codigo, '.txt') LEFT JOIN enumerac
 
 -- w2: the VAT rates the supplier invoice (I11, ucFacturaRecibida) offers read as numbers (ValorNumerico1), 21 % first.
 UPDATE enumeraciones SET ValorNumerico1 = CAST(SUBSTRING(Codigo, 6) AS DECIMAL(5,2)), ValorNumerico2 = Orden WHERE Codigo LIKE 'PIVA.%';
+
+-- G1: the claim's description picker (ucSiniestro.5, dxwDescripcionesSiniestros) lists the group its fault names
+-- (DESSINCA, DESSINCC, else DESSIN); the texts are the owner's.
+INSERT INTO gruposenumeraciones (Grupo, Descripcion, Oculto) VALUES ('DESSIN', 'Descripciones de siniestros', 0),
+  ('DESSINCA', 'Descripciones de siniestros con culpa del asegurado', 0), ('DESSINCC', 'Descripciones de siniestros con culpa del contrario', 0);
+INSERT INTO enumeraciones (Codigo, Descripcion, Orden, idGrupoEnumeracion, Oculto, ValorNumerico2, ValorNumerico3, ValorNumerico4)
+SELECT CONCAT(g.Grupo, '.1'), '(configurar)', 1, g.idGrupoEnumeracion, 0, 0, 0, 0 FROM gruposenumeraciones g WHERE g.Grupo IN ('DESSIN', 'DESSINCA', 'DESSINCC');

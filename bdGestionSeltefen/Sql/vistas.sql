@@ -246,6 +246,8 @@ LEFT JOIN vx_tomadores vt ON vt.idPoliza = p.idPoliza;
 DROP TABLE IF EXISTS vf_siniestrosextendidos;
 CREATE OR REPLACE VIEW vf_siniestrosextendidos AS
 SELECT s.idSiniestro, s.idPoliza, s.idUsuarioCreador, p.NumeroPoliza, c.Nombre AS Compania, ra.Descripcion AS Ramo, vt.Tomador,
+       vt.CIF AS CIFTomador, s.MatriculaContrario,
+       CONCAT(IFNULL(c.Codigo, ''), '-', IFNULL(p.NumeroPoliza, ''), '-', p.NumeroSuplemento) AS ReferenciaSeltefenHP,
        COALESCE(NULLIF(s.Matricula, ''), p.Matricula) AS Matricula, s.ReferenciaCompania, s.DescripcionSiniestro,
        s.FechaAccidente, s.FechaAlta, s.FechaCierre, s.FechaProximoRecordatorio
 FROM siniestros s

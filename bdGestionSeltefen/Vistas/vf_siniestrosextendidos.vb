@@ -7,6 +7,11 @@ Partial Public Class vf_siniestrosextendidos
     Public Property Compania As String
     Public Property Ramo As String
     Public Property Tomador As String
+    ' The fields the list's search reads (ucSiniestros): the policyholder's tax id, the other party's plate and the
+    ' policy's reference as the policy list gives it.
+    Public Property CIFTomador As String
+    Public Property MatriculaContrario As String
+    Public Property ReferenciaSeltefenHP As String
     Public Property Matricula As String
     Public Property ReferenciaCompania As String
     Public Property DescripcionSiniestro As String
