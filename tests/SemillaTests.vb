@@ -75,6 +75,10 @@ Public Class SemillaTests
             For Each c In {"FESTRO", "FIN", "REAPERTURA"}
                 Assert.True(bd.tiposgestionsiniestros.Any(Function(x) x.Codigo = c And x.idDestinatario.HasValue), c)
             Next
+            ' G1: the groups its description picker lists by the claim's fault.
+            For Each g In {"DESSIN", "DESSINCA", "DESSINCC"}
+                Assert.True(bd.enumeraciones.Any(Function(x) x.gruposenumeraciones.Grupo = g), g)
+            Next
             ' C7, B8, B9; C3's SME branches.
             Assert.True(bd.ramos.Any(Function(x) x.Codigo = "1") And bd.ramos.Any(Function(x) x.Codigo = "9999") And bd.agentes.Any(Function(x) x.Codigo = "3"))
             Assert.Equal(3, bd.ramos.Count(Function(x) x.Codigo = "3-3" Or x.Codigo = "3-3-1" Or x.Codigo = "3-3-2"))

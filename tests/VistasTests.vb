@@ -86,6 +86,8 @@ Public Class VistasTests
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim c = NuevaCartera(bd)
             idRecibo = NuevoRecibo(bd, c, "R1").idRecibo
+            bd.siniestros.AddObject(New siniestros With {.polizassg = c.Poliza, .FechaAlta = Now, .FechaModificacion = Now, .idTramitacion = Id(bd, "TIPTRA.CONVENCIONAL"), .MatriculaContrario = "Z" & sufijo})
+            bd.SaveChanges()
         End Using
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim v = bd.vf_recibosextendidos.Single(Function(x) x.idRecibo = idRecibo)
@@ -110,6 +112,11 @@ Public Class VistasTests
             Assert.Equal(idRecibo, ve.Single.idRecibo)
             Assert.Equal("Compañía " & sufijo, ve.Single.Compania)
             Assert.Empty(bd.Obtiene_ve_recibos(bd.recibos.Where(Function(x) x.idRecibo = idRecibo), "Tomador.Contains(@0)", New Object() {"nadie"}))
+            ' G1's list searches its claims by these fields: the claim is found by the other party's plate, with its policy.
+            Dim Valores As Object() = Nothing
+            Dim Exp = tsWPF.Utilidades.Varias.GeneraExpresionBusqueda("Z" & sufijo, {"idSiniestro"}, Nothing, {"Tomador", "CIFTomador", "NumeroPoliza", "Matricula", "MatriculaContrario", "ReferenciaSeltefenHP", "ReferenciaCompania"}, Nothing, Valores, Nothing, "and")
+            Dim sv = System.Linq.Dynamic.DynamicQueryable.Where(bd.vf_siniestrosextendidos, Exp, Valores).Single
+            Assert.Equal({"P" & sufijo, "T" & sufijo, "C" & sufijo.Substring(0, 4) & "-P" & sufijo & "-0"}, {sv.NumeroPoliza, sv.CIFTomador, sv.ReferenciaSeltefenHP})
         End Using
     End Sub
 
