@@ -522,7 +522,7 @@ Namespace DevExpress.Xpf.Grid
             tabla.Columns.Clear()
             botonesColumnas.Clear()
             columnasTabla.Clear()
-            For Each c In Columns.Where(Function(x) x.Visible).OrderBy(Function(x) If(x.VisibleIndex < 0, Integer.MaxValue, x.VisibleIndex))
+            For Each c In Mostradas(Columns)
                 Dim enlace = If(String.IsNullOrEmpty(c.FieldName), Nothing, New Binding(c.FieldName) With {.ConverterCulture = Globalization.CultureInfo.CurrentCulture})
                 Dim lookup = TryCast(c.EditSettings, LookUpEditSettingsBase)
                 Dim col As DataGridColumn
@@ -840,6 +840,13 @@ Namespace DevExpress.Xpf.Grid
         Public Sub SetCellValue(rowHandle As Integer, column As GridColumn, value As Object)
             SetCellValue(rowHandle, column.FieldName, value)
         End Sub
+        ' The columns shown, in VisibleIndex order: the visible ones. A grid none of whose columns is visible (the fields the
+        ' screens add hidden with AgregaTodosCampos, for a saved layout or the column chooser, neither of which the stand-in
+        ' has) shows them all.
+        Friend Shared Function Mostradas(cols As IEnumerable(Of GridColumn)) As IEnumerable(Of GridColumn)
+            Dim v = If(cols.Any(Function(x) x.Visible), cols.Where(Function(x) x.Visible), cols)
+            Return v.OrderBy(Function(x) If(x.VisibleIndex < 0, Integer.MaxValue, x.VisibleIndex))
+        End Function
         Friend Shared Function GetPath(o As Object, path As String) As Object
             For Each p In path.Split("."c)
                 If o Is Nothing Then Return Nothing
@@ -973,7 +980,7 @@ Namespace DevExpress.Xpf.Grid
         ' plain text. There is no legacy xls writer, so ExportToXls writes the xlsx content.
         Private Function Tabla() As List(Of Object())
             Dim g = TryCast(DataControl, GridControl)
-            Dim cols = Columns.Where(Function(c) c.Visible).OrderBy(Function(c) If(c.VisibleIndex < 0, Integer.MaxValue, c.VisibleIndex)).ToList()
+            Dim cols = GridControl.Mostradas(Columns).ToList()
             Dim t As New List(Of Object()) From {cols.Select(Function(c) CObj(If(c.Header?.ToString(), c.FieldName))).ToArray()}
             If g IsNot Nothing Then
                 For Each fila In g.Rows()
