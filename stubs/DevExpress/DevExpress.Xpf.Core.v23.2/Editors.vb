@@ -850,6 +850,10 @@ Namespace DevExpress.Xpf.Editors.Settings
         Public Property ForceValidate As Boolean
         Public Property ValidateOnTextInputChanged As Boolean
         Public Property NullValueButtonPlacement As NullValueButtonPlacement?
+        ' A grid cell's default button (...).
+        Friend Sub PulsaDefecto()
+            RaiseEvent DefaultButtonClick(Me, New RoutedEventArgs())
+        End Sub
     End Class
 
     Public Class PopupBaseEditSettings

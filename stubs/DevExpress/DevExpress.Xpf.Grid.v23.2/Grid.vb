@@ -593,6 +593,15 @@ Namespace DevExpress.Xpf.Grid
                 b.AddHandler(ButtonBase.ClickEvent, New RoutedEventHandler(AddressOf BotonCelda))
                 botones.AppendChild(b)
             Next
+            ' With AllowDefaultButton, a last button (...) raises the settings' DefaultButtonClick, as the editor does.
+            If ajustes.AllowDefaultButton Then
+                Dim d As New FrameworkElementFactory(GetType(Button))
+                d.SetValue(ContentControl.ContentProperty, "...")
+                d.SetValue(FrameworkElement.MinWidthProperty, 20.0)
+                d.SetValue(FrameworkElement.TagProperty, -1)
+                d.AddHandler(ButtonBase.ClickEvent, New RoutedEventHandler(AddressOf BotonCelda))
+                botones.AppendChild(d)
+            End If
             panel.AppendChild(botones)
             If Not String.IsNullOrEmpty(campo) Then
                 Dim texto As New FrameworkElementFactory(GetType(TextBlock))
@@ -612,8 +621,12 @@ Namespace DevExpress.Xpf.Grid
             Loop
             Dim lista As List(Of ButtonInfo) = Nothing
             If celda Is Nothing OrElse Not botonesColumnas.TryGetValue(CType(celda, DataGridCell).Column, lista) Then Return
-            Dim bi = lista(CInt(b.Tag))
             If tabla IsNot Nothing Then tabla.SelectedItem = b.DataContext
+            If CInt(b.Tag) < 0 Then
+                CType(columnasTabla(CType(celda, DataGridCell).Column).EditSettings, ButtonEditSettings).PulsaDefecto()
+                Return
+            End If
+            Dim bi = lista(CInt(b.Tag))
             bi.Pulsa()
             If bi.Command IsNot Nothing AndAlso bi.Command.CanExecute(Nothing) Then bi.Command.Execute(Nothing)
         End Sub
