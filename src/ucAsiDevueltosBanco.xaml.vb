@@ -31,7 +31,7 @@ Public Class ucAsiDevueltosBanco : Inherits tsUserControl
         docpanel.Caption = "Asiento Devueltos de Banco"
     End Sub
     Public Overrides Sub Cargado()
-        Dim t As Type = GetType(bdGestionSeltefen.recibos)
+        Dim t As Type = GetType(bdGestionSeltefen.vf_recibosextendidos)
         gc.AgregaTodosCampos(t, False, True)
         HabilitarRefresco = True
         GridSeleccion = gc
