@@ -522,7 +522,7 @@ Namespace DevExpress.Xpf.Grid
             tabla.Columns.Clear()
             botonesColumnas.Clear()
             columnasTabla.Clear()
-            For Each c In Columns.Where(Function(x) x.Visible).OrderBy(Function(x) If(x.VisibleIndex < 0, Integer.MaxValue, x.VisibleIndex))
+            For Each c In Mostradas(Columns)
                 Dim enlace = If(String.IsNullOrEmpty(c.FieldName), Nothing, New Binding(c.FieldName) With {.ConverterCulture = Globalization.CultureInfo.CurrentCulture})
                 Dim lookup = TryCast(c.EditSettings, LookUpEditSettingsBase)
                 Dim col As DataGridColumn
@@ -593,6 +593,15 @@ Namespace DevExpress.Xpf.Grid
                 b.AddHandler(ButtonBase.ClickEvent, New RoutedEventHandler(AddressOf BotonCelda))
                 botones.AppendChild(b)
             Next
+            ' With AllowDefaultButton, a last button (...) raises the settings' DefaultButtonClick, as the editor does.
+            If ajustes.AllowDefaultButton Then
+                Dim d As New FrameworkElementFactory(GetType(Button))
+                d.SetValue(ContentControl.ContentProperty, "...")
+                d.SetValue(FrameworkElement.MinWidthProperty, 20.0)
+                d.SetValue(FrameworkElement.TagProperty, -1)
+                d.AddHandler(ButtonBase.ClickEvent, New RoutedEventHandler(AddressOf BotonCelda))
+                botones.AppendChild(d)
+            End If
             panel.AppendChild(botones)
             If Not String.IsNullOrEmpty(campo) Then
                 Dim texto As New FrameworkElementFactory(GetType(TextBlock))
@@ -612,8 +621,12 @@ Namespace DevExpress.Xpf.Grid
             Loop
             Dim lista As List(Of ButtonInfo) = Nothing
             If celda Is Nothing OrElse Not botonesColumnas.TryGetValue(CType(celda, DataGridCell).Column, lista) Then Return
-            Dim bi = lista(CInt(b.Tag))
             If tabla IsNot Nothing Then tabla.SelectedItem = b.DataContext
+            If CInt(b.Tag) < 0 Then
+                CType(columnasTabla(CType(celda, DataGridCell).Column).EditSettings, ButtonEditSettings).PulsaDefecto()
+                Return
+            End If
+            Dim bi = lista(CInt(b.Tag))
             bi.Pulsa()
             If bi.Command IsNot Nothing AndAlso bi.Command.CanExecute(Nothing) Then bi.Command.Execute(Nothing)
         End Sub
@@ -840,6 +853,13 @@ Namespace DevExpress.Xpf.Grid
         Public Sub SetCellValue(rowHandle As Integer, column As GridColumn, value As Object)
             SetCellValue(rowHandle, column.FieldName, value)
         End Sub
+        ' The columns shown, in VisibleIndex order: the visible ones. A grid none of whose columns is visible (the fields the
+        ' screens add hidden with AgregaTodosCampos, for a saved layout or the column chooser, neither of which the stand-in
+        ' has) shows them all.
+        Friend Shared Function Mostradas(cols As IEnumerable(Of GridColumn)) As IEnumerable(Of GridColumn)
+            Dim v = If(cols.Any(Function(x) x.Visible), cols.Where(Function(x) x.Visible), cols)
+            Return v.OrderBy(Function(x) If(x.VisibleIndex < 0, Integer.MaxValue, x.VisibleIndex))
+        End Function
         Friend Shared Function GetPath(o As Object, path As String) As Object
             For Each p In path.Split("."c)
                 If o Is Nothing Then Return Nothing
@@ -973,7 +993,7 @@ Namespace DevExpress.Xpf.Grid
         ' plain text. There is no legacy xls writer, so ExportToXls writes the xlsx content.
         Private Function Tabla() As List(Of Object())
             Dim g = TryCast(DataControl, GridControl)
-            Dim cols = Columns.Where(Function(c) c.Visible).OrderBy(Function(c) If(c.VisibleIndex < 0, Integer.MaxValue, c.VisibleIndex)).ToList()
+            Dim cols = GridControl.Mostradas(Columns).ToList()
             Dim t As New List(Of Object()) From {cols.Select(Function(c) CObj(If(c.Header?.ToString(), c.FieldName))).ToArray()}
             If g IsNot Nothing Then
                 For Each fila In g.Rows()
