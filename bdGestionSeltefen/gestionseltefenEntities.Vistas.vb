@@ -167,17 +167,20 @@ Partial Public Class gestionseltefenEntities
         Dim q = From d In detallesamortizacionrecibos Join a In amortizacionrecibos On d.idAmortizacion Equals a.idAmortizacion
                 Group Join vr In vf_recibosextendidos On a.idRecibo Equals CType(vr.idRecibo, Integer?) Into vs = Group
                 From v In vs.DefaultIfEmpty
+                From cta In cuentas.Where(Function(c) c.idEmpresaAmortizacion = v.idCompania AndAlso c.ejercicioscontables.FechaInicio.Year * 100 + c.ejercicioscontables.FechaInicio.Month <= d.Mes AndAlso
+                    c.ejercicioscontables.FechaFin.Year * 100 + c.ejercicioscontables.FechaFin.Month >= d.Mes).DefaultIfEmpty
                 Select New ve_detallesamortizacionrecibos With {.idDetalle = d.idDetalle, .idAmortizacion = a.idAmortizacion, .idRecibo = a.idRecibo, .CodigoRecibo = v.CodigoRecibo,
-                    .Tomador = v.Tomador, .CIFTomador = v.CIFTomador, .Empresa = v.Compania, .NumeroCuenta = v.CodigoCia, .DenominacionCuenta = v.Compania, .Mes = d.Mes,
+                    .Tomador = v.Tomador, .CIFTomador = v.CIFTomador, .Empresa = v.Compania, .NumeroCuenta = cta.NumeroCuenta, .DenominacionCuenta = cta.Denominacion, .Mes = d.Mes,
                     .FechaAplicacion = d.FechaAplicacion, .FechaAlta = a.FechaAlta, .FechaBaja = v.FechaBaja, .ValorAmortizado = d.ValorAmortizado,
                     .ValorAcumulado = d.ValorAcumulado, .ValorResidual = d.ValorResidual}
+        ' The parts of the months (Mes, yyyyMM) from FechaInicio's to FechaFin's: those the summary lists and marks as applied.
         If FechaInicio.HasValue Then
-            Dim fi = FechaInicio.Value.Date
-            q = q.Where(Function(x) x.FechaAplicacion >= fi)
+            Dim fi = FechaInicio.Value.Year * 100 + FechaInicio.Value.Month
+            q = q.Where(Function(x) x.Mes >= fi)
         End If
         If FechaFin.HasValue Then
-            Dim ff = FechaFin.Value.Date.AddDays(1)
-            q = q.Where(Function(x) x.FechaAplicacion < ff)
+            Dim ff = FechaFin.Value.Year * 100 + FechaFin.Value.Month
+            q = q.Where(Function(x) x.Mes <= ff)
         End If
         Return q
     End Function

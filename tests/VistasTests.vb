@@ -283,9 +283,12 @@ Public Class VistasTests
             idRecibo = r.idRecibo : idPoliza = c.Poliza.idPoliza
             LiquidaACompania(bd, r, "TIPLIQ.LIQUIDACION")
             Dim a As New amortizacionrecibos With {.recibos = r, .FechaAlta = Today, .FechaInicioAmortizacion = Today, .FechaFinAmortizacion = Today.AddMonths(12)}
-            a.detallesamortizacionrecibos.Add(New detallesamortizacionrecibos With {.Mes = 203101, .ValorAmortizado = 60, .ValorAcumulado = 60, .ValorResidual = 40D, .FechaAplicacion = Today})
-            a.detallesamortizacionrecibos.Add(New detallesamortizacionrecibos With {.Mes = 203102, .ValorAmortizado = 40, .ValorAcumulado = 100, .ValorResidual = 0D, .FechaAplicacion = Today})
+            ' D12: two monthly parts not yet applied; the ledger account of their fiscal year flagged for the receipt's insurer.
+            a.detallesamortizacionrecibos.Add(New detallesamortizacionrecibos With {.Mes = 219601, .ValorAmortizado = 60, .ValorAcumulado = 60, .ValorResidual = 40D})
+            a.detallesamortizacionrecibos.Add(New detallesamortizacionrecibos With {.Mes = 219602, .ValorAmortizado = 40, .ValorAcumulado = 100, .ValorResidual = 0D})
             bd.amortizacionrecibos.AddObject(a)
+            bd.cuentas.AddObject(New cuentas With {.NumeroCuenta = "4800" & sufijo.Substring(0, 4), .Denominacion = "Amortización " & sufijo, .EsCuentaFinal = True,
+                .ejercicioscontables = New ejercicioscontables With {.Descripcion = "E" & sufijo, .FechaInicio = #1/1/2196#, .FechaFin = #12/31/2196#, .FechaApertura = Now}, .idEmpresaAmortizacion = c.Poliza.idCompania})
             bd.SaveChanges()
             idAmortizacion = a.idAmortizacion
         End Using
@@ -294,8 +297,11 @@ Public Class VistasTests
             Assert.Equal("T" & sufijo, va.CIFTomador)
             Assert.Equal(100.0, va.ValorAmortizado.Value, 6)
             Assert.Equal(0D, va.ValorResidual.Value)
-            Dim vd = bd.Obtiene_ve_detallesamortizacionrecibos(Today, Today).Where(Function(x) x.idAmortizacion = idAmortizacion).ToList
+            ' D12's summary lists the parts of the months asked for (to mark them applied), with the insurer's account.
+            Assert.Equal(1, bd.Obtiene_ve_detallesamortizacionrecibos(#1/1/2196#, #1/31/2196#).Count(Function(x) x.idAmortizacion = idAmortizacion))
+            Dim vd = bd.Obtiene_ve_detallesamortizacionrecibos(#1/1/2196#, #2/29/2196#).Where(Function(x) x.idAmortizacion = idAmortizacion).ToList
             Assert.Equal(2, vd.Count)
+            Assert.All(vd, Sub(x) Assert.Equal("4800" & sufijo.Substring(0, 4), x.NumeroCuenta))
             Assert.All(vd, Sub(x) Assert.Equal(idRecibo, x.idRecibo.Value))
             Assert.All(vd, Sub(x) Assert.Equal("T" & sufijo, x.CIFTomador))
             Assert.Equal(2, bd.detallesamortizacionrecibos.Count(Function(x) x.idAmortizacion = idAmortizacion))
