@@ -148,9 +148,9 @@ Public Class ucDifSuplPol
 					If cuv.IBAN <> cuw.IBAN Then GenLinMod(cuDifPol, "IBAN:", cuv.IBAN)
 
 					' Only persons whose Observaciones do not contain "TOMADOR" are compared as
-					' insured persons.
-					Dim cuenANT As List(Of entidadespolizas) = bd.entidadespolizas.Where(Function(x) x.idPoliza = cuw.idPoliza And x.idEntidadPoliza <> cuIdEsTom And Not x.Observaciones.ToUpper.Contains("TOMADOR")).ToList
-					Dim cuenNUE As List(Of entidadespolizas) = bd.entidadespolizas.Where(Function(x) x.idPoliza = cuv.idPoliza And x.idEntidadPoliza <> cuIdEsTom And Not x.Observaciones.ToUpper.Contains("TOMADOR")).ToList
+					' insured persons (one without Observaciones too).
+					Dim cuenANT As List(Of entidadespolizas) = bd.entidadespolizas.Where(Function(x) x.idPoliza = cuw.idPoliza And x.idEntidadPoliza <> cuIdEsTom And Not If(x.Observaciones, "").ToUpper.Contains("TOMADOR")).ToList
+					Dim cuenNUE As List(Of entidadespolizas) = bd.entidadespolizas.Where(Function(x) x.idPoliza = cuv.idPoliza And x.idEntidadPoliza <> cuIdEsTom And Not If(x.Observaciones, "").ToUpper.Contains("TOMADOR")).ToList
 
 					' An insured person counts as removed when its idEntidad is in the previous
 					' supplement but not in the current one. Matching is by entity, not by

@@ -706,7 +706,8 @@ FROM (SELECT 'TSG-DEST.AGENTE' AS Codigo, 'Carta de siniestro al agente' AS Desc
   UNION ALL SELECT 'CR.CD.CL', 'Recibo domiciliado'
   UNION ALL SELECT 'CR.CPE.CL', 'Recibo de extorno pagado'
   UNION ALL SELECT 'IMPRECGEN', 'Recibo con importe'
-  UNION ALL SELECT 'IMPRECGENC', 'Recibo con IBAN y pago por transferencia') x
+  UNION ALL SELECT 'IMPRECGENC', 'Recibo con IBAN y pago por transferencia'
+  UNION ALL SELECT 'REC-0037', 'Recibo de la compañía 0037') x
 JOIN enumeraciones g ON g.Codigo = IF(x.Codigo LIKE 'TSG-DEST.%', REPLACE(x.Codigo, 'TSG-', 'TGS-'), 'GRUPLA.RECIBOS');
 -- The balance sheet (ucEjercicioContable action 3): an accounting report, its workbook a line per group of the chart.
 INSERT INTO informescontables (Codigo, Descripcion, idFichero) SELECT 'BALSIT', f.Descripcion, f.idFichero FROM ficheros f WHERE f.NombreFichero = 'BALSIT.xlsx';
