@@ -64,7 +64,7 @@ Partial Public Class ucPolizaSG
         ' Recibos, Documentos and Gestiones are bound to the policy in the XAML.
         gcAsegurados.ItemsSource = ra.entidadespolizas.Where(Function(x) Not x.EsTomador).ToList
         gcSiniestros.ItemsSource = bd.siniestros.Where(Function(x) x.idPoliza = ra.idPoliza).ToList
-        gcSuplementos.ItemsSource = bd.vf_polizasextendidas.Where(Function(x) x.NumeroPoliza = ra.NumeroPoliza AndAlso x.idCompania = ra.idCompania).OrderBy(Function(x) x.NumeroSuplemento).ToList
+        gcSuplementos.ItemsSource = bd.vf_polizasextendidas.Where(Function(x) x.NumeroPoliza = ra.NumeroPoliza AndAlso x.idCompania = ra.idCompania).OrderBy(Function(x) x.NumeroSuplemento).AsNoTracking.ToList
         gcOtrasPolizassg.ItemsSource = bd.vf_polizasextendidas.Where(Function(x) x.CIFTomador = ra.CifTomadorTmp AndAlso x.idPoliza <> ra.idPoliza).OrderByDescending(Function(x) x.FechaEfecto).ToList
         gcLogs.ItemsSource = bd.logs.Where(Function(x) x.id = ra.idPoliza AndAlso x.Tabla = "POLIZASSG").ToList
         ' The agent's sub-agents still active, and the policy's own one even if it is not.
