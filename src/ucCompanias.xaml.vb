@@ -132,6 +132,10 @@ nuevo:
                 ' Rows come only from companies without FechaBaja, one per commission record with
                 ' its ramo and three rates.
                 Dim l1 = (From x In bd.comisionescompanias Where x.companias.FechaBaja Is Nothing Select Compañía = x.companias.Nombre, Ramo = x.ramos.Descripcion, PorcentajeEmision = x.PorcentajeComisionEmision, PorcentajeCartera = x.PorcentajeComisionCartera, PorcentajeEmisionAgente = x.PorcentajeComisionEmisionAgente)
+                ' The listing is written as xlsx in the temporary folder and opened, as ucPolizasSG's Excel actions do.
+                Dim archivo As String = tsl5.Utilidades.ObtieneFicheroNoExistente(Comun.RutaTemporal, "ComisionesPorRamos-" & Now.ToString("yyyy-MM-dd"), "xlsx")
+                IO.File.WriteAllBytes(archivo, tsWPF.Utilidades.Varias.IEnumerableAExcel(l1.ToList))
+                Process.Start(archivo)
 
         End Select
     End Sub

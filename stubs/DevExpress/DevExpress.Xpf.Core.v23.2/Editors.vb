@@ -850,6 +850,9 @@ Namespace DevExpress.Xpf.Editors.Settings
         Public Property ForceValidate As Boolean
         Public Property ValidateOnTextInputChanged As Boolean
         Public Property NullValueButtonPlacement As NullValueButtonPlacement?
+        Friend Sub PulsaPorDefecto()
+            RaiseEvent DefaultButtonClick(Me, New RoutedEventArgs())
+        End Sub
     End Class
 
     Public Class PopupBaseEditSettings

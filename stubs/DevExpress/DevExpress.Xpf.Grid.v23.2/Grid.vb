@@ -593,6 +593,15 @@ Namespace DevExpress.Xpf.Grid
                 b.AddHandler(ButtonBase.ClickEvent, New RoutedEventHandler(AddressOf BotonCelda))
                 botones.AppendChild(b)
             Next
+            ' With AllowDefaultButton, a last button (...) raises the settings' DefaultButtonClick, as a ButtonEdit's does.
+            If ajustes.AllowDefaultButton Then
+                Dim d As New FrameworkElementFactory(GetType(Button))
+                d.SetValue(ContentControl.ContentProperty, "...")
+                d.SetValue(FrameworkElement.MinWidthProperty, 20.0)
+                d.SetValue(FrameworkElement.TagProperty, ajustes)
+                d.AddHandler(ButtonBase.ClickEvent, New RoutedEventHandler(AddressOf BotonCelda))
+                botones.AppendChild(d)
+            End If
             panel.AppendChild(botones)
             If Not String.IsNullOrEmpty(campo) Then
                 Dim texto As New FrameworkElementFactory(GetType(TextBlock))
@@ -612,8 +621,9 @@ Namespace DevExpress.Xpf.Grid
             Loop
             Dim lista As List(Of ButtonInfo) = Nothing
             If celda Is Nothing OrElse Not botonesColumnas.TryGetValue(CType(celda, DataGridCell).Column, lista) Then Return
-            Dim bi = lista(CInt(b.Tag))
             If tabla IsNot Nothing Then tabla.SelectedItem = b.DataContext
+            If TypeOf b.Tag Is ButtonEditSettings Then CType(b.Tag, ButtonEditSettings).PulsaPorDefecto() : Return
+            Dim bi = lista(CInt(b.Tag))
             bi.Pulsa()
             If bi.Command IsNot Nothing AndAlso bi.Command.CanExecute(Nothing) Then bi.Command.Execute(Nothing)
         End Sub
