@@ -60,6 +60,8 @@ Public Class ucCompania
         Me.cbRamoexc.ItemsSource = (From x As ramos In bd.ramos.OrderBy(Function(x) x.Descripcion)).ToList
         Me.cbCargo.ItemsSource = (From x As enumeraciones In bd.enumeraciones Where x.gruposenumeraciones.Grupo = "CARGOS").ToList
         Me.cbDepartamento.ItemsSource = (From x As enumeraciones In bd.enumeraciones Where x.gruposenumeraciones.Grupo = "DEPART").ToList
+        ' A contact person's department is chosen from the same departments.
+        Me.cbDepartamentoPersona.ItemsSource = Me.cbDepartamento.ItemsSource
         ' The settlement-method choices come from the FormaLiquidacionEnum descriptions.
         Me.cbFormaLiquidacion.ItemsSource = tsl5.DescripcionValor.EnumADescripcionValor(GetType(companias.FormaLiquidacionEnum), Nothing)
 
