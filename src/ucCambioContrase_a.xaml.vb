@@ -68,7 +68,8 @@ Public Class ucCambioContrasenna
             Else
                 Dim NuevoHash As String = tsl5.crypt.SHA1("GarsaNor." & cre)
                 usuario.SHA1Passwd = NuevoHash
-                usuario.idGrupobd = 1
+                ' The user keeps the group chosen on the user screen; group 1 only when it has none, as ucUsuario does.
+                If usuario.idGrupobd = 0 Then usuario.idGrupobd = 1
             End If
         End If
         Dim dwi As dxwInicio = Comun.dwi
