@@ -66,7 +66,8 @@ Partial Public Class ProcesosYListados
 
 				Dim nombrefichero As String = ObtieneFicheroNoExistente(RutaTemporal, "Cartera-" & dd.FechaInicial.Value.Year.ToString & "-" & dd.FechaFinal.Value.Year.ToString, "xlsx")
 
-				IEnumerableAExcel(datos, nombrefichero)
+				' The workbook holds the rows made for it: net premium with its bonus or surcharge, total less the commission base.
+				IEnumerableAExcel(exportacion, nombrefichero)
 
 				Process.Start(nombrefichero)
 
