@@ -578,7 +578,8 @@ Namespace DevExpress.Xpf.Grid
             End Function
         End Class
         ' A column whose settings have buttons: the field's text with the buttons on its right, each as a text editor draws
-        ' it; a click makes its row the focused one, then raises the button's Click and runs its Command.
+        ' it; a click makes its row the focused one, then raises the button's Click and runs its Command (the default
+        ' button: the settings' DefaultButtonClick).
         Private Function ColumnaBotones(campo As String, ajustes As ButtonEditSettings) As DataGridColumn
             Dim panel As New FrameworkElementFactory(GetType(DockPanel))
             Dim botones As New FrameworkElementFactory(GetType(StackPanel))
@@ -589,12 +590,13 @@ Namespace DevExpress.Xpf.Grid
                 Dim b As New FrameworkElementFactory(GetType(Button))
                 b.SetValue(ContentControl.ContentProperty, If(TryCast(lista(i).Content, String), TextEdit.Signo(lista(i).GlyphKind)))
                 b.SetValue(FrameworkElement.MinWidthProperty, 20.0)
-                b.SetValue(FrameworkElement.TagProperty, i)
+                ' A button marked IsDefaultButton is the default one: it raises the settings' DefaultButtonClick.
+                b.SetValue(FrameworkElement.TagProperty, If(lista(i).IsDefaultButton, CObj(ajustes), CObj(i)))
                 b.AddHandler(ButtonBase.ClickEvent, New RoutedEventHandler(AddressOf BotonCelda))
                 botones.AppendChild(b)
             Next
-            ' With AllowDefaultButton, a last button (...) raises the settings' DefaultButtonClick, as a ButtonEdit's does.
-            If ajustes.AllowDefaultButton Then
+            ' With AllowDefaultButton and none of them the default one, a last button (...) raises DefaultButtonClick.
+            If ajustes.AllowDefaultButton AndAlso Not lista.Any(Function(x) x.IsDefaultButton) Then
                 Dim d As New FrameworkElementFactory(GetType(Button))
                 d.SetValue(ContentControl.ContentProperty, "...")
                 d.SetValue(FrameworkElement.MinWidthProperty, 20.0)
