@@ -94,9 +94,9 @@ Public Class dxwEliminarRamo
 
             End If
 
-            ' Closes after a True or False result alike; an exception instead is logged and leaves
-            ' the window open.
-            Me.Close()
+            ' Closes after a True or False result alike, telling the list whether the branch went (it then reloads); an
+            ' exception instead is logged and leaves the window open.
+            Me.DialogResult = eliminadoRamo
 
         Catch ex As Exception
 
