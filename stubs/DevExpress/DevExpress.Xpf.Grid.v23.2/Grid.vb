@@ -637,13 +637,13 @@ Namespace DevExpress.Xpf.Grid
             If lista Is Nothing Then Return ComponentModel.PropertyDescriptorCollection.Empty
             Return ComponentModel.TypeDescriptor.GetProperties(lista.GetGenericArguments(0))
         End Function
-        ' The row picked in the table becomes the view's focused row (FocusedRowChanged) and, with multiple selection,
-        ' the selected rows.
+        ' The row picked in the table becomes the view's focused row (FocusedRowChanged) and the selected rows (without
+        ' multiple selection, the focused row alone, which the lists' double-click handlers read as SelectedItems(0)).
         Private Sub FilaElegida(sender As Object, e As SelectionChangedEventArgs)
             If e.OriginalSource IsNot tabla Then Return
             Dim fila = tabla.SelectedItem
             If View IsNot Nothing AndAlso Not Equals(GetRow(View.FocusedRowHandle), fila) Then View.Enfoca(Asa(fila))
-            If SelectionMode <> MultiSelectMode.None AndAlso SelectedItems IsNot Nothing Then
+            If SelectedItems IsNot Nothing Then
                 SelectedItems.Clear()
                 For Each o In tabla.SelectedItems
                     If o IsNot CollectionView.NewItemPlaceholder Then SelectedItems.Add(o)
