@@ -880,8 +880,7 @@ Namespace DevExpress.Xpf.Editors.Settings
         Public Property ForceValidate As Boolean
         Public Property ValidateOnTextInputChanged As Boolean
         Public Property NullValueButtonPlacement As NullValueButtonPlacement?
-        ' A grid cell's default button (...).
-        Friend Sub PulsaDefecto()
+        Friend Sub PulsaPorDefecto()
             RaiseEvent DefaultButtonClick(Me, New RoutedEventArgs())
         End Sub
     End Class

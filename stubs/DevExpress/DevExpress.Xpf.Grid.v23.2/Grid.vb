@@ -578,7 +578,8 @@ Namespace DevExpress.Xpf.Grid
             End Function
         End Class
         ' A column whose settings have buttons: the field's text with the buttons on its right, each as a text editor draws
-        ' it; a click makes its row the focused one, then raises the button's Click and runs its Command.
+        ' it; a click makes its row the focused one, then raises the button's Click and runs its Command (the default
+        ' button: the settings' DefaultButtonClick).
         Private Function ColumnaBotones(campo As String, ajustes As ButtonEditSettings) As DataGridColumn
             Dim panel As New FrameworkElementFactory(GetType(DockPanel))
             Dim botones As New FrameworkElementFactory(GetType(StackPanel))
@@ -589,16 +590,17 @@ Namespace DevExpress.Xpf.Grid
                 Dim b As New FrameworkElementFactory(GetType(Button))
                 b.SetValue(ContentControl.ContentProperty, If(TryCast(lista(i).Content, String), TextEdit.Signo(lista(i).GlyphKind)))
                 b.SetValue(FrameworkElement.MinWidthProperty, 20.0)
-                b.SetValue(FrameworkElement.TagProperty, i)
+                ' A button marked IsDefaultButton is the default one: it raises the settings' DefaultButtonClick.
+                b.SetValue(FrameworkElement.TagProperty, If(lista(i).IsDefaultButton, CObj(ajustes), CObj(i)))
                 b.AddHandler(ButtonBase.ClickEvent, New RoutedEventHandler(AddressOf BotonCelda))
                 botones.AppendChild(b)
             Next
-            ' With AllowDefaultButton, a last button (...) raises the settings' DefaultButtonClick, as the editor does.
-            If ajustes.AllowDefaultButton Then
+            ' With AllowDefaultButton and none of them the default one, a last button (...) raises DefaultButtonClick.
+            If ajustes.AllowDefaultButton AndAlso Not lista.Any(Function(x) x.IsDefaultButton) Then
                 Dim d As New FrameworkElementFactory(GetType(Button))
                 d.SetValue(ContentControl.ContentProperty, "...")
                 d.SetValue(FrameworkElement.MinWidthProperty, 20.0)
-                d.SetValue(FrameworkElement.TagProperty, -1)
+                d.SetValue(FrameworkElement.TagProperty, ajustes)
                 d.AddHandler(ButtonBase.ClickEvent, New RoutedEventHandler(AddressOf BotonCelda))
                 botones.AppendChild(d)
             End If
@@ -622,10 +624,7 @@ Namespace DevExpress.Xpf.Grid
             Dim lista As List(Of ButtonInfo) = Nothing
             If celda Is Nothing OrElse Not botonesColumnas.TryGetValue(CType(celda, DataGridCell).Column, lista) Then Return
             If tabla IsNot Nothing Then tabla.SelectedItem = b.DataContext
-            If CInt(b.Tag) < 0 Then
-                CType(columnasTabla(CType(celda, DataGridCell).Column).EditSettings, ButtonEditSettings).PulsaDefecto()
-                Return
-            End If
+            If TypeOf b.Tag Is ButtonEditSettings Then CType(b.Tag, ButtonEditSettings).PulsaPorDefecto() : Return
             Dim bi = lista(CInt(b.Tag))
             bi.Pulsa()
             If bi.Command IsNot Nothing AndAlso bi.Command.CanExecute(Nothing) Then bi.Command.Execute(Nothing)
@@ -638,13 +637,13 @@ Namespace DevExpress.Xpf.Grid
             If lista Is Nothing Then Return ComponentModel.PropertyDescriptorCollection.Empty
             Return ComponentModel.TypeDescriptor.GetProperties(lista.GetGenericArguments(0))
         End Function
-        ' The row picked in the table becomes the view's focused row (FocusedRowChanged) and, with multiple selection,
-        ' the selected rows.
+        ' The row picked in the table becomes the view's focused row (FocusedRowChanged) and the selected rows (without
+        ' multiple selection, the focused row alone, which the lists' double-click handlers read as SelectedItems(0)).
         Private Sub FilaElegida(sender As Object, e As SelectionChangedEventArgs)
             If e.OriginalSource IsNot tabla Then Return
             Dim fila = tabla.SelectedItem
             If View IsNot Nothing AndAlso Not Equals(GetRow(View.FocusedRowHandle), fila) Then View.Enfoca(Asa(fila))
-            If SelectionMode <> MultiSelectMode.None AndAlso SelectedItems IsNot Nothing Then
+            If SelectedItems IsNot Nothing Then
                 SelectedItems.Clear()
                 For Each o In tabla.SelectedItems
                     If o IsNot CollectionView.NewItemPlaceholder Then SelectedItems.Add(o)
