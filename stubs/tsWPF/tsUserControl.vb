@@ -36,7 +36,7 @@ Namespace tsWPF
         Private Shared ReadOnly Abiertas As New List(Of WeakReference)
 
         Public Property ContenedorAplicacion As ucContenedorAplicacion
-        Public Property docpanel As DocumentPanel
+        Public Property docpanel As LayoutPanel
         Public Property DockLayoutManager As DockLayoutManager
         Public Property GrupoDocumentos As DocumentGroup
         Public Property Contexto As Object
@@ -106,6 +106,7 @@ Namespace tsWPF
         ' Opens the screen as a tab of DocumentGroup and runs its life cycle.
         Public Sub AbreAplicacionEnPestaña(DocumentGroup As DocumentGroup, FuncionAyuda As ApCabLin.Ayuda, FuncionDiseño As ApCabLin.Diseño, FuncionError As ErrorNoControlado, Optional OtrosParametros As String = "", Optional ValorCampoIndice As Object = Nothing, Optional Activar As Boolean = True)
             Me.FuncionAyuda = FuncionAyuda : Me.FuncionDiseño = FuncionDiseño : Me.FuncionError = FuncionError
+            TomaContenido()
             GrupoDocumentos = DocumentGroup
             ContenedorAplicacion = New ucContenedorAplicacion(Me)
             docpanel = New DocumentPanel With {.Content = ContenedorAplicacion, .Caption = DescripcionRegistro}
@@ -125,6 +126,7 @@ Namespace tsWPF
         ' Opens the screen alone in a dialog window, with its own toolbar; ShowDialog is True once it saved.
         Public Function AbreVentanaGenerica(FuncionAyuda As ApCabLin.Ayuda, FuncionDiseño As ApCabLin.Diseño, FuncionError As ErrorNoControlado, Optional OtrosParametros As String = "", Optional ValorCampoIndice As Object = Nothing) As dxwGenerica
             Me.FuncionAyuda = FuncionAyuda : Me.FuncionDiseño = FuncionDiseño : Me.FuncionError = FuncionError
+            TomaContenido()
             ContenedorAplicacion = New ucContenedorAplicacion(Me)
             Dim w As New dxwGenerica With {.Content = ContenedorAplicacion, .Title = DescripcionRegistro}
             AddHandler DespuesGuardar, Sub(s, e, o) w.Guardado = True
@@ -132,6 +134,18 @@ Namespace tsWPF
             Inicia()
             Return w
         End Function
+
+        ' A screen whose XAML puts its content in its own panel (docpanel) or DockLayoutManager shows that content.
+        Private Sub TomaContenido()
+            If Content IsNot Nothing Then Return
+            If docpanel IsNot Nothing Then
+                Dim c = docpanel.Content
+                docpanel.Content = Nothing
+                Content = c
+            Else
+                Content = DockLayoutManager
+            End If
+        End Sub
 
         Private Sub EstableceOtrosParametros(p As String)
             Me.OtrosParametros = p

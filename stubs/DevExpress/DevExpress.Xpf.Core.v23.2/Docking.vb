@@ -1,4 +1,5 @@
 ' Stand-in for DevExpress WPF docking (DevExpress.Xpf.Docking.v23.2): only the members GestionSeltefen uses.
+' Drawn plainly: a layout group lines up its items (the last one fills), a document group shows its panels as tabs.
 Imports System.Collections.ObjectModel
 Imports System.Windows.Controls
 Imports System.Windows.Markup
@@ -71,7 +72,11 @@ Namespace DevExpress.Xpf.Docking
                                                         Next
                                                     End If
                                                 End Sub
+            Content = Dibujo()
         End Sub
+        Protected Overridable Function Dibujo() As ItemsControl
+            Return New Alineados(Me)
+        End Function
         Public Property Orientation As Orientation
         Public Property DestroyOnClosingChildren As Boolean = True
         Public Sub Add(item As BaseLayoutItem)
@@ -82,8 +87,37 @@ Namespace DevExpress.Xpf.Docking
         End Sub
     End Class
 
+    ' The items side by side (Orientation), each at its ItemWidth/ItemHeight when that is a fixed size.
+    Friend Class Alineados
+        Inherits ItemsControl
+        Private ReadOnly Grupo As LayoutGroup
+        Public Sub New(Grupo As LayoutGroup)
+            Me.Grupo = Grupo
+            ItemsPanel = New ItemsPanelTemplate(New FrameworkElementFactory(GetType(DockPanel)))
+            ItemsSource = Grupo.Items
+        End Sub
+        Protected Overrides Sub PrepareContainerForItemOverride(element As DependencyObject, item As Object)
+            MyBase.PrepareContainerForItemOverride(element, item)
+            Dim i = DirectCast(item, BaseLayoutItem)
+            If Grupo.Orientation = Orientation.Horizontal Then
+                DockPanel.SetDock(i, Dock.Left)
+                If i.ItemWidth.IsAbsolute Then i.Width = i.ItemWidth.Value
+            Else
+                DockPanel.SetDock(i, Dock.Top)
+                If i.ItemHeight.IsAbsolute Then i.Height = i.ItemHeight.Value
+            End If
+        End Sub
+    End Class
+
     Public Class DocumentGroup
         Inherits LayoutGroup
+        Friend Pestañas As TabControl
+        ' One tab per panel, headed by its Caption.
+        Protected Overrides Function Dibujo() As ItemsControl
+            Pestañas = New TabControl With {.ItemsSource = Items, .ItemContainerStyle = New Style(GetType(TabItem))}
+            Pestañas.ItemContainerStyle.Setters.Add(New Setter(TabItem.HeaderProperty, New Data.Binding("Content.Caption") With {.RelativeSource = Data.RelativeSource.Self}))
+            Return Pestañas
+        End Function
     End Class
 
     Public Class DockController
@@ -92,6 +126,8 @@ Namespace DevExpress.Xpf.Docking
         End Sub
         Public ReadOnly Property Manager As DockLayoutManager
         Public Sub Activate(item As BaseLayoutItem)
+            Dim g = TryCast(LogicalTreeHelper.GetParent(item), DocumentGroup)
+            If g IsNot Nothing Then g.Pestañas.SelectedItem = item
             item.Focus()
         End Sub
         Public Function RemovePanel(panel As BaseLayoutItem) As Boolean
