@@ -261,14 +261,14 @@ reintento:
     Private Sub ucMovimientosCaja_ImprimirPlantilla(sender As Object, e As ItemClickEventArgs, idPlantilla As Integer) Handles MyBase.ImprimirPlantilla
         Select Case idPlantilla
             Case 0 'RECIBO 
-                If Me.DataContext IsNot Nothing Then
-                    Dim r As movimientoscaja = Me.DataContext
+                If gc.CurrentItem IsNot Nothing Then
+                    Dim r As movimientoscaja = gc.CurrentItem
 
                     ' Printing goes on only when the save button is enabled and Guardar returns
-                    ' True. Otherwise Cancelar stays True.
+                    ' False (saved). Otherwise Cancelar stays True.
                     Dim Cancelar As Boolean = True
                     If ContenedorAplicacion.btGuardar.IsEnabled Then
-                        Cancelar = Not Guardar(Nothing, Nothing, False, True, 0)
+                        Cancelar = Guardar(Nothing, Nothing, False, True, 0)
                     End If
 
 
@@ -285,6 +285,7 @@ reintento:
                             r.FechaCreacion = r.Fecha
                         End If
                         movimientoscaja.Add(r)
+                        FuncionesDinamicas.ImprimeDocumento(movimientoscaja, idPlantillaConsulta)
 
                     End If
 
