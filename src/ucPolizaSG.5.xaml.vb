@@ -175,10 +175,9 @@ Partial Public Class ucPolizaSG
                 hs.Add("Almacenar-DescripcionSuplemento", "La descripción del suplemento solo se debe rellenar si hay suplemento.")
             End If
             ' A new base policy (supplement 0) takes the highest NumeroDirectorio plus one, e.g.
-            ' 1200 gives 1201. First throws when polizassg is empty. Supplements keep the value
-            ' they already have.
+            ' 1200 gives 1201, the first policy 1. Supplements keep the value they already have.
             If ra.NumeroSuplemento = 0 And Estado = EstadosAplicacion.Nuevo Then
-                ra.NumeroDirectorio = bd.polizassg.OrderByDescending(Function(x) x.NumeroDirectorio).First.NumeroDirectorio + 1
+                ra.NumeroDirectorio = If(bd.polizassg.OrderByDescending(Function(x) x.NumeroDirectorio).FirstOrDefault?.NumeroDirectorio, 0) + 1
             End If
 
             ' These two accounts are matched by suffix, so any country and check-digit prefix
