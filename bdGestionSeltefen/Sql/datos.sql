@@ -67,7 +67,7 @@ FROM (SELECT 'CABAAMO.ANULADO' AS Codigo, 'Recibo anulado' AS Descripcion, 1 AS 
 
 INSERT INTO enumeraciones (Codigo, Descripcion, Orden, ValorNumerico1, idGrupoEnumeracion, Oculto, ValorNumerico2, ValorNumerico3, ValorNumerico4)
 SELECT x.Codigo, x.Descripcion, x.Orden, x.V1, g.idGrupoEnumeracion, 0, 0, 0, 0
-FROM (SELECT 'CAMPSMS.GENERAL' AS Codigo, 'Campaña general' AS Descripcion, 1 AS Orden, NULL AS V1) x JOIN gruposenumeraciones g ON g.Grupo = 'CAMPSMS';
+FROM (SELECT 'CAMPSMS.1' AS Codigo, 'Campaña general' AS Descripcion, 1 AS Orden, NULL AS V1) x JOIN gruposenumeraciones g ON g.Grupo = 'CAMPSMS';
 
 
 INSERT INTO enumeraciones (Codigo, Descripcion, Orden, ValorNumerico1, idGrupoEnumeracion, Oculto, ValorNumerico2, ValorNumerico3, ValorNumerico4)
