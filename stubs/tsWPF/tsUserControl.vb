@@ -237,9 +237,11 @@ Namespace tsWPF
                 End If
             Catch ex As Exception
                 RaiseEvent ErrorGuardando(sender, ex, OpcionGuardado)
+                CierraSplash()
                 Muestra("No se han podido guardar los cambios: " & If(ex.InnerException IsNot Nothing, ex.InnerException.Message, ex.Message))
                 Return True
             End Try
+            CierraSplash()
             RaiseEvent DespuesGuardar(sender, e, OpcionGuardado)
             If Estado = Comun.EstadosAplicacion.Nuevo Then Estado = Comun.EstadosAplicacion.Modificar
             If Refrescar Then
@@ -257,6 +259,11 @@ Namespace tsWPF
             Dim entrada As Object = Nothing
             If Contexto.ObjectStateManager.TryGetObjectStateEntry(DataContext, entrada) Then Return
             CallByName(Contexto, NombreTablaBase, CallType.Get).AddObject(DataContext)
+        End Sub
+
+        ' The splash a screen's AntesGuardar left open for the save ("Guardando cambios ...") closes once it is done.
+        Private Sub CierraSplash()
+            If DevExpress.Xpf.Core.DXSplashScreen.IsActive Then DevExpress.Xpf.Core.DXSplashScreen.Close()
         End Sub
 
         Private Sub Muestra(texto As String)
