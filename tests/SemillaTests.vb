@@ -85,6 +85,8 @@ Public Class SemillaTests
             Assert.Equal(0, bd.agentes.First(Function(x) x.Codigo = "3").LimiteCondicionesGenerales.Value) ' F6 reads it with .Value
             ' C1's save of a policy reads its branch's family.
             Assert.All(bd.ramos.Where(Function(x) x.Codigo = "9999" Or x.Codigo.StartsWith("3-3")).ToList, Sub(r) Assert.StartsWith("FAMRAM.", r.enumeraciones.Codigo))
+            ' C13: the SMS campaigns are numbered, as the screen numbers a new one after the highest.
+            Assert.All(bd.enumeraciones.Where(Function(x) x.gruposenumeraciones.Grupo = "CAMPSMS").ToList, Sub(c) Assert.True(Integer.TryParse(c.Codigo.Split("."c)(1), Nothing), c.Codigo))
             ' J2's declarant section: the company's name.
             Assert.NotNull(e("DATEMP.RAZONSOCIAL").ValorAlfabeticoLargo)
             ' J1, J2 (the own offices), C17/C18 and D5 (the insurers they take by code).
