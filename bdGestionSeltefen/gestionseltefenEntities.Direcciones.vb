@@ -1,6 +1,6 @@
 ' On save, the postcode and town set on an agent, insurer or entity (CodigoPostalTmp, CodigoPoblacionTmp) reach its
 ' address, with the town's province. A new entity's address becomes its principal address (idDireccionPrincipal is
-' required); it leaves the entity's other addresses, a link that would need the entity saved before its address, and
+' required: an entity saved with none, as a claim's other party or garage without a street, gets an empty one); it leaves the entity's other addresses, a link that would need the entity saved before its address, and
 ' rejoins them once both are saved (EnlazaDireccionesPrincipales).
 Partial Public Class gestionseltefenEntities
     Private ReadOnly DireccionesPrincipalesNuevas As New List(Of entidades)
@@ -15,7 +15,7 @@ Partial Public Class gestionseltefenEntities
                 If c.direcciones Is Nothing Then c.direcciones = New direcciones
                 AsignaCodigos(c.direcciones, c._CodigoPostalTmp, c._CodigoPoblacionTmp)
             ElseIf en IsNot Nothing Then
-                If f.State = EntityState.Added AndAlso en.direcciones1 Is Nothing AndAlso en.idDireccionPrincipal = 0 Then en.direcciones1 = en.direcciones.FirstOrDefault()
+                If f.State = EntityState.Added AndAlso en.direcciones1 Is Nothing AndAlso en.idDireccionPrincipal = 0 Then en.direcciones1 = If(en.direcciones.FirstOrDefault(), New direcciones)
                 If f.State = EntityState.Added AndAlso en.direcciones1 IsNot Nothing Then
                     en.direcciones.Remove(en.direcciones1)
                     DireccionesPrincipalesNuevas.Add(en)

@@ -86,8 +86,14 @@ Public Class VistasTests
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim c = NuevaCartera(bd)
             idRecibo = NuevoRecibo(bd, c, "R1").idRecibo
-            bd.siniestros.AddObject(New siniestros With {.polizassg = c.Poliza, .FechaAlta = Now, .FechaModificacion = Now, .idTramitacion = Id(bd, "TIPTRA.CONVENCIONAL"), .MatriculaContrario = "Z" & sufijo})
+            Dim s As New siniestros With {.polizassg = c.Poliza, .FechaAlta = Now, .FechaModificacion = Now, .idTramitacion = Id(bd, "TIPTRA.CONVENCIONAL"), .MatriculaContrario = "Z" & sufijo}
+            bd.siniestros.AddObject(s)
             bd.SaveChanges()
+            ' G1 after its save: the other party typed without a street is created as ucSiniestro_DespuesGuardar does.
+            s.entidades = New entidades With {.RazonSocial = "Contrario " & sufijo, .EsContrarioSiniestro = True}
+            bd.entidades.AddObject(s.entidades)
+            bd.GuardarCambios()
+            Assert.True(s.idEntidadContrario > 0)
         End Using
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim v = bd.vf_recibosextendidos.Single(Function(x) x.idRecibo = idRecibo)
