@@ -78,7 +78,9 @@ Public Class EjerciciosTests
         Dim l As New detallesfacturasrecibidas With {.Cantidad = 2, .Precio = 50.2525D, .PorcentajeIVA = 21}
         l.RefrescaImporte()
         Assert.Equal({100.51D, 21.11D, 121.62D}, {l.Importe, l.ImporteIva, l.ImporteIvaIncluido})
-        Dim f As New facturasrecibidas With {.BaseImponible1 = 100.5D, .PorcentajeIVA1 = 21, .BaseImponible2 = 9.8D, .PorcentajeIVA2 = 10, .PorcentajeIRPF = 15, .ImportePagado = 100D}
+        ' Paid: what its cash payments (costs, negative amounts) took out of the box, as ucFacturaRecibida sums it.
+        Dim pago As New movimientoscaja With {.Importe = -100D}
+        Dim f As New facturasrecibidas With {.BaseImponible1 = 100.5D, .PorcentajeIVA1 = 21, .BaseImponible2 = 9.8D, .PorcentajeIVA2 = 10, .PorcentajeIRPF = 15, .ImportePagado = pago.ImporteNegativo}
         f.RefrescaExtensiones()
         Assert.Equal({21.11D, 0.98D, 0D}, {f.CuotaIVA1.Value, f.CuotaIVA2.Value, f.CuotaIVA3.Value})
         Assert.Equal({110.3D, 22.09D, 16.55D, 115.84D, 15.84D}, {f.TotalBaseImponible, f.TotalIVA, f.IRPF, f.TotalFactura, f.ImportePendiente})

@@ -8,7 +8,15 @@ Partial Public Class movimientoscaja
     Public Property idMovimientoCierre As Integer?
     Public Property idUsuario As Integer?
     Public Property Importe As Decimal
+    ' The amount with its sign turned (a payment, a cost, counts positive), which the supplier invoice sums as paid.
     Public Property ImporteNegativo As Decimal
+        Get
+            Return -Importe
+        End Get
+        Set(value As Decimal)
+            Importe = -value
+        End Set
+    End Property
     Public Property Observaciones As String
     Public Property Tipo As Integer
     Public Property idAlbaranEntrega As Integer?
