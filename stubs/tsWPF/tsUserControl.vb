@@ -326,7 +326,7 @@ Namespace tsWPF
             Control.DoValidate()
         End Sub
 
-        ' Every editor of the screen validates through ValidarControl; an error is kept in ErroresValidacion.
+        ' Every editor of the screen validates (through ValidarControl, those of a tsLayoutItem); an error is kept in ErroresValidacion.
         Private ReadOnly Enganchados As New HashSet(Of BaseEdit)
         Private Sub EnganchaEditores()
             For Each be In Descendientes(Of BaseEdit)(Me)
@@ -339,8 +339,10 @@ Namespace tsWPF
             Dim original As Object = Nothing
             Dim li = TryCast(LogicalTreeHelper.GetParent(TryCast(sender, DependencyObject)), tsLayoutItem)
             Dim clave = "validando-" & If(li IsNot Nothing, li.PropiedadesTS.NombreCampo, "")
+            ' The screen's ValidarControl is for the editors of its tsLayoutItems, the ones that know their field (every
+            ' handler reads the editor's parent's PropiedadesTS); others only validate themselves.
             Try
-                RaiseEvent ValidarControl(sender, e, ev, original)
+                If li IsNot Nothing Then RaiseEvent ValidarControl(sender, e, ev, original)
             Catch ex As Exception
                 ev = New ErrorValidacion(clave, sender, ex.Message, ex, Nothing)
             End Try
