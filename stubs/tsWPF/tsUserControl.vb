@@ -98,7 +98,10 @@ Namespace tsWPF
         End Sub
 
         Public Sub New()
-            Me.AddHandler(Binding.SourceUpdatedEvent, New EventHandler(Of DataTransferEventArgs)(Sub(s, e) RaiseEvent CampoActualizado(e.OriginalSource, e)))
+            Me.AddHandler(Binding.SourceUpdatedEvent, New EventHandler(Of DataTransferEventArgs)(Sub(s, e)
+                                                                                                   RaiseEvent CampoActualizado(e.OriginalSource, e)
+                                                                                                   RefrescaEditores(e.OriginalSource)
+                                                                                               End Sub))
             Me.AddHandler(Control.MouseDoubleClickEvent, New MouseButtonEventHandler(AddressOf DobleClic), True)
             AddHandler Loaded, Sub(s, e) EnganchaEditores()
         End Sub
@@ -327,10 +330,26 @@ Namespace tsWPF
         End Sub
 
         ' Every editor of the screen validates (through ValidarControl, those of a tsLayoutItem); an error is kept in ErroresValidacion.
+        ' A grid's edited row, as a field the screen recomputes on a change (CampoActualizado), may change the record's
+        ' other fields (its totals): the editors show them then too.
         Private ReadOnly Enganchados As New HashSet(Of BaseEdit)
+        Private ReadOnly VistasEnganchadas As New HashSet(Of GridViewBase)
         Private Sub EnganchaEditores()
             For Each be In Descendientes(Of BaseEdit)(Me)
                 If Enganchados.Add(be) Then AddHandler be.Validate, AddressOf AlValidar
+            Next
+            For Each g In Descendientes(Of GridControl)(Me)
+                Dim v = TryCast(g.View, GridViewBase)
+                If v Is Nothing OrElse Not VistasEnganchadas.Add(v) Then Continue For
+                AddHandler v.RowUpdated, Sub(s As Object, e As RowEventArgs) RefrescaEditores(Nothing)
+                AddHandler v.CellValueChanged, Sub(s As Object, e As CellValueChangedEventArgs) RefrescaEditores(Nothing)
+            Next
+        End Sub
+
+        ' The entities raise no PropertyChanged: the editors but one re-read their fields.
+        Private Sub RefrescaEditores(excepto As Object)
+            For Each otro In Descendientes(Of BaseEdit)(Me)
+                If otro IsNot excepto Then BindingOperations.GetBindingExpression(otro, BaseEdit.EditValueProperty)?.UpdateTarget()
             Next
         End Sub
 
@@ -354,10 +373,8 @@ Namespace tsWPF
             Else
                 ErroresValidacion.EliminaError(clave)
             End If
-            ' The entities raise no PropertyChanged: the other editors show what the handler set on their fields.
-            For Each otro In Descendientes(Of BaseEdit)(Me)
-                If otro IsNot sender Then BindingOperations.GetBindingExpression(otro, BaseEdit.EditValueProperty)?.UpdateTarget()
-            Next
+            ' The other editors show what the handler set on their fields.
+            RefrescaEditores(sender)
         End Sub
 
         ' Row errors of a grid, kept as "TSGC-<object>:<row>:<key>" and shown on the row.
