@@ -25,7 +25,7 @@ Public Class StandInsUsoTests
                     .FechaEfecto = New Date(2024, 1, 1), .FechaVencimiento = New Date(2025, 1, 1), .FechaModificacion = Now, .TotalRecibo = 123.45, .Consorcio = 12.5}
                 bd.recibos.AddObject(r)
                 bd.SaveChanges()
-                For Each c In {({"123,45", "TotalRecibo", 1}), ({"99", "TotalRecibo", 0}), ({"12,5", "Consorcio", 1})}
+                For Each c In {({"123,45", "TotalRecibo", 1}), ({"99,5", "TotalRecibo", 0}), ({"12,5", "Consorcio", 1})}
                     Dim vCriterios() As Object = Nothing
                     Dim CamposBusqueda = tsWPF.Utilidades.Varias.GeneraExpresionBusqueda(c(0), Nothing, {c(1)}, {"Tomador", "NumeroPoliza", "Matricula", "CodigoRecibo", "CIFTomador"}, Nothing, vCriterios, Nothing, "and")
                     Assert.Equal(CInt(c(2)), bd.Obtiene_ve_recibos(bd.recibos.Where(Function(x) x.idRecibo = r.idRecibo), CamposBusqueda, vCriterios).Count)
