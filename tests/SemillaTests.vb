@@ -75,6 +75,8 @@ Public Class SemillaTests
             For Each c In {"FESTRO", "FIN", "REAPERTURA"}
                 Assert.True(bd.tiposgestionsiniestros.Any(Function(x) x.Codigo = c And x.idDestinatario.HasValue), c)
             Next
+            ' G1: a letter type per recipient, whose file the letter button merges.
+            Assert.Equal(5, bd.tiposgestionsiniestros.Where(Function(x) x.TienePlantilla And x.ficheros.Fichero IsNot Nothing).Select(Function(x) x.idDestinatario).Distinct.Count)
             ' G1: the groups its description picker lists by the claim's fault.
             For Each g In {"DESSIN", "DESSINCA", "DESSINCC"}
                 Assert.True(bd.enumeraciones.Any(Function(x) x.gruposenumeraciones.Grupo = g), g)

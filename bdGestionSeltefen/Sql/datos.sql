@@ -709,6 +709,13 @@ FROM (SELECT 'TSG-DEST.AGENTE' AS Codigo, 'Carta de siniestro al agente' AS Desc
   UNION ALL SELECT 'IMPRECGENC', 'Recibo con IBAN y pago por transferencia'
   UNION ALL SELECT 'REC-0037', 'Recibo de la compañía 0037') x
 JOIN enumeraciones g ON g.Codigo = IF(x.Codigo LIKE 'TSG-DEST.%', REPLACE(x.Codigo, 'TSG-', 'TGS-'), 'GRUPLA.RECIBOS');
+-- G1: a claim letter (ucSiniestro's letter button) is merged from its action type's file; one letter type per recipient,
+-- its file the recipient's letter, as B14 stores it (ucTiposGestionSiniestro: TIPFIC.TGS, TienePlantilla).
+INSERT INTO ficheros (idTipo, NombreFichero, Descripcion, Fecha, Fichero)
+SELECT t.idEnumeracion, CONCAT(p.Codigo, '.odt'), p.Descripcion, NOW(), p.Plantilla FROM plantillas p JOIN enumeraciones t ON t.Codigo = 'TIPFIC.TGS' WHERE p.Codigo LIKE 'TSG-DEST.%';
+INSERT INTO tiposgestionsiniestros (Codigo, Descripcion, TienePlantilla, idClase, idDestinatario, idFichero)
+SELECT REPLACE(p.Codigo, 'TSG-DEST.', 'CARTA.'), p.Descripcion, 1, c.idEnumeracion, p.idGrupo, f.idFichero
+FROM plantillas p JOIN ficheros f ON f.NombreFichero = CONCAT(p.Codigo, '.odt') JOIN enumeraciones c ON c.Codigo = 'TGS-CLASE.CARTA' WHERE p.Codigo LIKE 'TSG-DEST.%';
 -- The balance sheet (ucEjercicioContable action 3): an accounting report, its workbook a line per group of the chart.
 INSERT INTO informescontables (Codigo, Descripcion, idFichero) SELECT 'BALSIT', f.Descripcion, f.idFichero FROM ficheros f WHERE f.NombreFichero = 'BALSIT.xlsx';
 -- Its cells (ucEjercicioContable.GeneraInformeContable): the years in row 1, and beside each line of the workbook the balance
