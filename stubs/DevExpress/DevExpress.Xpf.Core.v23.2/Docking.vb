@@ -1,5 +1,6 @@
 ' Stand-in for DevExpress WPF docking (DevExpress.Xpf.Docking.v23.2): only the members GestionSeltefen uses.
-' Drawn plainly: a layout group lines up its items (the last one fills), a document group shows its panels as tabs.
+' Drawn plainly: a layout group lines up its items (the last one fills), a document group shows its panels as tabs
+' (a × on a tab closes its panel).
 Imports System.Collections.ObjectModel
 Imports System.Windows.Controls
 Imports System.Windows.Markup
@@ -114,10 +115,27 @@ Namespace DevExpress.Xpf.Docking
         Friend Pestañas As TabControl
         ' One tab per panel, headed by its Caption.
         Protected Overrides Function Dibujo() As ItemsControl
-            Pestañas = New TabControl With {.ItemsSource = Items, .ItemContainerStyle = New Style(GetType(TabItem))}
-            Pestañas.ItemContainerStyle.Setters.Add(New Setter(TabItem.HeaderProperty, New Data.Binding("Content.Caption") With {.RelativeSource = Data.RelativeSource.Self}))
+            Pestañas = New Pestañero With {.ItemsSource = Items}
             Return Pestañas
         End Function
+    End Class
+
+    ' A tab's header: the panel's Caption and, when the panel AllowClose, a × that closes it (takes it out of the group).
+    Friend Class Pestañero
+        Inherits TabControl
+        Protected Overrides Sub PrepareContainerForItemOverride(element As DependencyObject, item As Object)
+            MyBase.PrepareContainerForItemOverride(element, item)
+            Dim panel = DirectCast(item, BaseLayoutItem), cabecera As New StackPanel With {.Orientation = Orientation.Horizontal}
+            Dim titulo As New TextBlock With {.VerticalAlignment = VerticalAlignment.Center}
+            titulo.SetBinding(TextBlock.TextProperty, New Data.Binding("Caption") With {.Source = panel})
+            cabecera.Children.Add(titulo)
+            If panel.AllowClose Then
+                Dim cerrar As New Button With {.Content = "×", .Margin = New Thickness(6, 0, 0, 0), .Padding = New Thickness(3, 0, 3, 0), .ToolTip = "Cerrar"}
+                AddHandler cerrar.Click, Sub() CType(ItemsSource, IList(Of BaseLayoutItem)).Remove(panel)
+                cabecera.Children.Add(cerrar)
+            End If
+            CType(element, TabItem).Header = cabecera
+        End Sub
     End Class
 
     Public Class DockController
