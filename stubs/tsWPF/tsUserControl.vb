@@ -211,14 +211,14 @@ Namespace tsWPF
             End Try
         End Sub
 
-        ' Refreshes every other open screen that allows refreshing, e.g. the lists after a save here.
+        ' Refreshes every other open screen that allows refreshing, e.g. the lists after a save here (a closed tab's is no longer open).
         Public Sub RefrescaAplicaciones()
             Dim l As List(Of tsUserControl)
             SyncLock Abiertas
                 Abiertas.RemoveAll(Function(w) Not w.IsAlive)
                 l = Abiertas.Select(Function(w) TryCast(w.Target, tsUserControl)).Where(Function(u) u IsNot Nothing AndAlso u IsNot Me).ToList
             End SyncLock
-            For Each u In l.Where(Function(x) x.HabilitarRefresco)
+            For Each u In l.Where(Function(x) x.HabilitarRefresco AndAlso (x.GrupoDocumentos Is Nothing OrElse x.GrupoDocumentos.Items.Contains(x.docpanel)))
                 u.RefrescaUC(True)
             Next
         End Sub
