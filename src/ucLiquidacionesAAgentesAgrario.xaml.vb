@@ -15,7 +15,7 @@ Public Class ucLiquidacionesAAgentesAgrario
 #Region "DECLARACIONES"
 
     Dim bd As gestionseltefenEntities
-    Dim _CamposBusquedaNumericos As String() = {"ReferenciaHP", "idLiquidacionAgente"}
+    Dim _CamposBusquedaNumericos As String() = {"idLiquidacionAgente"}
 #End Region
 
     Public Overloads Overrides ReadOnly Property idRegistroAplicacionActual As String
@@ -74,7 +74,7 @@ Inicio:
             Dim lv As Object() = New Object(0) {}
             ' An empty search text loads the whole historicocomisiones table.
             If TextoBusqueda <> "" Then
-                Dim w As String = Varias.GeneraExpresionBusqueda(TextoBusqueda, Me._CamposBusquedaNumericos, Nothing, Nothing, Nothing, "and")
+                Dim w As String = Varias.GeneraExpresionBusqueda(TextoBusqueda, Me._CamposBusquedaNumericos, Nothing, Nothing, {"ReferenciaHP"}, "and")
                 r = bd.historicocomisiones.Where(w, lv).ToList()
             Else
                 r = bd.historicocomisiones.ToList()
