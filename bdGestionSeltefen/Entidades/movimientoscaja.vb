@@ -22,6 +22,12 @@ Partial Public Class movimientoscaja
     Public Property idAlbaranEntrega As Integer?
     Public Property idFacturaEmitida As Integer?
     Public Property ReferenciaDocumento As String
+    ' The party of the movement's invoice (a received one's supplier, else an issued one's customer), the list's RazonSocial column.
+    <NotMapped> Public ReadOnly Property RazonSocial As String
+        Get
+            Return If(facturasrecibidas?.entidades?.RazonSocial, facturas?.entidades?.RazonSocial)
+        End Get
+    End Property
     Public Property tb As String
     <ForeignKey("idCaja")> Public Overridable Property cajas As cajas
     <ForeignKey("idFacturaEmitida")> Public Overridable Property facturas As facturas
