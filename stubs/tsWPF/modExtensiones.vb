@@ -14,7 +14,8 @@ Namespace tsWPF
         Public Sub AgregaTodosCampos(gc As GridControl, Tipo As Type, Optional Visibles As Boolean = True, Optional SoloLectura As Boolean = False)
             Dim existentes = New HashSet(Of String)(gc.Columns.Select(Function(c) c.FieldName), StringComparer.OrdinalIgnoreCase)
             For Each n In ObtieneCampos(Tipo)
-                If existentes.Add(n) Then gc.Columns.Add(New GridColumn With {.FieldName = n, .Header = n, .Visible = Visibles, .ReadOnly = SoloLectura})
+                ' Fields added hidden wait for a saved layout or the column chooser, which this stand-in lacks: they are shown.
+                If existentes.Add(n) Then gc.Columns.Add(New GridColumn With {.FieldName = n, .Header = n, .Visible = True, .ReadOnly = SoloLectura})
             Next
         End Sub
 
