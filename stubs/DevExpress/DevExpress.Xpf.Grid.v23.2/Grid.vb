@@ -466,6 +466,7 @@ Namespace DevExpress.Xpf.Grid
                 RemoveHandler tabla.InitializingNewItem, AddressOf FilaIniciada
                 RemoveHandler tabla.CurrentCellChanged, AddressOf CeldaActual
                 RemoveHandler tabla.PreviewMouseLeftButtonDown, AddressOf PulsaCelda
+                RemoveHandler tabla.MouseDoubleClick, AddressOf DobleClicFila
             End If
             tabla = TryCast(GetTemplateChild("PART_Tabla"), DataGrid)
             If tabla Is Nothing Then Return
@@ -477,6 +478,7 @@ Namespace DevExpress.Xpf.Grid
             AddHandler tabla.InitializingNewItem, AddressOf FilaIniciada
             AddHandler tabla.CurrentCellChanged, AddressOf CeldaActual
             AddHandler tabla.PreviewMouseLeftButtonDown, AddressOf PulsaCelda
+            AddHandler tabla.MouseDoubleClick, AddressOf DobleClicFila
             PonFuente()
             PonColumnas()
         End Sub
@@ -637,6 +639,10 @@ Namespace DevExpress.Xpf.Grid
             If lista Is Nothing Then Return ComponentModel.PropertyDescriptorCollection.Empty
             Return ComponentModel.TypeDescriptor.GetProperties(lista.GetGenericArguments(0))
         End Function
+        ' A double click on a row is the view's MouseDoubleClick (the pickers accept the focused row on it).
+        Private Sub DobleClicFila(sender As Object, e As Input.MouseButtonEventArgs)
+            If View IsNot Nothing AndAlso ItemsControl.ContainerFromElement(tabla, TryCast(e.OriginalSource, DependencyObject)) IsNot Nothing Then View.RaiseEvent(New Input.MouseButtonEventArgs(e.MouseDevice, e.Timestamp, e.ChangedButton) With {.RoutedEvent = Control.MouseDoubleClickEvent})
+        End Sub
         ' The row picked in the table becomes the view's focused row (FocusedRowChanged) and the selected rows (without
         ' multiple selection, the focused row alone, which the lists' double-click handlers read as SelectedItems(0)).
         Private Sub FilaElegida(sender As Object, e As SelectionChangedEventArgs)
