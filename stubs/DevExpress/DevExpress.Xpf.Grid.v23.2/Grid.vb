@@ -467,6 +467,7 @@ Namespace DevExpress.Xpf.Grid
                 RemoveHandler tabla.CurrentCellChanged, AddressOf CeldaActual
                 RemoveHandler tabla.PreviewMouseLeftButtonDown, AddressOf PulsaCelda
                 RemoveHandler tabla.MouseDoubleClick, AddressOf DobleClicFila
+                RemoveHandler tabla.IsKeyboardFocusWithinChanged, AddressOf SaleFoco
             End If
             tabla = TryCast(GetTemplateChild("PART_Tabla"), DataGrid)
             If tabla Is Nothing Then Return
@@ -479,6 +480,7 @@ Namespace DevExpress.Xpf.Grid
             AddHandler tabla.CurrentCellChanged, AddressOf CeldaActual
             AddHandler tabla.PreviewMouseLeftButtonDown, AddressOf PulsaCelda
             AddHandler tabla.MouseDoubleClick, AddressOf DobleClicFila
+            AddHandler tabla.IsKeyboardFocusWithinChanged, AddressOf SaleFoco
             PonFuente()
             PonColumnas()
         End Sub
@@ -639,6 +641,12 @@ Namespace DevExpress.Xpf.Grid
             If lista Is Nothing Then Return ComponentModel.PropertyDescriptorCollection.Empty
             Return ComponentModel.TypeDescriptor.GetProperties(lista.GetGenericArguments(0))
         End Function
+        ' The focus leaving the table for another control of its window (a dialog's Aceptar) posts the edit, as the grid
+        ' posts its active editor on losing the focus.
+        Private Sub SaleFoco(sender As Object, e As DependencyPropertyChangedEventArgs)
+            Dim nuevo = TryCast(Input.Keyboard.FocusedElement, DependencyObject)
+            If Not CBool(e.NewValue) AndAlso nuevo IsNot Nothing AndAlso Window.GetWindow(nuevo) Is Window.GetWindow(tabla) Then Confirma()
+        End Sub
         ' A double click on a row is the view's MouseDoubleClick (the pickers accept the focused row on it).
         Private Sub DobleClicFila(sender As Object, e As Input.MouseButtonEventArgs)
             If View IsNot Nothing AndAlso ItemsControl.ContainerFromElement(tabla, TryCast(e.OriginalSource, DependencyObject)) IsNot Nothing Then View.RaiseEvent(New Input.MouseButtonEventArgs(e.MouseDevice, e.Timestamp, e.ChangedButton) With {.RoutedEvent = Control.MouseDoubleClickEvent})
