@@ -483,6 +483,12 @@ Namespace DevExpress.Xpf.Grid
             AddHandler tabla.IsKeyboardFocusWithinChanged, AddressOf SaleFoco
             PonFuente()
             PonColumnas()
+            ' Rows selected before the table is drawn (SelectAll) show selected.
+            If tabla.SelectionMode = DataGridSelectionMode.Extended Then
+                For Each o In SelectedItems.Cast(Of Object)().Where(Function(x) tabla.Items.Contains(x)).ToList()
+                    tabla.SelectedItems.Add(o)
+                Next
+            End If
         End Sub
         ' What the table shows: the bound rows. Where the view has a new-item row and the rows are a collection the table
         ' can't add to (an entity's child collection, no IList), a list kept in step with it (Espejo), so that a row
