@@ -443,7 +443,11 @@ Namespace DevExpress.Xpf.Grid
             f.SetValue(DataGrid.CanUserDeleteRowsProperty, False)
             f.SetBinding(Selector.SelectedItemProperty, New Binding("CurrentItem") With {.RelativeSource = RelativeSource.TemplatedParent, .Mode = BindingMode.TwoWay, .Converter = New SinMarcador})
             f.SetBinding(DataGrid.IsReadOnlyProperty, New Binding("View.AllowEditing") With {.RelativeSource = RelativeSource.TemplatedParent, .Converter = New Niega})
-            Return New ControlTemplate(GetType(GridControl)) With {.VisualTree = f}
+            ' Above the table, the place of the view's search panel.
+            Dim raiz As New FrameworkElementFactory(GetType(DockPanel)), busqueda As New FrameworkElementFactory(GetType(Border), "PART_Busqueda")
+            busqueda.SetValue(DockPanel.DockProperty, Dock.Top)
+            raiz.AppendChild(busqueda) : raiz.AppendChild(f)
+            Return New ControlTemplate(GetType(GridControl)) With {.VisualTree = raiz}
         End Function
         Private tabla As DataGrid
         ' The table's new-item row, picked, is no row: CurrentItem is then Nothing.
@@ -483,6 +487,12 @@ Namespace DevExpress.Xpf.Grid
             AddHandler tabla.IsKeyboardFocusWithinChanged, AddressOf SaleFoco
             PonFuente()
             PonColumnas()
+            Dim caja = TryCast(View?.SearchControl, TextBox), sitio = TryCast(GetTemplateChild("PART_Busqueda"), Border)
+            If caja IsNot Nothing AndAlso sitio IsNot Nothing AndAlso View.ShowSearchPanelMode = ShowSearchPanelMode.Always Then
+                sitio.Child = caja
+                RemoveHandler caja.TextChanged, AddressOf Busca
+                AddHandler caja.TextChanged, AddressOf Busca
+            End If
             ' Rows selected before the table is drawn (SelectAll) show selected.
             If tabla.SelectionMode = DataGridSelectionMode.Extended Then
                 For Each o In SelectedItems.Cast(Of Object)().Where(Function(x) tabla.Items.Contains(x)).ToList()
@@ -652,6 +662,16 @@ Namespace DevExpress.Xpf.Grid
         Private Sub SaleFoco(sender As Object, e As DependencyPropertyChangedEventArgs)
             Dim nuevo = TryCast(Input.Keyboard.FocusedElement, DependencyObject)
             If Not CBool(e.NewValue) AndAlso nuevo IsNot Nothing AndAlso Window.GetWindow(nuevo) Is Window.GetWindow(tabla) Then Confirma()
+        End Sub
+        ' The search panel: the rows whose shown columns' text holds every word typed; the first becomes the current row,
+        ' which Enter in the pickers accepts.
+        Private Sub Busca(sender As Object, e As TextChangedEventArgs)
+            Dim v = CType(tabla.Items, ComponentModel.IEditableCollectionView)
+            If Not tabla.Items.CanFilter OrElse v.IsAddingNew OrElse v.IsEditingItem Then Return
+            Dim palabras = CType(sender, TextBox).Text.Split({" "c}, StringSplitOptions.RemoveEmptyEntries)
+            Dim cols = Mostradas(Columns).Where(Function(c) Not String.IsNullOrEmpty(c.FieldName)).ToList()
+            tabla.Items.Filter = If(palabras.Length = 0, Nothing, New Predicate(Of Object)(Function(o) palabras.All(Function(p) cols.Any(Function(c) CStr(If(GetPath(o, c.FieldName), "").ToString()).IndexOf(p, StringComparison.CurrentCultureIgnoreCase) >= 0))))
+            If tabla.SelectedItem Is Nothing AndAlso tabla.Items.Count > 0 Then tabla.SelectedIndex = 0
         End Sub
         ' A double click on a row is the view's MouseDoubleClick (the pickers accept the focused row on it).
         Private Sub DobleClicFila(sender As Object, e As Input.MouseButtonEventArgs)
@@ -981,7 +1001,8 @@ Namespace DevExpress.Xpf.Grid
         End Property
         Public Property ActiveEditor As BaseEdit
         Public ReadOnly Property HasValidationError As Boolean
-        Public ReadOnly Property SearchControl As New Control
+        ' The search panel's box, drawn above the table with ShowSearchPanelMode Always.
+        Public ReadOnly Property SearchControl As Control = New TextBox
         Public Property NavigationStyle As GridViewNavigationStyle = GridViewNavigationStyle.Cell
         Public Property ShowSearchPanelMode As ShowSearchPanelMode
         Public Property ShowSearchPanelFindButton As Boolean
