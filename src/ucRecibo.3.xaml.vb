@@ -115,6 +115,7 @@ Partial Public Class ucRecibo
             ' Presencial".
             .GestionesRealizadas = tipo.ToString().Replace("_", " ") & " " & FormaComunicacionEnum.Presencial.ToString().Replace("_", " ")
             .idUsuario = dsc.idUsuario
+            .Fecha = bd.AhoraMysql
 
         End With
         ' This saves immediately. ra must already be set because it supplies idRecibo.
