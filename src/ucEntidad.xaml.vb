@@ -649,12 +649,13 @@ Public Class ucEntidad
                         DXMessageBox.Show("Ya estaban relacionadas las entidades")
                         Exit Sub
                     End If
-                    ' The relation is added through ra.entidadesrelacionadas and only
-                    ' idEntidadHijo is set here. Nothing is stored until the entity is saved.
+                    ' The relation is added through ra.entidadesrelacionadas with the other entity, whose
+                    ' name the grid shows. Nothing is stored until the entity is saved.
                     Dim er As New entidadesrelacionadas
                     ra.entidadesrelacionadas.Add(er)
                     With er
                         .idEntidadHijo = de.idEntidad
+                        .entidades1 = bd.entidades.First(Function(x) x.idEntidad = de.idEntidad)
                     End With
                     gcEntidadesRelacionadas.ItemsSource = ra.RelacionesEntreEntidades
                 End If
