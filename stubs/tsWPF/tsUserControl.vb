@@ -463,7 +463,9 @@ Namespace tsWPF
 
         Protected Overrides Sub OnPreviewKeyDown(e As KeyEventArgs)
             MyBase.OnPreviewKeyDown(e)
-            If e.Key >= Key.F1 AndAlso e.Key <= Key.F12 Then RaiseEvent TeclaFuncionPulsada(Me, e)
+            ' F10 and Alt+F-key come as Key.System with the key in SystemKey, which the screens' handlers read.
+            Dim k = If(e.Key = Key.System, e.SystemKey, e.Key)
+            If k >= Key.F1 AndAlso k <= Key.F12 Then RaiseEvent TeclaFuncionPulsada(Me, e)
         End Sub
 
         ' A double click on a grid cell follows its link: Enlazar with the grid's current column (the clicked cell's).
