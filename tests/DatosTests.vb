@@ -151,6 +151,7 @@ Public Class DatosTests
             Assert.True(c.CuerpoHTML)
             Assert.Null(c.FechaEnvio)
             Assert.Equal(New Byte() {1, 2, 3}, c.ficheros.Fichero)
+            Assert.Equal("a.pdf", c.FicheroAdjunto)
         End Using
     End Sub
     <Fact>

@@ -6,6 +6,7 @@ Partial Public Class correos
             .Remitente = If(String.IsNullOrEmpty(Remitente), CuentaCorreo?.Email, Remitente),
             .DireccionRespuesta = DireccionRespuesta, .Destinatario = Destinatario, .CC = CC, .CCO = CCO,
             .Asunto = Asunto, .Cuerpo = Cuerpo, .CuerpoHTML = EsHTML, .idFicheroAdjunto = idFicheroAdjunto,
+            .FicheroAdjunto = If(idFicheroAdjunto.HasValue, bd.ficheros.Where(Function(f) f.idFichero = idFicheroAdjunto.Value).Select(Function(f) f.NombreFichero).FirstOrDefault(), Nothing),
             .idAplicacion = idAplicacion, .CodigoAplicacion = CodigoAplicacion, .FechaCreacion = Utilidades.AhoraMysql(bd)}
         bd.correos.AddObject(c)
         bd.SaveChanges()

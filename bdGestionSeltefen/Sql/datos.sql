@@ -743,7 +743,7 @@ JOIN informescontables i ON i.idInforme = c.informescontables_idInforme AND i.Co
 -- Journal concepts, invoice series and mail accounts the jobs take by code.
 INSERT INTO conceptosapuntes (Codigo, Concepto) VALUES ('001', 'FACTURACIÓN DE RECIBOS'), ('002', 'COMISIONES DE RECIBOS'), ('005', 'REMESA DE RECIBOS'), ('006', 'DEVOLUCIÓN DE RECIBOS'), ('007', 'LIQUIDACIÓN COMPAÑÍA'), ('008', 'COMISIONES COMPAÑÍA'), ('013', 'LIQUIDACIÓN AGENTES'), ('014', 'RETENCIONES IRPF'), ('028', 'PAGO A AGENTES');
 INSERT INTO seriesfacturas (Serie, Descripcion) VALUES ('01', 'Facturas de agentes con IVA'), ('02', 'Facturas de agentes sin IVA');
-INSERT INTO cuentascorreo (Codigo, Descripcion, UsaSSL) VALUES ('SEG.GENERALES', 'Seguros generales (configurar)', 1), ('SEG.AGRARIOS', 'Seguros agrarios (configurar)', 1), ('TORVATIX', 'Envío de SMS (configurar)', 1);
+INSERT INTO cuentascorreo (Codigo, Descripcion, UsaSSL) VALUES ('SEG.GENERALES', 'Seguros generales (configurar)', 1), ('SEG.AGRARIOS', 'Seguros agrarios (configurar)', 1), ('TORVATIX', 'Envío de SMS (configurar)', 1), ('ITSOFT', 'Envío de SMS de campañas (configurar)', 1);
 
 -- h12b: the phases of policies as the insurers' EIAC files write them (dsc.FasesPolizas, read at log-in for the
 -- policy import); the codes are the owner's to enter (ucGruposEnumeraciones), as FASP.<code>.
