@@ -60,7 +60,7 @@ Public Module Utilidades
                 Dim cuenta = bd.cuentascorreo.FirstOrDefault(Function(x) x.Codigo = CuentaCorreoErrores)
                 Dim idFichero As Integer? = Nothing
                 If Captura IsNot Nothing AndAlso Captura.Length > 0 Then
-                    Dim f As New ficheros With {.NombreFichero = "Captura.png", .Descripcion = "Captura de pantalla del error", .Fecha = AhoraMysql(bd), .Fichero = Captura}
+                    Dim f As New ficheros With {.NombreFichero = "Captura.jpg", .Descripcion = "Captura de pantalla del error", .Fecha = AhoraMysql(bd), .Fichero = Captura}
                     bd.ficheros.AddObject(f)
                     bd.SaveChanges()
                     idFichero = f.idFichero

@@ -14,7 +14,7 @@ Public Class Comun
     Friend Shared dcn As New tsl5.Datos.DatosConexionCliente
     Friend Shared OtrosParametros As String = ""
 
-    Friend Shared Property RutaTemporal As String = System.IO.Path.GetTempPath() & "GestionSeltefen\"
+    Friend Shared Property RutaTemporal As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "GestionSeltefen") & System.IO.Path.DirectorySeparatorChar
     Public Shared dwi As dxwInicio
 
 

@@ -110,10 +110,13 @@ Public Class SemillaTests
     <Fact>
     Public Sub Los_errores_y_los_ficheros_de_companias_se_avisan_por_correo_y_los_grupos_de_plantillas_se_editan()
         Dim asunto = "Prueba " & sufijo
-        Utilidades.GeneraRegistroCorreoExcepcion(New Exception(asunto), "SemillaTests")
+        Utilidades.GeneraRegistroCorreoExcepcion(New Exception(asunto), "SemillaTests", False, New Byte() {255, 216, 255})
         recibos.GeneraEmailRecibosIncorporados(New List(Of ReciboAIncorporar), Nothing, Nothing, Nothing, Nothing)
         Using bd = gestionseltefenEntities.NuevoContexto()
-            Assert.Equal(bd.enumeraciones.First(Function(x) x.Codigo = "CONF.EMAILERR").ValorAlfabetico1, bd.correos.ToList.First(Function(c) c.Asunto.EndsWith(asunto)).Destinatario)
+            Dim err = bd.correos.ToList.First(Function(c) c.Asunto.EndsWith(asunto))
+            Assert.Equal(bd.enumeraciones.First(Function(x) x.Codigo = "CONF.EMAILERR").ValorAlfabetico1, err.Destinatario)
+            ' The screenshot (tsWPF's ObtieneImagen gives a JPEG) goes as the mail's named attachment.
+            Assert.Equal("Captura.jpg", err.FicheroAdjunto)
             Dim eiac = bd.enumeraciones.First(Function(x) x.Codigo = "CONF.EMAILEIAC").ValorAlfabetico1
             Assert.True(bd.correos.Any(Function(c) c.Destinatario = eiac))
             ' A8 (ucPlantillas): the groups whose permission lets the user edit them.
