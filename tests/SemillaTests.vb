@@ -119,6 +119,8 @@ Public Class SemillaTests
             Assert.Equal("Captura.jpg", err.FicheroAdjunto)
             Dim eiac = bd.enumeraciones.First(Function(x) x.Codigo = "CONF.EMAILEIAC").ValorAlfabetico1
             Assert.True(bd.correos.Any(Function(c) c.Destinatario = eiac))
+            ' E12 mails its summary of payments to insurers to the accounting address.
+            Assert.Contains("@", bd.enumeraciones.First(Function(x) x.Codigo = "CONF.EMAILCONTA").ValorAlfabeticoLargo)
             ' A8 (ucPlantillas): the groups whose permission lets the user edit them.
             Dim u = PrimerUsuario(bd)
             Assert.All(bd.enumeraciones.Where(Function(x) x.gruposenumeraciones.Grupo = "GRUPLA").ToList, Sub(g) Assert.True(Utilidades.ObtienePermisos(bd, g.Codigo, u.idUsuario).Modificar, g.Codigo))
