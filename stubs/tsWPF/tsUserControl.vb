@@ -184,6 +184,7 @@ Namespace tsWPF
             If ContenedorAplicacion Is Nothing Then Return
             Dim p = PermisosConcedidos
             ContenedorAplicacion.btNuevo.IsEnabled = p.Nuevos
+            ContenedorAplicacion.btEliminar.IsEnabled = p.Eliminar
             ContenedorAplicacion.btGuardar.IsEnabled = p.Modificar OrElse (p.Nuevos AndAlso Estado = Comun.EstadosAplicacion.Nuevo)
             ContenedorAplicacion.btGuardarYBuscar.IsEnabled = ContenedorAplicacion.btGuardar.IsEnabled
             ContenedorAplicacion.bePlantilla.IsEnabled = p.Impresion
@@ -327,7 +328,10 @@ Namespace tsWPF
                 RefrescaAplicaciones()
                 RefrescaUC(False, True)
             Catch ex As Exception
-                Muestra(ex.Message)
+                ' Not deleted: the record stays as it was, for the screen to go on with.
+                Dim entrada As Object = Nothing
+                If Contexto.ObjectStateManager.TryGetObjectStateEntry(DataContext, entrada) AndAlso CInt(entrada.State) = 8 Then entrada.ChangeState(2)
+                Muestra("No se ha podido eliminar: " & If(ex.InnerException IsNot Nothing, ex.InnerException.Message, ex.Message))
             End Try
         End Sub
 
