@@ -134,6 +134,15 @@ Partial Public Class gestionseltefenEntities
         Next
         ' An entry's lines go with it (I1 deletes the old closing and opening entries to generate them again).
         mb.Entity(Of asientos)().HasMany(Function(a) a.apuntes).WithRequired(Function(p) p.asientos).HasForeignKey(Function(p) p.idAsiento).WillCascadeOnDelete(True)
+        ' A record deleted from its screen takes the rows that screen keeps as its parts: a receipt its notes (ucRecibo
+        ' refuses only a billed one), an entity its relations with others (ucEntidad refuses for policies and claims), a
+        ' department its members, a permission its group and user authorisations.
+        mb.Entity(Of gestionesrecibos)().HasRequired(Function(g) g.recibos).WithMany().HasForeignKey(Function(g) g.idRecibo).WillCascadeOnDelete(True)
+        mb.Entity(Of entidades)().HasMany(Function(e) e.entidadesrelacionadas).WithRequired(Function(r) r.entidades).HasForeignKey(Function(r) r.idEntidadPadre).WillCascadeOnDelete(True)
+        mb.Entity(Of entidades)().HasMany(Function(e) e.entidadesrelacionadas1).WithRequired(Function(r) r.entidades1).HasForeignKey(Function(r) r.idEntidadHijo).WillCascadeOnDelete(True)
+        mb.Entity(Of departamentos)().HasMany(Function(d) d.departamentosmiembros).WithRequired(Function(m) m.departamentos).HasForeignKey(Function(m) m.idDepartamento).WillCascadeOnDelete(True)
+        mb.Entity(Of permisos)().HasMany(Function(x) x.autorizacionesgrupos).WithRequired(Function(a) a.permisos).HasForeignKey(Function(a) a.idPermiso).WillCascadeOnDelete(True)
+        mb.Entity(Of permisos)().HasMany(Function(x) x.autorizacionesusuarios).WithRequired(Function(a) a.permisos).HasForeignKey(Function(a) a.idPermiso).WillCascadeOnDelete(True)
         mb.Types().Configure(Sub(c) c.ToTable(c.ClrType.Name))
         mb.Properties(Of Decimal)().Configure(Sub(c) c.HasPrecision(18, 4))
         mb.Properties(Of String)().Configure(Sub(c) c.IsUnicode(False)) ' varchar in the database character set, not nvarchar (utf8mb3)

@@ -76,6 +76,9 @@ Public Class CapaDatosValoresTests
             Dim c = (From x In gea.recibos Where x.idAgente = idAgente AndAlso (x.FechaEfecto >= desde AndAlso x.FechaEfecto <= hasta) AndAlso x.enumeraciones1.ValorNumerico1 = 1
                      Select New With {.PrimaNeta = x.PrimaNeta.Value, .ComisionAgente = x.ComisionAgente.Value}).ToList
             Assert.Equal({80.0, 4.0}, {c.Single.PrimaNeta, c.Single.ComisionAgente})
+            ' D1: the receipt, not billed, deleted from ucRecibo with its note shown, takes it.
+            gea.DeleteObject(g.recibos) : gea.SaveChanges()
+            Assert.False(gea.gestionesrecibos.Any(Function(x) x.idRecibo = idRecibo))
         End Using
     End Sub
 

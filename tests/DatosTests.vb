@@ -109,6 +109,10 @@ Public Class DatosTests
             Assert.True(Utilidades.ObtienePermisos(bd, p.idPermiso.ToString(), u.idUsuario).Consultar)
             Assert.False(Utilidades.ObtienePermisos(bd, inactivo.Codigo, u.idUsuario).Consultar)
             Assert.False(Utilidades.ObtienePermisos(bd, "AP.NO-EXISTE", u.idUsuario).Consultar)
+            ' Deleted from ucPermiso, a permission takes its authorisations.
+            Dim idP = p.idPermiso
+            bd.DeleteObject(p) : bd.SaveChanges()
+            Assert.False(bd.autorizacionesgrupos.Any(Function(x) x.idPermiso = idP) Or bd.autorizacionesusuarios.Any(Function(x) x.idPermiso = idP))
         End Using
     End Sub
 

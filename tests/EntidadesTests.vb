@@ -24,6 +24,9 @@ Public Class EntidadesTests
             Assert.Equal({"EsPadreDeLaOtra", "EsHijaDeLaOtra"}, r.Select(Function(x) x.TipoRelacion.ToString()))
             Assert.Equal("Padre" & sufijo, r(1).CIF)
             Assert.Equal(idHija, r(1).EntRel.idEntidadHijo)
+            ' Deleted from its screen (no policies nor claims), it takes its relations with the others.
+            bd.DeleteObject(bd.entidades.First(Function(x) x.idEntidad = idHija)) : bd.SaveChanges()
+            Assert.False(bd.entidadesrelacionadas.Any(Function(x) x.idEntidadPadre = idHija OrElse x.idEntidadHijo = idHija))
         End Using
     End Sub
 End Class

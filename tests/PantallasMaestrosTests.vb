@@ -81,6 +81,9 @@ Public Class PantallasMaestrosTests
             Dim d = bd.departamentos.First(Function(x) x.idDepartamentos = idDep)
             Assert.Equal({"Calidad " & sufijo, "Usuario a" & sufijo}, {d.Descripcion, d.usuarios.Nombre})
             Assert.Equal({"Usuario b" & sufijo}, d.departamentosmiembros.Select(Function(x) x.usuarios.Nombre))
+            ' Deleted from its screen, it takes its members.
+            bd.DeleteObject(d) : bd.SaveChanges()
+            Assert.Equal(0L, bd.ExecuteStoreQuery(Of Long)("SELECT COUNT(*) FROM departamentosmiembros WHERE idDepartamento = {0}", idDep).Single())
         End Using
     End Sub
 End Class
