@@ -87,13 +87,21 @@ Namespace tsWPF
             End If
         End Sub
 
-        ' Ctrl+Del: the focused row leaves its collection (and the context, through the screen's save) after AntesEliminar.
+        ' Ctrl+Del: the focused row leaves its collection and its screen's context (deleted on the screen's save) after AntesEliminar.
         Public Sub EliminaFilaActual()
             Dim fila = CurrentItem
             If fila Is Nothing Then Return
             Dim Cancelar As Boolean = False
             RaiseEvent AntesEliminar(Me, Cancelar)
             If Cancelar Then Return
+            ' A row of its screen's context (a table's, not a view's) is deleted from it, as the screens' DespuesEliminar read
+            ' their records without it (a required link, as a department's member's, could not be saved just unlinked).
+            Dim d As DependencyObject = Me
+            While d IsNot Nothing AndAlso Not TypeOf d Is tsUserControl
+                d = tsUserControl.VisualOrLogicalParent(d)
+            End While
+            Dim ctx = If(d Is Nothing, Nothing, DirectCast(d, tsUserControl).Contexto), entrada As Object = Nothing
+            If ctx IsNot Nothing AndAlso ctx.ObjectStateManager.TryGetObjectStateEntry(fila, entrada) AndAlso Not CStr(entrada.EntitySet.Name).StartsWith("v") Then ctx.DeleteObject(fila)
             Dim lista = TryCast(ItemsSource, IList)
             If lista IsNot Nothing AndAlso Not lista.IsReadOnly Then
                 lista.Remove(fila)
