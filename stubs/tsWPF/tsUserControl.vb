@@ -184,7 +184,7 @@ Namespace tsWPF
             If ContenedorAplicacion Is Nothing Then Return
             Dim p = PermisosConcedidos
             ContenedorAplicacion.btNuevo.IsEnabled = p.Nuevos
-            ContenedorAplicacion.btEliminar.IsEnabled = p.Eliminar
+            ContenedorAplicacion.btEliminar.IsEnabled = p.Eliminar AndAlso Estado <> Comun.EstadosAplicacion.Nuevo ' a record not yet saved has nothing to delete
             ContenedorAplicacion.btGuardar.IsEnabled = p.Modificar OrElse (p.Nuevos AndAlso Estado = Comun.EstadosAplicacion.Nuevo)
             ContenedorAplicacion.btGuardarYBuscar.IsEnabled = ContenedorAplicacion.btGuardar.IsEnabled
             ContenedorAplicacion.bePlantilla.IsEnabled = p.Impresion
