@@ -778,14 +778,13 @@ Public Class ucPlantillas
     Private Sub gc_AntesEliminar(gc As tsGridControl, ByRef Cancelar As Boolean) Handles gc.AntesEliminar
 
         ' When the user confirms, the row is deleted from the context and the list and saved at
-        ' once. Cancelar is set to True only after that, and it stays unchanged when the user
-        ' answers No.
+        ' once. Cancelar is True either way, so the grid deletes nothing itself (an answer No keeps the template).
         If DXMessageBox.Show("¿Está seguro de querer eliminar la plantilla?", "Atención", MessageBoxButton.YesNo) = Windows.MessageBoxResult.Yes Then
             bd.plantillas.DeleteObject(gc.CurrentItem)
             bplas.Remove(gc.CurrentItem)
             bd.SaveChanges()
-            Cancelar = True
         End If
+        Cancelar = True
 
     End Sub
 End Class
