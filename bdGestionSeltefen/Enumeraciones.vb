@@ -33,7 +33,7 @@ Public Enum TipoMovimientoEnum
     Ingreso = 2
     Gasto = 3
     Traspaso = 4
-    Cierre = 5
+    Cierre = 9
 End Enum
 
 Public Enum FormaComunicacionEnum
