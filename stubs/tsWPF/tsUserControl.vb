@@ -61,6 +61,8 @@ Namespace tsWPF
             Set(value As Comun.EstadosAplicacion)
                 Dim anterior = _Estado
                 _Estado = value
+                ' Another state, another record: what EstableceSoloLectura(Boolean) locked is editable again.
+                If anterior <> value Then Bloqueados.ForEach(Sub(c) EstableceSoloLectura(c, False)) : Bloqueados.Clear()
                 If ContenedorAplicacion IsNot Nothing Then ContenedorAplicacion.MuestraEstado(value)
                 If anterior <> value Then RaiseEvent EstadoCambiado(anterior, value)
             End Set
@@ -165,6 +167,7 @@ Namespace tsWPF
                 Contexto = ObtieneBD()
                 Dim p = ObtienePermisos()
                 If p IsNot Nothing Then PermisosConcedidos = p
+                If Not PermisosConcedidos.Consultar Then NoPermitido() : Return
                 If Configuracion.FuncionModoSuperUsuario IsNot Nothing Then ModoSuperUsuario = Configuracion.FuncionModoSuperUsuario(Me)
                 Estado = EstableceDCPrincipal(False, False, False)
                 EstableceDataContextSecundarios(False)
@@ -178,6 +181,13 @@ Namespace tsWPF
             Finally
                 _Cargando = False
             End Try
+        End Sub
+
+        ' Without the Consultar right the screen does not open: its tab goes (a window is left empty) and the user is told.
+        Private Sub NoPermitido()
+            If GrupoDocumentos IsNot Nothing Then GrupoDocumentos.Items.Remove(docpanel)
+            If ContenedorAplicacion IsNot Nothing Then ContenedorAplicacion.Content = Nothing
+            Muestra("No tiene permiso para consultar esta aplicación.")
         End Sub
 
         Private Sub AplicaPermisos()
@@ -412,10 +422,14 @@ Namespace tsWPF
             e.ErrorContent = String.Join(Environment.NewLine, Errores.Values.Cast(Of Object).Select(Function(x) CStr(x)))
         End Sub
 
-        ' Makes every editor of the screen read-only or editable.
-        Public Sub EstableceSoloLectura(SoloLectura As Boolean)
+        ' Makes the whole screen read-only, its editors and grids (a change log, a closed year's entry, a claim without the
+        ' Modificar right), the screen then opening up what stays editable (tvDocumentos.AllowEditing, ucCompania's
+        ' exceptions); saving stays as the rights and the screen set it. Until the state changes (see Estado).
+        Private ReadOnly Bloqueados As New List(Of FrameworkElement)
+        Public Sub EstableceSoloLectura(PermitirGuardar As Boolean)
             For Each c In Descendientes(Of FrameworkElement)(Me)
-                If TypeOf c Is BaseEdit OrElse TypeOf c Is GridControl Then EstableceSoloLectura(c, SoloLectura)
+                Dim editable = If(TypeOf c Is BaseEdit, Not CType(c, BaseEdit).IsReadOnly, TypeOf c Is GridControl AndAlso TypeOf CType(c, GridControl).View Is TableView AndAlso CType(CType(c, GridControl).View, TableView).AllowEditing)
+                If editable Then EstableceSoloLectura(c, True) : Bloqueados.Add(c)
             Next
         End Sub
         ' Same, leaving the given layout items (their editors) as they were set by Excepciones' opposite.
