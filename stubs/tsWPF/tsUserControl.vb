@@ -322,15 +322,20 @@ Namespace tsWPF
             If MensajesError.Count > 0 Then Muestra(String.Join(Environment.NewLine, MensajesError.Values.Cast(Of Object).Select(Function(x) CStr(x)))) : Return
             If Cancelar Then Return
             If Not Omitir AndAlso DevExpress.Xpf.Core.DXMessageBox.Show("¿Desea eliminar " & DescripcionRegistro & "?", "Atención", MessageBoxButton.YesNo) <> MessageBoxResult.Yes Then Return
+            ' The rows the context holds (Unchanged 2, Modified 16) and their states: the delete also deletes the rows its
+            ' record cascades to and unlinks others.
+            Dim antes = CType(Contexto.ObjectStateManager.GetObjectStateEntries(2 Or 16), IEnumerable).Cast(Of Object)().Where(Function(x) Not x.IsRelationship).ToDictionary(Function(x) x.Entity, Function(x) CInt(x.State))
             Try
                 Contexto.DeleteObject(DataContext)
                 Contexto.SaveChanges()
                 RefrescaAplicaciones()
                 RefrescaUC(False, True)
             Catch ex As Exception
-                ' Not deleted: the record stays as it was, for the screen to go on with.
-                Dim entrada As Object = Nothing
-                If Contexto.ObjectStateManager.TryGetObjectStateEntry(DataContext, entrada) AndAlso CInt(entrada.State) = 8 Then entrada.ChangeState(2)
+                ' Not deleted: the record and the rows the delete touched (its cascaded parts too, which a later save would
+                ' otherwise delete) are read again as stored (RefreshMode.StoreWins), for the screen to go on with.
+                Dim cambiadas = antes.Keys.Where(Function(o) CInt(Contexto.ObjectStateManager.GetObjectStateEntry(o).State) <> antes(o)).ToList()
+                Dim modo = [Enum].ToObject(CObj(Contexto).GetType().GetMethods().First(Function(m) m.Name = "Refresh").GetParameters()(0).ParameterType, 1)
+                If cambiadas.Count > 0 Then Contexto.Refresh(modo, cambiadas)
                 Muestra("No se ha podido eliminar: " & If(ex.InnerException IsNot Nothing, ex.InnerException.Message, ex.Message))
             End Try
         End Sub
