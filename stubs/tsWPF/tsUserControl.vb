@@ -324,8 +324,9 @@ Namespace tsWPF
             If Not Omitir AndAlso DevExpress.Xpf.Core.DXMessageBox.Show("¿Desea eliminar " & DescripcionRegistro & "?", "Atención", MessageBoxButton.YesNo) <> MessageBoxResult.Yes Then Return
             ' The rows the context holds (Unchanged 2, Modified 16) and their states: the delete also deletes the rows its
             ' record cascades to and unlinks others.
-            Dim antes = CType(Contexto.ObjectStateManager.GetObjectStateEntries(2 Or 16), IEnumerable).Cast(Of Object)().Where(Function(x) Not x.IsRelationship).ToDictionary(Function(x) x.Entity, Function(x) CInt(x.State))
+            Dim antes As Dictionary(Of Object, Integer) = Nothing
             Try
+                antes = CType(Contexto.ObjectStateManager.GetObjectStateEntries(2 Or 16), IEnumerable).Cast(Of Object)().Where(Function(x) Not x.IsRelationship).ToDictionary(Function(x) x.Entity, Function(x) CInt(x.State))
                 Contexto.DeleteObject(DataContext)
                 Contexto.SaveChanges()
                 RefrescaAplicaciones()
@@ -333,9 +334,12 @@ Namespace tsWPF
             Catch ex As Exception
                 ' Not deleted: the record and the rows the delete touched (its cascaded parts too, which a later save would
                 ' otherwise delete) are read again as stored (RefreshMode.StoreWins), for the screen to go on with.
-                Dim cambiadas = antes.Keys.Where(Function(o) CInt(Contexto.ObjectStateManager.GetObjectStateEntry(o).State) <> antes(o)).ToList()
-                Dim modo = [Enum].ToObject(CObj(Contexto).GetType().GetMethods().First(Function(m) m.Name = "Refresh").GetParameters()(0).ParameterType, 1)
-                If cambiadas.Count > 0 Then Contexto.Refresh(modo, cambiadas)
+                Try
+                    Dim cambiadas = antes.Keys.Where(Function(o) CInt(Contexto.ObjectStateManager.GetObjectStateEntry(o).State) <> antes(o)).ToList()
+                    Dim modo = [Enum].ToObject(CObj(Contexto).GetType().GetMethods().First(Function(m) m.Name = "Refresh").GetParameters()(0).ParameterType, 1)
+                    If cambiadas.Count > 0 Then Contexto.Refresh(modo, cambiadas)
+                Catch ' no context, or the database unreachable: nothing to read again
+                End Try
                 Muestra("No se ha podido eliminar: " & If(ex.InnerException IsNot Nothing, ex.InnerException.Message, ex.Message))
             End Try
         End Sub
