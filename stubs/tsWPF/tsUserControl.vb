@@ -433,9 +433,11 @@ Namespace tsWPF
 
         ' Makes the whole screen read-only, its editors and grids (a change log, a closed year's entry, a claim without the
         ' Modificar right), the screen then opening up what stays editable (tvDocumentos.AllowEditing, ucCompania's
-        ' exceptions); saving stays as the rights and the screen set it. Until the state changes (see Estado).
+        ' exceptions); saving stays as the rights and the screen set it. Until the state changes (see Estado). A new record
+        ' stays editable: the Nuevos right lets it be made (ucEntidad, which calls this on every state change, grants it on sabado).
         Private ReadOnly Bloqueados As New List(Of FrameworkElement)
         Public Sub EstableceSoloLectura(PermitirGuardar As Boolean)
+            If Estado = Comun.EstadosAplicacion.Nuevo Then Return
             For Each c In Descendientes(Of FrameworkElement)(Me)
                 Dim editable = If(TypeOf c Is BaseEdit, Not CType(c, BaseEdit).IsReadOnly, TypeOf c Is GridControl AndAlso TypeOf CType(c, GridControl).View Is TableView AndAlso CType(CType(c, GridControl).View, TableView).AllowEditing)
                 If editable Then EstableceSoloLectura(c, True) : Bloqueados.Add(c)
