@@ -174,4 +174,8 @@ Public Class ucCaja
                 End If
         End Select
     End Sub
+    ' Keeps the saved record's id, so a refresh reloads it, a new one included.
+    Private Sub ucCaja_GuardaId(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, OpcionGuardado As Integer) Handles Me.DespuesGuardar
+        _idCaja = CType(DataContext, cajas).idCaja
+    End Sub
 End Class

@@ -332,4 +332,8 @@ Public Class ucConciliacionBancaria
 
         End Select
     End Sub
+    ' Keeps the saved record's id, so a refresh reloads it, a new one included.
+    Private Sub ucConciliacionBancaria_GuardaId(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, OpcionGuardado As Integer) Handles Me.DespuesGuardar
+        _idConciliacion = CType(DataContext, conciliacionesbancarias).idconciliacion
+    End Sub
 End Class

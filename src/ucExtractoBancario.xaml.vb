@@ -82,4 +82,8 @@ Public Class ucExtractoBancario
         Return p
     End Function
 
+    ' Keeps the saved record's id, so a refresh reloads it, a new one included.
+    Private Sub ucExtractoBancario_GuardaId(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, OpcionGuardado As Integer) Handles Me.DespuesGuardar
+        _idExtracto = ra.idExtracto
+    End Sub
 End Class

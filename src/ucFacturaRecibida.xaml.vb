@@ -184,7 +184,8 @@ Public Class ucFacturaRecibida
     End Sub
 
     Private Sub ap_DespuesGuardar(sender As Object, e As dx.Bars.ItemClickEventArgs, OpcionGuardado As Integer) Handles Me.DespuesGuardar
-
+        ' Keeps the saved invoice's id, so a refresh reloads it, a new one included.
+        _idFactura = CType(DataContext, facturasrecibidas).idFactura
     End Sub
 
     Private Sub ap_Enlazar(Celda As dx.Grid.EditGridCellData, Defecto As Boolean) Handles Me.Enlazar

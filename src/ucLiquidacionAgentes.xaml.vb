@@ -171,4 +171,8 @@ Public Class ucLiquidacionAgentes
         End Select
 
     End Sub
+    ' Keeps the saved record's id, so a refresh reloads it, a new one included.
+    Private Sub ucLiquidacionAgentes_GuardaId(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, OpcionGuardado As Integer) Handles Me.DespuesGuardar
+        _idLiquidacionAgentes = ra.idLiquidacionAgente
+    End Sub
 End Class

@@ -153,4 +153,8 @@ Public Class ucLiquidacionCompannias
 
     End Sub
 
+    ' Keeps the saved record's id, so a refresh reloads it, a new one included.
+    Private Sub ucLiquidacionCompannias_GuardaId(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, OpcionGuardado As Integer) Handles Me.DespuesGuardar
+        _idLiquidacionCompannia = CType(DataContext, liquidacionescompanias).idLiquidacionCia
+    End Sub
 End Class

@@ -200,4 +200,8 @@ Public Class ucMovimientoCaja
                 End If
         End Select
     End Sub
+    ' Keeps the saved record's id, so a refresh reloads it, a new one included.
+    Private Sub ucMovimientoCaja_GuardaId(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, OpcionGuardado As Integer) Handles Me.DespuesGuardar
+        _idMovimiento = CType(DataContext, movimientoscaja).idMovimiento
+    End Sub
 End Class

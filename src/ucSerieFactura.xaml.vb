@@ -109,4 +109,8 @@ Partial Public Class ucSerieFactura
         _idSerie = idSerieFactura
     End Sub
 
+    ' Keeps the saved record's id, so a refresh reloads it, a new one included.
+    Private Sub ucSerieFactura_GuardaId(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, OpcionGuardado As Integer) Handles Me.DespuesGuardar
+        _idSerie = CType(DataContext, bdGestionSeltefen.seriesfacturas).idSerieFactura
+    End Sub
 End Class

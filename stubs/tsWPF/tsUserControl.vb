@@ -42,7 +42,16 @@ Namespace tsWPF
         Public Property Contexto As Object
         Public Property PermisosConcedidos As New Permisos With {.Consultar = True, .Nuevos = True, .Modificar = True, .Eliminar = True, .Impresion = True, .Otros = True}
         Public Property ModoSuperUsuario As Boolean
+        ' Set by a screen to opt in or out of being refreshed when another saves; one that never sets it is refreshed too.
+        Private _HabilitarRefresco As Boolean?
         Public Property HabilitarRefresco As Boolean
+            Get
+                Return _HabilitarRefresco.GetValueOrDefault
+            End Get
+            Set(value As Boolean)
+                _HabilitarRefresco = value
+            End Set
+        End Property
         Public Property GridSeleccion As tsGridControl
         Public Property GridBusqueda As tsGridControl
         Public Property Tipo_ucControlBusqueda As Type
@@ -222,14 +231,15 @@ Namespace tsWPF
             End Try
         End Sub
 
-        ' Refreshes every other open screen that allows refreshing, e.g. the lists after a save here (a closed tab's is no longer open).
+        ' Refreshes every other open screen that does not opt out (HabilitarRefresco False), e.g. the lists after a save here,
+        ' but for a new record not yet saved (a closed tab's is no longer open).
         Public Sub RefrescaAplicaciones()
             Dim l As List(Of tsUserControl)
             SyncLock Abiertas
                 Abiertas.RemoveAll(Function(w) Not w.IsAlive)
                 l = Abiertas.Select(Function(w) TryCast(w.Target, tsUserControl)).Where(Function(u) u IsNot Nothing AndAlso u IsNot Me).ToList
             End SyncLock
-            For Each u In l.Where(Function(x) x.HabilitarRefresco AndAlso (x.GrupoDocumentos Is Nothing OrElse x.GrupoDocumentos.Items.Contains(x.docpanel)))
+            For Each u In l.Where(Function(x) (x.HabilitarRefresco OrElse (x._HabilitarRefresco Is Nothing AndAlso x.Estado <> Comun.EstadosAplicacion.Nuevo)) AndAlso (x.GrupoDocumentos Is Nothing OrElse x.GrupoDocumentos.Items.Contains(x.docpanel)))
                 u.RefrescaUC(True)
             Next
         End Sub
