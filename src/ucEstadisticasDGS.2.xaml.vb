@@ -333,8 +333,8 @@ Partial Public Class ucEstadisticasDGS
 					GeneraLineaDeRamos(hojaB, 28, lRecibos, 22, dbVolPPNoVSinCIF, dbVolPPNoVConCIF, dbVolTRNoVSinCIF.Value, dbVolTRNoVConCIF.Value)
 					GeneraLineaDeRamos(hojaB, 29, lRecibos, 23, dbVolPPNoVSinCIF, dbVolPPNoVConCIF, dbVolTRNoVSinCIF.Value, dbVolTRNoVConCIF.Value)
 
-					GeneraLineaDeRamos(hojaB, 40, lRecibos, 24, dbVolPPVSinCIF.Value, dbVolPPNoVConCIF, dbVolTRVSinCIF.Value, dbVolTRVConCIF.Value)
-					GeneraLineaDeRamos(hojaB, 41, lRecibos, 25, dbVolPPVSinCIF.Value, dbVolPPNoVConCIF, dbVolTRVSinCIF.Value, dbVolTRVConCIF.Value)
+					GeneraLineaDeRamos(hojaB, 40, lRecibos, 24, dbVolPPVSinCIF.Value, dbVolPPVConCIF.Value, dbVolTRVSinCIF.Value, dbVolTRVConCIF.Value)
+					GeneraLineaDeRamos(hojaB, 41, lRecibos, 25, dbVolPPVSinCIF.Value, dbVolPPVConCIF.Value, dbVolTRVSinCIF.Value, dbVolTRVConCIF.Value)
 
 					Dim hojaC = oWorkBook.Worksheets("CC.AA.")
 

@@ -187,9 +187,9 @@ Partial Public Class ucEstadisticasDGS
         ws.Cells("I" + Linea.ToString).NumberFormat = "#,##0.00 ""€"""
         ws.Cells("I" + Linea.ToString).Value = dscia.RedPropiaNuevaProduccionPJ
         ws.Cells("J" + Linea.ToString).NumberFormat = "#,##0.00 ""€"""
-        ws.Cells("J" + Linea.ToString).Value = dscia.ColaboradoresExternosPF
+        ws.Cells("J" + Linea.ToString).Value = dscia.ColaboradoresExternosNuevaProduccionPF
         ws.Cells("K" + Linea.ToString).NumberFormat = "#,##0.00 ""€"""
-        ws.Cells("K" + Linea.ToString).Value = dscia.ColaboradoresExternosPJ
+        ws.Cells("K" + Linea.ToString).Value = dscia.ColaboradoresExternosNuevaProduccionPJ
         ws.Cells("L" + Linea.ToString).NumberFormat = "#,##0.00 ""€"""
         ws.Cells("L" + Linea.ToString).Value = dscia.OtrosCorredoresNuevaProduccionPF
         ws.Cells("M" + Linea.ToString).NumberFormat = "#,##0.00 ""€"""
