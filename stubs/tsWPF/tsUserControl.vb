@@ -239,10 +239,24 @@ Namespace tsWPF
                 Abiertas.RemoveAll(Function(w) Not w.IsAlive)
                 l = Abiertas.Select(Function(w) TryCast(w.Target, tsUserControl)).Where(Function(u) u IsNot Nothing AndAlso u IsNot Me).ToList
             End SyncLock
-            For Each u In l.Where(Function(x) (x.HabilitarRefresco OrElse (x._HabilitarRefresco Is Nothing AndAlso x.Estado <> Comun.EstadosAplicacion.Nuevo)) AndAlso (x.GrupoDocumentos Is Nothing OrElse x.GrupoDocumentos.Items.Contains(x.docpanel)))
+            For Each u In l.Where(Function(x) (x.HabilitarRefresco OrElse (x._HabilitarRefresco Is Nothing AndAlso x.Estado <> Comun.EstadosAplicacion.Nuevo AndAlso x.SinCambios())) AndAlso (x.GrupoDocumentos Is Nothing OrElse x.GrupoDocumentos.Items.Contains(x.docpanel)))
                 u.RefrescaUC(True)
             Next
         End Sub
+
+        ' True when the screen's context holds no edits not yet saved (added, deleted or modified rows): a screen that never
+        ' asked to be refreshed keeps what is being typed in it.
+        Private Function SinCambios() As Boolean
+            Try
+                If Contexto Is Nothing Then Return True
+                Contexto.DetectChanges()
+                Dim osm As Object = Contexto.ObjectStateManager
+                Dim m = CType(osm, Object).GetType.GetMethods.First(Function(x) x.Name = "GetObjectStateEntries" AndAlso x.GetParameters.Length = 1)
+                Return Not CType(m.Invoke(osm, {[Enum].ToObject(m.GetParameters()(0).ParameterType, 4 Or 8 Or 16)}), IEnumerable).GetEnumerator.MoveNext
+            Catch
+                Return True
+            End Try
+        End Function
 
         ' Save: pending validation errors and AntesGuardar can stop it; returns True when nothing was saved.
         Public Function Guardar(sender As Object, e As ItemClickEventArgs, Optional MostrarMensajes As Boolean = True, Optional Refrescar As Boolean = True, Optional OpcionGuardado As Integer = 0) As Boolean
