@@ -231,8 +231,9 @@ Namespace tsWPF
             End Try
         End Sub
 
-        ' Refreshes every other open screen that does not opt out (HabilitarRefresco False), e.g. the lists after a save here,
-        ' but for a new record not yet saved (a closed tab's is no longer open); a save in a dialog window (no DocumentGroup)
+        ' Refreshes every other open screen that does not opt out (HabilitarRefresco False), e.g. the lists after a save here;
+        ' of those that never set it, only lists (no single record as DataContext, whose unsaved fields may not be in its
+        ' context) with nothing unsaved (a closed tab's is no longer open); a save in a dialog window (no DocumentGroup)
         ' leaves those that never set it alone, as the screen that opened the dialog is waiting on it.
         Public Sub RefrescaAplicaciones()
             Dim l As List(Of tsUserControl)
@@ -240,7 +241,7 @@ Namespace tsWPF
                 Abiertas.RemoveAll(Function(w) Not w.IsAlive)
                 l = Abiertas.Select(Function(w) TryCast(w.Target, tsUserControl)).Where(Function(u) u IsNot Nothing AndAlso u IsNot Me).ToList
             End SyncLock
-            For Each u In l.Where(Function(x) (x.HabilitarRefresco OrElse (x._HabilitarRefresco Is Nothing AndAlso GrupoDocumentos IsNot Nothing AndAlso x.Estado <> Comun.EstadosAplicacion.Nuevo AndAlso x.SinCambios())) AndAlso (x.GrupoDocumentos Is Nothing OrElse x.GrupoDocumentos.Items.Contains(x.docpanel)))
+            For Each u In l.Where(Function(x) (x.HabilitarRefresco OrElse (x._HabilitarRefresco Is Nothing AndAlso GrupoDocumentos IsNot Nothing AndAlso (x.DataContext Is Nothing OrElse TypeOf x.DataContext Is IEnumerable) AndAlso x.Estado <> Comun.EstadosAplicacion.Nuevo AndAlso x.SinCambios())) AndAlso (x.GrupoDocumentos Is Nothing OrElse x.GrupoDocumentos.Items.Contains(x.docpanel)))
                 u.RefrescaUC(True)
             Next
         End Sub
