@@ -60,16 +60,9 @@ Partial Public Class recibos
             Dim idConcepto = bd.conceptosapuntes.First(Function(x) x.Codigo = "001").idConcepto
             Dim numgen = asientos.AbreGeneracion(bd)
             For Each r In recs
-                Dim ag = r.agentes, cia = r.polizassg.companias
+                Dim ag = r.agentes
                 Dim ctaAgente = cuentas.CreaCuenta(bd, ej.idEjercicio, ag.CuentaContableR, ag.Nombre, "")
-                Dim cta4400 = asientos.CuentaCompania(bd, ej.idEjercicio, "4400", cia?.Codigo, cia?.Nombre)
-                Dim total = asientos.Redondea(r.TotalRecibo.GetValueOrDefault())
-                Dim a = asientos.Nuevo(bd, ej.idEjercicio, hoy)
-                Dim texto = $"RECIBO {r.CodigoRecibo} PAGO AGENTE {ag.Nombre}"
-                a.Apunta(ctaAgente, total, 0D, texto, idConcepto, r.CodigoRecibo)
-                a.Apunta(cta4400, 0D, total, texto, idConcepto, r.CodigoRecibo)
-                a.Importe = total
-                a.AplicaARecibo(bd, r.idRecibo)
+                ApuntaContraCompania(bd, ej.idEjercicio, hoy, r, ctaAgente, $"RECIBO {r.CodigoRecibo} PAGO AGENTE {ag.Nombre}", idConcepto)
                 bd.SaveChanges()
             Next
             asientos.CierraGeneracion(bd, numgen)
@@ -94,22 +87,27 @@ Partial Public Class recibos
         Dim idConcepto = bd.conceptosapuntes.First(Function(x) x.Codigo = "001").idConcepto
         Dim numgen = asientos.AbreGeneracion(bd)
         For Each r In recs
-            Dim t = r.polizassg.Tomador, cia = r.polizassg.companias
+            Dim t = r.polizassg.Tomador
             Dim ctaTomador = cuentas.CreaCuenta(bd, ej.idEjercicio, t.CuentaContable, t.RazonSocial, "")
-            Dim cta4400 = asientos.CuentaCompania(bd, ej.idEjercicio, "4400", cia?.Codigo, cia?.Nombre)
-            Dim total = asientos.Redondea(r.TotalRecibo.GetValueOrDefault())
-            Dim a = asientos.Nuevo(bd, ej.idEjercicio, hoy)
-            Dim texto = $"RECIBO {r.CodigoRecibo} COBRO CONTADO {t.RazonSocial}"
-            a.Apunta(ctaTomador, total, 0D, texto, idConcepto, r.CodigoRecibo)
-            a.Apunta(cta4400, 0D, total, texto, idConcepto, r.CodigoRecibo)
-            a.Importe = total
-            a.AplicaARecibo(bd, r.idRecibo)
+            ApuntaContraCompania(bd, ej.idEjercicio, hoy, r, ctaTomador, $"RECIBO {r.CodigoRecibo} COBRO CONTADO {t.RazonSocial}", idConcepto)
             r.FechaPago = ahora
             bd.SaveChanges()
         Next
         asientos.CierraGeneracion(bd, numgen)
         Return recs.Count
     End Function
+
+    ' One entry dated hoy for the receipt's total: Debe cta / Haber 4400 + the receipt's insurer, applied to the receipt.
+    Private Shared Sub ApuntaContraCompania(bd As gestionseltefenEntities, idEjercicio As Integer, hoy As Date, r As recibos, cta As cuentas, texto As String, idConcepto As Integer)
+        Dim cia = r.polizassg.companias
+        Dim cta4400 = asientos.CuentaCompania(bd, idEjercicio, "4400", cia?.Codigo, cia?.Nombre)
+        Dim total = asientos.Redondea(r.TotalRecibo.GetValueOrDefault())
+        Dim a = asientos.Nuevo(bd, idEjercicio, hoy)
+        a.Apunta(cta, total, 0D, texto, idConcepto, r.CodigoRecibo)
+        a.Apunta(cta4400, 0D, total, texto, idConcepto, r.CodigoRecibo)
+        a.Importe = total
+        a.AplicaARecibo(bd, r.idRecibo)
+    End Sub
 
     ' One row per record of the files (their content, in the layout of RegistrosFicheros.CamposReciboEIAC; the processed ones
     ' left out when SoloNoProcesados) whose effect date, as yyyyMM, starts with criterioPeriodo, of Poliza when given. The
