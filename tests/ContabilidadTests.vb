@@ -11,11 +11,16 @@ Public Class ContabilidadTests
 
     Public Sub New(bd As BaseDatosPrueba)
         Using ctx = gestionseltefenEntities.NuevoContexto()
-            Dim u As New usuarios With {.Usuario = "c" & sufijo, .SHA1Passwd = "x", .gruposusuarios = New gruposusuarios With {.Nombre = "G" & sufijo}}
-            ctx.usuarios.AddObject(u)
-            ctx.SaveChanges()
-            Utilidades.dsc = New tsl5.Datos.DatosSesionCliente With {.idUsuario = u.idUsuario}
+            EntraComoUsuarioNuevo(ctx, "c", sufijo)
         End Using
+    End Sub
+
+    ' Signs in (Utilidades.dsc) as a new user, inicial+sufijo, of a group of its own.
+    Friend Shared Sub EntraComoUsuarioNuevo(ctx As gestionseltefenEntities, inicial As String, sufijo As String)
+        Dim u As New usuarios With {.Usuario = inicial & sufijo, .SHA1Passwd = "x", .gruposusuarios = New gruposusuarios With {.Nombre = "G" & sufijo}}
+        ctx.usuarios.AddObject(u)
+        ctx.SaveChanges()
+        Utilidades.dsc = New tsl5.Datos.DatosSesionCliente With {.idUsuario = u.idUsuario}
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -45,7 +50,7 @@ Public Class ContabilidadTests
     End Function
 
     ' The entries applied to the receipt (aplicacionesasientos of type Recibos).
-    Private Shared Function AsientosDe(bd As gestionseltefenEntities, idRecibo As Integer) As List(Of asientos)
+    Friend Shared Function AsientosDe(bd As gestionseltefenEntities, idRecibo As Integer) As List(Of asientos)
         Dim tipo = CInt(Enums.TipoAplicacionAsientoEnum.Recibos)
         Return bd.aplicacionesasientos.Where(Function(x) x.Tipo = tipo AndAlso x.idAplicacion = idRecibo).Select(Function(x) x.asientos).ToList
     End Function

@@ -11,10 +11,7 @@ Public Class PantallasMovimientosTests
 
     Public Sub New(bd As BaseDatosPrueba)
         Using ctx = gestionseltefenEntities.NuevoContexto()
-            Dim u As New usuarios With {.Usuario = "m" & sufijo, .SHA1Passwd = "x", .gruposusuarios = New gruposusuarios With {.Nombre = "G" & sufijo}}
-            ctx.usuarios.AddObject(u)
-            ctx.SaveChanges()
-            Utilidades.dsc = New tsl5.Datos.DatosSesionCliente With {.idUsuario = u.idUsuario}
+            ContabilidadTests.EntraComoUsuarioNuevo(ctx, "m", sufijo)
             ejercicioscontables.AbreEjercicio(ctx, ctx.AhoraMysql().Date)
         End Using
     End Sub
@@ -51,11 +48,6 @@ Public Class PantallasMovimientosTests
         Return r
     End Function
 
-    Private Shared Function AsientosDe(bd As gestionseltefenEntities, idRecibo As Integer) As List(Of asientos)
-        Dim tipo = CInt(Enums.TipoAplicacionAsientoEnum.Recibos)
-        Return bd.aplicacionesasientos.Where(Function(x) x.Tipo = tipo AndAlso x.idAplicacion = idRecibo).Select(Function(x) x.asientos).ToList
-    End Function
-
     <Fact>
     Public Sub El_recibo_de_contado_pasa_de_la_compania_a_la_cuenta_del_tomador_una_sola_vez_y_toma_la_fecha_de_pago()
         Dim idRecibo As Integer
@@ -67,7 +59,7 @@ Public Class PantallasMovimientosTests
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim r = bd.recibos.First(Function(x) x.idRecibo = idRecibo)
             Assert.Equal(bd.AhoraMysql().Date, r.FechaPago.Value.Date)
-            Dim a = AsientosDe(bd, idRecibo).Single()
+            Dim a = ContabilidadTests.AsientosDe(bd, idRecibo).Single()
             Assert.Equal(100D, a.Importe)
             Assert.Equal({("43" & sufijo, 100D, 0D), ("4400" & sufijo, 0D, 100D)},
                          a.apuntes.OrderBy(Function(x) x.cuentas.NumeroCuenta).Select(Function(x) (x.cuentas.NumeroCuenta, x.Debe, x.Haber)).ToArray)
@@ -81,7 +73,7 @@ Public Class PantallasMovimientosTests
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim r = NuevoReciboContado(bd, defecto)
             Assert.Equal(0, recibos.ContabilizaRecibosContado(bd, {r.idRecibo}.ToList))
-            Assert.Empty(AsientosDe(bd, r.idRecibo))
+            Assert.Empty(ContabilidadTests.AsientosDe(bd, r.idRecibo))
             Assert.Null(bd.recibos.First(Function(x) x.idRecibo = r.idRecibo).FechaPago)
         End Using
     End Sub
