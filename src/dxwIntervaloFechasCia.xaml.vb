@@ -17,7 +17,7 @@ Public Class dxwIntervaloFechasCia
     Private _idCiaDefecto As Integer?
 
     ''' <summary>
-    ''' By default only the company is required. idCiaDefecto preselects by idCompania, which is the
+    ''' By default only the company is required. idCiaDefecto preselects by idCia, which is the
     ''' combo's value member.
     ''' </summary>
     Public Sub New(Cias As List(Of companias), Optional FechaInicio As Date? = Nothing, Optional FechaFin As Date? = Nothing, Optional Titulo As String = "Introduzca Datos", Optional CiaObligatoria As Boolean = True, Optional FechaInicialObligatoria As Boolean = False, Optional FechaFinalObligatoria As Boolean = False, Optional idCiaDefecto As Integer? = Nothing)

@@ -119,7 +119,7 @@ Public Class SemillaTests
             Assert.Equal("Captura.jpg", err.FicheroAdjunto)
             Dim eiac = bd.enumeraciones.First(Function(x) x.Codigo = "CONF.EMAILEIAC").ValorAlfabetico1
             Assert.True(bd.correos.Any(Function(c) c.Destinatario = eiac))
-            ' E12 mails its summary of payments to insurers to the accounting address.
+            ' E13 mails its listing of the settlements paid to insurers to the accounting address.
             Assert.Contains("@", bd.enumeraciones.First(Function(x) x.Codigo = "CONF.EMAILCONTA").ValorAlfabeticoLargo)
             ' A8 (ucPlantillas): the groups whose permission lets the user edit them.
             Dim u = PrimerUsuario(bd)

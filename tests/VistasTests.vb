@@ -49,12 +49,13 @@ Public Class VistasTests
         Return r
     End Function
 
-    Private Shared Sub LiquidaACompania(bd As gestionseltefenEntities, r As recibos, tipo As String)
+    Private Shared Function LiquidaACompania(bd As gestionseltefenEntities, r As recibos, tipo As String) As liquidacionescompanias
         Dim l As New liquidacionescompanias With {.idTipoLiquidacion = Id(bd, tipo), .Fecha = Now, .ReferenciaHP = "*NUEVO*"}
         l.liquidacionescompaniasrecibos.Add(New liquidacionescompaniasrecibos With {.idRecibo = r.idRecibo, .Importe = 80})
         bd.liquidacionescompanias.AddObject(l)
         bd.SaveChanges()
-    End Sub
+        Return l
+    End Function
 
     <Fact>
     Public Sub Cada_vista_es_una_vista_de_la_base_y_se_lee_con_su_modelo()
@@ -123,6 +124,10 @@ Public Class VistasTests
             Dim Exp = tsWPF.Utilidades.Varias.GeneraExpresionBusqueda("Z" & sufijo, {"idSiniestro"}, Nothing, {"Tomador", "CIFTomador", "NumeroPoliza", "Matricula", "MatriculaContrario", "ReferenciaSeltefenHP", "ReferenciaCompania"}, Nothing, Valores, Nothing, "and")
             Dim sv = System.Linq.Dynamic.DynamicQueryable.Where(bd.vf_siniestrosextendidos, Exp, Valores).Single
             Assert.Equal({"P" & sufijo, "T" & sufijo, "C" & sufijo.Substring(0, 4) & "-P" & sufijo & "-0"}, {sv.NumeroPoliza, sv.CIFTomador, sv.ReferenciaSeltefenHP})
+            ' G1's letter merges the claim with its policy's and policyholder's fields, the address among them.
+            Dim cc = CombinacionCorrespondencia.Utilidades.ObtieneCCSiniestros(bd.siniestros.Where(Function(x) x.idSiniestro = sv.idSiniestro).ToList).Single
+            Assert.Equal({"Calle Mayor 1", "14001", "957 000 000", "t@x.es", "Ramo " & sufijo}, {cc.Direccion, cc.CodigoPostal, cc.Telefono, cc.Email, cc.Ramo})
+            Assert.Equal(New Date?(New Date(2024, 1, 1)), cc.FechaEfecto)
         End Using
     End Sub
 
@@ -145,8 +150,7 @@ Public Class VistasTests
                 ids.Add(r.idRecibo)
             Next
             idSub = s.idSubagente : idCia = c.Compania.idCompania
-            LiquidaACompania(bd, bd.recibos.First(Function(x) x.CodigoRecibo = "AGE" & sufijo), "TIPLIQ.DEVUELTO")
-            idLiq = bd.liquidacionescompanias.OrderByDescending(Function(x) x.idLiquidacionCia).First().idLiquidacionCia
+            idLiq = LiquidaACompania(bd, bd.recibos.First(Function(x) x.CodigoRecibo = "AGE" & sufijo), "TIPLIQ.DEVUELTO").idLiquidacionCia
         End Using
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim lr = bd.vf_recibosextendidos.Where(Function(x) x.FechaVencimiento >= Today And x.FechaBaja.HasValue = False And

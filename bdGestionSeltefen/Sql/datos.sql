@@ -358,7 +358,7 @@ FROM (SELECT 'CONF.0013' AS Codigo, 'Credenciales del servicio de Zurich (config
 UPDATE enumeraciones SET Fecha1 = CURDATE() WHERE Codigo = 'CONF.VERIFACTU';
 UPDATE enumeraciones SET ValorAlfabetico1 = 'errores@correduria.example' WHERE Codigo = 'CONF.EMAILERR';
 UPDATE enumeraciones SET ValorAlfabetico1 = 'ficheros@correduria.example' WHERE Codigo = 'CONF.EMAILEIAC';
--- ValorAlfabeticoLargo: the accounting address that receives E12's summary of payments to insurers.
+-- ValorAlfabeticoLargo: the accounting address that receives E13's listing of the settlements paid to insurers.
 UPDATE enumeraciones SET ValorAlfabeticoLargo = 'contabilidad@correduria.example' WHERE Codigo = 'CONF.EMAILCONTA';
 
 

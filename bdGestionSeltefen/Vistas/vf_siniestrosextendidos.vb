@@ -8,7 +8,7 @@ Partial Public Class vf_siniestrosextendidos
     Public Property Ramo As String
     Public Property Tomador As String
     ' The fields the list's search reads (ucSiniestros): the policyholder's tax id, the other party's plate and the
-    ' policy's reference as the policy list gives it.
+    ' policy's reference, the insurer's code, the policy number and the supplement joined by "-".
     Public Property CIFTomador As String
     Public Property MatriculaContrario As String
     Public Property ReferenciaSeltefenHP As String
