@@ -151,7 +151,7 @@ Partial Public Class ProcesosYListados
                                 End If
                             End If
 
-                            If __Listapolizas.EntidadPolizaTomador IsNot Nothing AndAlso __Listapolizas.EntidadPolizaTomador.Email.NothingAVacio.Trim <> "" Then
+                            If __Listapolizas.EntidadPolizaTomador IsNot Nothing AndAlso __Listapolizas.EntidadPolizaTomador.Email.NothingAVacio.Trim = "" Then
                                 Dim correo As String = workbook.Worksheets(0).Cells("AC" & fila.ToString).Value.ToString.Trim.Acortar(100)
 
                                 If correo <> "" AndAlso __Listapolizas.EntidadPolizaTomador.Email = "" AndAlso correo.EsEmailValido Then

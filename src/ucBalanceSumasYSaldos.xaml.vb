@@ -129,7 +129,7 @@ Public Class ucBalanceSumasYSaldos
 
                     LCB = (From g In agr Select New CuentaBalanceSumasYSaldos With {
                                                                          .Cuenta = g.Key.Cta,
-                                                                         .Denominacion = (From x In lcuentas Where x.NumeroCuenta = g.Key.Cta).FirstOrDefault.Denominacion,
+                                                                         .Denominacion = (From x In lcuentas Where x.NumeroCuenta = g.Key.Cta).FirstOrDefault?.Denominacion,
                                                      .Debe = (From x In g Where x.asientos.Fecha >= FechaInicio AndAlso x.asientos.Fecha <= FechaFin Select x.Debe).Sum,
                                                                 .Haber = (From x In g Where x.asientos.Fecha >= FechaInicio AndAlso x.asientos.Fecha <= FechaFin Select x.Haber).Sum,
                                                                 .DebeAcumulado = (From x In g Where x.asientos.Fecha <= FechaFin Select x.Debe).Sum,
@@ -162,7 +162,7 @@ Public Class ucBalanceSumasYSaldos
 
                     LCB = (From g In agr Select New CuentaBalanceSumasYSaldos With {
                                                                          .Cuenta = g.Key.CtaSuperior,
-                                                                         .Denominacion = (From x In lcuentas Where x.NumeroCuenta = g.Key.CtaSuperior).FirstOrDefault.Denominacion,
+                                                                         .Denominacion = (From x In lcuentas Where x.NumeroCuenta = g.Key.CtaSuperior).FirstOrDefault?.Denominacion,
                                                      .Debe = (From x In g Where x.asientos.Fecha >= FechaInicio AndAlso x.asientos.Fecha <= FechaFin Select x.Debe).Sum,
                                                                 .Haber = (From x In g Where x.asientos.Fecha >= FechaInicio AndAlso x.asientos.Fecha <= FechaFin Select x.Haber).Sum,
                                                                 .DebeAcumulado = (From x In g Where x.asientos.Fecha <= FechaFin Select x.Debe).Sum,

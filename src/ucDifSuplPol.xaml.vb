@@ -149,8 +149,8 @@ Public Class ucDifSuplPol
 
 					' Only persons whose Observaciones do not contain "TOMADOR" are compared as
 					' insured persons (one without Observaciones too).
-					Dim cuenANT As List(Of entidadespolizas) = bd.entidadespolizas.Where(Function(x) x.idPoliza = cuw.idPoliza And x.idEntidadPoliza <> cuIdEsTom And Not If(x.Observaciones, "").ToUpper.Contains("TOMADOR")).ToList
-					Dim cuenNUE As List(Of entidadespolizas) = bd.entidadespolizas.Where(Function(x) x.idPoliza = cuv.idPoliza And x.idEntidadPoliza <> cuIdEsTom And Not If(x.Observaciones, "").ToUpper.Contains("TOMADOR")).ToList
+					Dim cuenANT As List(Of entidadespolizas) = bd.entidadespolizas.Where(Function(x) x.idPoliza = cuw.idPoliza And x.idEntidad <> cuIdEsTom And Not If(x.Observaciones, "").ToUpper.Contains("TOMADOR")).ToList
+					Dim cuenNUE As List(Of entidadespolizas) = bd.entidadespolizas.Where(Function(x) x.idPoliza = cuv.idPoliza And x.idEntidad <> cuIdEsTom And Not If(x.Observaciones, "").ToUpper.Contains("TOMADOR")).ToList
 
 					' An insured person counts as removed when its idEntidad is in the previous
 					' supplement but not in the current one. Matching is by entity, not by
@@ -175,8 +175,8 @@ Public Class ucDifSuplPol
 							GenLinMod(cuDifSeg, "CIF ASEGURADO NUEVO:", cuEntAlta.CIF)
 							GenLinMod(cuDifSeg, "FECHA NACIMIENTO ASEGURADO NUEVO:", cuEntAlta.FechaNacimientoSinHora.ToString)
 							GenLinMod(cuDifSeg, "DOMICILIO ASEGURADO NUEVO:", cuEntAlta.DireccionPrincipal.Direccion)
-							GenLinMod(cuDifSeg, "TELEFONO 1 ASEGURADO NUEVO:", cuEntAlta.Telefono1.ToString)
-							GenLinMod(cuDifSeg, "TELEFONO 2 ASEGURADO NUEVO:", cuEntAlta.Telefono2.ToString)
+							GenLinMod(cuDifSeg, "TELEFONO 1 ASEGURADO NUEVO:", tsl5.Extensiones.StringExtensions.NothingAVacio(cuEntAlta.Telefono1))
+							GenLinMod(cuDifSeg, "TELEFONO 2 ASEGURADO NUEVO:", tsl5.Extensiones.StringExtensions.NothingAVacio(cuEntAlta.Telefono2))
 							GenLinMod(cuDifSeg, "CODIGO POSTAL ASEGURADO NUEVO:", cuEntAlta.DireccionPrincipal.CodigoPostal)
 							GenLinMod(cuDifSeg, "POBLACIÓN ASEGURADO NUEVO:", cuEntAlta.DireccionPrincipal.municipios.Nombre)
 							GenLinMod(cuDifSeg, "PROVINCIA ASEGURADO NUEVO:", cuEntAlta.DireccionPrincipal.ProvinciaTmp)

@@ -35,30 +35,29 @@ Namespace CombinacionCorrespondencia
         End Function
 
         Public Shared Function ObtieneCCRecibos(recibos As List(Of recibos), IncluyeAgente As Boolean) As List(Of CombinacionCorrespondenciaRecibos)
-            Return recibos.Select(Function(r)
-                                      Dim p = r.polizassg
-                                      Dim t = p?.Tomador
-                                      Dim d = t?.direcciones1
-                                      Return New CombinacionCorrespondenciaRecibos With {
-                                          .CodigoRecibo = r.CodigoRecibo, .NumeroRecibo = r.NumeroRecibo, .NumeroPoliza = p?.NumeroPoliza, .Compania = p?.companias?.Nombre,
-                                          .Ramo = p?.ramos?.Descripcion, .BienesAsegurados = p?.BienesAsegurados, .Matricula = p?.Matricula, .Tomador = t?.RazonSocial,
-                                          .CIF = t?.CIF, .Direccion = d?.Direccion, .CodigoPostal = d?.CodigoPostal, .Poblacion = d?.municipios?.Nombre,
-                                          .Provincia = d?.municipios?.provincias?.Nombre, .FechaEfecto = r.FechaEfecto, .FechaVencimiento = r.FechaVencimiento,
+            Return recibos.Select(Function(r) ConPoliza(New CombinacionCorrespondenciaRecibos With {
+                                          .CodigoRecibo = r.CodigoRecibo, .NumeroRecibo = r.NumeroRecibo, .FechaEfecto = r.FechaEfecto, .FechaVencimiento = r.FechaVencimiento,
                                           .PrimaNeta = r.PrimaNeta, .TotalRecibo = r.TotalRecibo, .IBAN = r.IBAN,
-                                          .Agente = If(IncluyeAgente, r.agentes?.Nombre, Nothing), .TelefonoAgente = If(IncluyeAgente, r.agentes?.Telefono1, Nothing)}
-                                  End Function).ToList()
+                                          .Agente = If(IncluyeAgente, r.agentes?.Nombre, Nothing), .TelefonoAgente = If(IncluyeAgente, r.agentes?.Telefono1, Nothing)}, r.polizassg)).ToList()
+        End Function
+
+        ' The policy's fields and its policyholder's, with the principal address, as every letter about a policy has them.
+        Private Shared Function ConPoliza(Of T As CombinacionCorrespondenciaBase)(c As T, p As polizassg) As T
+            Dim tom = p?.Tomador
+            Dim d = tom?.direcciones1
+            c.NumeroPoliza = p?.NumeroPoliza : c.Compania = p?.companias?.Nombre : c.Ramo = p?.ramos?.Descripcion
+            c.BienesAsegurados = p?.BienesAsegurados : c.Matricula = p?.Matricula
+            c.Tomador = tom?.RazonSocial : c.CIF = tom?.CIF : c.Telefono = tom?.Telefono1 : c.Email = tom?.Email
+            c.Direccion = d?.Direccion : c.CodigoPostal = d?.CodigoPostal : c.Poblacion = d?.municipios?.Nombre : c.Provincia = d?.municipios?.provincias?.Nombre
+            Return c
         End Function
 
         Public Shared Function ObtieneCCSiniestros(siniestros As List(Of siniestros)) As List(Of CombinacionCorrespondenciaSiniestros)
-            Return siniestros.Select(Function(s)
-                                         Dim p = s.polizassg
-                                         Dim t = p?.Tomador
-                                         Return New CombinacionCorrespondenciaSiniestros With {
+            Return siniestros.Select(Function(s) ConPoliza(New CombinacionCorrespondenciaSiniestros With {
                                              .idSiniestro = s.idSiniestro, .ReferenciaCompania = s.ReferenciaCompania, .FechaAccidente = s.FechaAccidente,
                                              .DescripcionSiniestro = s.DescripcionSiniestro, .DanosCliente = s.DanosCliente, .DanosContrario = s.DanosContrario,
-                                             .NumeroPoliza = p?.NumeroPoliza, .Compania = p?.companias?.Nombre, .Matricula = p?.Matricula, .Tomador = t?.RazonSocial,
-                                             .CIF = t?.CIF, .Contrario = s.entidades?.RazonSocial, .CiaContrario = s.CiaContrario, .Taller = s.entidades1?.RazonSocial}
-                                     End Function).ToList()
+                                             .FechaEfecto = s.polizassg?.FechaEfecto, .FechaVencimiento = s.polizassg?.FechaVencimiento,
+                                             .Contrario = s.entidades?.RazonSocial, .CiaContrario = s.CiaContrario, .Taller = s.entidades1?.RazonSocial}, s.polizassg)).ToList()
         End Function
     End Class
 
