@@ -137,7 +137,7 @@ Partial Public Class gestionseltefenEntities
         ' A record deleted from its screen takes the rows that screen keeps as its parts: a receipt its notes (ucRecibo
         ' refuses only a billed one), an entity its relations with others (ucEntidad refuses for policies and claims), a
         ' department its members, a permission its group and user authorisations.
-        mb.Entity(Of gestionesrecibos)().HasRequired(Function(g) g.recibos).WithMany().HasForeignKey(Function(g) g.idRecibo).WillCascadeOnDelete(True)
+        mb.Entity(Of gestionesrecibos)().HasRequired(Function(g) g.recibos).WithMany(Function(r) r.gestionesrecibos).HasForeignKey(Function(g) g.idRecibo).WillCascadeOnDelete(True)
         mb.Entity(Of entidades)().HasMany(Function(e) e.entidadesrelacionadas).WithRequired(Function(r) r.entidades).HasForeignKey(Function(r) r.idEntidadPadre).WillCascadeOnDelete(True)
         mb.Entity(Of entidades)().HasMany(Function(e) e.entidadesrelacionadas1).WithRequired(Function(r) r.entidades1).HasForeignKey(Function(r) r.idEntidadHijo).WillCascadeOnDelete(True)
         mb.Entity(Of departamentos)().HasMany(Function(d) d.departamentosmiembros).WithRequired(Function(m) m.departamentos).HasForeignKey(Function(m) m.idDepartamento).WillCascadeOnDelete(True)

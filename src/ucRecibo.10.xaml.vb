@@ -33,7 +33,7 @@ Partial Public Class ucRecibo
         End If
 
         Me.DataContext = ra
-        gcGestiones.ItemsSource = bd.gestionesrecibos.Where(Function(x) x.idRecibo = ra.idRecibo).ToList
+        gcGestiones.ItemsSource = ra.gestionesrecibos
         gcAsegurados.ItemsSource = ra.polizassg?.entidadespolizas.Where(Function(x) Not x.EsTomador).ToList
         gcMensajes.ItemsSource = bd.mensajes.Where(Function(x) x.Aplicacion = "RECIBOS" AndAlso x.idAplicacion = ra.idRecibo).ToList
         gcLiquidacionesCia.ItemsSource = ra.liquidacionescompaniasrecibos

@@ -64,7 +64,9 @@ Public Class CapaDatosValoresTests
                 .ramos = New ramos With {.Codigo = "R" & sufijo}, .FechaEfecto = #1/1/2030#, .FechaVencimiento = #1/1/2031#, .FechaModificacion = Now, .idTipoCobro = Id(bd, "TCO.A")}
             Dim r As New recibos With {.CodigoRecibo = "R" & sufijo, .polizassg = p, .agentes = p.agentes, .idTipo = Id(bd, "TRC.C"), .FechaEfecto = #1/1/2030#, .FechaVencimiento = #1/1/2031#,
                 .FechaInicio = #1/1/2030#, .FechaModificacion = Now, .TotalRecibo = 100, .PrimaNeta = 80, .BonificacionORecargo = 0, .Consorcio = 1, .Impuesto = 5, .BaseComisionAgente = 10, .ComisionAgente = 4}
-            bd.gestionesrecibos.AddObject(New gestionesrecibos With {.recibos = r, .Fecha = #3/2/2030 10:00:00 AM#, .Tipo = TipoGestionEnum.Imperativo})
+            ' D1's notes grid adds a note to the receipt's notes, which are saved with it.
+            r.gestionesrecibos.Add(New gestionesrecibos With {.Fecha = #3/2/2030 10:00:00 AM#, .Tipo = TipoGestionEnum.Imperativo})
+            bd.recibos.AddObject(r)
             bd.SaveChanges()
             idRecibo = r.idRecibo : idAgente = p.idAgente
         End Using

@@ -60,6 +60,7 @@ Partial Public Class recibos
     <XmlIgnore> <ForeignKey("idSubagente")> Public Overridable Property subagentes As subagentes
     <XmlIgnore> <InverseProperty("recibos")> Public Overridable Property documentospolizassg As ICollection(Of documentospolizassg) = New HashSet(Of documentospolizassg)
     <XmlIgnore> <InverseProperty("recibos")> Public Overridable Property liquidacionesagenterecibos As ICollection(Of liquidacionesagenterecibos) = New HashSet(Of liquidacionesagenterecibos)
+    <XmlIgnore> <InverseProperty("recibos")> Public Overridable Property gestionesrecibos As ICollection(Of gestionesrecibos) = New HashSet(Of gestionesrecibos)
     <XmlIgnore> <InverseProperty("recibos")> Public Overridable Property liquidacionescompaniasrecibos As ICollection(Of liquidacionescompaniasrecibos) = New HashSet(Of liquidacionescompaniasrecibos)
     <XmlIgnore> <InverseProperty("recibos")> Public Overridable Property regularizacionespagosagentes As ICollection(Of regularizacionespagosagentes) = New HashSet(Of regularizacionespagosagentes)
 
