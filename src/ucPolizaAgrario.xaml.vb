@@ -194,8 +194,9 @@ Partial Public Class ucPolizaAgrario
 
                 Dim pol As polizasagrario = DataContext
 
-                ' The address entity is created before any address field is written, so nested
-                ' bindings have a target.
+                ' The policyholder (on a new policy) and the address entity are created before any
+                ' of their fields is written, so nested bindings have a target.
+                If pt.NombreCampo.StartsWith("entidades.") AndAlso pol.entidades Is Nothing Then pol.entidades = New entidades
                 If pt.NombreCampo.StartsWith("entidades.direcciones1.") Then
                     If pol.entidades.direcciones1 Is Nothing Then
                         pol.entidades.direcciones1 = New direcciones
