@@ -33,7 +33,8 @@ Partial Public Class ucRecibo
         End If
 
         Me.DataContext = ra
-        gcGestiones.ItemsSource = ra.gestionesrecibos
+        ' A change-log snapshot carries no notes (XmlIgnore): it shows the receipt's notes as stored.
+        gcGestiones.ItemsSource = If(_idlog.HasValue, bd.gestionesrecibos.Where(Function(x) x.idRecibo = ra.idRecibo).ToList, ra.gestionesrecibos)
         gcAsegurados.ItemsSource = ra.polizassg?.entidadespolizas.Where(Function(x) Not x.EsTomador).ToList
         gcMensajes.ItemsSource = bd.mensajes.Where(Function(x) x.Aplicacion = "RECIBOS" AndAlso x.idAplicacion = ra.idRecibo).ToList
         gcLiquidacionesCia.ItemsSource = ra.liquidacionescompaniasrecibos
