@@ -252,9 +252,8 @@ Namespace tsWPF
             Try
                 If Contexto Is Nothing Then Return True
                 Contexto.DetectChanges()
-                Dim osm As Object = Contexto.ObjectStateManager
-                Dim m = CType(osm, Object).GetType.GetMethods.First(Function(x) x.Name = "GetObjectStateEntries" AndAlso x.GetParameters.Length = 1)
-                Return Not CType(m.Invoke(osm, {[Enum].ToObject(m.GetParameters()(0).ParameterType, 4 Or 8 Or 16)}), IEnumerable).GetEnumerator.MoveNext
+                ' Added 4, Deleted 8, Modified 16, late-bound as the delete below reads the states.
+                Return Not CType(Contexto.ObjectStateManager.GetObjectStateEntries(4 Or 8 Or 16), IEnumerable).GetEnumerator.MoveNext
             Catch
                 Return True
             End Try
