@@ -605,25 +605,22 @@ Namespace DevExpress.Xpf.Grid
             Dim botones As New FrameworkElementFactory(GetType(StackPanel))
             botones.SetValue(StackPanel.OrientationProperty, Orientation.Horizontal)
             botones.SetValue(DockPanel.DockProperty, Dock.Right)
+            ' A button; its Tag is its index in the list, or the settings for the default one.
+            Dim agrega = Sub(contenido As Object, etiqueta As Object)
+                             Dim b As New FrameworkElementFactory(GetType(Button))
+                             b.SetValue(ContentControl.ContentProperty, contenido)
+                             b.SetValue(FrameworkElement.MinWidthProperty, 20.0)
+                             b.SetValue(FrameworkElement.TagProperty, etiqueta)
+                             b.AddHandler(ButtonBase.ClickEvent, New RoutedEventHandler(AddressOf BotonCelda))
+                             botones.AppendChild(b)
+                         End Sub
             Dim lista = ajustes.Buttons.OfType(Of ButtonInfo)().ToList()
             For i = 0 To lista.Count - 1
-                Dim b As New FrameworkElementFactory(GetType(Button))
-                b.SetValue(ContentControl.ContentProperty, If(TryCast(lista(i).Content, String), TextEdit.Signo(lista(i).GlyphKind)))
-                b.SetValue(FrameworkElement.MinWidthProperty, 20.0)
                 ' A button marked IsDefaultButton is the default one: it raises the settings' DefaultButtonClick.
-                b.SetValue(FrameworkElement.TagProperty, If(lista(i).IsDefaultButton, CObj(ajustes), CObj(i)))
-                b.AddHandler(ButtonBase.ClickEvent, New RoutedEventHandler(AddressOf BotonCelda))
-                botones.AppendChild(b)
+                agrega(If(TryCast(lista(i).Content, String), TextEdit.Signo(lista(i).GlyphKind)), If(lista(i).IsDefaultButton, CObj(ajustes), CObj(i)))
             Next
             ' With AllowDefaultButton and none of them the default one, a last button (...) raises DefaultButtonClick.
-            If ajustes.AllowDefaultButton AndAlso Not lista.Any(Function(x) x.IsDefaultButton) Then
-                Dim d As New FrameworkElementFactory(GetType(Button))
-                d.SetValue(ContentControl.ContentProperty, "...")
-                d.SetValue(FrameworkElement.MinWidthProperty, 20.0)
-                d.SetValue(FrameworkElement.TagProperty, ajustes)
-                d.AddHandler(ButtonBase.ClickEvent, New RoutedEventHandler(AddressOf BotonCelda))
-                botones.AppendChild(d)
-            End If
+            If ajustes.AllowDefaultButton AndAlso Not lista.Any(Function(x) x.IsDefaultButton) Then agrega("...", ajustes)
             panel.AppendChild(botones)
             If Not String.IsNullOrEmpty(campo) Then
                 Dim texto As New FrameworkElementFactory(GetType(TextBlock))
@@ -892,12 +889,9 @@ Namespace DevExpress.Xpf.Grid
         Public Sub SetCellValue(rowHandle As Integer, column As GridColumn, value As Object)
             SetCellValue(rowHandle, column.FieldName, value)
         End Sub
-        ' The columns shown, in VisibleIndex order: the visible ones. A grid none of whose columns is visible (the fields the
-        ' screens add hidden with AgregaTodosCampos, for a saved layout or the column chooser, neither of which the stand-in
-        ' has) shows them all.
+        ' The columns shown: the visible ones, in VisibleIndex order (the fields AgregaTodosCampos adds are visible).
         Friend Shared Function Mostradas(cols As IEnumerable(Of GridColumn)) As IEnumerable(Of GridColumn)
-            Dim v = If(cols.Any(Function(x) x.Visible), cols.Where(Function(x) x.Visible), cols)
-            Return v.OrderBy(Function(x) If(x.VisibleIndex < 0, Integer.MaxValue, x.VisibleIndex))
+            Return cols.Where(Function(x) x.Visible).OrderBy(Function(x) If(x.VisibleIndex < 0, Integer.MaxValue, x.VisibleIndex))
         End Function
         Friend Shared Function GetPath(o As Object, path As String) As Object
             For Each p In path.Split("."c)
