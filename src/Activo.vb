@@ -13,7 +13,7 @@ Public Class Activo
         Dim registro As New DEC_ANUAL_DE_CORREDORESD_MOD33_ACTIVO
         Try
             ' The period string is parsed with the current culture. If it does not parse, the
-            ' record is returned with nothing set.
+            ' exception is passed on to the caller.
             registro.TRIMESTRE = CDate(trimestre)
             registro.CLAVE = codigoXML
             registro.NVALACT01 = 0
@@ -37,7 +37,7 @@ Public Class Activo
             registro.NVALACT19 = 0
 
         Catch ex As Exception
-
+            Throw
         End Try
 
         Return registro
