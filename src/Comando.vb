@@ -47,22 +47,15 @@ Public Class Comando
                 Dim sClassType As Type
                 Dim sName As String = tsl5.Utilidades.Ttagi(sComandoAEjecutar, "ENS")
                 Dim sParam As String
+                Dim appD As AppDomain = Nothing
 
                 If sName <> "" Then
 
-                    Dim appD = AppDomain.CreateDomain("jalberen", Nothing)
+                    appD = AppDomain.CreateDomain("jalberen", Nothing)
 
                     Dim assembly() As Byte = System.IO.File.ReadAllBytes(sName)
 
                     sClassType = appD.Load(assembly).GetType(sClase, False, True)
-
-                    Try
-                        sClassType.GetMethod(tsl5.Utilidades.Ttagi(sComandoAEjecutar, "SUB")).Invoke(Nothing, Nothing)
-
-                        AppDomain.Unload(appD)
-                        sClassType = Nothing
-                    Catch ex As Exception
-                    End Try
 
                 Else
                     sClassType = tsl5.Utilidades.FindType(sClase)
@@ -71,15 +64,19 @@ Public Class Comando
                 sSub = tsl5.Utilidades.Ttagi(sComandoAEjecutar, "SUB")
                 sParam = tsl5.Utilidades.Ttagi(sComandoAEjecutar, "PAR")
 
-                If sClassType.GetMethod(sSub).GetParameters.Count = 0 Then
-                    sClassType.GetMethod(sSub).Invoke(Nothing, Nothing)
-                Else
-                    If sParam = "" Then
-                        sClassType.GetMethod(sSub).Invoke(Nothing, New Object() {PC.VentanaInicio, Comun.dcfg, Comun.dcn, bdGestionSeltefen.Utilidades.dsc, sComandoAEjecutar})
+                Try
+                    If sClassType.GetMethod(sSub).GetParameters.Count = 0 Then
+                        sClassType.GetMethod(sSub).Invoke(Nothing, Nothing)
                     Else
-                        sClassType.GetMethod(sSub).Invoke(Nothing, New Object() {sParam, PC.VentanaInicio, Comun.dcfg, Comun.dcn, bdGestionSeltefen.Utilidades.dsc, sComandoAEjecutar})
+                        If sParam = "" Then
+                            sClassType.GetMethod(sSub).Invoke(Nothing, New Object() {PC.VentanaInicio, Comun.dcfg, Comun.dcn, bdGestionSeltefen.Utilidades.dsc, sComandoAEjecutar})
+                        Else
+                            sClassType.GetMethod(sSub).Invoke(Nothing, New Object() {sParam, PC.VentanaInicio, Comun.dcfg, Comun.dcn, bdGestionSeltefen.Utilidades.dsc, sComandoAEjecutar})
+                        End If
                     End If
-                End If
+                Finally
+                    If appD IsNot Nothing Then AppDomain.Unload(appD)
+                End Try
 
             End If
         Catch e As Exception
