@@ -19,7 +19,7 @@ Public Class CuentaPerdidasGanancias
             registro.TRIMESTRE = CDate(trimestre)
 
             registro.CLAVE = codigoXML
-            Dim cuentas() As String = {"705", "752", "754", "769", "778"}
+            Dim cuentas() As String = {"705", "754"}
 
             registro.NVALCPG01 = funcionesXML.calcularContabilidad(cuentas)
             ' NVALCPG02 and NVALCPG03 repeat the income total from NVALCPG01.
@@ -67,8 +67,8 @@ Public Class CuentaPerdidasGanancias
             ' and 610 giving 200 add 1000 + (-200) for those two terms.
             registro.NVALCPG22 = registro.NVALCPG01 + registro.NVALCPG06 + registro.NVALCPG08 + registro.NVALCPG12 + registro.NVALCPG15 + registro.NVALCPG18
 
-            ' These accounts are also part of the NVALCPG01 set. They therefore reach NVALCPG29
-            ' through both NVALCPG22 and NVALCPG28.
+            ' These accounts are kept out of the NVALCPG01 set. They therefore reach NVALCPG29
+            ' only through NVALCPG28.
             cuentas = {"752", "769", "778"}
 
             registro.NVALCPG23 = funcionesXML.calcularContabilidad(cuentas)
@@ -96,7 +96,7 @@ Public Class CuentaPerdidasGanancias
 
 
         Catch ex As Exception
-
+            Throw
         End Try
 
         Return registro

@@ -360,7 +360,7 @@ Public Class DeclaracionDGSTests
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim u As New UtilidadesXMLCorredores(bd, año)
             Dim r = CuentaPerdidasGanancias.rellenarDatos(bd, "2024-10-10T00:00:00", Clave, u)
-            Assert.Equal({1020D, -50D, -300D, 670D, 20D, 690D}, {r.NVALCPG01, r.NVALCPG08, r.NVALCPG12, r.NVALCPG22, r.NVALCPG23, r.NVALCPG31})
+            Assert.Equal({1000D, -50D, -300D, 650D, 20D, 670D}, {r.NVALCPG01, r.NVALCPG08, r.NVALCPG12, r.NVALCPG22, r.NVALCPG23, r.NVALCPG31})
         End Using
     End Sub
 End Class
