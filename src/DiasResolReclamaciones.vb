@@ -15,7 +15,7 @@ Public Class DiasResolReclamaciones
         Try
 
 
-            ' A period string that does not parse leaves the record empty.
+            ' A period string that does not parse raises an error to the caller.
             registro.TRIMESTRE = CDate(trimestre)
 
             registro.CLAVE = codigoXML
@@ -31,6 +31,7 @@ Public Class DiasResolReclamaciones
             registro.NVALDEFDEF_DIA = 0
 
         Catch ex As Exception
+            Throw
 
         End Try
 
