@@ -14,8 +14,8 @@ Public Class DistribucionCartera
     ''' <summary>
     ''' tipoListado 1 takes the total accrued figures. Any other value takes the new-production
     ''' figures, except the external-collaborator sums, which always use the same fields. An empty
-    ''' list gives zero sums. A Nothing list fails at the first Sum, and the record is returned with
-    ''' no field set.
+    ''' list gives zero sums. A Nothing list fails at the first Sum, and the error is passed on to
+    ''' the caller.
     ''' </summary>
     Public Shared Function rellenarDatos(ByVal bd As bdGestionSeltefen.gestionseltefenEntities, ByVal trimestre As String, ByVal codigoXML As String, ByVal listadoCompanias As List(Of DatosEstDGS), ByVal tipoListado As Integer) As DEC_ANUAL_DE_CORREDORESD_MOD211_DISTRIBUCION_CARTERA
 
@@ -109,8 +109,8 @@ Public Class DistribucionCartera
 
             registro.TRIMESTRE = CDate(trimestre)
             registro.CLAVE = codigoXML
-            ' A tipoListado outside the Short range throws here. The record then holds only
-            ' TRIMESTRE and CLAVE.
+            ' A tipoListado outside the Short range throws here, and the error is passed on to
+            ' the caller.
             registro.NCODDISTRIBUCION = CShort(tipoListado)
             ' Every list entry is counted, so repeated insurers count more than once.
             registro.NCODNUMENTIDADES = calcularNumeroEntidades(listadoCompanias.Count)
@@ -142,7 +142,7 @@ Public Class DistribucionCartera
             registro.NVALHONORARIOS_PJ = 1
 
         Catch ex As Exception
-
+            Throw
         End Try
 
         Return registro
