@@ -245,10 +245,10 @@ Partial Public Class FuncionesDinamicas
                     Return Nothing
                 Case Else
                     Dim bdged As gestionseltefenEntities = gestionseltefenEntities.NuevoContexto(False, False, True, Nothing, True, Nothing)
-                    ' This removes one of the user's rows for this code, whether it is named or
-                    ' not, and does nothing if there is none.
-                    If bdged.ficherosconfiguracion.Any(Function(x) x.Codigo = CodigoAplicacion And (x.idUsuario = Utilidades.dsc.idUsuario)) Then
-                        bdged.ficherosconfiguracion.DeleteObject(bdged.ficherosconfiguracion.First(Function(x) x.Codigo = CodigoAplicacion And (x.idUsuario = Utilidades.dsc.idUsuario)))
+                    ' This removes the user's unnamed default layout for this code, and does
+                    ' nothing if there is none.
+                    If bdged.ficherosconfiguracion.Any(Function(x) x.Codigo = CodigoAplicacion And (x.idUsuario = Utilidades.dsc.idUsuario) And (x.Descripcion Is Nothing OrElse x.Descripcion = "")) Then
+                        bdged.ficherosconfiguracion.DeleteObject(bdged.ficherosconfiguracion.First(Function(x) x.Codigo = CodigoAplicacion And (x.idUsuario = Utilidades.dsc.idUsuario) And (x.Descripcion Is Nothing OrElse x.Descripcion = "")))
                         bdged.GuardarCambios()
                     End If
                     Return Nothing
