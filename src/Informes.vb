@@ -136,13 +136,14 @@ Public Class Informes
         Next
 
 
-        Dim printTool As New DevExpress.XtraReports.UI.ReportPrintTool(xr, False)
+        Using printTool As New DevExpress.XtraReports.UI.ReportPrintTool(xr, False)
 
-        If ImpresoraPredeterminada Then
-            printTool.Print()
-        Else
-            printTool.PrintDialog()
-        End If
+            If ImpresoraPredeterminada Then
+                printTool.Print()
+            Else
+                printTool.PrintDialog()
+            End If
+        End Using
     End Sub
 
     Public Shared Overloads Function GeneraPDF(pl As bdGestionSeltefen.plantillas, Datos As Object) As IO.MemoryStream
@@ -195,7 +196,7 @@ Public Class Informes
             prm.Visible = False
         Next
         xr.DataSource = Datos
-        xr.CreateDocument(True)
+        xr.CreateDocument(False)
         xr.ExportToPdf(mw)
         Return mw
     End Function

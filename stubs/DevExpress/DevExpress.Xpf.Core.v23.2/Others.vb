@@ -411,6 +411,7 @@ Namespace DevExpress.XtraReports.UI
     End Class
     ' No printer: printing prints nothing.
     Public Class ReportPrintTool
+        Implements IDisposable
         Public Sub New(report As XtraReport, Optional createDocument As Boolean = True)
             Me.Report = report
         End Sub
@@ -420,6 +421,8 @@ Namespace DevExpress.XtraReports.UI
         Public Function PrintDialog() As Boolean?
             Return True
         End Function
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
     End Class
 End Namespace
 
