@@ -16,7 +16,7 @@ Public Class Inversion
             doInversion.NVALINVERSION = 0
             doInversion.SCODMEDCOM = False
         Catch ex As Exception
-
+            Throw
         End Try
 
         Return doInversion
