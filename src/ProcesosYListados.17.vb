@@ -147,7 +147,7 @@ Partial Public Class ProcesosYListados
                             consultaCartilla.TotalPendiente += rg.TotalRecibo
                         End If
 
-                        Dim bPagado As Boolean? = If(rg.FechaBaja IsNot Nothing OrElse rg.FechaPago IsNot Nothing, False, rg.idTipoPago = tipoPolFA)
+                        Dim bPagado As Boolean? = If(rg.FechaBaja IsNot Nothing OrElse rg.FechaPago IsNot Nothing, False, rg.idTipoPago = tipoPolCI)
 
                         If bPagado AndAlso rg.idTipoPago = tipoPolCI Then
                             consultaCartilla.TotalCia += rg.TotalRecibo
