@@ -10,7 +10,7 @@ Partial Public Class ProcesosYListados
             DevExpress.Xpf.Core.DXSplashScreen.Show(Of tsWPF.SplashScreenJalberen)(System.Windows.WindowStartupLocation.CenterScreen)
             DevExpress.Xpf.Core.DXSplashScreen.SetState("Generando Listado ...")
 
-            Dim db As gestionseltefenEntities = gestionseltefenEntities.NuevoContextoCN
+            Using db As gestionseltefenEntities = gestionseltefenEntities.NuevoContextoCN
 
             ' A new file name is requested so an earlier same-day list is not overwritten.
             Dim ficheroPDF As String = tsl5.Utilidades.ObtieneFicheroNoExistente(Comun.RutaTemporal, "PolizasSinReciboEnVigor-" & Now.ToString("yyyy-MM-dd"), "xlsx")
@@ -30,6 +30,7 @@ Partial Public Class ProcesosYListados
             tsWPF.Utilidades.Varias.IEnumerableAExcel(query, ficheroPDF)
 
             Process.Start(ficheroPDF)
+            End Using
 
             DevExpress.Xpf.Core.DXSplashScreen.Close()
 
