@@ -112,43 +112,43 @@ Partial Public Class ProcesosYListados
  $"{p.NumeroPoliza.ToString()};" &
  $"{""};" & '"Solicitud
  $"{""};" & '"Número solicitud
- $"{p.enumeraciones3?.Descripcion};" & '"Duración
- $"{p.enumeraciones2?.Descripcion};" & '"Forma de pago
+ $"{CampoCsv(p.enumeraciones3?.Descripcion)};" & '"Duración
+ $"{CampoCsv(p.enumeraciones2?.Descripcion)};" & '"Forma de pago
  $"{""};" & '"Estado
- $"{p.EntidadPolizaTomador?.entidades?.RazonSocial};" & '"Nombre del tomador
+ $"{CampoCsv(p.EntidadPolizaTomador?.entidades?.RazonSocial)};" & '"Nombre del tomador
  $"{""};" & '"Tipo de producto
- $"{p.BienesAsegurados};" & '"Producto
+ $"{CampoCsv(p.BienesAsegurados)};" & '"Producto
  $"{p.FechaEfecto.ToString("dd/MM/yyyy")};" & '"Fecha efecto
  $"{p.FechaVencimiento.ToString("dd/MM/yyyy")};" & '"Fecha anulación
- $"{p.EntidadPolizaTomador?.entidades?.CIF};" & '"Documento de identidad del tomador
+ $"{CampoCsv(p.EntidadPolizaTomador?.entidades?.CIF)};" & '"Documento de identidad del tomador
  $"{p.EntidadPolizaTomador?.entidades?.FechaNacimiento};" & '"Fecha de nacimiento
- $"{p.EntidadPolizaTomador?.entidades?.direcciones1?.Direccion};" & '"Dirección del tomador
- $"{p.EntidadPolizaTomador?.entidades?.direcciones1?.CodigoPostal};" & '"Código postal del tomador
- $"{p.EntidadPolizaTomador?.entidades?.direcciones1?.municipios?.Nombre};" & '"Población del tomador
- $"{p.EntidadPolizaTomador?.entidades?.Telefono1};" & '"Teléfono del tomador
- $"{p.EntidadPolizaTomador?.entidades?.Email};" & '"Email del tomador
- $"{p.ramos.Descripcion};" & '"Modalidad
+ $"{CampoCsv(p.EntidadPolizaTomador?.entidades?.direcciones1?.Direccion)};" & '"Dirección del tomador
+ $"{CampoCsv(p.EntidadPolizaTomador?.entidades?.direcciones1?.CodigoPostal)};" & '"Código postal del tomador
+ $"{CampoCsv(p.EntidadPolizaTomador?.entidades?.direcciones1?.municipios?.Nombre)};" & '"Población del tomador
+ $"{CampoCsv(p.EntidadPolizaTomador?.entidades?.Telefono1)};" & '"Teléfono del tomador
+ $"{CampoCsv(p.EntidadPolizaTomador?.entidades?.Email)};" & '"Email del tomador
+ $"{CampoCsv(p.ramos.Descripcion)};" & '"Modalidad
  $"{p.FechaEfecto.ToString("dd/MM/yyyy")};" & '"Fecha efecto cartera
- $"{p.Coberturas};" & '"Descripción del riesgo
- $"{p.BienesAsegurados};" & '"Marca
+ $"{CampoCsv(p.Coberturas)};" & '"Descripción del riesgo
+ $"{CampoCsv(p.BienesAsegurados)};" & '"Marca
  $"{""};" & '"Modelo
  $"{""};" & '"Descripción modelo
  $"{""};" & '"Uso del vehículo
  $"{""};" & '"Valor del vehículo
  $"{""};" & '"Peso del vehículo
  $"{""};" & '"Número de plazas
- $"{p.EntidadPolizaConductor?.entidades?.RazonSocial};" & '"Nombre del conductor
- $"{p.EntidadPolizaConductor?.entidades?.CIF};" & '"NIF del conductor
+ $"{CampoCsv(p.EntidadPolizaConductor?.entidades?.RazonSocial)};" & '"Nombre del conductor
+ $"{CampoCsv(p.EntidadPolizaConductor?.entidades?.CIF)};" & '"NIF del conductor
  $"{p.EntidadPolizaConductor?.entidades?.FechaExpedicionCarnet};" & '"Fecha carnet del conductor
- $"{p.EntidadPolizaPropietario?.entidades?.RazonSocial};" & '"Nombre del propietario
- $"{p.EntidadPolizaConductorOcasional?.entidades?.RazonSocial};" & '"Nombre del conductor ocasional
- $"{p.EntidadPolizaConductor?.entidades?.RazonSocial};" & '"Nombre del conductor habitual
- $"{p.Matricula};" & '"Matrícula
+ $"{CampoCsv(p.EntidadPolizaPropietario?.entidades?.RazonSocial)};" & '"Nombre del propietario
+ $"{CampoCsv(p.EntidadPolizaConductorOcasional?.entidades?.RazonSocial)};" & '"Nombre del conductor ocasional
+ $"{CampoCsv(p.EntidadPolizaConductor?.entidades?.RazonSocial)};" & '"Nombre del conductor habitual
+ $"{CampoCsv(p.Matricula)};" & '"Matrícula
  $"{""};" & '"Póliza reemplazada
  $"{""};" & '"Póliza que reemplaza
- $"{p.IBAN};" & '"IBAN
- $"{p.EntidadPolizaTomador?.entidades?.RazonSocial};" & '"Titular
- $"{p.TipoCobro};" & '"Medio de cobro
+ $"{CampoCsv(p.IBAN)};" & '"IBAN
+ $"{CampoCsv(p.EntidadPolizaTomador?.entidades?.RazonSocial)};" & '"Titular
+ $"{CampoCsv(p.TipoCobro)};" & '"Medio de cobro
  $"{""};" & '"Motivo de anulación
  $"{""};" & '"Colaborador
  $"{""};" & '"Clave mediación
@@ -178,6 +178,14 @@ Partial Public Class ProcesosYListados
         End Try
 
     End Sub
+
+    Private Shared Function CampoCsv(valor As Object) As String
+        Dim texto As String = Convert.ToString(valor)
+        If texto.IndexOfAny({";"c, """"c, ControlChars.Cr, ControlChars.Lf}) >= 0 Then
+            Return """" & texto.Replace("""", """""") & """"
+        End If
+        Return texto
+    End Function
 
     Public Shared Sub EstableceSituacionExcelAXA()
 
