@@ -64,9 +64,9 @@ Public Class SaveCommandHandler
     End Sub
 
     Public Function CanHandleCommand(ByVal command As ReportCommand, ByRef useNextHandler As Boolean) As Boolean Implements ICommandHandler.CanHandleCommand
-        ' Only SaveFileAs and Preview are taken over here; every other command, SaveFile included,
+        ' Only SaveFile and SaveFileAs are taken over here; every other command, Preview included,
         ' goes to the next handler.
-        useNextHandler = Not command = ReportCommand.SaveFileAs AndAlso Not command = ReportCommand.Preview
+        useNextHandler = Not command = ReportCommand.SaveFile AndAlso Not command = ReportCommand.SaveFileAs
 
         Return Not useNextHandler
     End Function
