@@ -103,8 +103,8 @@ Partial Public Class ucEntidades
     End Sub
 
     ''' <summary>
-    ''' Failures are swallowed and the query is retried. After the fourth failed attempt intentos is
-    ''' 4, the loop stops and Nothing is returned, so the grid is left with no rows.
+    ''' Failures are caught and the query is retried. After the fourth failed attempt the last
+    ''' exception is rethrown to the caller.
     ''' </summary>
     Public Function ObtieneEntidades(ByRef DataContext As Object, BackGround As Boolean, TextoBusqueda As String) As List(Of bdGestionSeltefen.entidades)
         Dim intentos As Integer = 0
@@ -136,8 +136,7 @@ Partial Public Class ucEntidades
             Catch ex As Exception
                 intentos += 1
                 If intentos > 3 Then
-                    le = Nothing
-                    Exit Do
+                    Throw
                 End If
                 Continue Do
             End Try
