@@ -36,7 +36,7 @@ Partial Public Class UtilidadesXMLCorredores
             ' The accounts under each code (e.g. 705 takes 7050xxxx) are summed; if none match, the result is 0.
             Return (From x In listaCon Where listadoCodigos.Any(Function(c) x.Cuenta.StartsWith(c))).Sum(Function(x) x.Importe)
         Catch
-            Return 0
+            Throw
         End Try
     End Function
 #End Region
