@@ -46,6 +46,10 @@ Public Class dxwAgregarNuevoCodigoPostal
         InitializeComponent()
     End Sub
 
+    Private Sub dxwAgregarNuevoCodigoPostal_Closed(sender As Object, e As EventArgs) Handles Me.Closed
+        bd.Dispose()
+    End Sub
+
     Private Sub btCancelar_Click(sender As Object, e As RoutedEventArgs)
         DialogResult = False
         Close()
