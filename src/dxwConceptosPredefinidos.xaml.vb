@@ -79,7 +79,7 @@ Public Class dxwConceptosPredefinidos
             If DXSplashScreen.IsActive Then
                 DXSplashScreen.Close()
             End If
-
+            DXMessageBox.Show(ex.Message, "Error")
         End Try
     End Sub
 End Class
