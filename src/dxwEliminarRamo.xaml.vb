@@ -101,6 +101,7 @@ Public Class dxwEliminarRamo
         Catch ex As Exception
 
             Utilidades.GeneraRegistroCorreoExcepcion(ex, "dxwEliminarRamo.btAceptar_Click", False, Nothing)
+            DXMessageBox.Show(ex.Message, "Error")
 
         End Try
 
