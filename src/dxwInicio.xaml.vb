@@ -288,7 +288,7 @@ Public Class dxwInicio
 			End Try
 
 			' CONSULTO SI TIENE PERMISOS DE CONTABILIDAD
-			If Utilidades.ObtienePermisos(Me.bd, "AP.CONTABILIDAD", Utilidades.dsc.idUsuario).Otros Then
+			If Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", Utilidades.dsc.idUsuario).Otros Then
 				Await TareasTemporizador()
 			End If
 
@@ -370,10 +370,10 @@ Public Class dxwInicio
 									   EstableceAlerta()
 								   End Sub, System.Windows.Threading.DispatcherPriority.Background)
 
-			Return New Task(Of Boolean)(Function() True)
+			Return Task.FromResult(True)
 
 		Catch ex As Exception
-			Return New Task(Of Boolean)(Function() False)
+			Return Task.FromResult(False)
 		End Try
 	End Function
 
