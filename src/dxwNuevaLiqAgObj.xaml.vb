@@ -8,8 +8,8 @@ Imports tsl5.Extensiones.StringExtensions
 Public Class dxwNuevaLiqAgObj
 
     ''' <summary>
-    ''' One context serves the whole window. Each SaveChanges commits separately, with no
-    ''' transaction spanning the steps.
+    ''' One context serves the window until an attempt fails, when it is replaced. Each SaveChanges
+    ''' commits separately, with no transaction spanning the steps.
     ''' </summary>
     Private bd As gestionseltefenEntities = gestionseltefenEntities.NuevoContexto(False, False, True, Nothing, True, Nothing)
 
@@ -36,6 +36,10 @@ Public Class dxwNuevaLiqAgObj
                     Dim fecha As Date = Today
                     ''''Buscamos el ejercicio
                     Dim ejercicio As ejercicioscontables = (From x As ejercicioscontables In bd.ejercicioscontables Where x.FechaInicio <= fecha And x.FechaFin >= fecha And x.FechaCierre.HasValue = False).FirstOrDefault
+                    If ejercicio Is Nothing Then
+                        DXMessageBox.Show("No existe un ejercicio contable abierto para la fecha actual", "Atención")
+                        Exit Sub
+                    End If
 
                     ''''Incrementamos el mumero de la numeracion de remesas
                     Dim numeracion As enumeraciones = (From x As enumeraciones In bd.enumeraciones Where x.Codigo = "CONT.NUMGEN").First
@@ -87,9 +91,9 @@ Public Class dxwNuevaLiqAgObj
                     End If
                     ' This is the withholding amount, not a rate, and it is taken on the base
                     ' without VAT. With a base of 100.00 and IRPF 15 it is 15.00, so the total is
-                    ' 100.00 + 21.00 - 15.00 = 106.00. IRPF must have a value, or .Value throws
-                    ' into the Catch.
-                    Dim irpfporc As Double = Math.Round(baseconiva * usarage.IRPF.Value / 100, 2, MidpointRounding.AwayFromZero)
+                    ' 100.00 + 21.00 - 15.00 = 106.00. An agent without IRPF is treated as having
+                    ' no withholding.
+                    Dim irpfporc As Double = Math.Round(baseconiva * usarage.IRPF.GetValueOrDefault() / 100, 2, MidpointRounding.AwayFromZero)
                     Dim total As Double = Math.Round(baseconiva + iva - irpfporc, 2, MidpointRounding.AwayFromZero)
 
                     ''''''Creamos el asiento
@@ -120,7 +124,7 @@ Public Class dxwNuevaLiqAgObj
                     asiento.apuntes.Add(apunteagente)
 
                     ''''''''''''''''''''Obtenemos el apunte de la cuenta de la retencion
-                    If (usarage.IRPF.Value > 0) Then
+                    If (usarage.IRPF.GetValueOrDefault() > 0) Then
                         Dim apunteirpf As apuntes = New apuntes
                         With apunteirpf
                             .asientos = asiento
@@ -139,7 +143,7 @@ Public Class dxwNuevaLiqAgObj
                     With apunteCAgentes
                         .asientos = asiento
                         ' The expense account depends on whether the agent has withholding.
-                        Dim numcuenta As String = If(usarage.IRPF.Value > 0, "62300001", "62300002")
+                        Dim numcuenta As String = If(usarage.IRPF.GetValueOrDefault() > 0, "62300001", "62300002")
                         .idCuenta = cuentas.First(Function(X) X.NumeroCuenta = numcuenta).idCuenta
                         .Debe = Math.Round(baseconiva + iva, 2, MidpointRounding.AwayFromZero)
                         .Haber = 0
@@ -266,6 +270,8 @@ Public Class dxwNuevaLiqAgObj
             ' Closes the splash so the error box is not hidden behind it. Rows already committed
             ' by earlier SaveChanges calls stay in place.
             If DXSplashScreen.IsActive Then DXSplashScreen.Close()
+            ' Uncommitted changes of the failed attempt are discarded with the old context.
+            bd = gestionseltefenEntities.NuevoContexto(False, False, True, Nothing, True, Nothing)
             Utilidades.GeneraRegistroCorreoExcepcion(ex, "dxwNuevaLiqAgObj.btAceptar_Click", False, Nothing)
             DXMessageBox.Show(ex.Message, "Error")
         End Try
