@@ -92,9 +92,9 @@ Partial Public Class ucRecibo
           'IMPRIME DOCUMENTO ORIGINAL
         Case Accciones.ImprimirDocumentoOrigenRecibo
 
-          ' Guardar only runs while the save button is enabled, and the action goes on only when
-          ' that call returns False.
-          If Not (Me.ContenedorAplicacion.btGuardar.IsEnabled AndAlso Not Me.Guardar(Nothing, Nothing, False, True, 0)) Then
+          ' Guardar only runs while the save button is enabled, and the action stops when that
+          ' call returns True.
+          If Me.ContenedorAplicacion.btGuardar.IsEnabled AndAlso Me.Guardar(Nothing, Nothing, False, True, 0) Then
             Exit Select
           End If
           ' If a policy document is already linked to the receipt, the first one is opened and no
