@@ -130,7 +130,7 @@ Public Class ucActAseguradosDesdeExcel
 
                         For Each Archivo In MUltiArchivo
 
-                            Dim wk As New Workbook()
+                            Using wk As New Workbook()
                             wk.LoadDocument(Archivo)
 
                             ' Row 1 is treated as a header; data starts at row 2. Cell references
@@ -233,6 +233,7 @@ Public Class ucActAseguradosDesdeExcel
                                 fila += 1
 
                             Loop While wk.Worksheets(numHoja).Cells(CIF & fila.ToString).Value.ToString <> ""
+                            End Using
 
                         Next
 
