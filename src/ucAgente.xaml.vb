@@ -227,6 +227,8 @@ Public Class ucAgente
                 End Select
             End If
         Catch ex As Exception
+            e.IsValid = False
+            e.ErrorContent = ex.Message
             DXMessageBox.Show(ex.Message, "Error")
         End Try
 
@@ -260,8 +262,7 @@ Public Class ucAgente
                 hserror.Add("Almacenar-SUBORGAvant", "La suborganización es obligatoria si el agente o alguno de sus subagentes tienen código de usuario en avant2")
             End If
 
-            ' The tax ID is checked again on save, because the field validation above only shows a
-            ' message and does not block the value.
+            ' The tax ID is checked again on save, in addition to the field validation above.
             Dim vd As New tsl5.ValidarDocumentoIdentidad(ra.CIF)
             If Not vd.EsCorrecto Then
                 hserror.Add("almacenar-2", "El NIF/NIE/CIF del agente es incorrecto")
@@ -390,6 +391,7 @@ Public Class ucAgente
                 End If
             End If
         Catch ex As Exception
+            DXMessageBox.Show(ex.Message, "Error")
         End Try
     End Sub
 
