@@ -101,8 +101,8 @@ Public Class ucAgentes
         Dim ldrs As New List(Of agentes)
         Dim intentos As Integer
 
-' The whole query is rebuilt on each attempt: one try plus up to three retries, then Nothing is
-' returned and the grid gets no rows.
+' The whole query is rebuilt on each attempt: one try plus up to three retries, then the last
+' error is passed on to the caller.
 reintento:
         Try
             Dim parametros(0) As Object
@@ -122,6 +122,7 @@ reintento:
             intentos += 1
             If intentos > 3 Then
                 ldrs = Nothing
+                Throw
             Else
                 GoTo reintento
             End If
