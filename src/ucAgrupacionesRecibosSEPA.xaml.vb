@@ -120,8 +120,8 @@ Public Class ucAgrupacionesRecibosSEPA
 
         Dim intentos As Integer = 0
 
-        ' The query gets up to four attempts. After the fourth failure the loop stops and the
-        ' empty list is returned, so the caller's error box never sees the failure.
+        ' The query gets up to four attempts. After the fourth failure the error is passed on
+        ' to the caller, whose error box shows it.
         Do While True
 
             Try
@@ -146,8 +146,8 @@ Public Class ucAgrupacionesRecibosSEPA
                     ' Moving the end date one day forward and filtering with a strict "<" keeps
                     ' the whole end day. An end of day D becomes midnight of D+1, so a batch at
                     ' 23:59 on D still matches.
-                    FechaFin = FechaFin.Value.AddDays(1)
-                    r = r.Where(Function(x) x.Fecha < FechaFin.Value)
+                    Dim finExclusivo As DateTime = FechaFin.Value.AddDays(1)
+                    r = r.Where(Function(x) x.Fecha < finExclusivo)
                 End If
 
                 l = r.OrderByDescending(Function(x) x.Fecha).ToList
@@ -157,7 +157,7 @@ Public Class ucAgrupacionesRecibosSEPA
                 intentos += 1
                 If intentos > 3 Then
                     r = Nothing
-                    Exit Do
+                    Throw
                 Else
                     Continue Do
                 End If
