@@ -153,7 +153,7 @@ Public Class ucAmortizacionRecibos
             d.ValorResidual = Math.Round(ra.recibos.TotalRecibo.Value - d.ValorAcumulado, 2, MidpointRounding.AwayFromZero)
             ' Rows run in ascending order, so the last row's month wins. With no rows,
             ' FechaFinAmortizacion is left unchanged.
-            ra.FechaFinAmortizacion = New DateTime(d.Mes \ 100, d.Mes Mod 100, 1)
+            ra.FechaFinAmortizacion = New DateTime(d.Mes \ 100, d.Mes Mod 100, 1).AddMonths(1)
         Next
         gcDetalles.RefreshData()
     End Sub
