@@ -128,7 +128,8 @@ Public Class ucAmortizacionesRecibos
                     q = q.Where(Function(x) x.FechaAlta >= FechaInicio)
                 End If
                 If FechaFin IsNot Nothing Then
-                    q = q.Where(Function(x) x.FechaAlta <= FechaFin)
+                    Dim FechaLimite As Date = FechaFin.Value.Date.AddDays(1)
+                    q = q.Where(Function(x) x.FechaAlta < FechaLimite)
                 End If
 
                 ' The searched fields come from _CamposBusquedaNumericos and
