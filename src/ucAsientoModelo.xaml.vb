@@ -183,6 +183,7 @@ Public Class ucAsientoModelo : Inherits tsUserControl
             If dxw.ShowDialog Then
                 Dim elconcepto As conceptosapuntes = bd.conceptosapuntes.First(Function(x) x.idConcepto = dxw.idConcepto)
                 dt.Concepto = elconcepto.Concepto
+                dt.idConcepto = elconcepto.idConcepto
 
                 ' The open editor gets the same value so that PostEditor does not write the
                 ' editor's old text back over dt.Concepto.
