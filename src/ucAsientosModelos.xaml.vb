@@ -50,7 +50,7 @@ Public Class ucAsientosModelos
 
 		' Entries load only for a background start or a refresh. Every path reports Normal.
 		If Background Or Refrescar Then
-            ObtieneAsientosAsync(bd, False)
+            ObtieneAsientosAsync(bd, Background)
         End If
         Return Comun.EstadosAplicacion.Normal
     End Function
