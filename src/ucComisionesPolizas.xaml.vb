@@ -96,8 +96,8 @@ Public Class ucComisionesPolizas
         Dim rsl As List(Of bdGestionSeltefen.historicocomisiones) = Nothing
         Dim i As Integer = 0
 
-        ' Retries the whole query on any exception; after the fourth failed attempt it returns
-        ' Nothing instead of throwing, so the grid ends up empty.
+        ' Retries the whole query on any exception; after the fourth failed attempt it throws
+        ' the last exception to the caller.
         While True
             Try
 
@@ -135,8 +135,7 @@ Public Class ucComisionesPolizas
             Catch ex As Exception
                 i += 1
                 If i > 3 Then
-                    rsl = Nothing
-                    Exit While
+                    Throw
                 End If
             End Try
         End While
@@ -192,8 +191,8 @@ Public Class ucComisionesPolizas
                 dt = ObtieneHistoricoComisiones(bd, Background, ffInicio, ffFin, txt)
 
             End If
-            ' When the query gave up after its retries, dt is Nothing here and both bindings
-            ' clear.
+            ' When the query gave up after its retries, its exception reaches the Catch below
+            ' and both bindings keep their previous values.
             gc.ItemsSource = dt
             Me.DataContext = dt
 
