@@ -91,10 +91,10 @@ nuevo:
 
         Catch ex As Exception
             intentos += 1
-            ' intentos counts failures, so the first attempt plus three retries run before df
-            ' becomes Nothing, and that Nothing then reaches the grid.
+            ' intentos counts failures, so the first attempt plus three retries run before the
+            ' exception is rethrown to the caller.
             If intentos > 3 Then
-                df = Nothing
+                Throw
             Else
                 GoTo nuevo
             End If
