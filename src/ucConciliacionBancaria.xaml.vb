@@ -123,8 +123,8 @@ Public Class ucConciliacionBancaria
                 ' Loads the entries posted to the box's ledger account. Entries already tied to
                 ' this reconciliation are included whatever their date, so the ticks saved earlier
                 ' reappear.
-                Dim apuntes = bd.apuntes.Include(Function(x) x.conciliacionesbancarias).Include(Function(x) x.asientos).Where(Function(x) x.cuentas.NumeroCuenta = cuenta And ((x.idConciliacion Is Nothing Or x.asientos.Fecha <= ra.FechaFin Or (x.asientos.Fecha >= ra.FechaInicio And x.asientos.Fecha <= ra.FechaFin)) Or x.idConciliacion = ra.idconciliacion)).ToList
-                Dim movimientos = bd.movimientosbancarios.Include(Function(x) x.conciliacionesbancarias).Where(Function(x) x.extractosbancarios.idCaja = ra.idCaja And ((x.idConciliacion Is Nothing Or x.FechaOperacion <= ra.FechaFin Or (x.FechaOperacion >= ra.FechaInicio And x.FechaOperacion <= ra.FechaFin) Or (x.idConciliacion Is Nothing Or x.FechaValor <= ra.FechaFin) Or (x.FechaValor >= ra.FechaInicio And x.FechaValor <= ra.FechaFin)) Or x.idConciliacion = ra.idconciliacion)).ToList
+                Dim apuntes = bd.apuntes.Include(Function(x) x.conciliacionesbancarias).Include(Function(x) x.asientos).Where(Function(x) x.cuentas.NumeroCuenta = cuenta And (((x.idConciliacion Is Nothing And x.asientos.Fecha <= ra.FechaFin) Or (x.asientos.Fecha >= ra.FechaInicio And x.asientos.Fecha <= ra.FechaFin)) Or x.idConciliacion = ra.idconciliacion)).ToList
+                Dim movimientos = bd.movimientosbancarios.Include(Function(x) x.conciliacionesbancarias).Where(Function(x) x.extractosbancarios.idCaja = ra.idCaja And (((x.idConciliacion Is Nothing And x.FechaOperacion <= ra.FechaFin) Or (x.FechaOperacion >= ra.FechaInicio And x.FechaOperacion <= ra.FechaFin) Or (x.idConciliacion Is Nothing And x.FechaValor <= ra.FechaFin) Or (x.FechaValor >= ra.FechaInicio And x.FechaValor <= ra.FechaFin)) Or x.idConciliacion = ra.idconciliacion)).ToList
                 ' Every loaded row is pointed at the reconciliation on screen before the grids are
                 ' bound.
                 For Each ap In apuntes
