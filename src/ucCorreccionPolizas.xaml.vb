@@ -164,12 +164,16 @@ Public Class ucCorreccionPolizas
                                  ByVal EliminacionManual As Integer) Handles Me.AntesGuardar
 
         Dim lista As List(Of bdGestionSeltefen.vf_polizasextendidas) = gc.ItemsSource
+        If lista Is Nothing Then
+            Cancelar = True
+            Exit Sub
+        End If
 
         ' Only rows flagged by tvPolizas_CellValueChanged are written; rows that were never edited
         ' keep their stored values.
         Dim listaFiltrada As List(Of bdGestionSeltefen.vf_polizasextendidas) = lista.Where(Function(x) x.LibreDoble_TMP_1 = 1).ToList
 
-        Dim bdC As bdGestionSeltefen.gestionseltefenEntities = bdGestionSeltefen.gestionseltefenEntities.NuevoContexto
+        Using bdC As bdGestionSeltefen.gestionseltefenEntities = bdGestionSeltefen.gestionseltefenEntities.NuevoContexto
 
         For Each poliza As bdGestionSeltefen.vf_polizasextendidas In listaFiltrada
             ' First throws if the policy no longer exists in polizassg.
@@ -185,6 +189,7 @@ Public Class ucCorreccionPolizas
             poliza.LibreDoble_TMP_1 = 0
 
         Next
+        End Using
 
         ' The rows were loaded AsNoTracking, so bd holds none of these edits. They are written
         ' only through bdC above, and Cancelar is returned as True.
