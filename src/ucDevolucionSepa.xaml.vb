@@ -209,7 +209,6 @@ Public Class ucDevolucionSepa
 
                                                 Devolucion.Recibo = Recibo
                                                 Devolucion.CodigoRecibo = Recibo.CodigoRecibo
-                                                Devolucion.Importe = Recibo.TotalRecibo.Value
                                                 ' Each later check runs only while no error is set,
                                                 ' so a row shows just the first problem found.
                                                 If Recibo.FechaPago IsNot Nothing Then
@@ -241,6 +240,9 @@ Public Class ucDevolucionSepa
                                                     Devolucion.MensajeError = "El recibo ya fue marcado como devuelto"
                                                     Devolucion.ContieneErrores = True
                                                 End If
+                                                If Not Devolucion.ContieneErrores Then
+                                                    Devolucion.Importe = Recibo.TotalRecibo.Value
+                                                End If
 
 
                                             End If
@@ -262,6 +264,7 @@ Public Class ucDevolucionSepa
                                     Next
                                 Else
 
+                                    If fichero IsNot Nothing Then fichero.Close()
                                     fichero = New System.IO.StreamReader(sFichero, System.Text.Encoding.GetEncoding("ISO-8859-1"))
                                     Dim sLinea As String
                                     sLinea = fichero.ReadLine
@@ -314,8 +317,8 @@ Public Class ucDevolucionSepa
                                                     Devolucion.MotivoDevolucion = MotivoDevolucion + "** DESCONOCIDA **"
                                                 End If
                                                 ' Eleven digits in cents, for example "00000012345"
-                                                ' gives 123.45. Unlike the XML branch, this amount
-                                                ' is kept and compared against the receipt total.
+                                                ' gives 123.45. As in the XML branch, this amount
+                                                ' is compared against the receipt total.
                                                 Devolucion.Importe = sLinea.Substring(88, 11) / 100
                                                 ' The 140 characters at offset 441 are stored as
                                                 ' they are, without trimming.
@@ -329,7 +332,12 @@ Public Class ucDevolucionSepa
                                                 Else
 
                                                     Devolucion.Recibo = Recibo
-                                                    If bd.liquidacionescompaniasrecibos.Any(Function(x) x.idRecibo = Recibo.idRecibo) Then
+                                                    If Recibo.FechaPago IsNot Nothing Then
+                                                        Devolucion.MensajeError = "El recibo fue puesto como pagado"
+                                                        Devolucion.ContieneErrores = True
+                                                    End If
+                                                    If Not Devolucion.ContieneErrores AndAlso
+                                                        bd.liquidacionescompaniasrecibos.Any(Function(x) x.idRecibo = Recibo.idRecibo) Then
                                                         Devolucion.MensajeError = "El recibo fue liquidado, devuelto o descobrado a la compañía"
                                                         Devolucion.ContieneErrores = True
                                                     End If
