@@ -42,7 +42,7 @@ Public Class ucDocumentosPolizasBaja
 
     Public Overrides Sub Cargado()
         GridSeleccion = Me.gcDocumentos
-        AgregaTodosCampos(Me.gcDocumentos, GetType(vf_polizasextendidas), False, True)
+        AgregaTodosCampos(Me.gcDocumentos, GetType(vf_documentospolizassgextendidas), False, True)
         Me.HabilitarRefresco = True
         ' The file name cannot be typed. The file is opened only through the search button.
         gcFichero.ReadOnly = True
@@ -111,6 +111,7 @@ Public Class ucDocumentosPolizasBaja
         ' Foreground calls rethrow on the first failure.
         Do
             Try
+                p = bd.vf_documentospolizassgextendidas.AsQueryable
                 If TextoBusqueda <> "" Then
                     Dim Params(0) As Object
 
@@ -141,10 +142,11 @@ Public Class ucDocumentosPolizasBaja
 
                 If SuplementosPendientesRevision Then
                     p = p.Where(Function(x) x.FechaAceptacionPresupuesto.HasValue _
-                                And x.NumeroSuplemento > 0 And x.FechaDocumentosSuplementoRevisado Is Nothing).ToList
+                                And x.NumeroSuplemento > 0 And x.FechaDocumentosSuplementoRevisado Is Nothing)
 
                 End If
 
+                Resultado = p.OrderBy(Function(X) X.Fecha).ToList
                 Exit Do
             Catch ex As Exception
                 Cont += 1
@@ -159,7 +161,6 @@ Public Class ucDocumentosPolizasBaja
             End Try
         Loop
 
-        Resultado = p.OrderBy(Function(X) X.Fecha).ToList
         Return Resultado
     End Function
 
@@ -226,11 +227,12 @@ Public Class ucDocumentosPolizasBaja
     End Sub
 
     Private Sub ucDocumentosPolizasSG_AntesGuardar(sender As Object, e As ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, EliminacionManual As Integer) Handles Me.AntesGuardar
+        Dim bd2 As gestionseltefenEntities = Nothing
         Try
             ' Only modified rows of the view entity set are handled. The set name is compared in
             ' lower case.
             Dim ff As IEnumerable(Of ObjectStateEntry) = bd.ObjectStateManager.GetObjectStateEntries(EntityState.Modified).Where(Function(x) x.EntitySet.Name.ToLower = "vf_documentospolizassgextendidas")
-            Dim bd2 As gestionseltefenEntities = gestionseltefenEntities.NuevoContexto(True, False, True, Nothing, True, Nothing)
+            bd2 = gestionseltefenEntities.NuevoContexto(True, False, True, Nothing, True, Nothing)
             bd2.Aplicacion = Me
 
             For Each f As ObjectStateEntry In ff
@@ -296,6 +298,8 @@ Public Class ucDocumentosPolizasBaja
         Catch ex As Exception
             ErrorNoControladoAp(Me, ex)
             DXMessageBox.Show(ex.Message, "Error Guardando Cambios")
+        Finally
+            If bd2 IsNot Nothing Then bd2.Dispose()
         End Try
 
 
@@ -346,7 +350,7 @@ Public Class ucDocumentosPolizasBaja
             End If
 
         Catch ex As Exception
-
+            DXMessageBox.Show(ex.Message, "Error")
         End Try
 
     End Sub
