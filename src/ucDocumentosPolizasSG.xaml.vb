@@ -103,6 +103,7 @@ Public Class ucDocumentosPolizasSG
         Dim q As IQueryable(Of vf_documentospolizassgextendidas) = bd.vf_documentospolizassgextendidas.AsQueryable
         Do While True
             Try
+                q = bd.vf_documentospolizassgextendidas.AsQueryable
 
                 If TextoBusqueda <> "" Then
                     Dim exBusqueda As String = tsWPF.Utilidades.Varias.GeneraExpresionBusqueda(TextoBusqueda, _CamposBusquedaNumericos, _CamposBusquedaAlfabeticos, Nothing, Nothing, "and")
@@ -131,7 +132,7 @@ Public Class ucDocumentosPolizasSG
                     q = q.Where(Function(x) x.FechaAceptacionPresupuesto.HasValue And x.NumeroSuplemento > 0 And x.FechaDocumentosSuplementoRevisado Is Nothing)
                 End If
 
-                Exit Do
+                Return q.OrderBy(Function(X) X.Fecha).ToList
 
             Catch ex As Exception
                 Intentos += 1
@@ -173,7 +174,7 @@ Public Class ucDocumentosPolizasSG
 
         GridSeleccion = gcDocumentos
 
-        Dim TipoVista As Type = GetType(vf_polizasextendidas)
+        Dim TipoVista As Type = GetType(vf_documentospolizassgextendidas)
         gcDocumentos.AgregaTodosCampos(TipoVista, False, True)
 
         HabilitarRefresco = True
@@ -250,9 +251,6 @@ Public Class ucDocumentosPolizasSG
 
                 'Desconectamos la copia del origen
                 Dim e_cl As vf_documentospolizassgextendidas = CType(EntidadModificada.Entity, vf_documentospolizassgextendidas)
-                ' Marking the view row Unchanged keeps the main context from trying to persist it
-                ' after its values are copied below.
-                bd.ObjectStateManager.ChangeObjectState(e_cl, EntityState.Unchanged)
                 ' First throws if the document row no longer exists, and the catch below reports
                 ' it.
                 Dim dpSG As documentospolizassg = bdDocumentos.documentospolizassg.First(Function(x) x.idDocumento = e_cl.idDocumento)
@@ -284,6 +282,9 @@ Public Class ucDocumentosPolizasSG
                 ' Each document is committed on its own. A failure on one row stops the loop, but
                 ' rows saved before it stay saved.
                 bdDocumentos.SaveChanges()
+                ' Marking the view row Unchanged keeps the main context from trying to persist it
+                ' after its values are copied and saved above.
+                bd.ObjectStateManager.ChangeObjectState(e_cl, EntityState.Unchanged)
 
             Next
 
@@ -343,6 +344,7 @@ Public Class ucDocumentosPolizasSG
 
             End If
         Catch ex As Exception
+            DXMessageBox.Show(ex.Message, "Error")
 
         End Try
 
