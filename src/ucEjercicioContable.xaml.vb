@@ -311,7 +311,7 @@ Public Class ucEjercicioContable
             Dim afcta As bdGestionSeltefen.asientos = bd.asientos.FirstOrDefault(Function(x) x.idEjercicio = efct.idEjercicio And x.Tipo = 1)
             Dim afctc As bdGestionSeltefen.asientos = bd.asientos.FirstOrDefault(Function(x) x.idEjercicio = efct.idEjercicio And x.Tipo = 2)
 
-            Dim la As List(Of bdGestionSeltefen.asientos) = bd.asientos.Where(Function(x) x.idEjercicio = efct.idEjercicio And x.Tipo = 0).ToList
+            Dim la As List(Of bdGestionSeltefen.asientos) = bd.asientos.Where(Function(x) x.idEjercicio = efct.idEjercicio And x.Tipo = 0).OrderBy(Function(x) x.Fecha).ThenBy(Function(x) x.idAsiento).ToList
             Dim nA As Integer = 0
             ' Numbering order is: opening entry, then ordinary entries, then closing entry.
             ' Example: one opening, three ordinary and one closing entry become 1, 2–4 and 5.
@@ -330,6 +330,8 @@ Public Class ucEjercicioContable
 
             bd.GuardarCambios()
         Catch ex As Exception
+            FuncionesDinamicas.ErrorNoControladoAp(Me, ex)
+            DevExpress.Xpf.Core.DXMessageBox.Show(ex.Message, "Error")
         End Try
     End Sub
     ''' <summary>
@@ -346,7 +348,7 @@ Public Class ucEjercicioContable
             bd = bdGestionSeltefen.gestionseltefenEntities.NuevoContexto
             Dim efct As bdGestionSeltefen.ejercicioscontables = bd.ejercicioscontables.FirstOrDefault(Function(x) x.idEjercicio = ra.idEjercicio)
             ' A later fiscal year must exist to receive the opening entry.
-            Dim efctN As bdGestionSeltefen.ejercicioscontables = bd.ejercicioscontables.FirstOrDefault(Function(x) x.FechaInicio > efct.FechaInicio)
+            Dim efctN As bdGestionSeltefen.ejercicioscontables = bd.ejercicioscontables.OrderBy(Function(x) x.FechaInicio).FirstOrDefault(Function(x) x.FechaInicio > efct.FechaInicio)
             If efctN Is Nothing Then
                 DevExpress.Xpf.Core.DXMessageBox.Show("Antes debe crear el nuevo ejercicio", "Información")
                 Exit Sub
@@ -447,7 +449,7 @@ Public Class ucEjercicioContable
                 ' balances read next.
                 bd = bdGestionSeltefen.gestionseltefenEntities.NuevoContexto
                 efct = bd.ejercicioscontables.FirstOrDefault(Function(x) x.idEjercicio = ra.idEjercicio)
-                efctN = bd.ejercicioscontables.FirstOrDefault(Function(x) x.FechaInicio > efct.FechaInicio)
+                efctN = bd.ejercicioscontables.OrderBy(Function(x) x.FechaInicio).FirstOrDefault(Function(x) x.FechaInicio > efct.FechaInicio)
 
                 ' Level 8 returns final accounts only.
                 Dim lcvs As List(Of bdGestionSeltefen.vf_cuentas) = bdGestionSeltefen.vf_cuentas.Obtiene_vf_cuentas(bd, efct.idEjercicio, 8)
@@ -553,7 +555,7 @@ Public Class ucEjercicioContable
 
                 Dim [byte]() As Byte = infCnt.ficheros.Fichero
                 Dim ms As New System.IO.MemoryStream([byte])
-                Dim wb As New DevExpress.Spreadsheet.Workbook
+                Using wb As New DevExpress.Spreadsheet.Workbook
                 ' The template's format is chosen from its stored file name. The output is always
                 ' written as xlsx.
                 If infCnt.ficheros.NombreFichero.ToLower.EndsWith(".xls") Then
@@ -596,6 +598,7 @@ Public Class ucEjercicioContable
                     End Try
                 Next
                 wb.SaveDocument(FN.FileName, DevExpress.Spreadsheet.DocumentFormat.Xlsx)
+                End Using
 
                 If DevExpress.Xpf.Core.DXSplashScreen.IsActive Then DevExpress.Xpf.Core.DXSplashScreen.Close()
 
