@@ -73,10 +73,10 @@ Public Class ucEjerciciosContables
         Dim ejercicio As ejercicioscontables = Me.DataContext
         ' Only new years are checked. Changed dates on an existing year are not.
         If Estado = Comun.EstadosAplicacion.Nuevo Then
-            ' Another year of the same company clashes when its start or its end falls within the
-            ' new range, ends included. For example, an existing year starting halfway through the
+            ' Another year of the same company clashes when its range overlaps the new range,
+            ' ends included. For example, an existing year starting halfway through the
             ' new one is refused.
-            If bd.ejercicioscontables.Any(Function(x) x.idEmpresa = ejercicio.idEmpresa AndAlso ((x.FechaInicio >= ejercicio.FechaInicio AndAlso x.FechaInicio <= ejercicio.FechaFin) OrElse (x.FechaFin >= ejercicio.FechaInicio AndAlso x.FechaFin <= ejercicio.FechaFin))) Then
+            If bd.ejercicioscontables.Any(Function(x) x.idEmpresa = ejercicio.idEmpresa AndAlso x.FechaInicio <= ejercicio.FechaFin AndAlso x.FechaFin >= ejercicio.FechaInicio) Then
                 ' The save is cancelled without adding an entry to MensajesError.
                 Cancelar = True
             End If
