@@ -44,7 +44,7 @@ Public Class ucEntidad
         Dim direccion As direcciones = e.Row
         Select Case e.Column.FieldName.ToLower
             Case "codigopostal"
-                Dim cp As String = e.Value.ToString
+                Dim cp As String = If(e.Value Is Nothing, "", e.Value.ToString)
                 Dim lstMunicipios As IQueryable(Of municipios) = From c In bd.codigospostales Where c.CodigoPostal = cp Select c.municipios
                 If lstMunicipios.Count = 0 Then
                     ' Fallback to the province-level code, e.g. "46999" not found becomes "46000".
@@ -62,7 +62,7 @@ Public Class ucEntidad
                 Dim CodMunicipio As String = TryCast(e.Value, String)
                 If CodMunicipio <> "" Then
                     Dim municipio As municipios = (From x In bd.municipios Where x.CodigoMunicipio = CodMunicipio).First
-                    If direccion.CodigoPostal <> "" AndAlso (From x In bd.codigospostales Where x.CodigoPostal = direccion.CodigoPostal And direccion.CodigoMunicipio <> CodMunicipio).Any Then
+                    If direccion.CodigoPostal <> "" AndAlso Not (From x In bd.codigospostales Where x.CodigoPostal = direccion.CodigoPostal And x.CodigoMunicipio = CodMunicipio).Any AndAlso (From x In bd.codigospostales Where x.CodigoMunicipio = CodMunicipio).Any Then
                         direccion.CodigoPostal = (From x In bd.codigospostales Where x.CodigoMunicipio = CodMunicipio).First.CodigoPostal
                     ElseIf direccion.CodigoMunicipio = "" AndAlso (From x In bd.codigospostales Where x.CodigoPostal = direccion.CodigoPostal).First.CodigoMunicipio <> CodMunicipio Then
                         direccion.CodigoPostal = (From x In bd.codigospostales Where x.CodigoMunicipio = CodMunicipio).First.CodigoPostal
@@ -356,8 +356,10 @@ Public Class ucEntidad
                                     End If
                                     If Estado = EstadosAplicacion.Nuevo Then
                                         'comprobamos si este cliente ya existe
-                                        Dim misgestionseltefenEntities As gestionseltefenEntities = gestionseltefenEntities.NuevoContexto(True, False, True, Nothing, True, Nothing)
-                                        Dim micliente As entidades = (From x In misgestionseltefenEntities.entidades Where x.CIF = LetraNif).FirstOrDefault
+                                        Dim micliente As entidades
+                                        Using misgestionseltefenEntities As gestionseltefenEntities = gestionseltefenEntities.NuevoContexto(True, False, True, Nothing, True, Nothing)
+                                            micliente = (From x In misgestionseltefenEntities.entidades Where x.CIF = LetraNif).FirstOrDefault
+                                        End Using
 
                                         If micliente IsNot Nothing Then
                                             If DXMessageBox.Show("Atención ya existe un asegurado con ese DNI ¿Desea recuperar los datos de ese Asegurado", "Atencion", MessageBoxButton.YesNo) = MessageBoxResult.Yes Then
