@@ -68,14 +68,16 @@ Partial Public Class ucEstadisticasDGS
                 lrpf = lrpf.Where(Function(X) Provincias.Contains(X.idProvincia)).ToList
                 lrpj = lrpj.Where(Function(X) Provincias.Contains(X.idProvincia)).ToList
                 ' Agricultural policies are matched on the province of their agent's address. When
-                ' a province list is given, every such policy needs an agent with an address and a
-                ' province.
-                lppf = lppf.Where(Function(X) Provincias.Contains(X.agentes.direcciones.provincias2.CodigoProvincia)).ToList
-                lppj = lppj.Where(Function(X) Provincias.Contains(X.agentes.direcciones.provincias2.CodigoProvincia)).ToList
+                ' a province list is given, a policy whose agent has no address matches no province,
+                ' and an agent with an address must have a province.
+                lppf = lppf.Where(Function(X) X.agentes.idDireccion.HasValue AndAlso Provincias.Contains(X.agentes.direcciones.provincias2.CodigoProvincia)).ToList
+                lppj = lppj.Where(Function(X) X.agentes.idDireccion.HasValue AndAlso Provincias.Contains(X.agentes.direcciones.provincias2.CodigoProvincia)).ToList
 
                 ' Only the first province in the list decides the autonomous community shown.
                 Dim sProvincia As String = Provincias.FirstOrDefault
-                RetorData.ComunidadAutonoma = bd.provincias.First(Function(x) x.CodigoProvincia = sProvincia).ComunidadAutonoma
+                If Provincias.Count > 0 Then
+                    RetorData.ComunidadAutonoma = bd.provincias.First(Function(x) x.CodigoProvincia = sProvincia).ComunidadAutonoma
+                End If
             Else
                 RetorData.ComunidadAutonoma = "TODAS"
             End If
