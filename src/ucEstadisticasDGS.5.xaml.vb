@@ -108,6 +108,8 @@ Partial Public Class ucEstadisticasDGS
 
                 ' The denominator is the new-business totals, not the overall ones.
                 .PorcentajePrimasNuevaProduccion = Math.Round(.PrimasDevengadasNuevaProduccion * 100 / (PrimaTotalNuevaProduccionPF + PrimaTotalNuevaProduccionPJ), 2, MidpointRounding.AwayFromZero)
+                .PorcentajePrimasNuevaProduccionPF = Math.Round(.PrimasDevengadasNuevaProduccionPF * 100 / PrimaTotalNuevaProduccionPF, 2, MidpointRounding.AwayFromZero)
+                .PorcentajePrimasNuevaProduccionPJ = Math.Round(.PrimasDevengadasNuevaProduccionPJ * 100 / PrimaTotalNuevaProduccionPJ, 2, MidpointRounding.AwayFromZero)
 
 
                 .ComisionesDevengadasNuevaProduccion = .ComisionesDevengadasTotal
