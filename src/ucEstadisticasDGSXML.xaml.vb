@@ -140,8 +140,8 @@ Public Class ucEstadisticasDGSXML
 
     ''' <summary>
     ''' Goes only one level deep: each top-level property, or each element of a top-level array.
-    ''' Every top-level property must hold a value when this runs, because a Nothing array or object
-    ''' makes the loop or GetType throw.
+    ''' A top-level array left as Nothing is skipped. Every other top-level property must hold a value
+    ''' when this runs, because a Nothing object makes GetType throw.
     ''' </summary>
     Private Sub RecorrerAtributosEsquema(objEsquema As Object)
         Dim type As Type = objEsquema.GetType()
@@ -150,6 +150,7 @@ Public Class ucEstadisticasDGSXML
         For Each prop As Reflection.PropertyInfo In type.GetProperties()
             ' Verificar si el tipo de la propiedad es un array
             If prop.PropertyType.IsArray Then
+                If prop.GetValue(objEsquema) Is Nothing Then Continue For
                 ' Recorrer los elementos del array
                 For Each elem As Object In CType(prop.GetValue(objEsquema), Array)
                     ' Recorrer las propiedades del elemento del array

@@ -171,9 +171,10 @@ Public Class DeclaracionDGSTests
             d.D_MOD32_CUENTA_PERDIDASYGANANCIAS = CuentaPerdidasGanancias.rellenarDatos(bd, t, Clave, u)
             d.D_MOD33_ACTIVO = Activo.rellenarDatos(bd, t, Clave)
             d.D_MOD33_PASIVO = Pasivo.rellenarDatos(bd, t, Clave)
-            ' RecorrerAtributosEsquema: one level deep; an empty section (Nothing) makes the screen's loop throw.
+            ' RecorrerAtributosEsquema: one level deep; an empty section (a Nothing array) is skipped, any other Nothing makes the screen's loop throw.
             For Each p In GetType(DEC_ANUAL_DE_CORREDORES).GetProperties()
                 Dim v = p.GetValue(d)
+                If v Is Nothing AndAlso p.PropertyType.IsArray Then Continue For
                 If v Is Nothing Then Throw New NullReferenceException("Sección vacía: " & p.Name)
                 For Each o In If(p.PropertyType.IsArray, CType(v, IEnumerable).Cast(Of Object), {v})
                     For Each s In o.GetType.GetProperties.Where(Function(x) x.Name.EndsWith("Specified"))
