@@ -110,7 +110,7 @@ Partial Public Class ucExcelConAgente
 
             bd = gestionseltefenEntities.NuevoContextoCN
 
-            Dim workbook As New DevExpress.Spreadsheet.Workbook
+            Using workbook As New DevExpress.Spreadsheet.Workbook
 
             workbook.LoadDocument(ruta, DevExpress.Spreadsheet.DocumentFormat.Xlsx)
 
@@ -180,6 +180,14 @@ Partial Public Class ucExcelConAgente
             ' WriteAllBytes overwrites any earlier copy with the same name.
             IO.File.WriteAllBytes(bccGC, workbook.SaveDocument(DevExpress.Spreadsheet.DocumentFormat.Xlsx))
             System.Diagnostics.Process.Start(bccGC)
+
+            If numerrores > 0 Then
+                If DevExpress.Xpf.Core.DXSplashScreen.IsActive Then
+                    DevExpress.Xpf.Core.DXSplashScreen.Close()
+                End If
+                DevExpress.Xpf.Core.DXMessageBox.Show("No se pudo obtener el agente de " & numerrores.ToString & " líneas, que se han dejado en blanco.", "Atención")
+            End If
+            End Using
 
         Catch ex As Exception
             If DevExpress.Xpf.Core.DXSplashScreen.IsActive Then
