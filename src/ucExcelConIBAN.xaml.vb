@@ -110,10 +110,10 @@ Partial Public Class ucExcelConIBAN
 
     Private Sub RellenaExcelPremiadosZurichBD(ruta As String, columnaIban As String, columnaPoliza As String, numeroCaracteres As Integer, numeroHoja As Integer)
         Try
-            bd = bdGestionSeltefen.gestionseltefenEntities.NuevoContextoCN(False)
+            Using bdCN = bdGestionSeltefen.gestionseltefenEntities.NuevoContextoCN(False)
 
 
-            Dim workbook1 As New Workbook()
+            Using workbook1 As New Workbook()
             workbook1.LoadDocument(ruta, DocumentFormat.Xlsx)
 
             ' Row 1 holds the header. Row 2 is always read because the exit check comes after the
@@ -134,7 +134,7 @@ Partial Public Class ucExcelConIBAN
                 Try
                     ' With several supplements for one policy, the lowest NumeroSuplemento wins.
                     ' No match leaves the IBAN cell as it was.
-                    Dim DBPoliza As bdGestionSeltefen.polizassg = bd.polizassg.Where(Function(x) x.NumeroPoliza = Poliza).OrderBy(Function(x) x.NumeroSuplemento).FirstOrDefault
+                    Dim DBPoliza As bdGestionSeltefen.polizassg = bdCN.polizassg.Where(Function(x) x.NumeroPoliza = Poliza).OrderBy(Function(x) x.NumeroSuplemento).FirstOrDefault
                     If DBPoliza IsNot Nothing Then
 
                         MensajesMostrar = MensajesMostrar + "{""Texto"":"" " + (Fila - 1).ToString + ". Leyendo poliza " + Poliza + """,""Fecha"":""" + Date.Now + """},"
@@ -158,6 +158,8 @@ Partial Public Class ucExcelConIBAN
             File.WriteAllBytes(NuevaRuta, workbook1.SaveDocument(DocumentFormat.Xlsx))
 
             Process.Start(NuevaRuta)
+            End Using
+            End Using
 
         Catch ex As Exception
             ' Errors are handled here, so the caller's Catch never sees them. The splash must be
