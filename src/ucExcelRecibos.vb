@@ -143,8 +143,8 @@ Public Class ucExcelRecibos
 						DXSplashScreen.Show(Of tsWPF.SplashScreenJalberen)(WindowStartupLocation.CenterScreen, Nothing, SplashScreenClosingMode.Default)
 					End If
 					DXSplashScreen.SetState("Generando Fichero Excel ...")
-					bd = bdGestionSeltefen.gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
-					Dim wkb As New Workbook
+					Using bdCN = bdGestionSeltefen.gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
+					Using wkb As New Workbook
 
 					wkb.LoadDocument(FD.FileName)
 
@@ -160,7 +160,7 @@ Public Class ucExcelRecibos
 					Dim lr As List(Of bdGestionSeltefen.vf_recibosextendidos_ti)
 
 					' The whole view is loaded once, and every row searches this in-memory list.
-					lr = bd.vf_recibosextendidos_ti.ToList()
+					lr = bdCN.vf_recibosextendidos_ti.ToList()
 
 					Dim bHayErrores As Boolean = False
 					Do
@@ -280,6 +280,8 @@ Public Class ucExcelRecibos
 						DXMessageBox.Show("Atención, las filas con recibos no encontrados en la bd se han resaltado en rojo", "Atención")
 					End If
 					Process.Start(sfd.FileName)
+					End Using
+					End Using
 				End If
 
 			End If
