@@ -74,7 +74,7 @@ Public Class ucExtractosBancarios
         Dim Reintentos As Integer = 0
         Dim ex As IQueryable(Of extractosbancarios)
         ' Only building the query is retried, up to four attempts; ToList runs after the loop.
-        ' After the fourth failure the method returns Nothing and the grid is left empty.
+        ' After the fourth failure the error is passed on to the caller.
         While True
             Try
                 ex = bd.extractosbancarios.Include("cajas").AsQueryable
@@ -92,7 +92,7 @@ Public Class ucExtractosBancarios
                 Reintentos += 1
                 If Reintentos > 3 Then
                     ex = Nothing
-                    Exit While
+                    Throw
                 End If
             End Try
         End While
@@ -119,6 +119,7 @@ Public Class ucExtractosBancarios
                 Case 1 ' Leer Fichero de Extracto
                     Dim bdLoc As gestionseltefenEntities = gestionseltefenEntities.NuevoContexto(False, False, True, Nothing, True, Nothing)
                     Dim Linea As Integer
+                    Dim reader As System.IO.TextReader = Nothing
                     Try
                         Dim Dlg As New Microsoft.Win32.OpenFileDialog
                         Dlg.CheckPathExists = True
@@ -128,7 +129,7 @@ Public Class ucExtractosBancarios
                             DXSplashScreen.SetState("Leyendo Extractos ...")
                             Dim extracto As extractosbancarios = Nothing
                             Dim linc As movimientosbancarios = Nothing
-                            Dim reader As System.IO.TextReader = New IO.StreamReader(Dlg.FileName)
+                            reader = New IO.StreamReader(Dlg.FileName)
                             Dim txt As String = reader.ReadLine()
                             Linea = 1
                             Do While Not txt Is Nothing
@@ -177,7 +178,7 @@ Public Class ucExtractosBancarios
                                                 .FechaLectura = Now()
                                                 ' Amounts are in cents: "00000000012345" becomes
                                                 ' 123.45.
-                                                .SaldoAnterior = Math.Round(Double.Parse(Saldo) / 100, 2)
+                                                .SaldoAnterior = Math.Round(Double.Parse(Saldo) / 100, 2) * If(Signo = "1", -1, 1)
                                                 .idUsuario = bdGestionSeltefen.Utilidades.dsc.idUsuario
                                             End With
                                         Case "22"
@@ -214,15 +215,16 @@ Public Class ucExtractosBancarios
                                                 .ReferenciaBanco = Referencia1
                                             End With
                                         Case "23"
-                                            ' Unlike 11 and 22, this record is not padded, so it
-                                            ' must be at least 80 characters long. It also needs
+                                            ' Like 11 and 22, this record is padded to 80
+                                            ' characters. It also needs
                                             ' an earlier 22 record, because linc starts as
                                             ' Nothing.
+                                            txt = txt.PadRight(80, " ")
                                             Dim TipoConcepto As String = txt.Substring(2, 2)
                                             Dim Concepto1 As String = txt.Substring(4, 38)
                                             Dim Concepto2 As String = txt.Substring(4 + 38, 38)
                                             With linc
-                                                .Detalle += (" " & Concepto1 & " " & Concepto2).Trim
+                                                .Detalle += " " & (Concepto1 & " " & Concepto2).Trim
                                             End With
                                     End Select
                                 End If
@@ -230,8 +232,8 @@ Public Class ucExtractosBancarios
                                 Linea += 1
                             Loop
                             ' Every statement and movement in the file is saved in one call at the
-                            ' end. An error on any line leaves nothing saved, and bdLoc is simply
-                            ' dropped.
+                            ' end. An error on any line leaves nothing saved, and bdLoc is
+                            ' disposed.
                             bdLoc.SaveChanges()
                             reader.Close()
                             ObtieneExtractosAsync(bd, False)
@@ -246,6 +248,9 @@ Public Class ucExtractosBancarios
                         ' Linea is 1-based and counts blank lines too, so it matches the physical
                         ' line in the file.
                         Throw New Exception($"Error en la Línea {Linea.ToString} { ex.Message}", ex)
+                    Finally
+                        If reader IsNot Nothing Then reader.Close()
+                        bdLoc.Dispose()
                     End Try
             End Select
         Catch ex As Exception
