@@ -19,9 +19,12 @@ Public Class ucFacturaRecibida
         Try
             Dim factura = DirectCast(DataContext, facturasrecibidas)
 
-            ' This rebuilds the rate list without ordering and adds every rate used by the lines,
-            ' so a line's stored rate is always among the choices.
-            ivas = (From x In bd.enumeraciones Where x.gruposenumeraciones.Grupo = "PIVA" Select x.ValorNumerico1.Value).ToList
+            ' This rebuilds the rate list ordered by ValorNumerico2 and adds the invoice's header rates
+            ' and every rate used by the lines, so a stored rate is always among the choices.
+            ivas = (From x In bd.enumeraciones Where x.gruposenumeraciones.Grupo = "PIVA" Order By x.ValorNumerico2 Select x.ValorNumerico1.Value).ToList
+            If factura.PorcentajeIVA1.HasValue AndAlso Not ivas.Contains(factura.PorcentajeIVA1.Value) Then ivas.Add(factura.PorcentajeIVA1.Value)
+            If factura.PorcentajeIVA2.HasValue AndAlso Not ivas.Contains(factura.PorcentajeIVA2.Value) Then ivas.Add(factura.PorcentajeIVA2.Value)
+            If factura.PorcentajeIVA3.HasValue AndAlso Not ivas.Contains(factura.PorcentajeIVA3.Value) Then ivas.Add(factura.PorcentajeIVA3.Value)
 
 
             For Each d In factura.detallesfacturasrecibidas
