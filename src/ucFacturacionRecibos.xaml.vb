@@ -116,11 +116,11 @@ Public Class ucFacturacionRecibos
                 If FechaFin IsNot Nothing Then Recs = From x In Recs Where x.FechaEfecto <= FechaFin
                 Return Recs.ToList
             Catch ex As Exception
-                ' A failed query is retried. After the fourth failure this returns Nothing, and
-                ' the grid is left empty.
+                ' A failed query is retried. After the fourth failure the exception is passed to
+                ' the caller.
                 intentos += 1
                 If intentos > 3 Then
-                    Return Nothing
+                    Throw
                 Else
                     Continue While
                 End If
