@@ -160,12 +160,12 @@ Public Class ucFacturasRecibidas: Inherits tsWPF.tsUserControl
 
                 ' Both date bounds are inclusive. An empty date editor leaves that side of the
                 ' range open.
-                Dim cir = CType(Me.teFechaInicio.EditValue, DateTime?)
+                Dim cir = Me.Dispatcher.Invoke(Of DateTime?)(Function() CType(Me.teFechaInicio.EditValue, DateTime?))
                 If cir.HasValue Then
                     facturasits = From x In facturasits Where x.FechaFactura >= cir.Value
                 End If
 
-                Dim cis = CType(Me.teFechaFin.EditValue, DateTime?)
+                Dim cis = Me.Dispatcher.Invoke(Of DateTime?)(Function() CType(Me.teFechaFin.EditValue, DateTime?))
                 If cis.HasValue Then
                     facturasits = From x In facturasits Where x.FechaFactura <= cis.Value
                 End If
