@@ -192,7 +192,7 @@ Partial Public Class ucImportacionPolizas
             rai = bdGestionSeltefen.EIAC_Polizas.ImportaPolizasEIAC(bd, True, Me.fics, busq, FicsErrs)
             gc.ItemsSource = rai
             ' Save is enabled only when at least one row was parsed.
-            If rai.Count > 0 Then ContenedorAplicacion.btGuardar.IsEnabled = True
+            ContenedorAplicacion.btGuardar.IsEnabled = rai.Count > 0
         Catch ex As Exception
             ErrorNoControladoAp(Me, ex)
             DXMessageBox.Show(ex.Message, "Error")
