@@ -265,6 +265,7 @@ Public Class ucImportacionRecibos
                 ' before saving.
                 Dim dups = rnewinc.GroupBy(Function(x) x.Código_Recibo).Where(Function(x) x.Count > 1).ToList
                 If dups.Count > 0 Then
+                    resp = MsgBoxResult.Cancel
                     Dim touch As String = ""
                     For Each d In dups
                         touch += d.First.Código_Recibo & vbNewLine
@@ -325,8 +326,9 @@ Public Class ucImportacionRecibos
     End Sub
 
     Private Sub ucImportacionRecibos_DespuesCancelarGuardar(sender As Object, e As ItemClickEventArgs, OpcionGuardado As Integer) Handles Me.DespuesCancelarGuardar
-        ' resp holds the answer from the last save dialog. Guardar stays enabled only when that
-        ' dialog was cancelled, so the same rows can be saved later.
+        ' resp holds the answer from the last save dialog, or Cancel when duplicates refused the
+        ' save. Guardar stays enabled only when that dialog was cancelled, so the same rows can be
+        ' saved later.
         If resp <> MsgBoxResult.Cancel Then
             ContenedorAplicacion.btGuardar.IsEnabled = False
         End If
@@ -406,6 +408,8 @@ Public Class ucImportacionRecibos
             gc.ItemsSource = rai
             If rai.Count > 0 Then
                 ContenedorAplicacion.btGuardar.IsEnabled = True
+            Else
+                ContenedorAplicacion.btGuardar.IsEnabled = False
             End If
         Catch ex As Exception
             ErrorNoControladoAp(Me, ex)
