@@ -159,8 +159,8 @@ Public Class ucLiquidacionAAgentesAgrario
             'agrupamos por agente
 
             Dim res = comisiones.GroupBy(Function(c) c.idCodigoAgente).OrderBy(Function(x) x.First.idCodigoAgente).ToList
-            ' Each group's agent is taken from the policy of its first commission.
-            Dim agentes = res.Select(Function(x) x.First.polizasagrario.agentes).ToList
+            ' Each group's agent is taken from its first commission, as in the loop below.
+            Dim agentes = res.Select(Function(x) x.First.agentes).ToList
             ' IRPF.Value is read for every agent below, so a missing IRPF has to stop the run
             ' before anything is written.
             If agentes.Any(Function(a) a.IRPF Is Nothing) Then
