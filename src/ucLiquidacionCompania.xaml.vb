@@ -297,8 +297,8 @@ Public Class ucLiquidacionCompania
                 cont += 1
                 fichero2 = Directorio & "\0002-" & Now.ToString("yyyyMMddhhmmss") & "-" & cont.ToString & ".csv"
             End While
-            Dim myWriter As System.IO.TextWriter = New System.IO.StreamWriter(fichero)
-            Dim myWriter2 As System.IO.TextWriter = New System.IO.StreamWriter(fichero2)
+            Using myWriter As System.IO.TextWriter = New System.IO.StreamWriter(fichero)
+            Using myWriter2 As System.IO.TextWriter = New System.IO.StreamWriter(fichero2)
             myWriter2.WriteLine("NumeroRecibo")
             For Each ri In recscia.OrderBy(Function(x) x.NumeroRecibo)
                 Dim re As String = ri.NumeroRecibo.Trim
@@ -315,6 +315,8 @@ Public Class ucLiquidacionCompania
             myWriter.Close()
             myWriter2.Flush()
             myWriter2.Close()
+            End Using
+            End Using
         Catch ex As Exception
             Throw New Exception(ex.Message, ex)
         End Try
@@ -326,7 +328,7 @@ Public Class ucLiquidacionCompania
             cont += 1
             fichero = Directorio & "\0008-" & Now.ToString("yyyyMMddhhmmss") & "-" & cont.ToString & ".txt"
         End While
-        Dim myWriter As System.IO.TextWriter = New System.IO.StreamWriter(fichero)
+        Using myWriter As System.IO.TextWriter = New System.IO.StreamWriter(fichero)
         For Each ri In recscia.OrderBy(Function(x) x.NumeroRecibo)
             Dim re As String = ri.NumeroRecibo.Trim
             Dim UltimoDCtrl As String = re.Substring(re.Length - 1, 1)
@@ -339,6 +341,7 @@ Public Class ucLiquidacionCompania
         Next
         myWriter.Flush()
         myWriter.Close()
+        End Using
     End Sub
 
     Private Sub GeneraFicheroLiq_0025(Directorio As String, recscia As System.Linq.IGrouping(Of String, vf_recibosextendidos_lc))
