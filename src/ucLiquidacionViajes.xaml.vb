@@ -64,7 +64,7 @@ Public Class ucLiquidacionViajes
     Public Overrides Sub EstableceTitulo()
         If Estado = tsWPF.Comun.EstadosAplicacion.Existente Then
             docpanel.Caption = "Liquidación Viajes. " & ra.idLiquidacionesViajes.ToString
-            docpanel.Tag = "Recibo." & ra.idLiquidacionesViajes.ToString
+            docpanel.Tag = "LiquidacionViajes." & ra.idLiquidacionesViajes.ToString
         Else
             docpanel.Caption = "Liquidación Viajes Nueva"
             docpanel.Tag = "LiquidacionViajes.Nuevo"
