@@ -84,10 +84,9 @@ Inicio:
         Catch ex As Exception
             Intentos = Intentos + 1
             ' Four attempts in all: the first three failures jump back to Inicio, and the fourth
-            ' returns Nothing, which then becomes the grid's ItemsSource.
+            ' rethrows the exception to the caller.
             If Intentos > 3 Then
-                r = Nothing
-                Err.Clear()
+                Throw
             Else
                 Err.Clear()
                 GoTo Inicio
