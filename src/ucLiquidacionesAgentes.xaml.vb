@@ -11,14 +11,14 @@ Public Class ucLiquidacionesAgentes
     Public Sub New(ByVal ErroresVerifactu As Boolean)
         InitializeComponent()
         _ErroresVerifactu = ErroresVerifactu
-        If ErroresVerifactu Then
-            ' The search box is hidden in the XAML and shown only when this constructor gets True.
+        If Not ErroresVerifactu Then
+            ' The search box is hidden in the XAML and shown only when this constructor gets False.
             BusquedaRapida.Visibility = Visibility.Visible
         End If
     End Sub
 
     Public Sub New()
-        InitializeComponent()
+        Me.New(False)
     End Sub
 
     Public Overrides ReadOnly Property idRegistroAplicacionActual() As String
@@ -88,8 +88,8 @@ Public Class ucLiquidacionesAgentes
     Public Function ObtieneLiquidacionesAgentes(ByRef DataContext As Object, ByVal BackGround As Boolean, TextoBusqueda As String) As List(Of bdGestionSeltefen.vf_liquidacionesagentesverifactu)
         Dim iMaxVeces As Integer = 0
         Dim resultado As List(Of bdGestionSeltefen.vf_liquidacionesagentesverifactu) = New List(Of bdGestionSeltefen.vf_liquidacionesagentesverifactu)
-        ' Retries on any exception: after the fourth failed attempt the loop gives up and returns
-        ' Nothing instead of a list, so callers can get Nothing.
+        ' Retries on any exception: after the fourth failed attempt the loop gives up and the
+        ' exception is passed on to the caller.
         Do
             Try
                 Dim params As Object() = New Object(0) {}
@@ -110,7 +110,7 @@ Public Class ucLiquidacionesAgentes
             Catch ex As Exception
                 iMaxVeces = iMaxVeces + 1
                 If iMaxVeces > 3 Then
-                    resultado = Nothing
+                    Throw
                     Exit Do
                 End If
                 Continue Do
