@@ -62,8 +62,8 @@ Public Class ucMensajes
         Dim Registros As List(Of bdGestionSeltefen.mensajes) = Nothing
         Dim Intenta As Integer = 0
 
-' A failed query is retried until four attempts have failed, and then Nothing is returned instead
-' of an exception, so the caller's error box never shows query failures.
+' A failed query is retried until four attempts have failed, and then the exception is passed on
+' to the caller, whose error box shows it.
 Reintenta:
 
 
@@ -99,7 +99,7 @@ Reintenta:
 
             Intenta = Intenta + 1
             If Intenta > 3 Then
-                Registros = Nothing
+                Throw
             Else
                 GoTo Reintenta
 
