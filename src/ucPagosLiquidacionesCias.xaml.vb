@@ -120,7 +120,7 @@ Public Class ucPagosLiquidacionesCias
                 Reintento += 1
                 If Reintento > 3 Then
                     PagosLiquidacionesCompanias = Nothing
-                    Exit Do
+                    Throw
                 Else
                     Continue Do
                 End If
