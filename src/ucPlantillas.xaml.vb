@@ -140,7 +140,7 @@ Public Class ucPlantillas
     End Sub
 
     Private Sub tvPlantillas_InitNewRow(sender As Object, e As DevExpress.Xpf.Grid.InitNewRowEventArgs)
-        gc.SetCellValue(e.RowHandle, "Oculto", False)
+        gc.SetCellValue(e.RowHandle, "Oculta", False)
         gc.SetCellValue(e.RowHandle, "TipoListado", False)
 
     End Sub
@@ -171,8 +171,9 @@ Public Class ucPlantillas
 
             End If
         Catch ex As Exception
-            ' Errors here reach only the debug output; no message is shown to the user.
+            ' Errors are written to the debug output and shown to the user.
             Debug.Write(ex.Message)
+            DXMessageBox.Show(ex.Message, "Error", MessageBoxButton.OK, MessageBoxImage.Error)
         End Try
 
 
@@ -489,6 +490,7 @@ Public Class ucPlantillas
 
 
                     xrd.ShowDialog()
+                    xrd.Dispose()
 
 
             End Select
@@ -614,6 +616,7 @@ Public Class ucPlantillas
         End If
 
         fic.Fichero = ms.ToArray()
+        Me.PlantillaActual.Plantilla = fic.Fichero
 
         fic.Fecha = Now
         fic.Descripcion = Me.PlantillaActual.Descripcion
@@ -662,6 +665,7 @@ Public Class ucPlantillas
         bd.GuardarCambios()
         Dim formatoPlantilla = bd.enumeraciones.Where(Function(x) x.Codigo = "TIPFIC.PLANTILLA").First.idEnumeracion
 
+        If plantillaACopiar.ficheros IsNot Nothing Then
         pl.ficheros = New ficheros With {.idTipo = formatoPlantilla}
 
         Dim extension As String
@@ -675,14 +679,14 @@ Public Class ucPlantillas
 
         End If
 
-        ' Precondition: the source template must have a stored file, because ficheros is read
-        ' without a check.
+        ' The file is copied only when the source template has a stored file.
         pl.ficheros.Fichero = plantillaACopiar.ficheros.Fichero
         pl.ficheros.Fecha = Now
         pl.ficheros.Descripcion = pl.Descripcion
 
 
         pl.ficheros.NombreFichero = pl.idPlantilla.ToString & extension
+        End If
         bd.GuardarCambios()
         ' Reloading rebuilds the grid list so the new copy appears.
         EstableceDCPrincipal(False)

@@ -468,6 +468,8 @@ Namespace DevExpress.XtraReports.UserDesigner
         Public Function ShowDialog() As Object
             Return Nothing
         End Function
+        Public Sub Dispose()
+        End Sub
     End Class
 End Namespace
 
