@@ -317,7 +317,7 @@ Partial Public Class ucPolizaAgrario
                 ' A second context is used because the entity in bd already carries the user's
                 ' edits. poltemp holds the row as stored, so it gives the agent, company and
                 ' amounts from before this edit.
-                Dim bdp As gestionseltefenEntities = gestionseltefenEntities.NuevoContexto(False, False, True, Nothing, True, Nothing)
+                Using bdp As gestionseltefenEntities = gestionseltefenEntities.NuevoContexto(False, False, True, Nothing, True, Nothing)
                 Dim poltemp = (From p In bdp.polizasagrario
                                Where p.idPolizaAgrario = post.idPolizaAgrario
                                Select p).First
@@ -499,12 +499,15 @@ Partial Public Class ucPolizaAgrario
                 ' not the agent changed.
                 CalculaPorcentajesComisionesCobradas(post)
                 CalculaPorcentajesComisionesPrevistas(post)
+                End Using
 
             End If
 
 
         Catch ex As Exception
-
+            Cancelar = True
+            FuncionesDinamicas.ErrorNoControladoAp(Me, ex)
+            DXMessageBox.Show(ex.Message, "Error")
         End Try
 
 
@@ -529,7 +532,7 @@ Partial Public Class ucPolizaAgrario
             End If
 
         Catch ex As Exception
-
+            DXMessageBox.Show(ex.Message, "Error al abrir fichero")
 
         End Try
 
