@@ -190,6 +190,7 @@ Partial Public Class ucPolizaSG
                             DXMessageBox.Show("Se han descargado " & Cuenta.ToString & " documentos de la compañía.")
                             RefrescaUC(True, False)
                         Case Else
+                            If DXSplashScreen.IsActive Then DXSplashScreen.Close()
                             DXMessageBox.Show("Opción no disponible para esta compañía", "Atención")
                     End Select
 
