@@ -29,6 +29,7 @@ Partial Public Class ucPolizaSG
 
     Private Sub BtCancelarCodigoPostalTomador_Click(sender As Object, e As RoutedEventArgs)
         If ContenedorAplicacion.btGuardar.IsEnabled Then
+            ra.CodigoPoblacionTomadorTmp = Nothing
             ra.CodigoPostalTomadorTmp = ""
             ra.PoblacionTomadorTmp = ""
             ra.ProvinciaTomadorTmp = ""
