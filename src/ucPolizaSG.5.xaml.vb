@@ -31,6 +31,7 @@ Partial Public Class ucPolizaSG
 
     Private Sub apCL_AntesGuardar(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As System.Collections.Hashtable, OpcionGuardado As Integer) Handles Me.AntesGuardar
 
+        Dim ctxTmp As IDisposable = Nothing
         Try
             If Not String.IsNullOrEmpty(ra.NumeroPoliza) AndAlso ra.NumeroPoliza <> ra.NumeroPoliza.Trim Then ra.NumeroPoliza = ra.NumeroPoliza.Trim
 
@@ -51,6 +52,7 @@ Partial Public Class ucPolizaSG
             ' A second context from NuevoContexto. The duplicate, driver and policyholder lookups
             ' below use it instead of bd.
             Dim dbTmp = bdGestionSeltefen.gestionseltefenEntities.NuevoContexto(bEsNuevo, bEsNuevoIdPoliza, bEstaCancelando, Nothing, True, Nothing)
+            ctxTmp = TryCast(dbTmp, IDisposable)
             ' A duplicate is another policy with the same number, company and supplement. The
             ' match is kept and reused after validation.
             Dim DupPolizaSGTmp = (From x In dbTmp.polizassg Where x.idPoliza <> ra.idPoliza And x.NumeroPoliza = ra.NumeroPoliza And x.idCompania = ra.idCompania And x.NumeroSuplemento = ra.NumeroSuplemento And x.idPoliza <> ra.idPoliza).FirstOrDefault
@@ -238,8 +240,8 @@ Partial Public Class ucPolizaSG
                 Dim pasesCod As String() = tsl5.Extensiones.StringExtensions.NothingAVacio(paspermitidos).Split(",")
                 If pasesCod.Contains(ramo.Codigo) Then
                     Dim NoPermitido As Boolean = True
-                    If Me.ModoSuperUsuario Then NoPermitido = DXMessageBox.Show("El tipo de pago seleccionado no está permitido para este ramo. ¿Desea continuar de todos modos?", "Atención", MessageBoxButton.YesNo) = MessageBoxResult.Yes
-                    If NoPermitido Then
+                    If Me.ModoSuperUsuario Then NoPermitido = DXMessageBox.Show("El tipo de pago seleccionado no está permitido para este ramo. ¿Desea continuar de todos modos?", "Atención", MessageBoxButton.YesNo) = MessageBoxResult.No
+                    If NoPermitido AndAlso Not hs.ContainsKey("Almacenar-TipoPagoNoPermitido") Then
                         hs.Add("Almacenar-TipoPagoNoPermitido", "El tipo de pago seleccionado no está permitido para este ramo")
                     End If
                 End If
@@ -402,7 +404,7 @@ Partial Public Class ucPolizaSG
 
                     If OpcionGuardado = 0 AndAlso ra.NumeroSuplemento > 0 And ra.RechazoSuplemento Then
                         Dim LugarBajaSuplemento = (From x In bd.enumeraciones Where x.Codigo = "CABA.SUPL").First.idEnumeracion
-                        Dim SuplementoAnterior = bd.polizassg.Where(Function(x) x.NumeroPoliza = ra.NumeroPoliza AndAlso x.idCompania = ra.idCompania AndAlso x.NumeroSuplemento = ra.NumeroSuplemento - 1 AndAlso ra.idCausaBaja = LugarBajaSuplemento).FirstOrDefault
+                        Dim SuplementoAnterior = bd.polizassg.Where(Function(x) x.NumeroPoliza = ra.NumeroPoliza AndAlso x.idCompania = ra.idCompania AndAlso x.NumeroSuplemento = ra.NumeroSuplemento - 1 AndAlso x.idCausaBaja = LugarBajaSuplemento).FirstOrDefault
                         If Not SuplementoAnterior Is Nothing Then
                             If DXMessageBox.Show("¿Desea quitar la causa de baja del suplemento anterior?", "Atención", MessageBoxButton.YesNo) = MessageBoxResult.Yes Then
                                 SuplementoAnterior.FechaBaja = Nothing
@@ -444,6 +446,8 @@ Partial Public Class ucPolizaSG
             MensajesError.Add("Almacenar-Varios", ex.Message)
             Cancelar = True
 
+        Finally
+            If ctxTmp IsNot Nothing Then ctxTmp.Dispose()
         End Try
     End Sub
 
