@@ -36,10 +36,6 @@ Partial Public Class ucPolizaSG
                     Case "ciftomadortmp"
                         If e.Value IsNot Nothing Then
                             Dim vHabiaTomador = tsl5.Extensiones.StringExtensions.NothingAVacio(ra.CifTomadorTmp) <> ""
-                            If vHabiaTomador Then
-                                Dim vTomadorAnterior = ra.entidadespolizas.FirstOrDefault(Function(x) x.EsTomador)
-                                If vTomadorAnterior IsNot Nothing Then vTomadorAnterior.EsTomador = False
-                            End If
 
                             Dim vciftomadortmp = Tsl5.Utilidades.CalculoLetraCif(CStr(e.Value))
                             Dim vcorrectodocumentoidentidad = True
@@ -54,13 +50,17 @@ Partial Public Class ucPolizaSG
 
                                     Throw New TSException("El Documento de Identidad es incorrecto", "ERROR_SIMPLE.CIF_INCORRECTO", Nothing)
                                 Else
-                                    vciftomadortmp = e.Value.ToString.ToUpper
                                     If vciftomadortmp <> e.Value Then
                                         If DXMessageBox.Show("Se ha calculado el dato introducido como " & vciftomadortmp & ". ¿Desea continuar con este dato calculado?", "Validación", MessageBoxButton.YesNo) = MessageBoxResult.No Then
                                             vciftomadortmp = e.Value.ToString.ToUpper
                                         End If
                                     End If
                                 End If
+                            End If
+
+                            If vHabiaTomador Then
+                                Dim vTomadorAnterior = ra.entidadespolizas.FirstOrDefault(Function(x) x.EsTomador)
+                                If vTomadorAnterior IsNot Nothing Then vTomadorAnterior.EsTomador = False
                             End If
 
                             Dim vEntidadTomador = bd.entidades.FirstOrDefault(Function(x) x.CIF = vciftomadortmp)
@@ -104,7 +104,7 @@ Partial Public Class ucPolizaSG
 
                     Case "numeropoliza"
                         If Estado = tsWPF.Comun.EstadosAplicacion.Nuevo Then
-                            If e.Value.ToString <> "" Then
+                            If e.Value IsNot Nothing AndAlso e.Value.ToString <> "" Then
                                 Dim vNumeroPoliza = CStr(e.Value)
                                 If ra.idCompania_Nulable.HasValue = False Then Throw New TSException("Introduzca primero la compañia", "ERROR_SIMPLE.INTRODUZCA_ANTES_CIA", Nothing)
                                 If bd.polizassg.Any(Function(x) x.NumeroPoliza = vNumeroPoliza And x.idCompania = ra.idCompania) Then Throw New TSException("Ya existe una póliza con ese número", "ERROR_SIMPLE.POLIZA EXISTENTE", Nothing)
