@@ -110,7 +110,7 @@ Partial Public Class ucPolizaSG
                 End If
             End If
         Catch ex As Exception
-
+            DevExpress.Xpf.Core.DXMessageBox.Show(ex.Message, "Error al abrir fichero")
         End Try
 
     End Sub
@@ -215,7 +215,9 @@ Partial Public Class ucPolizaSG
                     If DevExpress.Xpf.Core.DXMessageBox.Show("¿Desea Eliminar el Documento Asociado?", "Atención", MessageBoxButton.YesNo) = MessageBoxResult.Yes Then
                         ' In Entity Framework, DeleteObject only marks the file for deletion; it
                         ' is removed from the database on the next SaveChanges.
-                        bd.ficheros.DeleteObject(rdc.ficheros)
+                        If rdc.ficheros IsNot Nothing Then
+                            bd.ficheros.DeleteObject(rdc.ficheros)
+                        End If
                         rdc.ficheros = Nothing
                         ' Without a file, the document no longer has a check date.
                         rdc.FechaComprobacion = Nothing
@@ -240,7 +242,7 @@ Partial Public Class ucPolizaSG
 
         Select Case CType(e.Column, GridColumn).FieldName.ToLower
             Case "fechacomprobacion"
-                If (ros.idUsuarioComprueba.HasValue) Then
+                If (e.Value IsNot Nothing) Then
                     ros.idUsuarioComprueba = dsc.idUsuario
 
                     ros.usuarios = bd.usuarios.First(Function(x) x.idUsuario = dsc.idUsuario)
