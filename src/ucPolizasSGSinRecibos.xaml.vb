@@ -118,7 +118,7 @@ Public Class ucPolizasSGSinRecibos
             Dim PolizasPendientes As New List(Of vf_polizasextendidas)
             Dim Recibos As List(Of vf_recibosextendidos) = (From x In bd.vf_recibosextendidos Where x.FechaEfecto >= fzx And x.FechaEfecto < fzy).ToList
             Dim PrimerAnno As Integer = fzx.Year
-            Dim UltimoAnno As Integer = fzy.Year
+            Dim UltimoAnno As Integer = fzy.AddDays(-1).Year
             Dim arAnnos(UltimoAnno - PrimerAnno) As String
 
             For Each Poliza In PolizasEnPlazo
@@ -171,7 +171,7 @@ Public Class ucPolizasSGSinRecibos
                                         FechaAComparar = New Date(idAño, PolizaActual.FechaEfecto.Month, PolizaActual.FechaEfecto.Day)
 
                                     End If
-                                    If FechaAComparar > PolizaActual.FechaBaja Then
+                                    If FechaAComparar < PolizaActual.FechaBaja Then
                                         PendientePoliza = True
                                         PolizaActual.GetType.GetProperty("LibreAlfabetico_TMP_" & (idAño - PrimerAnno + 1).ToString).SetValue(PolizaActual, "SIN RECIBOS")
                                     Else
