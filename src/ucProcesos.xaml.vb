@@ -77,8 +77,8 @@ Public Class ucProcesos
                 If clase <> "" Then
                     Dim ens = tsl5.Utilidades.Ttagi(Proceso.Accion, "ENS")
                     Dim t As Type
+                    Dim host As AppDomain = Nothing
                     If ens <> "" Then
-                        Dim host As AppDomain
 
                         host = AppDomain.CreateDomain("prueba2")
 
@@ -88,27 +88,25 @@ Public Class ucProcesos
 
                         'Para probar...
                         'para descargar el dll depués de usar reflection en el método load.
-                        Try
-                            t.GetMethod(tsl5.Utilidades.Ttagi(Proceso.Accion, "SUB")).Invoke(Nothing, Nothing)
-                            AppDomain.Unload(host)
-                            t = Nothing
-                        Catch ex As Exception
-                        End Try
                     Else
                         t = tsl5.Utilidades.FindType(clase)
                     End If
 
                     Dim sub_ = tsl5.Utilidades.Ttagi(Proceso.Accion, "SUB")
                     Dim pars = tsl5.Utilidades.Ttagi(Proceso.Accion, "PAR")
-                    If t.GetMethod(sub_).GetParameters.Count = 0 Then
-                        t.GetMethod(sub_).Invoke(Nothing, Nothing)
-                    Else
-                        If pars = "" Then
-                            t.GetMethod(sub_).Invoke(Nothing, {d, Comun.dcfg, Comun.dcn, Utilidades.dsc, Proceso.Accion})
+                    Try
+                        If t.GetMethod(sub_).GetParameters.Count = 0 Then
+                            t.GetMethod(sub_).Invoke(Nothing, Nothing)
                         Else
-                            t.GetMethod(sub_).Invoke(Nothing, {pars, d, Comun.dcfg, Comun.dcn, Utilidades.dsc, Proceso.Accion})
+                            If pars = "" Then
+                                t.GetMethod(sub_).Invoke(Nothing, {d, Comun.dcfg, Comun.dcn, Utilidades.dsc, Proceso.Accion})
+                            Else
+                                t.GetMethod(sub_).Invoke(Nothing, {pars, d, Comun.dcfg, Comun.dcn, Utilidades.dsc, Proceso.Accion})
+                            End If
                         End If
-                    End If
+                    Finally
+                        If host IsNot Nothing Then AppDomain.Unload(host)
+                    End Try
                 End If
 
             Else
