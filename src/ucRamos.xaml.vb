@@ -100,11 +100,11 @@ Partial Public Class ucRamos
                 Lista = bd.ramos.ToList
             End If
         Catch ex As Exception
-            ' The first failure and the next two retry the query. A fourth failure returns
-            ' Nothing, which leaves the grid empty.
+            ' The first failure and the next two retry the query. A fourth failure rethrows
+            ' the error so the caller can report it.
             veces += 1
             If veces > 3 Then
-                Lista = Nothing
+                Throw
             Else
                 GoTo 1
             End If
