@@ -111,7 +111,8 @@ Public Class ucRamosDGS
             Dim TextoBusqueda As String = teBusqueda.Text.Trim
             If Background Then
                 ContenedorAplicacion.IsEnabled = False
-                Await Task.Run(Sub() Res = ObtieneRamos(cbSoloPendientes.IsChecked.Value, TextoBusqueda))
+                Dim SoloPendientes As Boolean = cbSoloPendientes.IsChecked.Value
+                Await Task.Run(Sub() Res = ObtieneRamos(SoloPendientes, TextoBusqueda))
             Else
                 If Not DXSplashScreen.IsActive Then DXSplashScreen.Show(Of SplashScreenJalberen)(WindowStartupLocation.CenterScreen, Nothing, SplashScreenClosingMode.Default)
                 DXSplashScreen.SetState("Buscando Ramos DGS ...")
