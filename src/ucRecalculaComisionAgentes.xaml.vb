@@ -49,6 +49,7 @@ Public Class ucRecalculaComisionAgentes
 
     Public Overrides Function EstableceDCPrincipal(Optional Background As Boolean = False, Optional ByVal FuerzaNuevo As Boolean = False, Optional Refrescar As Boolean = False) As Comun.EstadosAplicacion
         Try
+            cbAgente.ItemsSource = bd.agentes.Where(Function(x) x.FechaBaja.HasValue = False).OrderBy(Function(x) x.Nombre).ToList  'Lista de agentes activos
             ' Reloads only on an explicit refresh, or in background when a result is already
             ' shown.
             If (Background AndAlso gc.ItemsSource IsNot Nothing) Or Refrescar Then
@@ -56,8 +57,6 @@ Public Class ucRecalculaComisionAgentes
 
 
             End If
-
-            cbAgente.ItemsSource = bd.agentes.Where(Function(x) x.FechaBaja.HasValue = False).OrderBy(Function(x) x.Nombre).ToList  'Lista de agentes activos
         Catch ex As Exception
             If DXSplashScreen.IsActive Then DXSplashScreen.Close()
             DXMessageBox.Show(ex.Message, "Error")
@@ -191,10 +190,12 @@ Public Class ucRecalculaComisionAgentes
                 ' Stored total is captured before it may be recomputed below, so
                 ' TotalComisionAnterior shows what was saved.
                 Dim t1 As Nullable(Of Double) = rb.TotalComision
+                Dim tc As Nullable(Of Double) = rb.TotalComision
+                Dim bc As Nullable(Of Double) = rb.BaseComisionAgente
                 ' Only a zero total is derived from company rates; a campaign rate applies when
                 ' the effect date falls within its dates, and a line-specific rate is tried before
                 ' the company-wide one. With no match both rates stay 0 and the total becomes 0.
-                If rb.TotalComision = 0 Then
+                If tc = 0 Then
                     Dim por2 As Double = 0
                     Dim por3 As Double = 0
                     Dim comcia As comisionescompanias = comisionescompania.FirstOrDefault(Function(x) x.idCompania = rb.polizassg.idCompania AndAlso x.idRamo = rb.polizassg.idRamo AndAlso (x.FechaInicioCampana Is Nothing OrElse x.FechaInicioCampana <= rb.FechaEfecto) AndAlso (x.FechaFinCampana Is Nothing OrElse x.FechaFinCampana >= rb.FechaEfecto))
@@ -211,16 +212,16 @@ Public Class ucRecalculaComisionAgentes
                     ' These processing types use the emission rate, all others the portfolio rate,
                     ' e.g. premium 1000 at 12% gives 120.00.
                     If rb.idTipo = Tramitacion Or rb.idTipo = TramitacionNueva Or rb.idTipo = TramitacionProspect Then
-                        rb.TotalComision = Math.Round(rb.PrimaNeta.Value * por2 / 100, 2, MidpointRounding.AwayFromZero)
+                        tc = Math.Round(rb.PrimaNeta.Value * por2 / 100, 2, MidpointRounding.AwayFromZero)
                     Else
-                        rb.TotalComision = Math.Round(rb.PrimaNeta.Value * por3 / 100, 2, MidpointRounding.AwayFromZero)
+                        tc = Math.Round(rb.PrimaNeta.Value * por3 / 100, 2, MidpointRounding.AwayFromZero)
                     End If
                 End If
                 ' A zero base defaults to the whole total commission.
-                If rb.BaseComisionAgente = 0 Then rb.BaseComisionAgente = rb.TotalComision
+                If bc = 0 Then bc = tc
                 ' A negative total is used as is; otherwise the base is capped at the total, e.g.
                 ' base 150 and total 120 give 120, and at 40% the commission line is 48.00.
-                Dim basecomaux As Double = If(rb.TotalComision.Value < 0, rb.TotalComision.Value, Math.Min(rb.BaseComisionAgente.Value, rb.TotalComision.Value))
+                Dim basecomaux As Double = If(tc.Value < 0, tc.Value, Math.Min(bc.Value, tc.Value))
                 Dim Comisionlinea As Double = Math.Round(basecomaux * nuevaComPorc / 100, 2, MidpointRounding.AwayFromZero)
                 ' Rounded to cents before comparing, so only real cent differences produce a row.
                 If Comisionlinea <> rb.ComisionAgente.Value Then
@@ -236,7 +237,7 @@ Public Class ucRecalculaComisionAgentes
                     dc.FechaEfecto = rb.FechaEfecto
                     dc.CodigoAgente = rb.agentes.Codigo
                     dc.NombreAgente = rb.agentes.Nombre
-                    dc.TotalComision = rb.TotalComision.Value
+                    dc.TotalComision = tc.Value
                     dc.TotalRecibo = CStr(rb.TotalRecibo.Value)
                     dc.PorcentajeComisionActual = por1.Value
                     dc.ComisionActual = rb.ComisionAgente.Value
@@ -287,16 +288,16 @@ Public Class ucRecalculaComisionAgentes
                 ' A receipt already in an agent settlement is left untouched and gets a pending
                 ' type 3 adjustment instead.
                 If rb.liquidacionesagenterecibos.Any Then
-                    ' Reuses the first type 3 record not yet linked to a settlement, otherwise
-                    ' adds a new one.
-                    Dim registro As regularizacionespagosagentes = bd.regularizacionespagosagentes.FirstOrDefault(Function(x) x.Tipo = 3 AndAlso x.idLiquidacionAgente.HasValue = False)
+                    ' Reuses the first type 3 record of this receipt not yet linked to a settlement,
+                    ' otherwise adds a new one.
+                    Dim registro As regularizacionespagosagentes = bd.regularizacionespagosagentes.FirstOrDefault(Function(x) x.Tipo = 3 AndAlso x.idLiquidacionAgente.HasValue = False AndAlso x.idRecibo = dc.idRecibo)
                     If registro Is Nothing Then
                         registro = New regularizacionespagosagentes
                         bd.regularizacionespagosagentes.AddObject(registro)
                     End If
                     With registro
                         .idRecibo = rb.idRecibo
-                        .Importe = rb.DiferenciaComision
+                        .Importe = dc.DiferenciaComision
                         .idLiquidacionARRelacionada = Nothing
                         .Tipo = 3
                         .Concepto = "RECIBO " + rb.CodigoRecibo + " RECÁLCULO COMISIÓN" 'Concepto o glosa de Regularización o devolución. No es obligatorio.
