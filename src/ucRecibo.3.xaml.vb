@@ -47,8 +47,8 @@ Partial Public Class ucRecibo
                     End If
 
                     Dim datos As Byte() = File.ReadAllBytes(dlgOpenFile.FileName)
-                    ' First throws if the TIPFIC.DOCPOL code is missing, and the empty Catch then
-                    ' swallows it.
+                    ' First throws if the TIPFIC.DOCPOL code is missing, and the Catch then
+                    ' shows the error to the user.
                     Dim idtipoficheroPoliza = (From x In bd.enumeraciones Where x.Codigo = "TIPFIC.DOCPOL").First().idEnumeracion
                     ' An existing ficheros record is overwritten in place, so replacing a file
                     ' never creates a second one.
@@ -73,6 +73,7 @@ Partial Public Class ucRecibo
 
             End If
         Catch ex As Exception
+            tsWPF.tsmensajes.Advertir(ex.Message)
         End Try
 
     End Sub
@@ -101,6 +102,7 @@ Partial Public Class ucRecibo
                 End If
             End If
         Catch ex As Exception
+            tsWPF.tsmensajes.Advertir(ex.Message)
         End Try
     End Sub
     Sub GeneraGestionImpresionRecibo(ByVal bd As gestionseltefenEntities, ByVal tipo As bdGestionSeltefen.TipoGestionEnum)
