@@ -325,7 +325,7 @@ Partial Public Class ucRecibo
             End If
 
         Catch ex As Exception
-
+            DXMessageBox.Show(ex.Message, "Atención")
         End Try
 
     End Sub
