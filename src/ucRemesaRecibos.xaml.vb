@@ -100,7 +100,7 @@ Partial Public Class ucRemesaRecibos
     Public Function ObtieneRecibos(ByRef DataContext As Object, ByRef Background As Boolean, FechaFin As Date?) As List(Of vf_recibosextendidos)
 
         Dim Consulta As IQueryable(Of vf_recibosextendidos) = Nothing
-        ' A failed query is retried. After the fourth failure the method returns Nothing.
+        ' A failed query is retried. After the fourth failure the exception is passed to the caller.
         Dim Tentativos As Integer = 0
         While (True)
             Try
@@ -117,8 +117,7 @@ Partial Public Class ucRemesaRecibos
             Catch ex As Exception
                 Tentativos += 1
                 If Tentativos > 3 Then
-                    Consulta = Nothing
-                    Exit While
+                    Throw
                 End If
             End Try
         End While
@@ -224,6 +223,11 @@ Partial Public Class ucRemesaRecibos
 
                     If DXSplashScreen.IsActive = False Then DXSplashScreen.Show(Of SplashScreenJalberen)()
                     DXSplashScreen.SetState("Remesando Recibos ...")
+
+                    Dim reciposagrupados = Agrupados.ToList
+                    ' The file is written before any database change, then read back at the end so
+                    ' the stored bytes are exactly what was written.
+                    GeneraSEPA(reciposagrupados, fic.FileName, FechaMandato)
 
                     Dim IBANR = (From x In bd.enumeraciones Where x.Codigo = "DATEMP.IBANR").First
                     Dim lCuentas = (From x In ej.cuentas Where x.NumeroCuenta.StartsWith("4400") Or x.NumeroCuenta.StartsWith("4190") Or x.NumeroCuenta.StartsWith("7050") Or x.NumeroCuenta = IBANR.ValorAlfabetico2).ToList
@@ -345,11 +349,6 @@ Partial Public Class ucRemesaRecibos
 
 
                     Next
-
-                    Dim reciposagrupados = Agrupados.ToList
-                    ' The file is written after the database changes, then read back so the stored
-                    ' bytes are exactly what was written.
-                    GeneraSEPA(reciposagrupados, fic.FileName, FechaMandato)
 
                     ' The grid is cleared so that remitted receipts cannot be selected again.
                     gc.ItemsSource = Nothing
