@@ -312,6 +312,8 @@ Public Class ucRemesaRecibosAgentes
 
     Private Sub GeneraApunte()
 
+        Dim transaccion As System.Data.Common.DbTransaction = Nothing
+
         Try
 
             If gc.ItemsSource Is Nothing Then
@@ -358,7 +360,7 @@ Public Class ucRemesaRecibosAgentes
                                                                 Not x.FechaBaja.HasValue AndAlso Not x.idRemesa.HasValue).ToList
             If Me.teFechaFin.EditValue IsNot Nothing Then
                 Dim fechaHasta As Date = Me.teFechaFin.EditValue
-                ldatosAll = ldatosAll.Where(Function(x) x.FechaEfecto <= fechaHasta).ToList
+                ldatosAll = ldatosAll.Where(Function(x) x.FechaEfecto <= fechaHasta OrElse data.Any(Function(d) d.idRecibo = x.idRecibo)).ToList
             End If
 
             Dim numeroRemesaHisto As bdGestionSeltefen.enumeraciones =
@@ -380,6 +382,8 @@ Public Class ucRemesaRecibosAgentes
                 .idTipo = codigoRemesaAgente
             End With
             Me.bd.remesas.AddObject(remesa)
+            If Me.bd.Connection.State <> System.Data.ConnectionState.Open Then Me.bd.Connection.Open()
+            transaccion = Me.bd.Connection.BeginTransaction()
             ' Saving here assigns the store-generated idRemesa, which the entry lines below need
             ' for Concepto and NumeroDocumento. This save also stores the incremented CONT.NUMGEN
             ' counter.
@@ -450,10 +454,9 @@ Public Class ucRemesaRecibosAgentes
 
                 Dim fechaPagoRemesa As Date = tsl5.bbdd.AhoraMysql(Me.bd)
                 For Each f In r
-                    ' Each SaveChanges in this loop commits on its own, so an exception for a
-                    ' later agent leaves earlier agents already remitted, saved and queued for
-                    ' e-mail. First throws if a selected row is not among the tracked receipts in
-                    ' ldatosAll.
+                    ' Each SaveChanges in this loop runs inside the remittance transaction, so an
+                    ' exception for a later agent rolls back earlier agents as well. First throws
+                    ' if a selected row is not among the tracked receipts in ldatosAll.
                     Dim drRecibo As bdGestionSeltefen.recibos = ldatosAll.First(Function(x) x.idRecibo = f.idRecibo)
                     drRecibo.idRemesa = remesa.idRemesa
                     drRecibo.idSituacion = codigoSituacionRemesada
@@ -505,6 +508,10 @@ Public Class ucRemesaRecibosAgentes
             Me.bd.ExecuteStoreCommand("UPDATE registrosactualizados " &
                                     " SET FechaCreacion=Now() where FechaCreacion Is null and NumeroGeneracion={0};", numeroRemesaHisto.ValorNumerico1)
 
+            transaccion.Commit()
+            transaccion = Nothing
+            Me.bd.Connection.Close()
+
             ' Remitted receipts now have idRemesa set, so the view filter drops them from the
             ' refreshed list.
             ObtieneRecibosAsync(Me.bd, False)
@@ -514,6 +521,16 @@ Public Class ucRemesaRecibosAgentes
             End If
 
         Catch ex As Exception
+
+            If transaccion IsNot Nothing Then
+                transaccion.Rollback()
+                transaccion = Nothing
+                Me.bd.Connection.Close()
+                ' The rolled-back rows are dropped from the context, so a retry reads them as stored.
+                For Each entrada In Me.bd.ObjectStateManager.GetObjectStateEntries(System.Data.Entity.EntityState.Added Or System.Data.Entity.EntityState.Modified Or System.Data.Entity.EntityState.Unchanged).Where(Function(x) Not x.IsRelationship).ToList
+                    Me.bd.Detach(entrada.Entity)
+                Next
+            End If
 
             If DXSplashScreen.IsActive Then
                 DXSplashScreen.Close()
