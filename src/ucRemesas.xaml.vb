@@ -86,15 +86,15 @@ Public Class ucRemesas
 
 
     Public Overrides Function EstableceDCPrincipal(Optional Background As Boolean = False, Optional FuerzaNuevo As Boolean = False, Optional Refrescar As Boolean = False) As tsWPF.Comun.EstadosAplicacion
+        ' The filters are reset on every call: the start keeps the current time of day one month
+        ' back, while the end is today with no time part.
+        teFechaInicio.EditValue = Now.AddMonths(-1)
+        teFechaFin.EditValue = New Date(Now.Year, Now.Month, Now.Day)
         ' A background refresh reloads only once the grid already has data; Refrescar forces a
         ' reload.
         If (Background = True AndAlso gc.ItemsSource IsNot Nothing) Or Refrescar = True Then
             ObtieneRemesasAsync(bd, Background)
         End If
-        ' The filters are reset on every call: the start keeps the current time of day one month
-        ' back, while the end is today with no time part.
-        teFechaInicio.EditValue = Now.AddMonths(-1)
-        teFechaFin.EditValue = New Date(Now.Year, Now.Month, Now.Day)
         Return tsWPF.Comun.EstadosAplicacion.SoloLectura
     End Function
 
