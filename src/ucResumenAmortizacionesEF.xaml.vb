@@ -102,7 +102,7 @@ Public Class ucResumenAmortizacionesEF
         Dim Intentos As Integer = 0
 
 ' A failed query is retried by jumping back here. Four attempts are made in all, and after the
-' fourth failure Nothing is returned.
+' fourth failure the exception is thrown to the caller.
 Inicio:
         Try
             Dim vars(0) As Object
@@ -126,7 +126,7 @@ Inicio:
             Intentos += 1
             If Intentos > 3 Then
                 rs = Nothing
-                Exit Try
+                Throw
             Else : GoTo Inicio
             End If
 
@@ -263,7 +263,7 @@ Inicio:
             ' and the name comes from the accounts of the latest exercise. Example: three receipts
             ' on one account with 10, 20 and 5 give NumeroRecibos 3 and SumaAmortizado 35.
             Dim gruposPorCuenta = rs.GroupBy(Function(x) x.NumeroCuenta).Select(Function(x) New With {.Empresa = x.First.Empresa, .NumeroCuenta = x.First.NumeroCuenta,
-                                      .DenominacionCuenta = cuentas.First(Function(y) y.NumeroCuenta = x.First.NumeroCuenta).Denominacion,
+                                      .DenominacionCuenta = cuentas.Where(Function(y) y.NumeroCuenta = x.First.NumeroCuenta).Select(Function(y) y.Denominacion).FirstOrDefault,
                                       .NumeroRecibos = x.Count, .SumaAmortizado = x.Sum(Function(y) y.ValorAmortizado)})
 
             gcResumen.ItemsSource = gruposPorCuenta
