@@ -193,11 +193,11 @@ Partial Public Class ucSiniestro
                 If ra.FechaAccidente IsNot Nothing Then
                     FechaVigenciaEfecto = ra.FechaAccidente
                 End If
-                ' The warning appears only when no receipt takes effect on or after the reference
-                ' date. Example: a claim whose receipts all take effect before the accident gets
-                ' the warning, while one receipt taking effect after it is enough to suppress it.
+                ' The warning appears only when no receipt takes effect on or before the reference
+                ' date. Example: a claim whose receipts all take effect after the accident gets
+                ' the warning, while one receipt taking effect before it is enough to suppress it.
                 ' It is never shown in background loads.
-                If Not background AndAlso Not aa.Any(Function(X) X.FechaEfecto >= FechaVigenciaEfecto) Then
+                If Not background AndAlso Not aa.Any(Function(X) X.FechaEfecto <= FechaVigenciaEfecto) Then
                     ' The splash is closed so the message box is not left behind it.
                     If DevExpress.Xpf.Core.DXSplashScreen.IsActive Then DevExpress.Xpf.Core.DXSplashScreen.Close()
                     DevExpress.Xpf.Core.DXMessageBox.Show("Atención. No existen recibos vigentes de la póliza seleccionada en la fecha del siniestro", "Atención")
