@@ -49,10 +49,10 @@ Partial Public Class ucSiniestro
                 ' Commits the row being edited in the actions grid so its reminder date is counted
                 ' below.
                 gcGestiones.View.CommitEditing()
-                If siniestro.gestionessiniestros.Any(Function(x) x.FechaRecordatorio IsNot Nothing) Then
-                    ' Takes the latest reminder date, not the nearest. With reminders on the 3rd
-                    ' and 20th, the 20th is stored.
-                    siniestro.FechaProximoRecordatorio = siniestro.gestionessiniestros.Where(Function(x) x.FechaRecordatorio IsNot Nothing).OrderByDescending(Function(x) x.FechaRecordatorio).First.FechaRecordatorio
+                If siniestro.gestionessiniestros.Any(Function(x) x.FechaRecordatorio IsNot Nothing AndAlso x.FechaRecordatorio.Value >= now.Date) Then
+                    ' Takes the nearest reminder from today on, as DespuesGuardar counts them. With
+                    ' reminders on the 3rd and 20th, the 3rd is stored.
+                    siniestro.FechaProximoRecordatorio = siniestro.gestionessiniestros.Where(Function(x) x.FechaRecordatorio IsNot Nothing AndAlso x.FechaRecordatorio.Value >= now.Date).OrderBy(Function(x) x.FechaRecordatorio).First.FechaRecordatorio
                 End If
             End If
 
