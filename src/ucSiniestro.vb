@@ -37,7 +37,7 @@ Partial Public Class ucSiniestro
                         ' Compares only the date part against the database server's current date.
                         ' Any time today passes, and an empty date is accepted.
                         Dim fechahoy As Date = bdGestionSeltefen.Utilidades.AhoraMysql(bd).Date
-                        If e.Value IsNot Nothing AndAlso CDate(e.Value) > fechahoy Then Throw New Exception("La fecha del accidente no puede ser posterior a hoy")
+                        If e.Value IsNot Nothing AndAlso CDate(e.Value).Date > fechahoy Then Throw New Exception("La fecha del accidente no puede ser posterior a hoy")
                     Case "numeropolizacontrario"
                         ' Runs before any check, so clearing the number or failing a check below
                         ' still drops the counterparty data loaded earlier.
@@ -113,7 +113,7 @@ Partial Public Class ucSiniestro
                         If siniestro.NumeroPolizaContrario.NothingAVacio <> "" AndAlso bd.polizassg.Any(Function(X) X.NumeroPoliza = siniestro.NumeroPolizaContrario) Then _
                                poliza = bd.polizassg.Where(Function(X) X.NumeroPoliza = siniestro.NumeroPolizaContrario).OrderByDescending(Function(x) x.NumeroSuplemento).First
                         ' A stored policy with an empty plate does not lock this field.
-                        If poliza IsNot Nothing AndAlso poliza.Matricula <> "" AndAlso poliza.Matricula <> DirectCast(e.Value, String).ToString Then Throw New Exception("La matrícula del contrario no modificables al ser ya cliente")
+                        If poliza IsNot Nothing AndAlso poliza.Matricula <> "" AndAlso poliza.Matricula <> DirectCast(e.Value, String) Then Throw New Exception("La matrícula del contrario no modificables al ser ya cliente")
 
                     Case "domiciliocontrariotmp", "emailcontrariotmp", "telefonocontrario1tmp", "telefonocontrario2tmp"
                         CompruebaCampoEntidadContrario(e.Value, pTs.NombreCampo, siniestro)
