@@ -104,8 +104,8 @@ Public Class ucSiniestros
         ' time today counts as pending.
         Dim _gor As Date = Utilidades.AhoraMysql(bd).Date
         Dim _Contador As Integer = 0
-        ' The query is tried up to four times. After the fourth failure the method returns Nothing
-        ' instead of throwing.
+        ' The query is tried up to four times. After the fourth failure the exception is passed
+        ' on to the caller.
         While True
             Try
                 Dim Resultados As IQueryable(Of vf_siniestrosextendidos)
@@ -159,8 +159,7 @@ Public Class ucSiniestros
             Catch ex As Exception
                 _Contador += 1
                 If _Contador > 3 Then
-                    _Siniestros = Nothing
-                    Exit While
+                    Throw
                 End If
             End Try
         End While
