@@ -175,11 +175,10 @@ Public Class ucSiniestrosEiac
 
             Catch ex As Exception
                 ' The first attempt plus three retries makes four tries in all. After the fourth
-                ' consecutive failure the result is Nothing, not an empty list.
+                ' consecutive failure the error is passed on to the caller.
                 reintentos += 1
                 If reintentos > 3 Then
-                    siniestrosEIAC = Nothing
-                    Exit Do
+                    Throw
                 End If
 
             End Try
@@ -219,9 +218,11 @@ Public Class ucSiniestrosEiac
         ' The column name is lower-cased, so every Case label must be written in lower case.
         Select Case Celda.Column.FieldName.ToLower
             Case "idsiniestro"
-                Dim Siniestro As ucSiniestro
-                Siniestro = New ucSiniestro(CInt(SiniestroEIAC.idSiniestro), Nothing)
-                FuncionesDinamicas.AbrirAp(Siniestro, "")
+                If SiniestroEIAC.idSiniestro.HasValue Then
+                    Dim Siniestro As ucSiniestro
+                    Siniestro = New ucSiniestro(CInt(SiniestroEIAC.idSiniestro), Nothing)
+                    FuncionesDinamicas.AbrirAp(Siniestro, "")
+                End If
 
             Case "numeropoliza"
                 Dim Poliza As ucPolizaSG
