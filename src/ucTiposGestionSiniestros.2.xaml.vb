@@ -68,6 +68,7 @@ Public Class ucTipoGestionSiniestro
         Dim res As tsWPF.Comun.EstadosAplicacion
         Dim dc As tiposgestionsiniestros
 
+        recEditor.CreateNewDocument(False)
         ' A null id or FuerzaNuevo gives an unsaved entity in the Nuevo state.
         If FuerzaNuevo OrElse Not _idTipoSiniestro.HasValue Then
             dc = New tiposgestionsiniestros

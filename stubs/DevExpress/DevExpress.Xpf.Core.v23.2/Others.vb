@@ -209,6 +209,10 @@ Namespace DevExpress.Xpf.RichEdit
             stream.CopyTo(ms)
             doc = ms.ToArray()
         End Sub
+        Public Function CreateNewDocument(Optional raiseDocumentClosing As Boolean = False) As Boolean
+            doc = Nothing
+            Return True
+        End Function
         Public Sub SaveDocument(stream As Stream, format As XtraRichEdit.DocumentFormat)
             If doc IsNot Nothing Then stream.Write(doc, 0, doc.Length)
         End Sub
