@@ -83,7 +83,7 @@ Public Class ucTiposGestionSiniestros
 
     Public Function ObtieneTiposGestion(ByRef DataContext As Object, BackGround As Boolean, TextoBusqueda As String) As List(Of bdGestionSeltefen.tiposgestionsiniestros)
         ' Up to four attempts in all: each failure retries, and after the fourth failure the
-        ' result is Nothing.
+        ' exception is passed on to the caller.
         Dim vecesFallo As Integer = 0
         Dim lreturn = New List(Of bdGestionSeltefen.tiposgestionsiniestros)
         Do
@@ -111,8 +111,7 @@ Public Class ucTiposGestionSiniestros
 
                 If vecesFallo > 3 Then
 
-                    lreturn = Nothing
-                    Exit Do
+                    Throw
 
                 Else
 
@@ -180,7 +179,7 @@ Public Class ucTiposGestionSiniestros
 
             End If
 
-            ' When every attempt failed the list is Nothing, which leaves the grid empty.
+            ' When every attempt failed the exception reaches the Catch block below and is reported.
             gc.ItemsSource = lTiposGestion
 
             DataContext = lTiposGestion
