@@ -91,7 +91,7 @@ Public Class ucDepartamento
         If gcMiembros.CurrentItem Is Nothing Then
             tvMiembros.AddNewRow(False)
         End If
-        Dim rec As liquidacionescompaniasrecibos = gcMiembros.CurrentItem
+        Dim rec As departamentosmiembros = gcMiembros.CurrentItem
 
     End Sub
 
