@@ -119,7 +119,7 @@ Public Class ucRegularizaRecibosDesdeExcel
                         For Each fichero In ficheros
 
 
-                            Dim MiEXcel As New Workbook
+                            Using MiEXcel As New Workbook
                             MiEXcel.LoadDocument(fichero)
 
                             ' Row 1 is skipped and taken as a header.
@@ -145,6 +145,7 @@ Public Class ucRegularizaRecibosDesdeExcel
 
                                 fila += 1
                             Loop Until MiEXcel.Worksheets(SP1).Cells(CodigoRecibo & fila.ToString).Value.ToString = ""
+                            End Using
 
 
                         Next
