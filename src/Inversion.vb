@@ -24,15 +24,15 @@ Public Class Inversion
     End Function
 
     ''' <summary>
-    ''' Result is group1 − 610 + group3 − (610 + group5 + 631), so 752, 769 and 778 count twice and
-    ''' 610 is subtracted twice. Example: 1000 − 100 + 200 − (100 + 300 + 50) = 650.
+    ''' Result is group1 − 610 + group3 − (610 + group5 + 631), so 610 is subtracted twice; 752, 769
+    ''' and 778 count only in group3. Example: 1000 − 100 + 200 − (100 + 300 + 50) = 650.
     ''' </summary>
     Private Shared Function calcularDatos(funcionesXML As UtilidadesXMLCorredores) As Double
 
         ' declaracion de arrays
 
         Dim cuentas1(4) As String
-        cuentas1 = {"705", "752", "754", "769", "778"}
+        cuentas1 = {"705", "754"}
         Dim cuentas2(0) As String
         cuentas2 = {"610"}
 
