@@ -72,18 +72,21 @@ Partial Public Class UtilidadesXMLCorredores
                 lrs_Naturales = lrs_Naturales.Where(Function(X) Provincias.Contains(X.ProvinciaAgente)).ToList
                 lrs_Juridicas = lrs_Juridicas.Where(Function(X) Provincias.Contains(X.ProvinciaAgente)).ToList
 
-                lps_Naturales = lps_Naturales.Where(Function(X) Not X.entidades1.CIF.EsCIFValido AndAlso Provincias.Contains(X.agentes.direcciones.CodigoProvincia)).ToList
-                lps_Juridicas = lps_Juridicas.Where(Function(X) X.entidades1.CIF.EsCIFValido AndAlso Provincias.Contains(X.agentes.direcciones.CodigoProvincia)).ToList
+                ' A policy whose agent has no address matches no province.
+                lps_Naturales = lps_Naturales.Where(Function(X) Not X.entidades1.CIF.EsCIFValido AndAlso X.agentes.idDireccion.HasValue AndAlso Provincias.Contains(X.agentes.direcciones.CodigoProvincia)).ToList
+                lps_Juridicas = lps_Juridicas.Where(Function(X) X.entidades1.CIF.EsCIFValido AndAlso X.agentes.idDireccion.HasValue AndAlso Provincias.Contains(X.agentes.direcciones.CodigoProvincia)).ToList
 
                 ' Only the first province decides ComunidadAutonoma and CodigoDGS. An empty list
-                ' makes the First below throw.
+                ' sets neither.
                 Dim sCodigoProvincia = Provincias.FirstOrDefault
+                If Provincias.Count > 0 Then
                 ' Throws when no province has this code.
                 Dim oProvincia = bd.provincias.First(Function(x) x.CodigoProvincia = sCodigoProvincia)
                 d.ComunidadAutonoma = oProvincia.ComunidadAutonoma
                 ' The region code is the enumeration's ValorNumerico1 padded to two digits, e.g. 1
                 ' becomes "01". It replaces any insurer code set above.
                 d.CodigoDGS = bd.enumeraciones.FirstOrDefault(Function(x) x.idEnumeracion = oProvincia.idCCAA).ValorNumerico1.ToString.PadLeft(2, "0"c)
+                End If
             Else
                 d.ComunidadAutonoma = "TODAS"
 
