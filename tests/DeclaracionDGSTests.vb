@@ -312,6 +312,8 @@ Public Class DeclaracionDGSTests
             Recibo(bd, cia, Ramo(bd, Familia(bd, True)), ag, pf, "TRC.E", 25, 1, 1)
             Recibo(bd, cia, Ramo(bd, Familia(bd, False)), ag, pj, "TRC.C", 75, 1, 1)
             PolizaAgraria(bd, cia, ag, pf, 100, 10, 5)
+            ' An agent with no address puts its agrarian policy in no region.
+            PolizaAgraria(bd, cia, New agentes With {.Codigo = "Y" & sufijo, .Nombre = "Sin dirección"}, pj, 40, 4, 2)
         End Using
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim c = New UtilidadesXMLCorredores(bd, año).devolverListadoComunidades().Single
