@@ -364,6 +364,8 @@ Public Class DeclaracionDGSTests
             Dim u As New UtilidadesXMLCorredores(bd, año)
             Dim r = CuentaPerdidasGanancias.rellenarDatos(bd, "2024-10-10T00:00:00", Clave, u)
             Assert.Equal({1000D, -50D, -300D, 650D, 20D, 670D}, {r.NVALCPG01, r.NVALCPG08, r.NVALCPG12, r.NVALCPG22, r.NVALCPG23, r.NVALCPG31})
+            ' The investment return's valuation counts the 769 income once: 1000 + 20 - 50.
+            Assert.Equal(970D, Inversion.rellenarDatos(bd, "2024-10-10T00:00:00", Clave, u).NVALVALORACF)
         End Using
     End Sub
 End Class
