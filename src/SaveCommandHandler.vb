@@ -53,6 +53,7 @@ Public Class SaveCommandHandler
             End If
 
             _PlantillaActual.ficheros.Fichero = ms.ToArray
+            _PlantillaActual.Plantilla = _PlantillaActual.ficheros.Fichero
             _PlantillaActual.ficheros.Fecha = Now
             _PlantillaActual.ficheros.Descripcion = _PlantillaActual.Descripcion
             ' The file name is the template id plus extension, e.g. template 42 in a GRUPLA.AV-
