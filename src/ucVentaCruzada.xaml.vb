@@ -366,10 +366,10 @@ Inicio:
             Return ListaEntidades
         Catch ex As Exception
             intentos += 1
-            ' The query gets four attempts in total. After the fourth failure the function ends
-            ' and returns Nothing.
+            ' The query gets four attempts in total. After the fourth failure the error is passed
+            ' on to the caller.
             If intentos > 3 Then
-                ListaEntidades = Nothing
+                Throw
             Else
                 GoTo Inicio
             End If
