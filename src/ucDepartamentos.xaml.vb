@@ -60,7 +60,7 @@ Public Class ucDepartamentos
         Dim args = New Object(0) {}
         Dim intentos As Integer = 0
         ' Up to four attempts in total, one after another with no pause; after the fourth failure
-        ' the result is Nothing.
+        ' the error is passed on to the caller.
         While True
             Try
                 ' The caller trims the text, so a blank or all-space search returns every
@@ -75,8 +75,7 @@ Public Class ucDepartamentos
             Catch ex As Exception
                 intentos = intentos + 1
                 If intentos > 3 Then
-                    qr = Nothing
-                    Exit While
+                    Throw
                 End If
             End Try
         End While
