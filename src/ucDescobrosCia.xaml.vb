@@ -145,8 +145,8 @@ Public Class ucDescobrosCia
     End Sub
 
     ''' <summary>
-    ''' Tries the query up to four times. After the fourth failure it returns Nothing and the error
-    ''' is dropped.
+    ''' Tries the query up to four times. After the fourth failure the error is passed on to the
+    ''' caller.
     ''' </summary>
     Function ObtieneRecibos(ByRef DataContext As Object, ByRef Background As Boolean) As List(Of bd.vf_recibosextendidos)
         ObtieneRecibos = Nothing
@@ -159,14 +159,14 @@ Public Class ucDescobrosCia
             Catch ex As Exception
                 Intentos += 1
                 If Intentos > 3 Then
-                    Recibos = Nothing
+                    Throw
                 Else
                     ' Jumps to the end of the loop body, so the loop runs the query again.
                     GoTo reintento
                 End If
             End Try
 
-            ' Reached after a success or after the last failed attempt.
+            ' Reached after a success.
             Exit Do
 reintento:
         Loop
