@@ -312,7 +312,7 @@ Public Class ucComunicacionesConAgentes
         Dim lr As List(Of vf_recibosextendidos) = Nothing
         Dim errores As Integer = 0
 ' A failed query is retried from here. It runs at most four times: after the fourth error the
-' method returns Nothing and the grid gets no rows.
+' exception is passed on to the caller.
 tag1:
         Try
 
@@ -329,8 +329,7 @@ tag1:
 
             errores += 1
             If errores > 3 Then
-                lr = Nothing
-                GoTo salir
+                Throw
             End If
             GoTo tag1
 
