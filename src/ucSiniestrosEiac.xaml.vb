@@ -225,9 +225,11 @@ Public Class ucSiniestrosEiac
                 End If
 
             Case "numeropoliza"
-                Dim Poliza As ucPolizaSG
-                Poliza = New ucPolizaSG(CInt(SiniestroEIAC.idPoliza), Nothing, Nothing)
-                FuncionesDinamicas.AbrirAp(Poliza, "")
+                If SiniestroEIAC.idPoliza.HasValue Then
+                    Dim Poliza As ucPolizaSG
+                    Poliza = New ucPolizaSG(CInt(SiniestroEIAC.idPoliza), Nothing, Nothing)
+                    FuncionesDinamicas.AbrirAp(Poliza, "")
+                End If
 
             Case "idsiniestroeiac"
                 Dim SiniestroEIAC2 As ucSiniestroEIAC
