@@ -142,8 +142,7 @@ Public Class ucFacturasRecibidas: Inherits tsWPF.tsUserControl
 
         Dim i As Integer = 0
         Dim reintentar As Boolean
-        ' A failed query is retried. After the fourth failure the loop stops and the empty list is
-        ' returned, so the caller shows no rows instead of an error.
+        ' A failed query is retried. After the fourth failure the error is passed on to the caller.
         Do
             Try
                 reintentar = False
@@ -178,8 +177,7 @@ Public Class ucFacturasRecibidas: Inherits tsWPF.tsUserControl
             Catch ex As Exception
                 i += 1
                 If i > 3 Then
-                    facturasits = Nothing
-                    Exit Do
+                    Throw
                 Else
                     reintentar = True
                 End If
