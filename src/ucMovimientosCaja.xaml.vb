@@ -149,9 +149,8 @@ Public Class ucMovimientosCaja
         Dim resultado As New List(Of movimientoscaja)
         Dim cont As Integer = 0
 
-        ' Up to four attempts: each failure raises cont, and after the fourth the loop ends.
-        ' Exceptions are swallowed, so after repeated failures the caller gets the initial empty
-        ' list and no error.
+        ' Up to four attempts: each failure raises cont, and after the fourth the error is passed
+        ' on to the caller.
         Do
             Try
 
@@ -170,12 +169,12 @@ Public Class ucMovimientosCaja
                     data = bd.movimientoscaja.Include("facturas.entidades").Include("facturasrecibidas.entidades").Include("cajas").OrderByDescending(Function(x As movimientoscaja) x.Fecha)
 
 
-                    Dim FechaInicio As Date? = teFechaInicio.EditValue
+                    Dim FechaInicio As Date? = Me.Dispatcher.Invoke(Of Date?)(Function() CType(teFechaInicio.EditValue, Date?))
                     If FechaInicio IsNot Nothing Then
                         data = data.Where(Function(x As movimientoscaja) x.Fecha >= FechaInicio.Value)
                     End If
 
-                    Dim FechaFin As Date? = teFechaFin.EditValue
+                    Dim FechaFin As Date? = Me.Dispatcher.Invoke(Of Date?)(Function() CType(teFechaFin.EditValue, Date?))
                     If FechaFin IsNot Nothing Then
                         ' The upper bound is exclusive, so one day is added to include the whole
                         ' end day. For example, an end date of the 10th gives Fecha < 11th 00:00,
@@ -188,7 +187,7 @@ Public Class ucMovimientosCaja
                 ' IsChecked is three-state and starts as Nothing. Not Nothing is Nothing, and If
                 ' treats that as False. So only an explicit False limits the list to rows without
                 ' idMovimientoCierre.
-                If Not cbIncluirTodos.IsChecked Then
+                If Not Me.Dispatcher.Invoke(Of Boolean?)(Function() cbIncluirTodos.IsChecked) Then
                     data = data.Where(Function(x As movimientoscaja) x.idMovimientoCierre Is Nothing)
                 End If
 
@@ -200,8 +199,7 @@ Public Class ucMovimientosCaja
             Catch ex As Exception
                 cont += 1
                 If cont > 3 Then
-                    data = Nothing
-                    Exit Do
+                    Throw
                 Else
                     GoTo reintento
                 End If
