@@ -239,9 +239,7 @@ Public Class ucDocumentosPolizasBaja
                 Dim fp As vf_documentospolizassgextendidas = CType(f.Entity, vf_documentospolizassgextendidas)
                 Dim docu As documentospolizassg
 
-                ' The view row is reset to Unchanged so bd no longer treats it as modified. Its
-                ' values are copied onto the documentospolizassg row loaded in bd2.
-                bd.ObjectStateManager.ChangeObjectState(fp, EntityState.Unchanged)
+                ' The view row's values are copied onto the documentospolizassg row loaded in bd2.
 
 
                 docu = bd2.documentospolizassg.First(Function(x) x.idDocumento = fp.idDocumento)
@@ -293,6 +291,9 @@ Public Class ucDocumentosPolizasBaja
                 ' Each row is saved on its own. If a later row fails, rows already saved stay
                 ' saved, and the error is shown without stopping the cancel below.
                 bd2.SaveChanges()
+                ' Once saved, the view row is reset to Unchanged so bd no longer treats it as
+                ' modified. A row whose save failed stays modified and can be saved again.
+                bd.ObjectStateManager.ChangeObjectState(fp, EntityState.Unchanged)
             Next
 
         Catch ex As Exception
