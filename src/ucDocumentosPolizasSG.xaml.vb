@@ -241,10 +241,11 @@ Public Class ucDocumentosPolizasSG
     End Function
 
     Private Sub ucDocumentosPolizasSG_AntesGuardar(sender As Object, e As ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, EliminacionManual As Integer) Handles Me.AntesGuardar
+        Dim bdDocumentos As gestionseltefenEntities = Nothing
         Try
             Dim lModificados = (From x In bd.ObjectStateManager.GetObjectStateEntries(EntityState.Modified) Where x.EntitySet.Name.ToLower = "vf_documentospolizassgextendidas")
 
-            Dim bdDocumentos As gestionseltefenEntities = gestionseltefenEntities.NuevoContexto(True, False, True, Nothing, True, Nothing)
+            bdDocumentos = gestionseltefenEntities.NuevoContexto(True, False, True, Nothing, True, Nothing)
             bdDocumentos.Aplicacion = Me
 
             For Each EntidadModificada In lModificados
@@ -291,6 +292,8 @@ Public Class ucDocumentosPolizasSG
         Catch ex As Exception
             FuncionesDinamicas.ErrorNoControladoAp(Me, ex)
             DXMessageBox.Show(ex.Message, "Error Guardando Cambios")
+        Finally
+            If bdDocumentos IsNot Nothing Then bdDocumentos.Dispose()
         End Try
 
         ' The base save is always cancelled, even after a successful loop. Edited rows belong to
