@@ -48,6 +48,7 @@ Partial Public Class ucRecibo
     ''' regularisations and shows the splash. Any exception also cancels the save.
     ''' </summary>
     Private Sub apCL_AntesGuardar(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As System.Collections.Hashtable, OpcionGuardado As Integer) Handles Me.AntesGuardar
+        Dim contexto As gestionseltefenEntities = Nothing
         Try
             Dim msjint As New Collections.Hashtable
             ' First throws if an enumeration code is missing. The catch block reports that as
@@ -60,7 +61,7 @@ Partial Public Class ucRecibo
 
             ' vGZD is read through this separate context and serves as the stored state that the
             ' edited ra is compared against.
-            Dim contexto As gestionseltefenEntities = gestionseltefenEntities.NuevoContexto
+            contexto = gestionseltefenEntities.NuevoContexto
 
             If Estado = EstadosAplicacion.Edicion Then
                 ' Set only when editing, so on a new receipt every rule that depends on vGZD is
@@ -384,6 +385,7 @@ Partial Public Class ucRecibo
             If DXSplashScreen.IsActive And Cancelar Then
                 DXSplashScreen.Close()
             End If
+            If contexto IsNot Nothing Then contexto.Dispose()
         End Try
 
     End Sub
