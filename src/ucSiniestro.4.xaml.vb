@@ -134,7 +134,7 @@ Partial Public Class ucSiniestro
                 System.Diagnostics.Process.Start(archivo)
             End If
         Catch ex As Exception
-
+            DXMessageBox.Show(ex.Message, "Error al abrir fichero")
         End Try
 
     End Sub
