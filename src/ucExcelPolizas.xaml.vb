@@ -148,7 +148,7 @@ Public Class ucExcelPolizas
 
                     bd = bdGestionSeltefen.gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True)
 
-                    Dim workbook As New DevExpress.Spreadsheet.Workbook()
+                    Using workbook As New DevExpress.Spreadsheet.Workbook()
                     workbook.LoadDocument(ofd.FileName)
 
                     ' A header row of 0 means no captions are written.
@@ -247,6 +247,7 @@ Public Class ucExcelPolizas
                     ' The saved file is opened with whatever application the system associates
                     ' with it.
                     Process.Start(sdialog.FileName)
+                    End Using
 
                 End If
 
