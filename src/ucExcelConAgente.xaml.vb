@@ -108,7 +108,7 @@ Partial Public Class ucExcelConAgente
         Try
 
 
-            bd = gestionseltefenEntities.NuevoContextoCN
+            Using bdCN = gestionseltefenEntities.NuevoContextoCN
 
             Using workbook As New DevExpress.Spreadsheet.Workbook
 
@@ -141,7 +141,7 @@ Partial Public Class ucExcelConAgente
 
                     ' Among all supplements of the policy, the one with the lowest
                     ' NumeroSuplemento supplies the agent.
-                    Dim polrel = bd.polizassg.Where(Function(x) x.NumeroPoliza = eyp).OrderBy(Function(x) x.NumeroSuplemento).FirstOrDefault
+                    Dim polrel = bdCN.polizassg.Where(Function(x) x.NumeroPoliza = eyp).OrderBy(Function(x) x.NumeroSuplemento).FirstOrDefault
 
                     ' When no policy matches, the row's agent cells keep whatever they held.
                     If polrel IsNot Nothing Then
@@ -187,6 +187,7 @@ Partial Public Class ucExcelConAgente
                 End If
                 DevExpress.Xpf.Core.DXMessageBox.Show("No se pudo obtener el agente de " & numerrores.ToString & " líneas, que se han dejado en blanco.", "Atención")
             End If
+            End Using
             End Using
 
         Catch ex As Exception
