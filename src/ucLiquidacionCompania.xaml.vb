@@ -352,7 +352,7 @@ Public Class ucLiquidacionCompania
             cont += 1
             fichero = Directorio & "\0025-" & Now.ToString("yyyyMMddhhmmss") & "-" & cont.ToString & ".xls"
         End While
-        Dim documento As New DevExpress.Spreadsheet.Workbook
+        Using documento As New DevExpress.Spreadsheet.Workbook
         cont = 0
         For Each ri In recscia.OrderBy(Function(x) x.NumeroRecibo)
             cont += 1
@@ -362,6 +362,7 @@ Public Class ucLiquidacionCompania
             documento.Worksheets(0).Cells("B" & cont.ToString).SetValue(Math.Round(ri.TotalRecibo.Value, 2, MidpointRounding.AwayFromZero))
         Next
         documento.SaveDocument(fichero)
+        End Using
     End Sub
     Private Sub GeneraFicheroLiq_0037(Directorio As String, recscia As System.Linq.IGrouping(Of String, vf_recibosextendidos_lc))
         Dim fichero As String = Directorio & "\0037-" & Now.ToString("yyyyMMddhhmmss") & ".xls"
