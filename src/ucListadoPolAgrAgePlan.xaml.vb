@@ -138,7 +138,7 @@ Public Class ucListadoPolAgrAgePlan
                         If Not DXSplashScreen.IsActive Then DXSplashScreen.Show(Of SplashScreenJalberen)(WindowStartupLocation.CenterScreen)
                         DXSplashScreen.SetState("Generando Informe ...")
 
-                        Dim objDoc As New Workbook
+                        Using objDoc As New Workbook
 
                         Dim FormatoEuro As String = "#,##0.00 " & Chr(34) & "€" & Chr(34)
                         Dim colorFondoFichaFac As System.Drawing.Color = System.Drawing.Color.FromArgb(255, 255, 255, 201)
@@ -307,6 +307,7 @@ Public Class ucListadoPolAgrAgePlan
                         ' name. It is then opened with the program associated with .xlsx.
                         File.WriteAllBytes(archivo.FileName, objDoc.SaveDocument(DocumentFormat.Xlsx))
                         Process.Start(archivo.FileName)
+                        End Using
 
 
                         ' The splash closes only after the save and open succeed. On failure the
