@@ -291,9 +291,8 @@ Public Class ucLiquidacionAAgentes
                 End If
                 ' The withholding is worked out on the base, not on the total. With 15 on a base
                 ' of 100.00, the withholding is 15.00 and the transfer is 100.00 + 21.00 - 15.00 =
-                ' 106.00. An agent with no IRPF value throws here. Agents handled earlier in the
-                ' loop are already saved by then.
-                Dim IRPF_TMP As Double = Math.Round(BaseImponible_TMP * objagente.IRPF.Value / 100, 2, MidpointRounding.AwayFromZero)
+                ' 106.00. An agent with no IRPF value has no withholding, as below.
+                Dim IRPF_TMP As Double = Math.Round(BaseImponible_TMP * objagente.IRPF.GetValueOrDefault() / 100, 2, MidpointRounding.AwayFromZero)
                 Dim TotalLiquidar_TMP As Double = Math.Round(BaseImponible_TMP + ImporteIVA_TMP - IRPF_TMP, 2, MidpointRounding.AwayFromZero)
 
                 '''''''''''''''''''''''''''''' Preparar el asiento
