@@ -132,8 +132,8 @@ Partial Public Class ucPolizasPagoUnico : Inherits tsWPF.tsUserControl
 					lp = lp.Where(Function(x) x.FechaAlta >= FechaDesde)
 				End If
 				If FechaFin.HasValue Then
-					Dim FechaHasta As Date = FechaFin.Value
-					lp = lp.Where(Function(x) x.FechaAlta <= FechaHasta)
+					Dim FechaHasta As Date = FechaFin.Value.Date.AddDays(1)
+					lp = lp.Where(Function(x) x.FechaAlta < FechaHasta)
 				End If
 				' The policy id breaks ties between equal start dates, so rows keep the same order
 				' across refreshes.
