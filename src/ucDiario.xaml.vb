@@ -322,6 +322,7 @@ Public Class ucDiario
 				End If
 				Dim cnc = bd.conceptosapuntes.First(Function(x) x.idConcepto = dlg.idConcepto)
 				ac.Concepto = cnc.Concepto
+				ac.idConcepto = cnc.idConcepto
 				If tvApuntes.ActiveEditor IsNot Nothing Then
 					tvApuntes.ActiveEditor.EditValue = cnc.Concepto
 				End If
