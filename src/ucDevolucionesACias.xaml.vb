@@ -110,8 +110,7 @@ Partial Public Class ucDevolucionesACias
         Dim d As List(Of vf_recibosextendidos_lc) = Nothing
         Dim i As Integer
         ' A failing query, including a missing enumeration code making First throw, is retried.
-        ' After the fourth failed attempt the method returns Nothing, and the grid is then left
-        ' without a source.
+        ' After the fourth failed attempt the exception is passed to the caller.
         While True
             Try
                 ' The date comes from the database server, not the local clock, so the filter
@@ -130,8 +129,7 @@ Partial Public Class ucDevolucionesACias
             Catch ex As Exception
                 i += 1
                 If i > 3 Then
-                    d = Nothing
-                    Exit While
+                    Throw
                 End If
             End Try
         End While
@@ -414,7 +412,7 @@ Partial Public Class ucDevolucionesACias
             nomficep = Directorio & "\0002-" & Now.ToString("yyyyMMddhhmmss") & "-" & i.ToString & ".txt"
         End While
 
-        Dim ficep As TextWriter = New StreamWriter(nomficep)
+        Using ficep As TextWriter = New StreamWriter(nomficep)
 
         For Each regpoliza In recscia.OrderBy(Function(x) x.NumeroRecibo)
             Dim numrec As String = regpoliza.NumeroRecibo.Trim
@@ -424,6 +422,7 @@ Partial Public Class ucDevolucionesACias
 
         ficep.Flush()
         ficep.Close()
+        End Using
     End Sub
 
     Private Sub GeneraFicheroLiq_0008(Directorio As String, recscia As IGrouping(Of String, vf_recibosextendidos_lc))
