@@ -158,6 +158,12 @@ Partial Public Class ucExcelConIBAN
             File.WriteAllBytes(NuevaRuta, workbook1.SaveDocument(DocumentFormat.Xlsx))
 
             Process.Start(NuevaRuta)
+            If FilasConError > 0 Then
+                If DXSplashScreen.IsActive Then
+                    DXSplashScreen.Close()
+                End If
+                DevExpress.Xpf.Core.DXMessageBox.Show("No se pudo obtener el IBAN de " & FilasConError.ToString & " líneas, que se han dejado en blanco.", "Atención")
+            End If
             End Using
             End Using
 
