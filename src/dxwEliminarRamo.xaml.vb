@@ -30,6 +30,10 @@ Public Class dxwEliminarRamo
 
     End Sub
 
+    Private Sub dxwEliminarRamo_Closed(sender As Object, e As EventArgs) Handles Me.Closed
+        bd.Dispose()
+    End Sub
+
     Private Sub btCancelar_Click(sender As Object, e As RoutedEventArgs)
 
         Me.Close()
