@@ -26,6 +26,10 @@ Public Class dxwAgregarNuevoMunicipio
         teCodigoPostal.EditValue = CodigoPostal
     End Sub
 
+    Private Sub dxwAgregarNuevoMunicipio_Closed(sender As Object, e As EventArgs) Handles Me.Closed
+        bd.Dispose()
+    End Sub
+
     Private Sub btCancelar_Click(sender As Object, e As RoutedEventArgs)
         DialogResult = False
         Close()
