@@ -15,6 +15,10 @@ Public Class dxwCambioAgenteRecPol
         cbAgeAnt.Focus()
     End Sub
 
+    Private Sub dxwCambioAgenteRecPol_Closed(sender As Object, e As EventArgs) Handles Me.Closed
+        bd.Dispose()
+    End Sub
+
     Private Sub btCancelar_Click(sender As Object, e As Windows.RoutedEventArgs)
         Me.Close()
     End Sub
