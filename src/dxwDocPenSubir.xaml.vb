@@ -25,6 +25,10 @@ Public Class dxwDocPenSubir
         cbRamo.Focus()
     End Sub
 
+    Private Sub dxwDocPenSubir_Closed(sender As Object, e As EventArgs) Handles Me.Closed
+        bd.Dispose()
+    End Sub
+
     Private Sub btCancelar_Click(sender As Object, e As Windows.RoutedEventArgs)
         Me.Close()
     End Sub
