@@ -363,12 +363,13 @@ Public Class ucAgente
             If ex IsNot Nothing AndAlso ex.ficheros IsNot Nothing AndAlso ex.ficheros.NombreFichero IsNot Nothing AndAlso ex.ficheros.Fichero IsNot Nothing Then
                 Dim NombreFichero As String
                 ' The stored bytes are written to a file under a temporary directory and opened
-                ' with the program associated with its extension. Failures are silently ignored.
+                ' with the program associated with its extension. A failure is shown to the user.
                 NombreFichero = tsl5.Utilidades.ObtieneDirectorioAleatorio("gestionseltefen") + "\" + ex.ficheros.NombreFichero
                 tsl5.Utilidades.ByteArrayAFichero(ex.ficheros.Fichero, NombreFichero, True)
                 System.Diagnostics.Process.Start(NombreFichero)
             End If
         Catch ex As Exception
+            DXMessageBox.Show(ex.Message, "Atención")
         End Try
 
     End Sub
