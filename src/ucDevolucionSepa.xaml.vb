@@ -380,9 +380,11 @@ Public Class ucDevolucionSepa
                             gc.ItemsSource = ListadoRecibos
 
                             ' Save is enabled whenever at least one row was read, even if every
-                            ' row has errors.
+                            ' row has errors, and disabled by a read that finds none.
                             If ListadoRecibos.Count > 0 Then
                                 ContenedorAplicacion.btGuardar.IsEnabled = True
+                            Else
+                                ContenedorAplicacion.btGuardar.IsEnabled = False
                             End If
 
                         Catch ex As Exception
