@@ -53,9 +53,7 @@ Partial Public Class ProcesosYListados
 
         Try
 
-            Dim Bd As gestionseltefenEntities
-
-            Bd = gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
+            Using Bd As gestionseltefenEntities = gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
 
             ' The default range runs from the first day of the current month to today.
             Dim fini As Date? = New Date(Now.Year, Now.Month, 1)
@@ -170,6 +168,7 @@ Partial Public Class ProcesosYListados
                 If DXSplashScreen.IsActive Then DXSplashScreen.Close()
 
             End If
+            End Using
 
         Catch ex As Exception
             FuncionesDinamicas.ErrorNoControladoAp("GeneraExcelPolizasPorIdAgente", ex)
@@ -191,9 +190,9 @@ Partial Public Class ProcesosYListados
 
         Try
 
-            Dim bdatos As gestionseltefenEntities = gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
+            Using bdatos As gestionseltefenEntities = gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
 
-            Dim workbook As New Workbook()
+            Using workbook As New Workbook()
             Dim openFD As New Microsoft.Win32.OpenFileDialog()
             openFD.CheckPathExists = True
             openFD.Filter = "Ficheros Excel|*.xls;*.xlsx"
@@ -262,6 +261,8 @@ Partial Public Class ProcesosYListados
                 End If
 
             End If
+            End Using
+            End Using
 
 
         Catch ex As Exception
