@@ -7,8 +7,8 @@ Partial Public Class ProcesosYListados
     Public Shared Sub EstableceEmailyTelefonoBonoZurich_2020_05()
 
         Try
-            Dim gen = bd.gestionseltefenEntities.NuevoContextoCN
-            Dim workbook As Workbook = New Workbook()
+            Using gen = bd.gestionseltefenEntities.NuevoContextoCN
+            Using workbook As Workbook = New Workbook()
 
             Dim openDialog As New Microsoft.Win32.OpenFileDialog()
             openDialog.CheckPathExists = True
@@ -72,6 +72,8 @@ Partial Public Class ProcesosYListados
                     System.Diagnostics.Process.Start(savedialog.FileName)
                 End If
             End If
+            End Using
+            End Using
         Catch ex As Exception
             ' The exception may occur before the splash is shown, so it is closed only when
             ' active.
@@ -87,8 +89,8 @@ Partial Public Class ProcesosYListados
     Public Shared Sub EstableceEmailyTelefonoBonoZurich_2020_05_EN_BD()
 
         Try
-            Dim gen = bd.gestionseltefenEntities.NuevoContextoCN
-            Dim workbook As Workbook = New Workbook()
+            Using gen = bd.gestionseltefenEntities.NuevoContextoCN
+            Using workbook As Workbook = New Workbook()
 
             Dim openDialog As New Microsoft.Win32.OpenFileDialog()
             openDialog.CheckPathExists = True
@@ -210,6 +212,8 @@ Partial Public Class ProcesosYListados
                     System.Diagnostics.Process.Start(savedialog.FileName)
                 End If
             End If
+            End Using
+            End Using
         Catch ex As Exception
             If DevExpress.Xpf.Core.DXSplashScreen.IsActive Then
                 DevExpress.Xpf.Core.DXSplashScreen.Close()
