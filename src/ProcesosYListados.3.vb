@@ -35,7 +35,7 @@ Partial Public Class ProcesosYListados
         Try
 
 
-            Dim BD As gestionseltefenEntities = gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
+            Using BD As gestionseltefenEntities = gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
             ' Defaults to the whole previous calendar year.
             Dim Inicio As Date? = New Date(Now.Year - 1, 1, 1)
             Dim Fin As Date? = New Date(Now.Year - 1, 12, 31)
@@ -110,6 +110,7 @@ Partial Public Class ProcesosYListados
                 DXSplashScreen.Close()
 
             End If
+            End Using
 
         Catch ex As Exception
             ' The error can occur before or after the splash opens, so it is closed only when
