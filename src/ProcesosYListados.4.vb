@@ -17,7 +17,7 @@ Partial Public Class ProcesosYListados
             DevExpress.Xpf.Core.DXSplashScreen.Show(Of tsWPF.SplashScreenJalberen)(System.Windows.WindowStartupLocation.CenterScreen)
             DevExpress.Xpf.Core.DXSplashScreen.SetState("Incorporando ficheros Patria Hispania ...")
 
-            Dim ct = bdGestionSeltefen.gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
+            Using ct = bdGestionSeltefen.gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
             ' First throws if the company code is absent, and the Catch reports it.
             Dim Cia = ct.companias.First(Function(x) x.Codigo = "0037")
 
@@ -201,6 +201,7 @@ Partial Public Class ProcesosYListados
 
             DevExpress.Xpf.Core.DXSplashScreen.Close()
             DevExpress.Xpf.Core.DXMessageBox.Show("Se han incorporado " & correctos.Count.ToString & " de " & lrec.Count.ToString & " recibos.", "Recibos Patria Hispania")
+            End Using
          End If
       Catch ex As Exception
          FuncionesDinamicas.ErrorNoControladoAp("IncorporaRecibosPatriaHispana", ex)
