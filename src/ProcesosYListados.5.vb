@@ -48,7 +48,7 @@ Partial Public Class ProcesosYListados
 
     Shared Sub GeneraExcelCarteraPerdidaEFAnt()
         Try
-            Dim bd = gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
+            Using bd = gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
 
             ' The default range offered is the last month up to today.
             Dim fi = New Date?(Today.AddMonths(-1))
@@ -89,6 +89,7 @@ Partial Public Class ProcesosYListados
                 ' Opens the file with whatever program is registered for .xlsx.
                 Process.Start(np)
             End If
+            End Using
         Catch ex As Exception
             ' The splash is still open if generation threw, so it is closed before the error box
             ' is shown.
@@ -100,7 +101,7 @@ Partial Public Class ProcesosYListados
 
     Shared Sub GeneraExcelCarteraPerdidaEF()
         Try
-            Dim bd = gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
+            Using bd = gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
 
             ' The default start date is 13 months back.
             Dim fi As Date? = Today.AddMonths(-13)
@@ -132,6 +133,7 @@ Partial Public Class ProcesosYListados
                 IO.File.WriteAllBytes(np, excel)
                 Process.Start(np)
             End If
+            End Using
         Catch ex As Exception
             If DevExpress.Xpf.Core.DXSplashScreen.IsActive Then DevExpress.Xpf.Core.DXSplashScreen.Close()
             ErrorNoControladoAp("GeneraExcelLiquidadoAgentesEF", ex)
