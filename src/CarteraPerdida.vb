@@ -13,7 +13,7 @@ Public Class CarteraPerdida
     ' Returns the xlsx bytes, or Nothing when no policy was cancelled between the two dates (both
     ' included).
     Public Shared Function GeneraExcelCarteraPerdidaEF(FechaInicio As Date?, FechaFin As Date?) As Byte()
-        Dim bd = gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
+        Using bd = gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
         Dim fi As Date = FechaInicio.Value.Date
         Dim ff As Date = FechaFin.Value.Date.AddDays(1)
         Dim codigos = {"CABA.SUPL", "CABA.SUST", "CABA.DUP", "CABA.ER"}
@@ -30,7 +30,7 @@ Public Class CarteraPerdida
         Dim recs = bd.vf_recibosextendidos.Where(Function(x) numeros.Contains(x.NumeroPoliza)).ToList
         Dim filas = pols.Select(Function(p) New With {.p = p, .r = recs.Where(Function(x) x.NumeroPoliza = p.NumeroPoliza AndAlso x.idCompania = p.idCompania).OrderByDescending(Function(x) x.FechaEfecto).FirstOrDefault}).ToList
 
-        Dim wb As New Workbook
+        Using wb As New Workbook
         Dim ws = wb.Worksheets(0)
         Dim cabecera = {"Compañía", "Número póliza", "Suplemento", "Ramo", "Agente", "Subagente", "Tomador", "CIF tomador", "Matrícula", "Bienes asegurados",
                         "Fecha efecto", "Fecha baja", "Causa baja", "Último recibo", "Efecto último recibo", "Total último recibo", "Comisión último recibo"}
@@ -76,6 +76,8 @@ Public Class CarteraPerdida
         ws.Cells("Q" & ft).Value = filas.Where(Function(x) x.r IsNot Nothing AndAlso x.r.TotalComision IsNot Nothing).Sum(Function(x) CDbl(x.r.TotalComision))
 
         Return wb.SaveDocument(DevExpress.Spreadsheet.DocumentFormat.Xlsx)
+        End Using
+        End Using
     End Function
 
 End Class
