@@ -30,7 +30,7 @@ Partial Public Class ProcesosYListados
 
 		Try
 
-			Dim gea As New bdGestionSeltefen.gestionseltefenEntities
+			Using gea As New bdGestionSeltefen.gestionseltefenEntities
 
 			' The default range is the whole previous calendar year.
 			Dim finicial As Date? = New Date(Now.Year - 1, 1, 1)
@@ -75,6 +75,7 @@ Partial Public Class ProcesosYListados
 				DevExpress.Xpf.Core.DXSplashScreen.Close()
 
 			End If
+			End Using
 
 
 		Catch ex As Exception
@@ -116,7 +117,7 @@ Partial Public Class ProcesosYListados
 
 		Try
 
-			Dim gea As New bdGestionSeltefen.gestionseltefenEntities
+			Using gea As New bdGestionSeltefen.gestionseltefenEntities
 
 
 			Dim finicial As Date? = Date.Today
@@ -173,6 +174,7 @@ Partial Public Class ProcesosYListados
 
 				End If
 			End If
+			End Using
 
 			' This point is also reached on cancel, when no splash was shown. The IsActive guard
 			' covers that case.
