@@ -17,7 +17,7 @@ Partial Public Class ProcesosYListados
     Public Shared Sub GeneraExcelProduccionEFCompanias()
         Try
 
-            Dim contexto As bdGestionSeltefen.gestionseltefenEntities = bdGestionSeltefen.gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
+            Using contexto As bdGestionSeltefen.gestionseltefenEntities = bdGestionSeltefen.gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
             Dim fechaInicio As Nullable(Of Date) = Now.AddMonths(-1)
             Dim fechaFin As Nullable(Of Date) = Now
 
@@ -61,7 +61,7 @@ Partial Public Class ProcesosYListados
                     OrderBy(Function(x) x.Compañía).ToList
 
                 Dim bytesExcel As Byte() = tsWPF.Utilidades.Varias.IEnumerableAExcel(listaRetorno)
-                Dim libro As New Workbook
+                Using libro As New Workbook
                 libro.LoadDocument(bytesExcel, DocumentFormat.Xlsx)
                 Dim fila As Integer = 5
 
@@ -75,9 +75,11 @@ Partial Public Class ProcesosYListados
                 libro.Worksheets(0).Cells("F" & (listaRetorno.Count + 2).ToString).Value = listaRetorno.Sum(Function(x) x.Seltefen_Comision_Total)
 
                 IO.File.WriteAllBytes(fichero, libro.SaveDocument(DocumentFormat.Xlsx))
+                End Using
                 Process.Start(fichero)
                 DevExpress.Xpf.Core.DXSplashScreen.Close()
             End If
+            End Using
         Catch ex As Exception
             ' The error may come before the splash screen is shown.
             If DevExpress.Xpf.Core.DXSplashScreen.IsActive Then
