@@ -8,7 +8,7 @@ Imports tsWPF
 Partial Public Class ProcesosYListados
     Public Shared Sub GeneraExcelCMI()
         Try
-            Dim db As bdGestionSeltefen.gestionseltefenEntities = bdGestionSeltefen.gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
+            Using db As bdGestionSeltefen.gestionseltefenEntities = bdGestionSeltefen.gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
             Dim fechaDesde As DateTime?
             Dim fechaHasta As DateTime?
             ' The dialog opens preset to the last month up to now.
@@ -28,7 +28,7 @@ Partial Public Class ProcesosYListados
                 fechaHasta = intervalo.FechaFinal.Value.AddDays(1)
                 DevExpress.Xpf.Core.DXSplashScreen.Show(Of SplashScreenJalberen)()
                 DevExpress.Xpf.Core.DXSplashScreen.SetState("Generando Listado ...")
-                Dim ss As New DevExpress.Spreadsheet.Workbook
+                Using ss As New DevExpress.Spreadsheet.Workbook
                 ' First throws if no template has the code "CMI". That exception is handled in the
                 ' Catch block.
                 Dim ByteFichero = (From x In db.plantillas Where x.Codigo = "CMI").First.ficheros.Fichero
@@ -101,10 +101,12 @@ Partial Public Class ProcesosYListados
                 IO.File.WriteAllBytes(xlFich, ss.SaveDocument(DevExpress.Spreadsheet.DocumentFormat.Xlsx))
                 ' Muestra la hoja de exportación.
                 Process.Start(xlFich)
+                End Using
                 ' This line runs only on success. On an error, the Catch block closes the splash
                 ' screen if it is still active.
                 DevExpress.Xpf.Core.DXSplashScreen.Close()
             End If
+            End Using
         Catch ex As Exception
             If DevExpress.Xpf.Core.DXSplashScreen.IsActive Then
                 DevExpress.Xpf.Core.DXSplashScreen.Close()
