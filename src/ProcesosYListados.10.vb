@@ -19,7 +19,7 @@ Partial Public Class ProcesosYListados
 
     Public Shared Sub GeneraExcelProduccionEFAgentes()
         Try
-            Dim db = bdGestionSeltefen.gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
+            Using db = bdGestionSeltefen.gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
             Dim InicioMes As Date?, FinMes As Date?
             ' The dialog is prefilled with the last month up to now.
             InicioMes = (Now).AddMonths(-1)
@@ -87,7 +87,7 @@ Partial Public Class ProcesosYListados
                 Dim ListadoDataOrden = ListadoData.OrderBy(Function(x) x.Agente).ToList
 
                 Dim bytes = tsWPF.Utilidades.Varias.IEnumerableAExcel(ListadoDataOrden)
-                Dim wb As New DevExpress.Spreadsheet.Workbook()
+                Using wb As New DevExpress.Spreadsheet.Workbook()
                 wb.LoadDocument(bytes, DevExpress.Spreadsheet.DocumentFormat.Xlsx)
                 ' The inserted row shifts the generated sheet down by one, which frees row 1 for
                 ' the title.
@@ -117,9 +117,11 @@ Partial Public Class ProcesosYListados
                 ' The file must be written before Process.Start opens it with the associated
                 ' application.
                 IO.File.WriteAllBytes(FicheroXls, wb.SaveDocument(DevExpress.Spreadsheet.DocumentFormat.Xlsx))
+                End Using
                 System.Diagnostics.Process.Start(FicheroXls)
                 DXSplashScreen.Close()
             End If 'Cancelar
+            End Using
         Catch ex As Exception
             ' The error may occur before the splash screen is shown, hence the IsActive check.
             If DXSplashScreen.IsActive Then DXSplashScreen.Close()
