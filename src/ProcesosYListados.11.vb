@@ -13,7 +13,7 @@ Partial Public Class ProcesosYListados
         Dim fechaDesde As Nullable(Of Date)
         Dim fechaHasta As Nullable(Of Date)
         Try
-            Dim bd As bdGestionSeltefen.gestionseltefenEntities = bdGestionSeltefen.gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
+            Using bd As bdGestionSeltefen.gestionseltefenEntities = bdGestionSeltefen.gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
             fechaDesde = Now.AddMonths(-1)
             fechaHasta = Now
             Dim intervalo As dxwIntervaloFechas
@@ -40,7 +40,7 @@ Partial Public Class ProcesosYListados
 
                 Dim datos() As Byte = tsWPF.Utilidades.Varias.IEnumerableAExcel(lista)
 
-                Dim spreadsheetControl As Workbook = New Workbook()
+                Using spreadsheetControl As Workbook = New Workbook()
                 spreadsheetControl.LoadDocument(datos, DocumentFormat.Xlsx)
                 ' The totals go in row Count + 2, the first row after a header row and Count data
                 ' rows. With 5 groups, the totals land in row 7.
@@ -49,9 +49,11 @@ Partial Public Class ProcesosYListados
                 spreadsheetControl.Worksheets(0).Cells($"D{(lista.Count + 2).ToString}").Value = (From x In lista Select x.Total_Comision).Sum
                 spreadsheetControl.Worksheets(0).Cells($"E{(lista.Count + 2).ToString}").Value = (From x In lista Select x.Seltefen_Comision_Total).Sum
                 IO.File.WriteAllBytes(NombreFichero, spreadsheetControl.SaveDocument(DocumentFormat.Xlsx))
+                End Using
                 Process.Start(NombreFichero)
                 DevExpress.Xpf.Core.DXSplashScreen.Close()
             End If
+            End Using
         Catch ex As Exception
             If DevExpress.Xpf.Core.DXSplashScreen.IsActive Then
                 DevExpress.Xpf.Core.DXSplashScreen.Close()
