@@ -8,7 +8,7 @@ Partial Public Class ProcesosYListados
         Try
             Dim fi As Date?
             Dim ff As Date?
-            Dim cn = bdGestionSeltefen.gestionseltefenEntities.NuevoContextoCN
+            Using cn = bdGestionSeltefen.gestionseltefenEntities.NuevoContextoCN
             fi = Now.AddMonths(-1)
             ff = Now
 
@@ -38,7 +38,7 @@ Partial Public Class ProcesosYListados
 
 
                 Dim byteFichero As Byte() = l1.IEnumerableAExcel
-                Dim workbook As New DevExpress.Spreadsheet.Workbook()
+                Using workbook As New DevExpress.Spreadsheet.Workbook()
                 workbook.LoadDocument(byteFichero, DevExpress.Spreadsheet.DocumentFormat.Xlsx)
                 Dim nfilafinal As Integer = 5
 
@@ -57,9 +57,11 @@ Partial Public Class ProcesosYListados
                 workbook.Worksheets(0).Cells("F" & (l1.Count + 2).ToString).Value = l1.Sum(Function(x) x.ComisionAgente)
 
                 IO.File.WriteAllBytes(fichero, workbook.SaveDocument(DevExpress.Spreadsheet.DocumentFormat.Xlsx))
+                End Using
                 Process.Start(fichero)
                 DXSplashScreen.Close()
             End If
+            End Using
 
         Catch ex As Exception
             ' The error may occur before the splash opens or after it closes, so it is closed only
