@@ -20,7 +20,7 @@ Partial Public Class ProcesosYListados
     ''' </summary>
     Public Shared Sub GeneraExcelRecibosUltimaBajaSupl()
         Try
-            Dim gc = gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
+            Using gc = gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
             Dim epe As Date? = Now.AddMonths(-1)
             Dim epf As Date? = Now
             Dim dxwdlgFechas As dxwIntervaloFechas
@@ -81,6 +81,7 @@ Partial Public Class ProcesosYListados
                 End If
 
             End If
+            End Using
         Catch ex As Exception
             ' The error can arise before the splash is shown, hence the check.
             If DXSplashScreen.IsActive Then DXSplashScreen.Close()
@@ -95,7 +96,7 @@ Partial Public Class ProcesosYListados
     ''' </summary>
     Public Shared Sub GeneraExcelPolizasBajaSupl()
         Try
-            Dim gc = gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
+            Using gc = gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
             Call DXSplashScreen.Show(Of SplashScreenJalberen)(startuplocation:=WindowStartupLocation.CenterScreen)
             Call DXSplashScreen.SetState("Generando Listado ...")
 
@@ -120,6 +121,7 @@ Partial Public Class ProcesosYListados
                 Call DXSplashScreen.Close()
                 DXMessageBox.Show("No hay Datos que mostrar", "Atención")
             End If
+            End Using
 
         Catch ex As Exception
             If DXSplashScreen.IsActive Then DXSplashScreen.Close()
