@@ -28,7 +28,7 @@ Partial Public Class ProcesosYListados
 
             Dim nombreFichero = tsl5.Utilidades.ObtieneFicheroNoExistente(Comun.RutaTemporal, "PolizasMatriculaDuplicada", "xlsx")
 
-            Dim bdatos = bd.gestionseltefenEntities.NuevoContextoCN
+            Using bdatos = bd.gestionseltefenEntities.NuevoContextoCN
 
             ' Taken once so the query and the loops use the same cutoff. Receipts due today count
             ' as live.
@@ -82,6 +82,7 @@ Partial Public Class ProcesosYListados
                 DXSplashScreen.Close()
                 DXMessageBox.Show("No hay Datos que mostrar", "Atención")
             End If
+            End Using
         Catch ex As Exception
             ' The splash may already be closed if the error came after the export.
             If DXSplashScreen.IsActive Then
