@@ -17,7 +17,7 @@ Partial Public Class ProcesosYListados
 
       Dim NombreFichero As String = tsl5.Utilidades.ObtieneFicheroNoExistente(RutaTemporal, "PolizasMatriculaDuplicada", "xlsx")
 
-      Dim ctx As gestionseltefenEntities = gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
+      Using ctx As gestionseltefenEntities = gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
       Dim fecha1 = Today
       ' First throws if no enumeration has code TCO.U. The catch below reports it. Policies with
       ' this collection type are left out.
@@ -65,6 +65,7 @@ Partial Public Class ProcesosYListados
         DXSplashScreen.Close()
         DXMessageBox.Show("No hay Datos que mostrar", "Atención")
       End If
+      End Using
     Catch ex As Exception
       ' The error may come after the splash was already closed.
       If DXSplashScreen.IsActive Then
