@@ -4,7 +4,7 @@ Imports tsWPF
 Partial Public Class ProcesosYListados
     Public Shared Sub GeneraListadoRecibosPowerBI()
         Try
-            Dim ctx = gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
+            Using ctx = gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
 
             ' Agents are sorted by name for the dialog. They are loaded even if the dialog is then
             ' cancelled.
@@ -58,6 +58,7 @@ Partial Public Class ProcesosYListados
 
                 End If
             End If
+            End Using
         Catch ex As Exception
             ErrorNoControladoAp("GeneraListadoRecibosParaPowerBI", ex)
             ' The failure may come before the splash was opened, for example while the context or
@@ -71,7 +72,7 @@ Partial Public Class ProcesosYListados
     End Sub
     Public Shared Sub GeneraListadoPolizasPowerBI()
         Try
-            Dim ctx = gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
+            Using ctx = gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
 
             Dim dlgSave As New Microsoft.Win32.SaveFileDialog()
             dlgSave.FileName = "ListadoPolizasPowerBI.xlsx"
@@ -161,6 +162,7 @@ Partial Public Class ProcesosYListados
 
                 DevExpress.Xpf.Core.DXMessageBox.Show("Exportación realizada correctamente en el fichero " & dlgSave.FileName, "Atención")
             End If
+            End Using
 
         Catch ex As Exception
             ErrorNoControladoAp("GeneraListadoPolizasPowerBI", ex)
