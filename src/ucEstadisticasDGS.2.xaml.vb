@@ -23,7 +23,7 @@ Partial Public Class ucEstadisticasDGS
 					If Not DXSplashScreen.IsActive Then DXSplashScreen.Show(Of SplashScreenJalberen)()
 					DXSplashScreen.SetState("Generando Informe ...")
 
-					Dim oWorkBook As New DevExpress.Spreadsheet.Workbook
+					Using oWorkBook As New DevExpress.Spreadsheet.Workbook
 
 					' First throws if no template has code "ESTDGS". The Catch below reports that
 					' error, and no file is produced.
@@ -376,6 +376,7 @@ Partial Public Class ucEstadisticasDGS
 						' The saved file is opened with the program associated with .xlsx.
 						Process.Start(sDialog.FileName)
 					End If
+					End Using
 
 				Catch ex As Exception
 					' Any failure above, such as a missing template, code or sheet, or an invalid
