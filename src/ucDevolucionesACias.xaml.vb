@@ -433,7 +433,7 @@ Partial Public Class ucDevolucionesACias
             nomficep = Directorio & "\0008-" & Now.ToString("yyyyMMddhhmmss") & "-" & i.ToString & ".csv"
         End While
 
-        Dim ficep = New Workbook
+        Using ficep = New Workbook
 
         i = 0
         For Each regpoliza In recscia.OrderBy(Function(x) x.NumeroRecibo)
@@ -442,6 +442,7 @@ Partial Public Class ucDevolucionesACias
         Next
 
         ficep.SaveDocument(nomficep)
+        End Using
     End Sub
 
     ''' <summary>
@@ -456,7 +457,7 @@ Partial Public Class ucDevolucionesACias
             nomficep = Directorio & "\0025-" & Now.ToString("yyyyMMddhhmmss") & "-" & i.ToString & ".xls"
         End While
 
-        Dim ficep = New Workbook
+        Using ficep = New Workbook
 
         i = 0
         For Each regpoliza In recscia.OrderBy(Function(x) x.NumeroRecibo)
@@ -466,6 +467,7 @@ Partial Public Class ucDevolucionesACias
         Next
 
         ficep.SaveDocument(nomficep)
+        End Using
     End Sub
 
     Private Sub GeneraFicheroLiq_0037(Directorio As String, recscia As IGrouping(Of String, vf_recibosextendidos_lc))
