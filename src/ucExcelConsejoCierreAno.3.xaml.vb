@@ -38,7 +38,7 @@ Partial Public Class ucExcelConsejoCierreAno
                             .TotalImporteC = Importe(g.Where(Cartera)), .NumeroRecibosC = g.Count(Cartera), .NumeroPolizasC = Polizas(g.Where(Cartera)),
                             .TotalImporteP = Importe(g.Where(Emision)), .NumeroRecibosP = g.Count(Emision), .NumeroPolizasP = Polizas(g.Where(Emision))}).OrderBy(Function(x) x.Familia).ToList
 
-                        Dim wb As New Workbook
+                        Using wb As New Workbook
                         wb.Worksheets.Add()
                         Dim ws = wb.Worksheets(0)
                         Dim fila = 0
@@ -77,6 +77,7 @@ Partial Public Class ucExcelConsejoCierreAno
 
                         DXSplashScreen.Close()
                         wb.SaveDocument(savedialog.FileName, DocumentFormat.Xlsx)
+                        End Using
                         System.Diagnostics.Process.Start(savedialog.FileName)
                     End If
                 Catch ex As Exception
