@@ -60,7 +60,7 @@ Public Class ucDifSuplPol
 				Try
 					If Not DXSplashScreen.IsActive Then DXSplashScreen.Show(Of tsWPF.SplashScreenJalberen)(WindowStartupLocation.CenterScreen)
 					DXSplashScreen.SetState("Generando Informe ...")
-					Dim Work As New DevExpress.Spreadsheet.Workbook
+					Using Work As New DevExpress.Spreadsheet.Workbook
 					Dim idPlantilla As Integer = bd.plantillas.First(Function(x) x.Codigo = "DIFSUPLPOL").idPlantilla
 
 					' OtrosParametros must hold at least three values separated by ";". The second
@@ -191,6 +191,7 @@ Public Class ucDifSuplPol
 					' never stays open after a failure.
 					Informes.MuestraImpresos(bd, idPlantilla, lis, GrupoDocumentos, CType(dm.DockController, DockController))
 					If DXSplashScreen.IsActive Then DXSplashScreen.Close()
+					End Using
 				Catch ex As Exception
 					If DXSplashScreen.IsActive Then DXSplashScreen.Close()
 					DXMessageBox.Show(ex.Message, "Atención")
