@@ -1,7 +1,7 @@
 Imports System.Data.Entity.Core.EntityClient
 
 Partial Public Class gestionseltefenEntities
-    ' New gestionseltefenEntities() (ProcesosYListados.7) opens the configured database, as NuevoContexto() does, with
+    ' New gestionseltefenEntities() (ProcesosYListados.CarteraAgenteYRepeticionCartas) opens the configured database, as NuevoContexto() does, with
     ' the model's container, which its queries name.
     Public Sub New()
         Me.New(CType(NuevoContexto().Connection, EntityConnection))

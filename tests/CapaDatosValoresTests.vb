@@ -54,7 +54,7 @@ Public Class CapaDatosValoresTests
         End Using
     End Sub
 
-    ' D11's letter reprints and B5's portfolio workbook (ProcesosYListados.7) open New gestionseltefenEntities() and query it:
+    ' D11's letter reprints and B5's portfolio workbook (ProcesosYListados.CarteraAgenteYRepeticionCartas) open New gestionseltefenEntities() and query it:
     ' the letters of a type and dates with their receipt's policy, and the agent's portfolio receipts of a period.
     <Fact>
     Public Sub New_gestionseltefenEntities_consulta_las_cartas_de_D11_y_la_cartera_de_B5()

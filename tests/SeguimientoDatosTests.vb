@@ -9,7 +9,7 @@ Public Class SeguimientoDatosTests
     Public Sub New(bd As BaseDatosPrueba)
     End Sub
 
-    ' K1 sums each agent's receipts with .Value (ProcesosYListados.10); a receipt imported without commission (D4/D5 for
+    ' K1 sums each agent's receipts with .Value (ProcesosYListados.ProduccionAgentes); a receipt imported without commission (D4/D5 for
     ' an insurer with no rate, as ucRecibo leaves it) counts 0 instead of stopping the listing.
     <Fact>
     Public Sub K1_suma_los_recibos_sin_comision_como_cero()

@@ -138,7 +138,7 @@ Namespace tsl5.Utilidades
             Return i1 < f2 AndAlso i2 < f1
         End Function
 
-        ' Same as tsl5.Extensiones.StringExtensions.NothingAVacio, for ucPolizaSG.12, which calls .NothingAVacio with
+        ' Same as tsl5.Extensiones.StringExtensions.NothingAVacio, for ucPolizaSG.EjecutarAccion, which calls .NothingAVacio with
         ' only Imports tsl5 and tsl5.Utilidades.
         <Extension>
         Public Function NothingAVacio(Texto As String) As String
@@ -154,7 +154,7 @@ Namespace tsl5.Utilidades
 End Namespace
 
 Namespace tsl5.funciones_generales
-    ' ProcesosYListados.7 calls ObtieneFicheroNoExistente unqualified with, of the tsl5 namespaces, only tsl5,
+    ' ProcesosYListados.CarteraAgenteYRepeticionCartas calls ObtieneFicheroNoExistente unqualified with, of the tsl5 namespaces, only tsl5,
     ' tsl5.funciones_generales and the extension modules imported: the same routine as tsl5.Utilidades'.
     Public Module FuncionesGenerales
         Public Function ObtieneFicheroNoExistente(Directorio As String, Nombre As String, Extension As String) As String
