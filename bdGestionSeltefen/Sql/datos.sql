@@ -645,7 +645,7 @@ INSERT INTO ramos (Codigo, Descripcion, CodigoYDescripcion, idFamilia, idFamilia
 SELECT '1', 'Automóviles', '1 - Automóviles', f.idEnumeracion, d.idEnumeracion FROM enumeraciones f, enumeraciones d WHERE f.Codigo = 'FAMRAM.AU' AND d.Codigo = 'FAMDGS.18';
 INSERT INTO ramos (Codigo, Descripcion, CodigoYDescripcion) VALUES ('9999', 'Ramo pendiente de asignar', '9999 - Ramo pendiente de asignar'),
   ('3-3', 'Pymes (configurar)', '3-3 - Pymes (configurar)'), ('3-3-1', 'Pymes 1 (configurar)', '3-3-1 - Pymes 1 (configurar)'), ('3-3-2', 'Pymes 2 (configurar)', '3-3-2 - Pymes 2 (configurar)');
--- A policy's save reads its branch's family (ucPolizaSG.5): these are of the family Diversos.
+-- A policy's save reads its branch's family (ucPolizaSG.AntesGuardar): these are of the family Diversos.
 UPDATE ramos SET idFamilia = (SELECT idEnumeracion FROM enumeraciones WHERE Codigo = 'FAMRAM.DI') WHERE Codigo IN ('9999', '3-3', '3-3-1', '3-3-2');
 -- Agent 3 has a tax ID, as the agent screen requires of every agent (J2 reads the first character of every active
 -- agent's): a person's NIF, so that it is no external collaborator. Its limit is 0, as the agent screen starts an agent
@@ -767,7 +767,7 @@ JOIN ficheros f ON f.NombreFichero = CONCAT(x.Codigo, '.txt') LEFT JOIN enumerac
 -- w2: the VAT rates the supplier invoice (I11, ucFacturaRecibida) offers read as numbers (ValorNumerico1), 21 % first.
 UPDATE enumeraciones SET ValorNumerico1 = CAST(SUBSTRING(Codigo, 6) AS DECIMAL(5,2)), ValorNumerico2 = Orden WHERE Codigo LIKE 'PIVA.%';
 
--- G1: the claim's description picker (ucSiniestro.5, dxwDescripcionesSiniestros) lists the group its fault names
+-- G1: the claim's description picker (ucSiniestro.BotonesYAlerta, dxwDescripcionesSiniestros) lists the group its fault names
 -- (DESSINCA, DESSINCC, else DESSIN); the texts are the owner's.
 INSERT INTO gruposenumeraciones (Grupo, Descripcion, Oculto) VALUES ('DESSIN', 'Descripciones de siniestros', 0),
   ('DESSINCA', 'Descripciones de siniestros con culpa del asegurado', 0), ('DESSINCC', 'Descripciones de siniestros con culpa del contrario', 0);
