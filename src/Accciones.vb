@@ -1,4 +1,4 @@
-' Action ids of ucRecibo. The values are the idAccion of the action list built in ucRecibo.2.
+' Action ids of ucRecibo. The values are the idAccion of the action list built in ucRecibo.ContextoTituloYTeclas.
 Public Enum Accciones
     ImprimirPlantillaRecibo = 1
     ImprimirDocumentoOrigenRecibo = 2
