@@ -1,9 +1,0 @@
-Imports bdGestionSeltefen
-Imports DevExpress.Xpf.Grid
-Imports tsWPF
-
-Partial Public Class ucSiniestro
-
-    Inherits tsUserControl
-
-End Class
