@@ -53,23 +53,23 @@ Partial Public Class ucRecibo
             Dim msjint As New Collections.Hashtable
             ' First throws if an enumeration code is missing. The catch block reports that as
             ' "Almacenar-Varios" and cancels the save.
-            Dim idCrearAsientoUnido As Integer = bd.enumeraciones.First(Function(x) x.Codigo = "TIPP.BA").idEnumeracion
-            Dim idCia As Integer = bd.enumeraciones.First(Function(x) x.Codigo = "TIPP.CIA").idEnumeracion
-            Dim idtp As Integer = bd.enumeraciones.First(Function(x) x.Codigo = "TIPP.FAE").idEnumeracion
+            Dim idTipoPagoBanco As Integer = bd.enumeraciones.First(Function(x) x.Codigo = "TIPP.BA").idEnumeracion
+            Dim idTipoPagoCia As Integer = bd.enumeraciones.First(Function(x) x.Codigo = "TIPP.CIA").idEnumeracion
+            Dim idTipoPagoFAE As Integer = bd.enumeraciones.First(Function(x) x.Codigo = "TIPP.FAE").idEnumeracion
             Dim idPersonal As Integer = bd.enumeraciones.First(Function(x) x.Codigo = "TIPP.PE").idEnumeracion
-            Dim vGZD As recibos = Nothing
+            Dim reciboGuardado As recibos = Nothing
 
-            ' vGZD is read through this separate context and serves as the stored state that the
+            ' reciboGuardado is read through this separate context and serves as the stored state that the
             ' edited ra is compared against.
             contexto = gestionseltefenEntities.NuevoContexto
 
             If Estado = EstadosAplicacion.Edicion Then
-                ' Set only when editing, so on a new receipt every rule that depends on vGZD is
+                ' Set only when editing, so on a new receipt every rule that depends on reciboGuardado is
                 ' skipped.
-                vGZD = contexto.recibos.First(Function(x) x.idRecibo = ra.idRecibo)
+                reciboGuardado = contexto.recibos.First(Function(x) x.idRecibo = ra.idRecibo)
             End If
 
-            If ra.idTipoPago = idCrearAsientoUnido Then
+            If ra.idTipoPago = idTipoPagoBanco Then
                 If ra.IBAN.NothingAVacio = "" Then
                     msjint.Add("Almacenar-IBAN", "IBAN Obligatorio con tipo de pago bancario.")
                 End If
@@ -104,7 +104,7 @@ Partial Public Class ucRecibo
 
 
             '27/12/2024: Validación de fecha de pago y de devolucion al mismo tiempo
-            If ra.idTipoPago = idCrearAsientoUnido AndAlso ra.FechaPago IsNot Nothing AndAlso ra.FechaDevolucionBanco IsNot Nothing Then
+            If ra.idTipoPago = idTipoPagoBanco AndAlso ra.FechaPago IsNot Nothing AndAlso ra.FechaDevolucionBanco IsNot Nothing Then
                 msjint.Add("Almacenar-FechaPagoyDevolucion", "El recibo de tipo de pago 'BANCO' no puede tener fecha de pago y de devolucion al mismo tiempo ")
 
             End If
@@ -138,7 +138,7 @@ Partial Public Class ucRecibo
 
             ' Applies only when the cancellation is new: the stored receipt has a
             ' settlement-to-company date and no cancellation date yet.
-            If Not ModoSuperUsuario AndAlso vGZD IsNot Nothing AndAlso vGZD.FechaAsientoLiquidacionCia IsNot Nothing AndAlso vGZD.FechaBaja Is Nothing AndAlso ra.idCausaBaja IsNot Nothing Then
+            If Not ModoSuperUsuario AndAlso reciboGuardado IsNot Nothing AndAlso reciboGuardado.FechaAsientoLiquidacionCia IsNot Nothing AndAlso reciboGuardado.FechaBaja Is Nothing AndAlso ra.idCausaBaja IsNot Nothing Then
                 Dim idBajaDescobro As Integer = bd.enumeraciones.First(Function(x) x.Codigo = "CABA.DES").idEnumeracion
                 If ra.idCausaBaja = idBajaDescobro OrElse ra.idCausaBaja = idBajaPagada Then
                     'Puede darse de baja
@@ -148,7 +148,7 @@ Partial Public Class ucRecibo
             End If
 
             ' Same rule after a return to the company, but only CABA.PGO is accepted here.
-            If Not ModoSuperUsuario AndAlso vGZD IsNot Nothing AndAlso vGZD.FechaAsientoDevueltoCia IsNot Nothing AndAlso vGZD.FechaBaja Is Nothing AndAlso ra.idCausaBaja IsNot Nothing Then
+            If Not ModoSuperUsuario AndAlso reciboGuardado IsNot Nothing AndAlso reciboGuardado.FechaAsientoDevueltoCia IsNot Nothing AndAlso reciboGuardado.FechaBaja Is Nothing AndAlso ra.idCausaBaja IsNot Nothing Then
                 'Puede darse de baja
                 If ra.idCausaBaja = idBajaPagada Then
                 Else
@@ -157,8 +157,8 @@ Partial Public Class ucRecibo
             End If
 
             If ra.idTipoPago = idPersonal Then
-                Dim corecto As entidades = contexto.entidades.FirstOrDefault(Function(x) x.idEntidad = ra.polizassg.Tomador.idEntidad)
-                If corecto.VIP = False Or corecto.CuentaContable.NothingAVacio() = "" Then
+                Dim tomador As entidades = contexto.entidades.FirstOrDefault(Function(x) x.idEntidad = ra.polizassg.Tomador.idEntidad)
+                If tomador.VIP = False Or tomador.CuentaContable.NothingAVacio() = "" Then
                     msjint.Add("Almacenar-TieneQueSerVip", "Para poder utilizar el tipo de pago personal, el tomador debe ser VIP y tener cuenta contable")
                 End If
             End If
@@ -191,10 +191,10 @@ Partial Public Class ucRecibo
             Dim CambiarAgente As Boolean = False
             ' The dialogs run only when no earlier rule failed, so the user is not asked about a
             ' save that would be refused anyway.
-            If msjint.Count = 0 AndAlso vGZD IsNot Nothing AndAlso
-                (vGZD.idAgente.Value <> ra.idAgente.Value AndAlso
-                 vGZD.idAgente.Value <> idAgenteGZ AndAlso
-                 vGZD.idAgente.Value <> idAgenteADM AndAlso ra.liquidacionesagenterecibos.Any
+            If msjint.Count = 0 AndAlso reciboGuardado IsNot Nothing AndAlso
+                (reciboGuardado.idAgente.Value <> ra.idAgente.Value AndAlso
+                 reciboGuardado.idAgente.Value <> idAgenteGZ AndAlso
+                 reciboGuardado.idAgente.Value <> idAgenteADM AndAlso ra.liquidacionesagenterecibos.Any
                 ) Then
                 ' A pending regularisation, one without idLiquidacionAgente, is moved to the new
                 ' agent on Yes. If it has already been deducted, nothing is asked and no error is
@@ -224,8 +224,8 @@ Partial Public Class ucRecibo
 
             ' Removing the cancellation date from a receipt with a TIPLIQ.DEVUELTO company
             ' settlement needs a superuser's confirmation.
-            If msjint.Count = 0 AndAlso vGZD IsNot Nothing AndAlso
-                vGZD.FechaBaja IsNot Nothing AndAlso
+            If msjint.Count = 0 AndAlso reciboGuardado IsNot Nothing AndAlso
+                reciboGuardado.FechaBaja IsNot Nothing AndAlso
                 ra.FechaBaja Is Nothing AndAlso
                 ra.liquidacionescompaniasrecibos.Any(Function(x) x.liquidacionescompanias.enumeraciones.Codigo = "TIPLIQ.DEVUELTO") Then
                 If ModoSuperUsuario Then
@@ -238,20 +238,20 @@ Partial Public Class ucRecibo
 
             End If
             Dim CrearRegularizacionParaPagoAgente As Boolean = False
-            Dim noesdaodescobro As Boolean?
+            Dim noEsBajaPagada As Boolean?
             ' The earlier pairing rule guarantees that idCausaBaja is set whenever FechaBaja is
             ' and msjint is empty. So the result is True or False, never Nothing.
             If msjint.Count = 0 AndAlso Not CambiarAgente AndAlso ra.FechaBaja IsNot Nothing Then
-                noesdaodescobro = ra.idCausaBaja <> idBajaPagada
+                noEsBajaPagada = ra.idCausaBaja <> idBajaPagada
             Else
                 ' False skips the regularisation prompt below when there are errors, when an agent
                 ' change is under way, or when there is no cancellation date.
-                noesdaodescobro = New Boolean?(False) 'False
+                noEsBajaPagada = False 'False
             End If
 
             ' Asked only when no regularisation exists yet, which keeps a second one from being
             ' created on a later save.
-            If (noesdaodescobro AndAlso ra.liquidacionesagenterecibos.Any(Function(x) x.liquidacionesagentes.enumeraciones.Codigo = "TIPLIQAG.LIQUIDACION")) AndAlso
+            If (noEsBajaPagada AndAlso ra.liquidacionesagenterecibos.Any(Function(x) x.liquidacionesagentes.enumeraciones.Codigo = "TIPLIQAG.LIQUIDACION")) AndAlso
                 Not ra.regularizacionespagosagentes.Any Then
                 If DXMessageBox.Show("Atención, el recibo ya fue liquidado al agente. ¿Desea regularizar la liquidación del agente?", "Atención", MessageBoxButton.YesNo) = MessageBoxResult.Yes Then
                     CrearRegularizacionParaPagoAgente = True
@@ -264,34 +264,34 @@ Partial Public Class ucRecibo
 
             '04/04/2025: Comprobar recibos que generan factura electrónica para dar aviso de que ya están generados
             'También comprobar que no sea el superusuario para poder modificar el recibo.
-            Dim idrecibopg As Integer = bd.enumeraciones.First(Function(x) x.Codigo = "TIPP.AG").idEnumeracion
+            Dim idTipoPagoAgente As Integer = bd.enumeraciones.First(Function(x) x.Codigo = "TIPP.AG").idEnumeracion
 
-            If vGZD IsNot Nothing Then
-                If vGZD.FechaFacturacion IsNot Nothing AndAlso Not ModoSuperUsuario Then
+            If reciboGuardado IsNot Nothing Then
+                If reciboGuardado.FechaFacturacion IsNot Nothing AndAlso Not ModoSuperUsuario Then
                     Dim idFacCIA As Integer = bd.enumeraciones.First(Function(x) x.Codigo = "TIPP.CIA").idEnumeracion
                     Dim idFaE As Integer = bd.enumeraciones.First(Function(x) x.Codigo = "TIPP.FAE").idEnumeracion
                     ' The payment type now on ra, when it differs from the stored one: a billed receipt already CIA or FAE
                     ' can still be saved (its payment date then makes its entry, see DespuesGuardar). A superuser may
                     ' move it, and the billing is then undone below.
-                    If vGZD.idTipoPago <> ra.idTipoPago AndAlso (ra.idTipoPago = idFacCIA Or ra.idTipoPago = idFaE) Then
+                    If reciboGuardado.idTipoPago <> ra.idTipoPago AndAlso (ra.idTipoPago = idFacCIA Or ra.idTipoPago = idFaE) Then
                         msjint.Add("Almacenar-TipoPagoErroneo", "No se puede cambiar el tipo de pago a CIA o Factura Electrónica si ya está facturado")
                     End If
 
                 End If
 
                 'Ocultamos el error si tiene su fecha de pago borrada y generará el asiento a su agente.
-                Dim cuentafechapagoag As Boolean? = If(ModoSuperUsuario, False, Not (vGZD.idTipoPago = idrecibopg AndAlso vGZD.FechaPago IsNot Nothing))
-                If ra.FechaPago IsNot Nothing AndAlso cuentafechapagoag AndAlso idrecibopg = ra.idTipoPago Then
+                Dim cuentafechapagoag As Boolean? = If(ModoSuperUsuario, False, Not (reciboGuardado.idTipoPago = idTipoPagoAgente AndAlso reciboGuardado.FechaPago IsNot Nothing))
+                If ra.FechaPago IsNot Nothing AndAlso cuentafechapagoag AndAlso idTipoPagoAgente = ra.idTipoPago Then
                     msjint.Add("Almacenar-FechaPagoAG", "La fecha de pago se pondrá automáticamente por la noche y se generará entonces el apunte. Quite la fecha de pago")
                 End If
             Else
                 ' On a new receipt, TIPP.AG with a payment date is refused unless in superuser
                 ' mode.
                 If Not ModoSuperUsuario Then
-                    If idrecibopg = ra.idTipoPago AndAlso ra.FechaPago IsNot Nothing Then
+                    If idTipoPagoAgente = ra.idTipoPago AndAlso ra.FechaPago IsNot Nothing Then
                         If Estado = EstadosAplicacion.Edicion Then
-                            vGZD = contexto.recibos.First(Function(x) x.idRecibo = ra.idRecibo)
-                            If vGZD.FechaPago Is Nothing Then
+                            reciboGuardado = contexto.recibos.First(Function(x) x.idRecibo = ra.idRecibo)
+                            If reciboGuardado.FechaPago Is Nothing Then
                                 msjint.Add("Almacenar-FechaPagoAG", "La fecha de pago se pondrá automáticamente por la noche y se generará entonces el apunte. Quite la fecha de pago")
                             End If
                         Else
@@ -307,17 +307,17 @@ Partial Public Class ucRecibo
             Else
                 ' Moving an invoiced receipt from another payment type to CIA or FAE reverses its
                 ' invoicing entry and clears FechaFacturacion.
-                If vGZD IsNot Nothing AndAlso
-                    (vGZD.idTipoPago <> idtp AndAlso vGZD.idTipoPago <> idCia) AndAlso
-                    (ra.idTipoPago = idCia OrElse ra.idTipoPago = idtp) AndAlso
-                    vGZD.FechaFacturacion IsNot Nothing Then
-                    Dim recibosDesfacturar As List(Of vf_recibosextendidos) = contexto.vf_recibosextendidos.Where(Function(x) x.idRecibo = vGZD.idRecibo).ToList
+                If reciboGuardado IsNot Nothing AndAlso
+                    (reciboGuardado.idTipoPago <> idTipoPagoFAE AndAlso reciboGuardado.idTipoPago <> idTipoPagoCia) AndAlso
+                    (ra.idTipoPago = idTipoPagoCia OrElse ra.idTipoPago = idTipoPagoFAE) AndAlso
+                    reciboGuardado.FechaFacturacion IsNot Nothing Then
+                    Dim recibosDesfacturar As List(Of vf_recibosextendidos) = contexto.vf_recibosextendidos.Where(Function(x) x.idRecibo = reciboGuardado.idRecibo).ToList
                     ucFacturacionRecibos.GeneraAsientoFacturacion(contexto, recibosDesfacturar, Nothing, True, "DESFACREC")
                     ra.FechaFacturacion = Nothing
                 End If
 
                 ' True only when editing and a payment date is newly set on a CIA or FAE receipt.
-                Me.GenerarAsientoPagoCIA = vGZD IsNot Nothing AndAlso vGZD.FechaPago Is Nothing AndAlso ra.FechaPago IsNot Nothing AndAlso (ra.idTipoPago = idtp OrElse ra.idTipoPago = idCia)
+                Me.GenerarAsientoPagoCIA = reciboGuardado IsNot Nothing AndAlso reciboGuardado.FechaPago Is Nothing AndAlso ra.FechaPago IsNot Nothing AndAlso (ra.idTipoPago = idTipoPagoFAE OrElse ra.idTipoPago = idTipoPagoCia)
 
                 If Estado = EstadosAplicacion.Adicion Then ra.idUsuario = bdGestionSeltefen.Utilidades.dsc.idUsuario
                 ' Timestamp is taken from the database through bd, not from the local clock.
@@ -326,7 +326,7 @@ Partial Public Class ucRecibo
                 ' Regularisation of type 4 for the previous agent, using the stored commission.
                 If CambiarAgente Then
                     'Creo la regularización de cambio de agente...
-                    Dim rpa = ra.regularizacionespagosagentes.FirstOrDefault(Function(x) x.idRecibo = CType(vGZD.idRecibo, Integer?))
+                    Dim rpa = ra.regularizacionespagosagentes.FirstOrDefault(Function(x) x.idRecibo = CType(reciboGuardado.idRecibo, Integer?))
                     If rpa Is Nothing Then
                         rpa = New regularizacionespagosagentes
                         ' A new regularisation goes into contexto and is committed by the
@@ -335,12 +335,12 @@ Partial Public Class ucRecibo
                     End If
                     With rpa
                         .idRecibo = ra.idRecibo
-                        .Importe = vGZD.ComisionAgente.Value
+                        .Importe = reciboGuardado.ComisionAgente.Value
                         .idLiquidacionARRelacionada = Nothing
                         .Tipo = 4
                         .Concepto = "RECIBO " & ra.CodigoRecibo & " CAMBIADO DE AGENTE"
                         .FechaCreacion = bbdd.AhoraMysql(bd)
-                        .idAgente = vGZD.idAgente
+                        .idAgente = reciboGuardado.idAgente
                     End With
                     contexto.SaveChanges()
 
@@ -353,7 +353,7 @@ Partial Public Class ucRecibo
                         .idRecibo = ra.idRecibo
                         .Importe = ra.ComisionAgente.Value
                         .idLiquidacionARRelacionada = Nothing
-                        .Tipo = 1
+                        .Tipo = RegularizacionesAgentesTipos.DEVOLUCION_PAGO
                         .Concepto = "RECIBO " & ra.CodigoRecibo & " DESCOBRO DESDE EL RECIBO"
                         .FechaCreacion = bbdd.AhoraMysql(bd)
                         .idAgente = ra.idAgente
