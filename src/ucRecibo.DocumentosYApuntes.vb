@@ -144,12 +144,12 @@ Partial Public Class ucRecibo
                 Dim tiposapuntes = (From x In bd.enumeraciones Where x.gruposenumeraciones.Grupo = "TIPP").ToList()
                 ' The fiscal year is chosen by the database date. If no open year contains that
                 ' date, one is opened.
-                Dim ejerccico = (From x As ejercicioscontables In bd.ejercicioscontables
+                Dim ejercicio = (From x As ejercicioscontables In bd.ejercicioscontables
                                  Where x.FechaInicio <= fechaHoy AndAlso x.FechaFin >= fechaHoy AndAlso x.FechaCierre Is Nothing).FirstOrDefault
-                If ejerccico Is Nothing Then
-                    ejerccico = ejercicioscontables.AbreEjercicio(bd, fechaHoy)
+                If ejercicio Is Nothing Then
+                    ejercicio = ejercicioscontables.AbreEjercicio(bd, fechaHoy)
                 End If
-                Dim asiento = asientos.GeneraAsientoReciboPagadoEnCiaYaFacturado(bd, ra, ejerccico.idEjercicio)
+                Dim asiento = asientos.GeneraAsientoReciboPagadoEnCiaYaFacturado(bd, ra, ejercicio.idEjercicio)
 
                 ' For a receipt already cancelled, the policy's cancellation is cleared and the
                 ' receipt's cancellation is restamped with cause CABA.PGO.
