@@ -52,7 +52,7 @@ Partial Public Class ucPolizaSG
             ' A second context from NuevoContexto. The duplicate, driver and policyholder lookups
             ' below use it instead of bd.
             Dim dbTmp = bdGestionSeltefen.gestionseltefenEntities.NuevoContexto(bEsNuevo, bEsNuevoIdPoliza, bEstaCancelando, Nothing, True, Nothing)
-            ctxTmp = TryCast(dbTmp, IDisposable)
+            ctxTmp = dbTmp
             ' A duplicate is another policy with the same number, company and supplement. The
             ' match is kept and reused after validation.
             Dim DupPolizaSGTmp = (From x In dbTmp.polizassg Where x.idPoliza <> ra.idPoliza And x.NumeroPoliza = ra.NumeroPoliza And x.idCompania = ra.idCompania And x.NumeroSuplemento = ra.NumeroSuplemento And x.idPoliza <> ra.idPoliza).FirstOrDefault
@@ -122,8 +122,8 @@ Partial Public Class ucPolizaSG
             ' CifTomadorTmp is marked. This runs before validation, so the flags stay changed in
             ' memory even when the save is cancelled. An entity link without an entity throws and
             ' ends up under "Almacenar-Varios".
-            For Each t1 In ra.entidadespolizas.Where(Function(x) x.EsTomador).ToList
-                t1.EsTomador = False
+            For Each entidadPoliza In ra.entidadespolizas.Where(Function(x) x.EsTomador).ToList
+                entidadPoliza.EsTomador = False
             Next
             rap = ra.entidadespolizas.FirstOrDefault(Function(x) x.entidades.CIF = ra.CifTomadorTmp)
             ' When no entity has this CIF, a new one is created, but it is only added to the
@@ -236,9 +236,9 @@ Partial Public Class ucPolizaSG
                 ' The same field is split on commas here and read as the list of branch codes for
                 ' which the payment type is not allowed. Entries are not trimmed, so "1-3, 2-1"
                 ' holds " 2-1" and will not match "2-1".
-                Dim paspermitidos As String = (From x In bd.enumeraciones Where x.idEnumeracion = ra.idTipoPago.Value).First.ValorAlfabeticoLargo
-                Dim pasesCod As String() = tsl5.Extensiones.StringExtensions.NothingAVacio(paspermitidos).Split(",")
-                If pasesCod.Contains(ramo.Codigo) Then
+                Dim listaRamosNoPermitidos As String = (From x In bd.enumeraciones Where x.idEnumeracion = ra.idTipoPago.Value).First.ValorAlfabeticoLargo
+                Dim ramosNoPermitidos As String() = tsl5.Extensiones.StringExtensions.NothingAVacio(listaRamosNoPermitidos).Split(",")
+                If ramosNoPermitidos.Contains(ramo.Codigo) Then
                     Dim NoPermitido As Boolean = True
                     If Me.ModoSuperUsuario Then NoPermitido = DXMessageBox.Show("El tipo de pago seleccionado no está permitido para este ramo. ¿Desea continuar de todos modos?", "Atención", MessageBoxButton.YesNo) = MessageBoxResult.No
                     If NoPermitido AndAlso Not hs.ContainsKey("Almacenar-TipoPagoNoPermitido") Then
@@ -367,14 +367,14 @@ Partial Public Class ucPolizaSG
                         End If
                     End If
 
-                    Dim bnm As Boolean
+                    Dim polizaModificada As Boolean
 
                     ' FechaModificacion changes when a stored policy was modified or when any
                     ' other entity set has pending changes. A new policy on its own does not
                     ' count.
-                    bnm = (From x In bd.ObjectStateManager.GetObjectStateEntries(EntityState.Modified) Where x.EntitySet.Name.ToLower = "polizassg").Count > 0
+                    polizaModificada = (From x In bd.ObjectStateManager.GetObjectStateEntries(EntityState.Modified) Where x.EntitySet.Name.ToLower = "polizassg").Count > 0
 
-                    If bnm Or (From x In bd.ObjectStateManager.GetObjectStateEntries(EntityState.Deleted Or EntityState.Added Or EntityState.Modified) Where x.EntitySet.Name.ToLower <> "polizassg").Count > 0 Then
+                    If polizaModificada Or (From x In bd.ObjectStateManager.GetObjectStateEntries(EntityState.Deleted Or EntityState.Added Or EntityState.Modified) Where x.EntitySet.Name.ToLower <> "polizassg").Count > 0 Then
                         ra.FechaModificacion = tsl5.bbdd.AhoraMysql(bd)
                         If ra.usuarios Is Nothing Then ra.usuarios = bd.usuarios.First(Function(x) x.idUsuario = bdGestionSeltefen.Utilidades.dsc.idUsuario)
                     End If
@@ -386,9 +386,9 @@ Partial Public Class ucPolizaSG
                             ' Base policies let the user pick the documents. Closing the dialog
                             ' without accepting creates none. Supplements get theirs generated
                             ' without asking.
-                            Dim ovtana As New dxwDocsASolicitar(bd, ra.idRamo)
-                            Dim bAccept = ovtana.ShowDialog
-                            If bAccept Then bdGestionSeltefen.documentospolizassg.GeneraDocumentosASolicitar(bd, ra, ovtana.ldSel)
+                            Dim dxwDocumentos As New dxwDocsASolicitar(bd, ra.idRamo)
+                            Dim bAccept = dxwDocumentos.ShowDialog
+                            If bAccept Then bdGestionSeltefen.documentospolizassg.GeneraDocumentosASolicitar(bd, ra, dxwDocumentos.ldSel)
                         End If
                     End If
 
