@@ -168,8 +168,8 @@ Partial Public Class ucRecibo
                 Dim ramoCodigo As String = ra.polizassg.ramos.Codigo
                 ' The payment type holds a comma-separated list of ramo codes. A ramo that appears
                 ' in the list triggers the error below.
-                Dim tpPermitidos() As String = bd.enumeraciones.First(Function(x) x.idEnumeracion = ra.idTipoPago.Value).ValorAlfabeticoLargo.NothingAVacio.Split(",")
-                If tpPermitidos.Contains(ramoCodigo) Then
+                Dim ramosNoPermitidos() As String = bd.enumeraciones.First(Function(x) x.idEnumeracion = ra.idTipoPago.Value).ValorAlfabeticoLargo.NothingAVacio.Split(",")
+                If ramosNoPermitidos.Contains(ramoCodigo) Then
                     ' Receipt types whose ValorNumerico1 is 1 are exempt from this rule.
                     If bd.enumeraciones.First(Function(x) x.idEnumeracion = ra.idTipo).ValorNumerico1 <> 1 Then 'Válido para Pago Bancario y Recibo CUENTA DE AGENTE,  Ref INC000001023240
                         Dim crearAviso As Boolean = True
