@@ -48,16 +48,16 @@ Partial Public Class ucPolizaSG
 
             Case "entidades.cif" '   Se está seleccionando la celda correspondiente al Cliente en cualquier grid o viñeta
                 Dim idEntidad As Integer = CType(gcAsegurados.CurrentItem, bdGestionSeltefen.entidadespolizas).entidades.idEntidad
-                Dim Accion2 As New ucEntidad(idEntidad)
-                FuncionesDinamicas.AbrirAp(Accion2, "")
+                Dim Entidad As New ucEntidad(idEntidad)
+                FuncionesDinamicas.AbrirAp(Entidad, "")
 
             Case "idlog"
                 '   Abrir log
                 Dim Log As bdGestionSeltefen.logs = CType(gcLogs.CurrentItem, bdGestionSeltefen.logs)
                 ' The idLog goes as the third argument with no policy id, so the new screen opens
                 ' as a log.
-                Dim Accion As New ucPolizaSG(Nothing, Nothing, Log.idLog)
-                FuncionesDinamicas.AbrirAp(Accion, "")
+                Dim PolizaLog As New ucPolizaSG(Nothing, Nothing, Log.idLog)
+                FuncionesDinamicas.AbrirAp(PolizaLog, "")
 
         End Select
     End Sub
