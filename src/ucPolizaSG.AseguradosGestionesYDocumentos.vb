@@ -141,7 +141,7 @@ Partial Public Class ucPolizaSG
                     Exit Sub
                 End If
                 Dim bytes = IO.File.ReadAllBytes(ofd.FileName)
-                Dim ida = bd.enumeraciones.First(Function(x) x.Codigo = "TIPFIC.DOCPOL").idEnumeracion
+                Dim idTipoFichero = bd.enumeraciones.First(Function(x) x.Codigo = "TIPFIC.DOCPOL").idEnumeracion
 
                 ' An existing ficheros record is reused, so replacing a file overwrites it instead
                 ' of creating a second one.
@@ -162,18 +162,18 @@ Partial Public Class ucPolizaSG
                 ' The description is copied once, when the file is attached. Later edits to the
                 ' row do not reach the file record.
                 rdc.ficheros.Descripcion = rdc.Descripcion
-                rdc.ficheros.idTipo = ida
+                rdc.ficheros.idTipo = idTipoFichero
 
                 ' Attaching counts as checking. The check date equals the attach date, and the
                 ' same user is recorded both as checker and as attacher.
                 rdc.Fecha = tsl5.bbdd.AhoraMysql(bd)
                 rdc.FechaComprobacion = rdc.Fecha
 
-                Dim res = bd.usuarios.First(Function(x) x.idUsuario = dsc.idUsuario)
+                Dim usuario = bd.usuarios.First(Function(x) x.idUsuario = dsc.idUsuario)
                 rdc.idUsuarioComprueba = dsc.idUsuario
                 rdc.idUsuarioAdjuntaFichero = dsc.idUsuario
-                rdc.usuarios = res
-                rdc.usuarios1 = res
+                rdc.usuarios = usuario
+                rdc.usuarios1 = usuario
 
                 ' Both the mail id and its navigation property are cleared, so the document is no
                 ' longer tied to a mail.
@@ -238,14 +238,14 @@ Partial Public Class ucPolizaSG
     End Sub
 
     Private Sub tvDocumentos_CellValueChanged(sender As Object, e As DevExpress.Xpf.Grid.CellValueChangedEventArgs) Handles tvDocumentos.CellValueChanged
-        Dim ros = CType(e.Row, documentospolizassg)
+        Dim documento = CType(e.Row, documentospolizassg)
 
         Select Case CType(e.Column, GridColumn).FieldName.ToLower
             Case "fechacomprobacion"
                 If (e.Value IsNot Nothing) Then
-                    ros.idUsuarioComprueba = dsc.idUsuario
+                    documento.idUsuarioComprueba = dsc.idUsuario
 
-                    ros.usuarios = bd.usuarios.First(Function(x) x.idUsuario = dsc.idUsuario)
+                    documento.usuarios = bd.usuarios.First(Function(x) x.idUsuario = dsc.idUsuario)
                 End If
 
         End Select
