@@ -86,9 +86,9 @@ Partial Public Class ucPolizaSG
                     End If
 
                     If _guardado Then
-                        Dim ldDA As New dxwDocsASolicitar(bd, ra.idRamo)
-                        If ldDA.ShowDialog Then
-                            bdGestionSeltefen.documentospolizassg.GeneraDocumentosASolicitar(bd, ra, ldDA.ldSel)
+                        Dim dxwDocumentos As New dxwDocsASolicitar(bd, ra.idRamo)
+                        If dxwDocumentos.ShowDialog Then
+                            bdGestionSeltefen.documentospolizassg.GeneraDocumentosASolicitar(bd, ra, dxwDocumentos.ldSel)
                             ' Saved again because GeneraDocumentosASolicitar changes the record
                             ' after the first save.
                             Guardar(Nothing, Nothing, False, False, 1) 'Para que no lo cierre.
