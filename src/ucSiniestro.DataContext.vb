@@ -74,8 +74,8 @@ Partial Public Class ucSiniestro
         Else
 
             ' _idSiniestro is copied to a plain Integer before it is used in the query.
-            Dim gph As Integer = _idSiniestro
-            ra = (From x In bd.siniestros Where x.idSiniestro = gph).First
+            Dim idSiniestro As Integer = _idSiniestro
+            ra = (From x In bd.siniestros Where x.idSiniestro = idSiniestro).First
 
             ModoLocal = Comun.EstadosAplicacion.Upd
 
@@ -117,9 +117,9 @@ Partial Public Class ucSiniestro
                 If _idPoliza IsNot Nothing Then
                     idPoliza = _idPoliza
                 Else
-                    Dim ct As New dxwPolizassg(bd)
-                    If ct.ShowDialog Then
-                        idPoliza = ct.idPoliza
+                    Dim dxwPolizas As New dxwPolizassg(bd)
+                    If dxwPolizas.ShowDialog Then
+                        idPoliza = dxwPolizas.idPoliza
                     End If
                 End If
 
@@ -178,8 +178,8 @@ Partial Public Class ucSiniestro
 
                 ' Receipts are matched by policy number rather than id, so every policy row with
                 ' that number contributes; newest effective date first.
-                Dim aa As List(Of recibos) = (From x In bd.recibos Where x.polizassg.NumeroPoliza = p.NumeroPoliza Order By x.FechaEfecto Descending).ToList
-                gcRecibos.ItemsSource = aa
+                Dim recibosPoliza As List(Of recibos) = (From x In bd.recibos Where x.polizassg.NumeroPoliza = p.NumeroPoliza Order By x.FechaEfecto Descending).ToList
+                gcRecibos.ItemsSource = recibosPoliza
 
 
                 gcAsegurados.ItemsSource = ra.polizassg.entidadespolizas
@@ -197,7 +197,7 @@ Partial Public Class ucSiniestro
                 ' date. Example: a claim whose receipts all take effect after the accident gets
                 ' the warning, while one receipt taking effect before it is enough to suppress it.
                 ' It is never shown in background loads.
-                If Not background AndAlso Not aa.Any(Function(X) X.FechaEfecto <= FechaVigenciaEfecto) Then
+                If Not background AndAlso Not recibosPoliza.Any(Function(X) X.FechaEfecto <= FechaVigenciaEfecto) Then
                     ' The splash is closed so the message box is not left behind it.
                     If DevExpress.Xpf.Core.DXSplashScreen.IsActive Then DevExpress.Xpf.Core.DXSplashScreen.Close()
                     DevExpress.Xpf.Core.DXMessageBox.Show("Atención. No existen recibos vigentes de la póliza seleccionada en la fecha del siniestro", "Atención")
@@ -271,8 +271,7 @@ Partial Public Class ucSiniestro
 
     Public Overrides Function ObtienePermisos() As tsWPF.Permisos
 
-        Dim PermisosObtenidos As tsWPF.Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.SINIESTROS-SG", bdGestionSeltefen.Utilidades.dsc.idUsuario)
-        Return PermisosObtenidos
+        Return bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.SINIESTROS-SG", bdGestionSeltefen.Utilidades.dsc.idUsuario)
 
     End Function
 
