@@ -45,14 +45,14 @@ Partial Public Class ucSiniestro
                     DXMessageBox.Show("Atención. No existen recibos vigentes para la fecha del accidente.", "Atención")
                 End If
 
-                Dim now = Utilidades.AhoraMysql(bd)
+                Dim ahora = Utilidades.AhoraMysql(bd)
                 ' Commits the row being edited in the actions grid so its reminder date is counted
                 ' below.
                 gcGestiones.View.CommitEditing()
-                If siniestro.gestionessiniestros.Any(Function(x) x.FechaRecordatorio IsNot Nothing AndAlso x.FechaRecordatorio.Value >= now.Date) Then
+                If siniestro.gestionessiniestros.Any(Function(x) x.FechaRecordatorio IsNot Nothing AndAlso x.FechaRecordatorio.Value >= ahora.Date) Then
                     ' Takes the nearest reminder from today on, as DespuesGuardar counts them. With
                     ' reminders on the 3rd and 20th, the 3rd is stored.
-                    siniestro.FechaProximoRecordatorio = siniestro.gestionessiniestros.Where(Function(x) x.FechaRecordatorio IsNot Nothing AndAlso x.FechaRecordatorio.Value >= now.Date).OrderBy(Function(x) x.FechaRecordatorio).First.FechaRecordatorio
+                    siniestro.FechaProximoRecordatorio = siniestro.gestionessiniestros.Where(Function(x) x.FechaRecordatorio IsNot Nothing AndAlso x.FechaRecordatorio.Value >= ahora.Date).OrderBy(Function(x) x.FechaRecordatorio).First.FechaRecordatorio
                 End If
             End If
 
