@@ -151,9 +151,9 @@ Partial Public Class ucSiniestro
                     tbAlerta.Text = "Atención: " & siniestro.polizassg.AvisosEntidades
                     ' The storyboard gets its target in code before it starts. FindResource throws
                     ' if "sbBlink" is missing, and that is caught below.
-                    Dim sbStord As Storyboard = CType(FindResource("sbBlink"), Storyboard)
-                    Storyboard.SetTarget(sbStord, tbAlerta)
-                    BeginStoryboard(sbStord)
+                    Dim sbParpadeo As Storyboard = CType(FindResource("sbBlink"), Storyboard)
+                    Storyboard.SetTarget(sbParpadeo, tbAlerta)
+                    BeginStoryboard(sbParpadeo)
                 Else
                     ' Hidden, not Collapsed, keeps the alert's layout space, so the form does not
                     ' shift when a warning appears.
