@@ -155,9 +155,7 @@ Public Class ucGeneraTransferenciaExtornos
                 ' total, which are the refunds.
                 Dim r = (From x In bd.vf_recibosextendidos Where x.idTipoPago = q And x.FechaPago.HasValue And x.FechaImpresionTalon.HasValue = False And x.TotalRecibo.Value < 0)
 
-                Dim rq = (From x In r Where x.FechaPago = FechaPago).ToList
-
-                Return rq
+                Return (From x In r Where x.FechaPago = FechaPago).ToList
 
 
             Catch ex As Exception
@@ -239,8 +237,8 @@ Public Class ucGeneraTransferenciaExtornos
                 ' The generation counter is incremented and committed before any receipt is
                 ' touched. A run that fails later still uses up its number. The new value numbers
                 ' the PDF and is the key for the final UPDATE.
-                Dim llentnumerogeneracion = (From x In bd.enumeraciones Where x.Codigo = "CONT.NUMGEN").First
-                With llentnumerogeneracion
+                Dim contadorGeneracion = (From x In bd.enumeraciones Where x.Codigo = "CONT.NUMGEN").First
+                With contadorGeneracion
                     .ValorNumerico1 += 1
                 End With
 
@@ -298,7 +296,7 @@ Public Class ucGeneraTransferenciaExtornos
                 lpag.Add(pag)
 
                 With pag
-                    .NumeroGeneracion = llentnumerogeneracion.ValorNumerico1
+                    .NumeroGeneracion = contadorGeneracion.ValorNumerico1
                     .FechaGeneracion = fechageneracion
                 End With
 
@@ -314,7 +312,7 @@ Public Class ucGeneraTransferenciaExtornos
 
                 ' Stamps a creation date on registrosactualizados rows with this run's generation
                 ' number and none yet. It relies on the counter value committed above.
-                bd.ExecuteStoreCommand("UPDATE registrosactualizados  SET FechaCreacion=Now() where FechaCreacion Is null and NumeroGeneracion={0};", llentnumerogeneracion.ValorNumerico1)
+                bd.ExecuteStoreCommand("UPDATE registrosactualizados  SET FechaCreacion=Now() where FechaCreacion Is null and NumeroGeneracion={0};", contadorGeneracion.ValorNumerico1)
 
                 If DXSplashScreen.IsActive Then DXSplashScreen.Close()
 
@@ -334,22 +332,22 @@ Public Class ucGeneraTransferenciaExtornos
         Try
 
 
-            Dim CIFENT As String = (From x In bd.enumeraciones Where x.Codigo = "DATEMP.IBANR").First.ValorAlfabetico1
-            Dim oO As bancos = Nothing
+            Dim ibanOrdenante As String = (From x In bd.enumeraciones Where x.Codigo = "DATEMP.IBANR").First.ValorAlfabetico1
+            Dim banco As bancos = Nothing
 
             ' In a Spanish IBAN, characters 5 to 8 are the bank code, e.g. "ESkkBBBB…" yields
             ' "BBBB". It is used to look up the payer's BIC. Other countries leave the BIC unset.
             ' An IBAN shorter than 8 characters throws here.
-            If CIFENT.Substring(0, 2) = "ES" Then
+            If ibanOrdenante.Substring(0, 2) = "ES" Then
 
-                oO = (From x In bd.bancos Where x.Codigo = CIFENT.Substring(4, 4)).FirstOrDefault
+                banco = (From x In bd.bancos Where x.Codigo = ibanOrdenante.Substring(4, 4)).FirstOrDefault
 
             End If
 
             Dim O As New tsl5.SEPA3414.Ordenante  'Datos del emisor
 
-            O.IBAN = CIFENT
-            If oO IsNot Nothing Then O.BIC = oO.BIC
+            O.IBAN = ibanOrdenante
+            If banco IsNot Nothing Then O.BIC = banco.BIC
             O.CIF = (From x In bd.enumeraciones Where x.Codigo = "DATEMP.CIF").First.ValorAlfabeticoLargo
             O.DOMICILIO = (From x In bd.enumeraciones Where x.Codigo = "DATEMP.DOMICILIO").First.ValorAlfabeticoLargo
             O.CPO = (From x In bd.enumeraciones Where x.Codigo = "DATEMP.CPO").First.ValorAlfabeticoLargo
