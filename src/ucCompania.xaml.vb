@@ -71,19 +71,19 @@ Public Class ucCompania
     Private Sub BtAñadirCodigoPostal_Click(sender As Object, e As RoutedEventArgs)
         ' A municipality can be added only while saving is enabled.
         If ContenedorAplicacion.btGuardar.IsEnabled Then
-            Dim JRA As New dxwAgregarNuevoMunicipio("")
-            If JRA.ShowDialog Then
-                Me.ra.CodigoPoblacionTmp = JRA._CodigoMunicipio
-                Me.ra.CodigoPostalTmp = JRA._CodigoPostal
+            Dim dxwMunicipio As New dxwAgregarNuevoMunicipio("")
+            If dxwMunicipio.ShowDialog Then
+                Me.ra.CodigoPoblacionTmp = dxwMunicipio._CodigoMunicipio
+                Me.ra.CodigoPostalTmp = dxwMunicipio._CodigoPostal
             End If
         End If
     End Sub
 
     Private Sub BeCodigoPostal_DefaultButtonClick(sender As Object, e As RoutedEventArgs)
-        Dim JRA As New dxwMunicipios(bd, "")
-        If JRA.ShowDialog Then
-            Me.ra.CodigoPoblacionTmp = JRA.CodigoMunicipio
-            Me.ra.CodigoPostalTmp = JRA.CodigoPostal
+        Dim dxwMunicipio As New dxwMunicipios(bd, "")
+        If dxwMunicipio.ShowDialog Then
+            Me.ra.CodigoPoblacionTmp = dxwMunicipio.CodigoMunicipio
+            Me.ra.CodigoPostalTmp = dxwMunicipio.CodigoPostal
         End If
     End Sub
 
@@ -113,9 +113,9 @@ Public Class ucCompania
             Estado = EstadosAplicacion.Nuevo
         Else
             ' The id is copied into a non-nullable local before it is used in the query.
-            Dim etk As Integer? = _idCompania
+            Dim idCompania As Integer? = _idCompania
             ' First throws if no company has this id.
-            ra = bd.companias.First(Function(x) x.idCompania = etk)
+            ra = bd.companias.First(Function(x) x.idCompania = idCompania)
             Estado = EstadosAplicacion.Existente
         End If
 
@@ -221,8 +221,8 @@ Public Class ucCompania
                                 ' picks one.
                                 Select Case Me.bd.codigospostales.Count(Function(x) x.CodigoPostal = codigopostal)
                                     Case 0
-                                        Dim JRA As New dxwAgregarNuevoCodigoPostal(codigopostal)
-                                        If JRA.ShowDialog Then
+                                        Dim dxwCodigoPostal As New dxwAgregarNuevoCodigoPostal(codigopostal)
+                                        If dxwCodigoPostal.ShowDialog Then
                                             ' First throws unless the dialog left a matching row
                                             ' that bd can see.
                                             Dim mun As codigospostales = bd.codigospostales.First(Function(x) x.CodigoPostal = codigopostal)
@@ -236,9 +236,9 @@ Public Class ucCompania
                                         Dim mun As codigospostales = bd.codigospostales.First(Function(x) x.CodigoPostal = codigopostal)
                                         ra.CodigoPoblacionTmp = mun.CodigoMunicipio
                                     Case Else
-                                        Dim JRA As New dxwMunicipios(bd, codigopostal)
-                                        If JRA.ShowDialog Then
-                                            ra.CodigoPoblacionTmp = JRA.CodigoMunicipio
+                                        Dim dxwMunicipio As New dxwMunicipios(bd, codigopostal)
+                                        If dxwMunicipio.ShowDialog Then
+                                            ra.CodigoPoblacionTmp = dxwMunicipio.CodigoMunicipio
                                         Else
                                             Throw New PKICOAS.TSException("El código postal no es correcto", "ERROR_SIMPLE.CODIGOPOSTAL_CONTRARIO_INCORRECTO", Nothing)
                                         End If
@@ -269,9 +269,9 @@ Public Class ucCompania
         Catch ex As Exception
             ' Every failure above, including plain Exceptions, becomes a critical validation
             ' error, and e.IsValid = False keeps the editor invalid.
-            Dim p1 As String = "validando-"
-            If p IsNot Nothing Then p1 += p.NombreCampo
-            ErrorValidacion = New tsWPF.ErrorValidacion(p1, sender, ex.Message, ex, DevExpress.XtraEditors.DXErrorProvider.ErrorType.Critical)
+            Dim claveError As String = "validando-"
+            If p IsNot Nothing Then claveError += p.NombreCampo
+            ErrorValidacion = New tsWPF.ErrorValidacion(claveError, sender, ex.Message, ex, DevExpress.XtraEditors.DXErrorProvider.ErrorType.Critical)
             e.IsValid = False
         End Try
 
