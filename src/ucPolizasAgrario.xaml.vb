@@ -50,7 +50,7 @@ Partial Public Class ucPolizasAgrario
     ''' inclusive, newest fechaPoliza first and then by poliza descending.
     ''' </summary>
     Public Function ObtienePolizasAgrario(FechaInicio As Date?, FechaFin As Date?, TextoBusqueda As String) As List(Of vf_polagrextendidas)
-        Dim ListaAccuReach As List(Of vf_polagrextendidas) = Nothing
+        Dim ListaPolizas As List(Of vf_polagrextendidas) = Nothing
         Dim _intentos As Integer = 0
         ' Each failure reruns the whole query. Up to three failures are retried, and the fourth is
         ' rethrown with the last error as its inner exception.
@@ -77,7 +77,7 @@ Partial Public Class ucPolizasAgrario
 
                 ' ToList runs the query inside the Try, so database errors raised here are also
                 ' retried.
-                ListaAccuReach = PolizasAgrario.OrderByDescending(Function(x) x.fechaPoliza).ThenByDescending(Function(x) x.poliza).ToList
+                ListaPolizas = PolizasAgrario.OrderByDescending(Function(x) x.fechaPoliza).ThenByDescending(Function(x) x.poliza).ToList
                 Exit While
             Catch ex As Exception
                 _intentos += 1
@@ -86,7 +86,7 @@ Partial Public Class ucPolizasAgrario
                 End If
             End Try
         End While
-        Return ListaAccuReach
+        Return ListaPolizas
     End Function
 
     Public Overrides Function EstableceDCPrincipal(Optional Background As Boolean = False, Optional FuerzaNuevo As Boolean = False, Optional Refrescar As Boolean = False) As Comun.EstadosAplicacion
@@ -101,7 +101,7 @@ Partial Public Class ucPolizasAgrario
         ' later calls.
         If ContenedorAplicacion.cbAcciones.ItemsSource Is Nothing Then
             Dim AccionesPolizas As New List(Of tsWPF.Accion)
-            ' These idAccion values must match the Select Case in ApLineas_EjecutarAccion. List
+            ' These idAccion values must match the Select Case in ucPolizasAgrario_EjecutarAccion. List
             ' order is display order, not id order.
             AccionesPolizas.Add(New tsWPF.Accion With {.idAccion = 1, .Descripcion = "INFORME AGRARIO ANTIGUO GUIVICRES18"})
             AccionesPolizas.Add(New tsWPF.Accion With {.idAccion = 2, .Descripcion = "LISTADO PÓLIZAS AGENTE AGRARIO"})
@@ -149,7 +149,7 @@ Partial Public Class ucPolizasAgrario
         teBusqueda.SelectAll()
         HabilitarRefresco = True
     End Sub
-    Private Sub ApLineas_EjecutarAccion(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, idAccion As Integer) Handles Me.EjecutarAccion
+    Private Sub ucPolizasAgrario_EjecutarAccion(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, idAccion As Integer) Handles Me.EjecutarAccion
         Try
             Select Case idAccion
                 Case 1
