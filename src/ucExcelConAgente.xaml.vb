@@ -69,7 +69,7 @@ Partial Public Class ucExcelConAgente
         Return pp
     End Function
 
-    Private Sub ucExcelConsejo_EjecutarAccion(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, idAccion As Integer) Handles Me.EjecutarAccion
+    Private Sub ucExcelConAgente_EjecutarAccion(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, idAccion As Integer) Handles Me.EjecutarAccion
         Select Case idAccion
             Case 1
                 Try

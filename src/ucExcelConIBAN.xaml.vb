@@ -66,7 +66,7 @@ Partial Public Class ucExcelConIBAN
     End Function
 #End Region
 #Region "EjecutarAccion"
-    Private Sub ucExcelConsejo_EjecutarAccion(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, idAccion As Integer) Handles Me.EjecutarAccion
+    Private Sub ucExcelConIBAN_EjecutarAccion(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, idAccion As Integer) Handles Me.EjecutarAccion
 
         Select Case idAccion
             Case 1

@@ -92,7 +92,7 @@ Public Class ucExcelPolizas
     End Function
 
 
-    Private Sub ucExcelConsejo_EjecutarAccion(ByVal sender As Object, ByVal e As DevExpress.Xpf.Bars.ItemClickEventArgs, ByVal idAccion As Integer) Handles Me.EjecutarAccion
+    Private Sub ucExcelPolizas_EjecutarAccion(ByVal sender As Object, ByVal e As DevExpress.Xpf.Bars.ItemClickEventArgs, ByVal idAccion As Integer) Handles Me.EjecutarAccion
         Select Case idAccion
             ' This id must match the single action registered in EstableceDCPrincipal.
             Case 1

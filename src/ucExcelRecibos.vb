@@ -87,7 +87,7 @@ Public Class ucExcelRecibos
 		Return oPermisos
 	End Function
 
-	Private Sub ucExcelConsejo_EjecutarAccion(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, idAccion As Integer) Handles Me.EjecutarAccion
+	Private Sub ucExcelRecibos_EjecutarAccion(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, idAccion As Integer) Handles Me.EjecutarAccion
 		Select Case idAccion
 			Case 1
 				Try

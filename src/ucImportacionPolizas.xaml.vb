@@ -126,7 +126,7 @@ Partial Public Class ucImportacionPolizas
         End Try
     End Sub
 
-    Private Sub tvPolizas_ShownEditor(sender As Object, e As Grid.ShowingEditorEventArgs) Handles tvPolizas.ShowingEditor
+    Private Sub tvPolizas_ShowingEditor(sender As Object, e As Grid.ShowingEditorEventArgs) Handles tvPolizas.ShowingEditor
         ' The Correcto checkbox can only be edited on rows whose policy is Corregible.
         If gc.CurrentColumn.FieldName.ToLower = "correcto" Then
             Dim pol As bdGestionSeltefen.PolizaEIAC_Seltefen = gc.GetRow(e.RowHandle)

@@ -314,7 +314,7 @@ Public Class ucImportacionRecibos
     ''' Correcto can only be edited on rows marked Corregible. Field names are compared in lower
     ''' case.
     ''' </summary>
-    Private Sub tvRecibos_ShownEditor(sender As Object, e As ShowingEditorEventArgs) Handles tvRecibos.ShowingEditor
+    Private Sub tvRecibos_ShowingEditor(sender As Object, e As ShowingEditorEventArgs) Handles tvRecibos.ShowingEditor
         Select Case gc.CurrentColumn.FieldName.ToLower
             Case "correcto"
                 Dim recibo As ReciboAIncorporar = gc.GetRow(e.RowHandle)

@@ -174,7 +174,7 @@ Partial Public Class ucPolizaSG
         End If
     End Sub
 
-    Private Sub btBuscarAgente_PreviewKeyDown(sender As Object, e As Windows.Input.KeyEventArgs) Handles cbAgente.PreviewKeyDown
+    Private Sub cbAgente_PreviewKeyDown(sender As Object, e As Windows.Input.KeyEventArgs) Handles cbAgente.PreviewKeyDown
         If e.Key = Input.Key.F6 Then
             ' The handler ignores its arguments, so Nothing is passed for both.
             btBuscarAgente_Click(Nothing, Nothing)
@@ -229,7 +229,7 @@ Partial Public Class ucPolizaSG
         End Try
     End Sub
 
-    Private Sub btAñadirCodigoPostalTomador_PreviewKeyDown(sender As Object, e As Windows.Input.KeyEventArgs) Handles beCodigoPostalTomador.PreviewKeyDown
+    Private Sub beCodigoPostalTomador_PreviewKeyDown(sender As Object, e As Windows.Input.KeyEventArgs) Handles beCodigoPostalTomador.PreviewKeyDown
         If e.Key = Input.Key.F6 Then
             BeCodigoPostalTomador_DefaultButtonClick(Nothing, Nothing)
         End If

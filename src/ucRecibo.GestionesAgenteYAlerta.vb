@@ -69,7 +69,7 @@ Partial Public Class ucRecibo
         End If
     End Sub
 
-    Private Sub btBuscarAgente_PreviewKeyDown(sender As Object, e As Windows.Input.KeyEventArgs) Handles cbAgente.PreviewKeyDown
+    Private Sub cbAgente_PreviewKeyDown(sender As Object, e As Windows.Input.KeyEventArgs) Handles cbAgente.PreviewKeyDown
         ' F6 passes Nothing for sender and args, and btBuscarAgente_Click never reads either one.
         If e.Key = Windows.Input.Key.F6 Then btBuscarAgente_Click(Nothing, Nothing)
     End Sub

@@ -31,7 +31,7 @@ Partial Public Class ucRecibo
 
     End Function
 
-    Private Sub ucpersona_ValidarControl(sender As Object, e As DevExpress.Xpf.Editors.ValidationEventArgs, ByRef ev As ErrorValidacion, ByRef ValorOriginalCambiado As Object) Handles Me.ValidarControl
+    Private Sub ucRecibo_ValidarControl(sender As Object, e As DevExpress.Xpf.Editors.ValidationEventArgs, ByRef ev As ErrorValidacion, ByRef ValorOriginalCambiado As Object) Handles Me.ValidarControl
 
         Dim ps As PropiedadesTS
         ps = sender.parent.propiedadests
