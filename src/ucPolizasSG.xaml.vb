@@ -115,8 +115,8 @@ Public Class ucPolizasSG
 				If gestionseltefenEntities.bdga.id.ToLower = "sabado" Or gestionseltefenEntities.bdga.id.ToLower = "desarrollo" Or gestionseltefenEntities.bdga.id.ToLower = "producción" Then
 					lstAcciones.Add(New tsWPF.Accion With {.idAccion = 3, .Descripcion = "AÑADIR NUEVO SUPLEMENTO PÓLIZA SELECCIONADA"})
 				End If
-				Dim puc As tsWPF.Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", bdGestionSeltefen.Utilidades.dsc.idUsuario)
-				If puc.Consultar Then
+				Dim permisos As tsWPF.Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", bdGestionSeltefen.Utilidades.dsc.idUsuario)
+				If permisos.Consultar Then
 					lstAcciones.Add(New tsWPF.Accion With {.idAccion = 1, .Descripcion = "GENERAR EXCEL PARA CONSEJO"})
 					lstAcciones.Add(New tsWPF.Accion With {.idAccion = 2, .Descripcion = "PÓLIZAS SIN RECIBOS"})
 				End If
@@ -461,33 +461,33 @@ reseguir:
 						Dim lb() As String = teBusqueda.Text.Split(" "c)
 						Dim lstIdsPolizas As List(Of String) = lb.Where(Function(x) x.Trim <> "").ToList
 
-						Dim mdor = cbModoOR.IsChecked And lstIdsPolizas.Count > 0
+						Dim modoOr = cbModoOR.IsChecked And lstIdsPolizas.Count > 0
 
 						' In OR mode, labels follow the order of the search terms. For example,
 						' with "A B", the latest supplement of A prints first and B second. Older
 						' supplements get -1 and are dropped.
-						If mdor Then
+						If modoOr Then
 
-							Dim iz As Double = 0
-							For Each Agp As String In lstIdsPolizas
+							Dim contador As Double = 0
+							For Each numeroPoliza As String In lstIdsPolizas
 
-								Dim lpc As List(Of vf_polizasextendidas) = (p.Where(Function(x) x.NumeroPoliza = Agp).OrderByDescending(Function(x) x.NumeroSuplemento)).ToList
+								Dim lpc As List(Of vf_polizasextendidas) = (p.Where(Function(x) x.NumeroPoliza = numeroPoliza).OrderByDescending(Function(x) x.NumeroSuplemento)).ToList
 
 								If lpc.Count > 0 Then
 									For li = 0 To lpc.Count - 1
 										If li = 0 Then
-											lpc(li).LibreDoble_TMP_1 = iz
+											lpc(li).LibreDoble_TMP_1 = contador
 										Else
 											lpc(li).LibreDoble_TMP_1 = -1
 										End If
 									Next
 								Else
-									DXMessageBox.Show("Atención la Póliza " & Agp & " no existe.")
+									DXMessageBox.Show("Atención la Póliza " & numeroPoliza & " no existe.")
 								End If
 
 								' The counter advances even for a term with no match, so the order
 								' of the other terms still holds.
-								iz += 1
+								contador += 1
 							Next
 
 							p = (From x In p Where x.LibreDoble_TMP_1 >= 0).OrderBy(Function(x) x.LibreDoble_TMP_1).ToList
@@ -524,14 +524,14 @@ reseguir:
 						DXSplashScreen.SetState("Cargando ...")
 					End If
 
-					Dim rid As Integer = (From x As ramos In bd.ramos Where x.Codigo = "3-3-1").First.idRamo
-					Dim rim As Integer = (From x As ramos In bd.ramos Where x.Codigo = "3-3").First.idRamo
+					Dim idRamo331 As Integer = (From x As ramos In bd.ramos Where x.Codigo = "3-3-1").First.idRamo
+					Dim idRamo33 As Integer = (From x As ramos In bd.ramos Where x.Codigo = "3-3").First.idRamo
 
-					Dim rav As Integer = (From x As ramos In bd.ramos Where x.Codigo = "3-3-2").First.idRamo
+					Dim idRamo332 As Integer = (From x As ramos In bd.ramos Where x.Codigo = "3-3-2").First.idRamo
 
 					' This takes active policies in the three branches that have a live receipt
 					' not yet expired and a policyholder whose CIF starts with F, V or G.
-					Dim polizas = (From p In bd.polizassg Where p.FechaBaja Is Nothing And (p.idRamo = rid Or p.idRamo = rim Or p.idRamo = rav) And p.recibos.Any(Function(y) y.FechaBaja Is Nothing And y.FechaVencimiento >= Today) And p.entidadespolizas.Any(Function(Y) (Y.entidades.CIF.StartsWith("F") Or Y.entidades.CIF.StartsWith("V") Or Y.entidades.CIF.StartsWith("G")) And Y.EsTomador = True)).ToList.Select(Function(x) New With {
+					Dim polizas = (From p In bd.polizassg Where p.FechaBaja Is Nothing And (p.idRamo = idRamo331 Or p.idRamo = idRamo33 Or p.idRamo = idRamo332) And p.recibos.Any(Function(y) y.FechaBaja Is Nothing And y.FechaVencimiento >= Today) And p.entidadespolizas.Any(Function(Y) (Y.entidades.CIF.StartsWith("F") Or Y.entidades.CIF.StartsWith("V") Or Y.entidades.CIF.StartsWith("G")) And Y.EsTomador = True)).ToList.Select(Function(x) New With {
 							.NumeroPoliza = x.NumeroPoliza,
 							.Compañía = x.companias.Nombre,
 							.Ramo = x.ramos.Codigo,
