@@ -99,26 +99,26 @@ Public Class ucPolizasSGSinRecibos
     Public Sub ObtienePolizas()
 
         Try
-            Dim fzx, fzy As Date
+            Dim fechaInicio, fechaFin As Date
             If DevExpress.Xpf.Core.DXSplashScreen.IsActive = False Then
                 DevExpress.Xpf.Core.DXSplashScreen.Show(Of SplashScreenJalberen)(WindowStartupLocation.CenterScreen)
             End If
             DevExpress.Xpf.Core.DXSplashScreen.SetState("Obteniendo Pólizas ...")
-            fzx = teFechaInicio.EditValue
-            fzy = teFechaFin.EditValue
+            fechaInicio = teFechaInicio.EditValue
+            fechaFin = teFechaFin.EditValue
 
             ' Adding a day lets the strict "<" filters include the whole end day. For example, an
             ' end date of 10 March filters on "< 11 March", which keeps everything dated 10 March.
-            fzy = fzy.AddDays(1)
+            fechaFin = fechaFin.AddDays(1)
             ' The date filter runs in the database, and grouping by CiaNumeroPoliza happens in
             ' memory. Each policy number therefore yields one grid row, even when it has several
             ' records.
-            Dim PolizasEnPlazo As List(Of IGrouping(Of String, vf_polizasextendidas)) = (From x In bd.vf_polizasextendidas Where x.FechaAlta >= fzx And x.FechaAlta < fzy).ToList.GroupBy(Function(x) x.CiaNumeroPoliza).ToList
+            Dim PolizasEnPlazo As List(Of IGrouping(Of String, vf_polizasextendidas)) = (From x In bd.vf_polizasextendidas Where x.FechaAlta >= fechaInicio And x.FechaAlta < fechaFin).ToList.GroupBy(Function(x) x.CiaNumeroPoliza).ToList
 
             Dim PolizasPendientes As New List(Of vf_polizasextendidas)
-            Dim Recibos As List(Of vf_recibosextendidos) = (From x In bd.vf_recibosextendidos Where x.FechaEfecto >= fzx And x.FechaEfecto < fzy).ToList
-            Dim PrimerAnno As Integer = fzx.Year
-            Dim UltimoAnno As Integer = fzy.AddDays(-1).Year
+            Dim Recibos As List(Of vf_recibosextendidos) = (From x In bd.vf_recibosextendidos Where x.FechaEfecto >= fechaInicio And x.FechaEfecto < fechaFin).ToList
+            Dim PrimerAnno As Integer = fechaInicio.Year
+            Dim UltimoAnno As Integer = fechaFin.AddDays(-1).Year
             Dim arAnnos(UltimoAnno - PrimerAnno) As String
 
             For Each Poliza In PolizasEnPlazo
@@ -126,7 +126,7 @@ Public Class ucPolizasSGSinRecibos
                 ' order. The registration date comes from the earliest FechaAlta in the group.
                 Dim PolizaActual = Poliza.Last
                 Dim AltaPoliza As Date? = Poliza.OrderBy(Function(x) x.FechaAlta).First.FechaAlta
-                ' Every record passed the FechaAlta >= fzx filter, so Value is never Nothing here.
+                ' Every record passed the FechaAlta >= fechaInicio filter, so Value is never Nothing here.
                 Dim annoAlta = AltaPoliza.Value.Year
                 Dim BajaPoliza As Date? = PolizaActual.FechaBaja
                 Dim PendientePoliza As Boolean = False
