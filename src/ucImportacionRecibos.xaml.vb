@@ -237,9 +237,9 @@ Public Class ucImportacionRecibos
             Dim cia As companias = bdinc.companias.First(Function(x) x.Codigo = CDbl(idcia))
             ' The highest NumeroSuplemento comes first, so the latest supplement of the policy is
             ' the one opened.
-            Dim poll As polizassg = bdinc.polizassg.OrderByDescending(Function(x) x.NumeroSuplemento).FirstOrDefault(Function(x) x.NumeroPoliza = numpol And x.idCompania = cia.idCompania)
-            If poll IsNot Nothing Then
-                AbrirAp(New ucPolizaSG(poll.idPoliza))
+            Dim poliza As polizassg = bdinc.polizassg.OrderByDescending(Function(x) x.NumeroSuplemento).FirstOrDefault(Function(x) x.NumeroPoliza = numpol And x.idCompania = cia.idCompania)
+            If poliza IsNot Nothing Then
+                AbrirAp(New ucPolizaSG(poliza.idPoliza))
             Else
                 DXMessageBox.Show("No existe la póliza seleccionada", "Atención")
             End If
@@ -266,11 +266,11 @@ Public Class ucImportacionRecibos
                 Dim dups = rnewinc.GroupBy(Function(x) x.Código_Recibo).Where(Function(x) x.Count > 1).ToList
                 If dups.Count > 0 Then
                     resp = MsgBoxResult.Cancel
-                    Dim touch As String = ""
+                    Dim codigosDuplicados As String = ""
                     For Each d In dups
-                        touch += d.First.Código_Recibo & vbNewLine
+                        codigosDuplicados += d.First.Código_Recibo & vbNewLine
                     Next
-                    DXMessageBox.Show("Los siguientes recibos están duplicados. Desmarque alguno e inténtelo de nuevo." & vbNewLine & touch, "Atención")
+                    DXMessageBox.Show("Los siguientes recibos están duplicados. Desmarque alguno e inténtelo de nuevo." & vbNewLine & codigosDuplicados, "Atención")
                 Else
 
                     ' Voided receipts are taken from every row whose code is in recsanu, whatever
