@@ -121,7 +121,6 @@ reintento:
         Catch ex As Exception
             intentos += 1
             If intentos > 3 Then
-                ldrs = Nothing
                 Throw
             Else
                 GoTo reintento
@@ -187,8 +186,8 @@ reintento:
                         If Fechas.FechaInicial.HasValue Then lrx = lrx.Where(Function(x) x.FechaLiquidacionAgente >= Fechas.FechaInicial.Value)
                         If Fechas.FechaFinal.HasValue Then lrx = lrx.Where(Function(x) x.FechaLiquidacionAgente <= Fechas.FechaFinal.Value)
 
-                        Dim lriex = (From rec In lrx Select rec.CodigoRecibo, rec.NumeroPoliza, rec.Ramo, Compañia = rec.Compania, rec.Agente, Subagente = rec.SubAgente, rec.FechaBaja, rec.CausaBaja, rec.TotalRecibo, PorcentajeComisiónAgente = rec.PorcentajeComisionAgente, ComisiónAgente = rec.ComisionAgente, FechaLiquidaciónAgente = rec.FechaLiquidacionAgente).ToList
-                        Dim exc = IEnumerableAExcel(lriex)
+                        Dim listadoExportar = (From rec In lrx Select rec.CodigoRecibo, rec.NumeroPoliza, rec.Ramo, Compañia = rec.Compania, rec.Agente, Subagente = rec.SubAgente, rec.FechaBaja, rec.CausaBaja, rec.TotalRecibo, PorcentajeComisiónAgente = rec.PorcentajeComisionAgente, ComisiónAgente = rec.ComisionAgente, FechaLiquidaciónAgente = rec.FechaLiquidacionAgente).ToList
+                        Dim exc = IEnumerableAExcel(listadoExportar)
 
                         ' The splash is closed before the save dialog is shown.
                         DXSplashScreen.Close()
@@ -221,7 +220,7 @@ reintento:
                         Dim CuentaCorreo = (From c In bd.cuentascorreo Where c.Codigo = "SEG.GENERALES").First
                         ' Addresses already used in this run. The check is an exact,
                         ' case-sensitive string match.
-                        Dim ldeax As New List(Of String)
+                        Dim destinatarios As New List(Of String)
                         For Each agente In ldr
                             Dim Destinatario As String = Correo._Destinatarios
                             If Destinatario.ToUpper = "** VARIOS **" Then Destinatario = agente.Email
@@ -229,8 +228,8 @@ reintento:
                             ' address the agent's name is used. If the user typed a fixed
                             ' recipient, only the first record is created and every later one
                             ' is skipped as a duplicate.
-                            If Not ldeax.Contains(Destinatario) Then
-                                ldeax.Add(Destinatario)
+                            If Not destinatarios.Contains(Destinatario) Then
+                                destinatarios.Add(Destinatario)
                                 Dim Asunto As String = Regex.Replace(Correo._Asunto, "\$AGENTE\$", agente.Nombre, RegexOptions.IgnoreCase)
                                 Dim Cuerpo As String = Regex.Replace(Correo._Cuerpo, "\$AGENTE\$", agente.Nombre, RegexOptions.IgnoreCase).Replace(vbCrLf, "<br />")
                                 correos.GeneraRegistroCorreo(bd, Asunto, Cuerpo, CuentaCorreo, Destinatario, Correo._CC, Correo._BCC, Nothing, False, "", "")
@@ -241,9 +240,9 @@ reintento:
                                 If Destinatariosa.ToUpper = "** VARIOS **" Then Destinatariosa = sa.Email
                                 ' The subagent's own address is validated even when a typed
                                 ' recipient replaces it.
-                                If ldeax.Contains(Destinatariosa) OrElse Not sa.Email.EsEmailValido Then Continue For
+                                If destinatarios.Contains(Destinatariosa) OrElse Not sa.Email.EsEmailValido Then Continue For
 
-                                ldeax.Add(Destinatariosa)
+                                destinatarios.Add(Destinatariosa)
                                 Dim Asuntosa As String = Regex.Replace(Correo._Asunto, "\$AGENTE\$", sa.Nombre, RegexOptions.IgnoreCase)
                                 Dim Cuerposa As String = Regex.Replace(Correo._Cuerpo, "\$AGENTE\$", sa.Nombre, RegexOptions.IgnoreCase).Replace(vbCrLf, "<br />")
                                 correos.GeneraRegistroCorreo(bd, Asuntosa, Cuerposa, CuentaCorreo, Destinatariosa, Correo._CC, Correo._BCC, Nothing, False, "", "")
