@@ -502,25 +502,25 @@ Public Class ucEntidad
                     For Each pz As polizassg In polizas
                         ' This cannot fail to find a row, because each policy in the list was
                         ' reached through an entidadespolizas row with this idEntidad.
-                        Dim ErelTom As entidadespolizas = pz.entidadespolizas.First(Function(x) x.idEntidad = Me._idEntidad)
+                        Dim entidadPoliza As entidadespolizas = pz.entidadespolizas.First(Function(x) x.idEntidad = Me._idEntidad)
                         If Lista.First(Function(X) X.CodigoCampo = "TELS").Actualizar Then
-                            ErelTom.Telefono1 = ra.Telefono1
+                            entidadPoliza.Telefono1 = ra.Telefono1
                         End If
                         ' One flag, "TELS", covers both Telefono1 and Telefono2.
                         If Lista.First(Function(X) X.CodigoCampo = "TELS").Actualizar Then
-                            ErelTom.Telefono2 = ra.Telefono2
+                            entidadPoliza.Telefono2 = ra.Telefono2
                         End If
                         If Lista.First(Function(X) X.CodigoCampo = "EMAIL").Actualizar Then
-                            ErelTom.Email = ra.Email
+                            entidadPoliza.Email = ra.Email
                         End If
 
                         If Lista.First(Function(X) X.CodigoCampo = "DIR").Actualizar Then
-                            ErelTom.idDireccion = ra.idDireccionPrincipal
+                            entidadPoliza.idDireccion = ra.idDireccionPrincipal
                         End If
 
                         ' IBAN is copied only where this entity is tomador and its IBAN is not
                         ' empty. Receipts are changed only while they have no idRemesa.
-                        If Lista.First(Function(X) X.CodigoCampo = "IBAN").Actualizar And ErelTom.EsTomador And ra.IBAN.NothingAVacio <> "" Then
+                        If Lista.First(Function(X) X.CodigoCampo = "IBAN").Actualizar And entidadPoliza.EsTomador And ra.IBAN.NothingAVacio <> "" Then
                             pz.IBAN = ra.IBAN
                             For Each rc As recibos In pz.recibos.Where(Function(x) Not x.idRemesa.HasValue).ToList
                                 If rc.IBAN.NothingAVacio <> ra.IBAN Then
@@ -591,11 +591,11 @@ Public Class ucEntidad
                 FuncionesDinamicas.AbrirAp(New ucEntidad(idEntidadAbrir), "")
             Case "ficheroadjunto"
                 Dim f As correos = gcCorreos.CurrentItem
-                Dim byf() As Byte = f.ficheros.Fichero
+                Dim bytes() As Byte = f.ficheros.Fichero
                 Dim filename As String = tsl5.Utilidades.ObtieneFicheroAleatorio(Path.GetExtension(f.ficheros.NombreFichero))
                 ' The attachment goes to a new random file and opens with the default program;
                 ' nothing here removes the file.
-                File.WriteAllBytes(filename, byf)
+                File.WriteAllBytes(filename, bytes)
                 Process.Start(filename)
         End Select
     End Sub
@@ -757,7 +757,6 @@ Public Class ucEntidad
             If Not tbAlerta Is Nothing Then
                 If ra.Avisos.NothingAVacio <> "" Then
                     tbAlerta.Visibility = Visibility.Visible
-                    Dim ua As String = ra.Avisos
                     tbAlerta.Text = "Atención: " & ra.Avisos
                     Dim s As Storyboard = DirectCast(Me.FindResource("sbBlink"), Storyboard)
                     Storyboard.SetTarget(s, tbAlerta)
