@@ -52,15 +52,15 @@ Public Class dxwPolizassg
         End If
         DXSplashScreen.SetState("Cargando ...")
         Dim l As IQueryable(Of bdGestionSeltefen.vf_polizasextendidas)
-        Dim dbl As List(Of bdGestionSeltefen.vf_polizasextendidas)
+        Dim polizas As List(Of bdGestionSeltefen.vf_polizasextendidas)
         ' IsChecked is a nullable Boolean; an unset box counts as unchecked here.
         If cbIncluirTodos.IsChecked Then
             l = _bd.vf_polizasextendidas.AsQueryable()
         Else
-            Dim edx As Date = Now.Date
+            Dim hoy As Date = Now.Date
             ' Keeps policies with no cancellation date or one from today on: cancelled today still
             ' shows, cancelled yesterday does not.
-            l = _bd.vf_polizasextendidas.Where(Function(x) Not x.FechaBaja.HasValue OrElse x.FechaBaja.Value >= edx)
+            l = _bd.vf_polizasextendidas.Where(Function(x) Not x.FechaBaja.HasValue OrElse x.FechaBaja.Value >= hoy)
         End If
         ' With empty text no search filter is added and the whole set is loaded.
         If teBusqueda.Text <> "" Then
@@ -75,26 +75,26 @@ Public Class dxwPolizassg
                                                                                    CamposEnterosBusquedas, CamposFechasBusquedas, "and")
             l = l.Where(FiltroBusqueda, ParamsBusqueda)
         End If
-        dbl = l.ToList()
+        polizas = l.ToList()
         DXSplashScreen.Close()
         ' No match leaves the dialog open; a single match is accepted without showing the grid.
-        Select Case dbl.Count
+        Select Case polizas.Count
             Case 0
                 DXMessageBox.Show("No se han encontrado pólizas con los datos suministrados", "Atención")
             Case 1
-                idPoliza = dbl.First.idPoliza
+                idPoliza = polizas.First.idPoliza
                 DialogResult = True
                 Close()
             Case Else
                 ' Rows that all share one CiaNumeroPoliza count as one policy and the highest
                 ' NumeroSuplemento wins: 0, 1, 2 returns the row with 2. Otherwise the user picks
                 ' from the grid.
-                If dbl.GroupBy(Function(x) x.CiaNumeroPoliza).Count = 1 Then
-                    idPoliza = dbl.OrderByDescending(Function(x) x.NumeroSuplemento).First.idPoliza
+                If polizas.GroupBy(Function(x) x.CiaNumeroPoliza).Count = 1 Then
+                    idPoliza = polizas.OrderByDescending(Function(x) x.NumeroSuplemento).First.idPoliza
                     DialogResult = True
                     Close()
                 Else
-                    gc.ItemsSource = dbl
+                    gc.ItemsSource = polizas
                 End If
         End Select
     End Sub
