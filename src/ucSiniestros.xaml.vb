@@ -102,7 +102,7 @@ Public Class ucSiniestros
         Dim _Siniestros As New List(Of vf_siniestrosextendidos)
         ' The date comes from the database server, truncated to the day, so a reminder due any
         ' time today counts as pending.
-        Dim _gor As Date = Utilidades.AhoraMysql(bd).Date
+        Dim _Hoy As Date = Utilidades.AhoraMysql(bd).Date
         Dim _Contador As Integer = 0
         ' The query is tried up to four times. After the fourth failure the exception is passed
         ' on to the caller.
@@ -118,7 +118,7 @@ Public Class ucSiniestros
                         ' Pending review covers open claims plus closed ones whose next reminder
                         ' is due today or earlier.
                         If PendientesRevision Then
-                            Resultados = Resultados.Where(Function(x) Not x.FechaCierre.HasValue OrElse (x.FechaProximoRecordatorio.HasValue AndAlso x.FechaProximoRecordatorio <= _gor))
+                            Resultados = Resultados.Where(Function(x) Not x.FechaCierre.HasValue OrElse (x.FechaProximoRecordatorio.HasValue AndAlso x.FechaProximoRecordatorio <= _Hoy))
                         Else
                             Resultados = Resultados.Where(Function(x) Not x.FechaCierre.HasValue)
                         End If
@@ -128,7 +128,7 @@ Public Class ucSiniestros
                         Resultados = bd.vf_siniestrosextendidos
                     Else
                         If PendientesRevision Then
-                            Resultados = bd.vf_siniestrosextendidos.Where(Function(x) Not x.FechaCierre.HasValue OrElse (x.FechaProximoRecordatorio.HasValue AndAlso x.FechaProximoRecordatorio <= _gor))
+                            Resultados = bd.vf_siniestrosextendidos.Where(Function(x) Not x.FechaCierre.HasValue OrElse (x.FechaProximoRecordatorio.HasValue AndAlso x.FechaProximoRecordatorio <= _Hoy))
                         Else
                             Resultados = bd.vf_siniestrosextendidos.Where(Function(x) Not x.FechaCierre.HasValue)
                         End If
