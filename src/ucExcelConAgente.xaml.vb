@@ -127,11 +127,11 @@ Partial Public Class ucExcelConAgente
             ' so a blank row in the middle ends the run.
             Do
 
-                Dim eyp As String = workbook.Worksheets(numeroHoja).Cells(columnaPoliza & CStr(LineaTratada)).Value.ToString
+                Dim numeroPoliza As String = workbook.Worksheets(numeroHoja).Cells(columnaPoliza & CStr(LineaTratada)).Value.ToString
                 ' Keeps the rightmost characters so the value has exactly the entered length, for
                 ' example with 8: "ES0012345678" becomes "12345678" and "4567" becomes "00004567".
-                If eyp.Count > numeroCaracteres Then eyp = eyp.Substring(eyp.Count - numeroCaracteres)
-                If eyp.Count < numeroCaracteres Then eyp = eyp.PadLeft(numeroCaracteres, "0")
+                If numeroPoliza.Count > numeroCaracteres Then numeroPoliza = numeroPoliza.Substring(numeroPoliza.Count - numeroCaracteres)
+                If numeroPoliza.Count < numeroCaracteres Then numeroPoliza = numeroPoliza.PadLeft(numeroCaracteres, "0")
 
 
                 Try
@@ -141,13 +141,13 @@ Partial Public Class ucExcelConAgente
 
                     ' Among all supplements of the policy, the one with the lowest
                     ' NumeroSuplemento supplies the agent.
-                    Dim polrel = bdCN.polizassg.Where(Function(x) x.NumeroPoliza = eyp).OrderBy(Function(x) x.NumeroSuplemento).FirstOrDefault
+                    Dim poliza = bdCN.polizassg.Where(Function(x) x.NumeroPoliza = numeroPoliza).OrderBy(Function(x) x.NumeroSuplemento).FirstOrDefault
 
                     ' When no policy matches, the row's agent cells keep whatever they held.
-                    If polrel IsNot Nothing Then
-                        Dim agente As String = polrel.agentes.Codigo & " (" & polrel.agentes.Nombre & ")"
+                    If poliza IsNot Nothing Then
+                        Dim agente As String = poliza.agentes.Codigo & " (" & poliza.agentes.Nombre & ")"
                         ' The subagent is optional and is written as an empty string when missing.
-                        Dim subagente As String = If(polrel.subagentes IsNot Nothing, polrel.subagentes.Codigo & " (" & polrel.subagentes.Nombre & ")", "")
+                        Dim subagente As String = If(poliza.subagentes IsNot Nothing, poliza.subagentes.Codigo & " (" & poliza.subagentes.Nombre & ")", "")
 
                         workbook.Worksheets(numeroHoja).Cells(columnaAgente & CStr(LineaTratada)).Value = agente
                         workbook.Worksheets(numeroHoja).Cells(columnaSubagente & CStr(LineaTratada)).Value = subagente
@@ -174,12 +174,12 @@ Partial Public Class ucExcelConAgente
             ' The copy goes next to the source with "_Relleno" before the extension, for example
             ' "pol.xlsx" becomes "pol_Relleno.xlsx". The source is not changed.
             Dim Pos = ruta.LastIndexOf(".")
-            Dim bccGC As String = ruta.Substring(0, Pos) & "_Relleno" + ruta.Substring(Pos)
+            Dim rutaRelleno As String = ruta.Substring(0, Pos) & "_Relleno" + ruta.Substring(Pos)
 
 
             ' WriteAllBytes overwrites any earlier copy with the same name.
-            IO.File.WriteAllBytes(bccGC, workbook.SaveDocument(DevExpress.Spreadsheet.DocumentFormat.Xlsx))
-            System.Diagnostics.Process.Start(bccGC)
+            IO.File.WriteAllBytes(rutaRelleno, workbook.SaveDocument(DevExpress.Spreadsheet.DocumentFormat.Xlsx))
+            System.Diagnostics.Process.Start(rutaRelleno)
 
             If numerrores > 0 Then
                 If DevExpress.Xpf.Core.DXSplashScreen.IsActive Then
