@@ -80,11 +80,11 @@ Public Class ucComisionesPolizas
         Return bd
     End Function
     Public Overrides Function ObtienePermisos() As Permisos
-        Dim rslt As Permisos
-        rslt = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.SEG-AGRARIOS", bdGestionSeltefen.Utilidades.dsc.idUsuario)
+        Dim permisos As Permisos
+        permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.SEG-AGRARIOS", bdGestionSeltefen.Utilidades.dsc.idUsuario)
         ' The screen only lists settlements, so creating new records is always turned off.
-        rslt.Nuevos = False
-        Return rslt
+        permisos.Nuevos = False
+        Return permisos
     End Function
 #End Region
 
@@ -93,7 +93,7 @@ Public Class ucComisionesPolizas
 
 
     Function ObtieneHistoricoComisiones(ByRef DataContext As Object, BackGround As Boolean, FechaInicio As DateTime?, FechaFin As DateTime?, TextoBusqueda As String) As List(Of bdGestionSeltefen.historicocomisiones)
-        Dim rsl As List(Of bdGestionSeltefen.historicocomisiones) = Nothing
+        Dim comisiones As List(Of bdGestionSeltefen.historicocomisiones) = Nothing
         Dim i As Integer = 0
 
         ' Retries the whole query on any exception; after the fourth failed attempt it throws
@@ -130,7 +130,7 @@ Public Class ucComisionesPolizas
                 ' id first.
                 q = q.OrderByDescending(Function(x) x.fechaLiquidacion).ThenByDescending(Function(x) x.idHistoricoComisiones)
 
-                rsl = q.ToList
+                comisiones = q.ToList
                 Exit While
             Catch ex As Exception
                 i += 1
@@ -139,7 +139,7 @@ Public Class ucComisionesPolizas
                 End If
             End Try
         End While
-        Return rsl
+        Return comisiones
     End Function
 #Region "Control Gridcontrol"
     Private Sub ucComisionesPolizas_Enlazar(Celda As DevExpress.Xpf.Grid.EditGridCellData, Defecto As Boolean) Handles Me.Enlazar
