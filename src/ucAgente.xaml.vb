@@ -148,11 +148,11 @@ Public Class ucAgente
     End Sub
 
     Private Sub ucAgente_ValidarControl(sender As Object, e As DevExpress.Xpf.Editors.ValidationEventArgs, ByRef ErrorValidacion As tsWPF.ErrorValidacion, ByRef ValorOriginalCambiado As Object) Handles Me.ValidarControl
-        Dim prts As PropiedadesTS = sender.parent.propiedadests
+        Dim propiedadTS As PropiedadesTS = sender.parent.propiedadests
         Try
-            If Not prts Is Nothing Then
+            If Not propiedadTS Is Nothing Then
                 Dim valAgente As agentes = DataContext
-                Select Case prts.NombreCampo.ToLower
+                Select Case propiedadTS.NombreCampo.ToLower
                     Case "cif"
                         If e.Value IsNot Nothing Then
                             Dim vd As New tsl5.ValidarDocumentoIdentidad(CStr(e.Value))
