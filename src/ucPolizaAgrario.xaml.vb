@@ -386,7 +386,7 @@ Partial Public Class ucPolizaAgrario
                             ' be enumerating. Only rows of the previous (stored) agent are moved.
                             For Each hc As historicocomisiones In (From xx In post.historicocomisiones Where xx.idCodigoAgente = poltemp.idAgente).ToList
 
-                                Dim availNew As historicocomisiones
+                                Dim nuevoHistorico As historicocomisiones
                                 Dim totalComServicio As Double
                                 Dim totalIncServicio As Double
                                 Dim comisionnueva As Double
@@ -397,52 +397,52 @@ Partial Public Class ucPolizaAgrario
                                 ' comes to zero. A null NIF or own-policyholder amount becomes 0
                                 ' in that row.
                                 If hc.fechaLiquidacion IsNot Nothing Then
-                                    availNew = New historicocomisiones
-                                    availNew.idCodigoAgente = poltemp.idAgente
-                                    availNew.idPolizaAgrario = hc.idPolizaAgrario
-                                    availNew.comisionAgente = hc.comisionAgente * -1
-                                    availNew.comisionSeltefen = hc.comisionSeltefen * -1
-                                    availNew.incentivoAgente = hc.incentivoAgente * -1
-                                    availNew.incentivoSeltefen = hc.incentivoSeltefen * -1
-                                    availNew.primaBaseDeCalculo = hc.primaBaseDeCalculo * -1
-                                    availNew.totalComisiones = hc.totalComisiones * -1
+                                    nuevoHistorico = New historicocomisiones
+                                    nuevoHistorico.idCodigoAgente = poltemp.idAgente
+                                    nuevoHistorico.idPolizaAgrario = hc.idPolizaAgrario
+                                    nuevoHistorico.comisionAgente = hc.comisionAgente * -1
+                                    nuevoHistorico.comisionSeltefen = hc.comisionSeltefen * -1
+                                    nuevoHistorico.incentivoAgente = hc.incentivoAgente * -1
+                                    nuevoHistorico.incentivoSeltefen = hc.incentivoSeltefen * -1
+                                    nuevoHistorico.primaBaseDeCalculo = hc.primaBaseDeCalculo * -1
+                                    nuevoHistorico.totalComisiones = hc.totalComisiones * -1
                                     If hc.comisionesNIFNuevo IsNot Nothing Then
-                                        availNew.comisionesNIFNuevo = hc.comisionesNIFNuevo * -1
+                                        nuevoHistorico.comisionesNIFNuevo = hc.comisionesNIFNuevo * -1
                                     Else
-                                        availNew.comisionesNIFNuevo = 0
+                                        nuevoHistorico.comisionesNIFNuevo = 0
                                     End If
                                     If hc.comisionesTomadorPropio IsNot Nothing Then
-                                        availNew.comisionesTomadorPropio = hc.comisionesTomadorPropio * -1
+                                        nuevoHistorico.comisionesTomadorPropio = hc.comisionesTomadorPropio * -1
                                     Else
-                                        availNew.comisionesTomadorPropio = 0
+                                        nuevoHistorico.comisionesTomadorPropio = 0
                                     End If
-                                    availNew.Ano = hc.Ano
-                                    availNew.Mes = hc.Mes
-                                    availNew.dia = hc.dia
-                                    availNew.nombreFichero = "Cambio de Agente"
-                                    availNew.fechaIncorporacion = Now
+                                    nuevoHistorico.Ano = hc.Ano
+                                    nuevoHistorico.Mes = hc.Mes
+                                    nuevoHistorico.dia = hc.dia
+                                    nuevoHistorico.nombreFichero = "Cambio de Agente"
+                                    nuevoHistorico.fechaIncorporacion = Now
                                     If poltemp.agentes.Codigo.Trim <> "1" And poltemp.agentes.Codigo.Trim <> "2" Then
-                                        availNew.fechaLiquidacion = Nothing
-                                        availNew.numeroLiquidacion = ""
+                                        nuevoHistorico.fechaLiquidacion = Nothing
+                                        nuevoHistorico.numeroLiquidacion = ""
                                     End If
-                                    post.historicocomisiones.Add(availNew)
+                                    post.historicocomisiones.Add(nuevoHistorico)
                                 End If
 
-                                availNew = New historicocomisiones
-                                ' An unsettled row is rewritten in place (availNew is hc itself).
+                                nuevoHistorico = New historicocomisiones
+                                ' An unsettled row is rewritten in place (nuevoHistorico is hc itself).
                                 ' A settled one gets a new row for the new agent, so the settled
                                 ' history is kept.
                                 If hc.fechaLiquidacion Is Nothing Then
-                                    availNew = hc
+                                    nuevoHistorico = hc
                                 Else
-                                    availNew.nombreFichero = "Cambio de Agente"
-                                    availNew.fechaIncorporacion = Now
+                                    nuevoHistorico.nombreFichero = "Cambio de Agente"
+                                    nuevoHistorico.fechaIncorporacion = Now
                                 End If
 
-                                availNew.idCodigoAgente = post.idAgente
-                                availNew.idPolizaAgrario = hc.idPolizaAgrario
+                                nuevoHistorico.idCodigoAgente = post.idAgente
+                                nuevoHistorico.idPolizaAgrario = hc.idPolizaAgrario
                                 ' The totals are read from hc before the assignments below. When
-                                ' availNew is hc, reading them afterwards would pick up the new
+                                ' nuevoHistorico is hc, reading them afterwards would pick up the new
                                 ' split.
                                 totalComServicio = hc.comisionAgente + hc.comisionSeltefen
                                 totalIncServicio = hc.incentivoAgente + hc.incentivoSeltefen
@@ -452,30 +452,30 @@ Partial Public Class ucPolizaAgrario
                                 comisionnueva = Math.Round(totalComServicio * porcentajenue / 100, 2, MidpointRounding.AwayFromZero)
                                 incentivonuevo = Math.Round(Double.Parse(hc.primaBaseDeCalculo) * porcentajeincentivoantiguo / 100, 2, MidpointRounding.AwayFromZero)
 
-                                availNew.comisionAgente = comisionnueva
-                                availNew.comisionSeltefen = totalComServicio - comisionnueva
-                                availNew.incentivoAgente = incentivonuevo
-                                availNew.incentivoSeltefen = totalIncServicio - incentivonuevo
-                                availNew.comisionesNIFNuevo = hc.comisionesNIFNuevo
-                                availNew.comisionesTomadorPropio = hc.comisionesTomadorPropio
-                                availNew.Ano = hc.Ano
-                                availNew.Mes = hc.Mes
-                                availNew.dia = hc.dia
-                                availNew.primaBaseDeCalculo = hc.primaBaseDeCalculo
-                                availNew.totalComisiones = hc.totalComisiones
+                                nuevoHistorico.comisionAgente = comisionnueva
+                                nuevoHistorico.comisionSeltefen = totalComServicio - comisionnueva
+                                nuevoHistorico.incentivoAgente = incentivonuevo
+                                nuevoHistorico.incentivoSeltefen = totalIncServicio - incentivonuevo
+                                nuevoHistorico.comisionesNIFNuevo = hc.comisionesNIFNuevo
+                                nuevoHistorico.comisionesTomadorPropio = hc.comisionesTomadorPropio
+                                nuevoHistorico.Ano = hc.Ano
+                                nuevoHistorico.Mes = hc.Mes
+                                nuevoHistorico.dia = hc.dia
+                                nuevoHistorico.primaBaseDeCalculo = hc.primaBaseDeCalculo
+                                nuevoHistorico.totalComisiones = hc.totalComisiones
                                 ' Only the new-agent rows are summed. Reversals and rows of other
                                 ' agents are left out. With no rows for the previous agent, all
                                 ' four totals become 0.
-                                comisionAgenteNuevo += availNew.comisionAgente
-                                comisionSeltefenNuevo += availNew.comisionSeltefen
-                                incentivoAgenteNuevo += availNew.incentivoAgente
-                                incentivoSeltefenNuevo += availNew.incentivoSeltefen
+                                comisionAgenteNuevo += nuevoHistorico.comisionAgente
+                                comisionSeltefenNuevo += nuevoHistorico.comisionSeltefen
+                                incentivoAgenteNuevo += nuevoHistorico.incentivoAgente
+                                incentivoSeltefenNuevo += nuevoHistorico.incentivoSeltefen
 
                                 ' Every reassigned row is left unsettled, so it is picked up by
                                 ' the next settlement.
-                                availNew.fechaLiquidacion = Nothing
-                                availNew.numeroLiquidacion = ""
-                                post.historicocomisiones.Add(availNew)
+                                nuevoHistorico.fechaLiquidacion = Nothing
+                                nuevoHistorico.numeroLiquidacion = ""
+                                post.historicocomisiones.Add(nuevoHistorico)
 
                             Next
 
