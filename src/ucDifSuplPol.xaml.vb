@@ -67,14 +67,14 @@ Public Class ucDifSuplPol
 					' and third are converted to Integer. Too few parts or a non-numeric value
 					' throws, and the Catch below shows the message.
 					Dim arrAux() As String = OtrosParametros.Split(";")
-					Dim cut As String = arrAux(0)
-					Dim cuu As Integer = arrAux(1)
-					Dim cus As Integer = arrAux(2)
+					Dim cuNumPoliza As String = arrAux(0)
+					Dim cuNumSuplemento As Integer = arrAux(1)
+					Dim cuIdPoliza As Integer = arrAux(2)
 
-					Dim cuv As vf_polizasextendidas = bd.vf_polizasextendidas.First(Function(x) x.idPoliza = cus)
+					Dim cuPolizaNueva As vf_polizasextendidas = bd.vf_polizasextendidas.First(Function(x) x.idPoliza = cuIdPoliza)
 					' The comparison base is the same NumeroPoliza with a supplement number one
 					' lower. If no such row exists, First throws and the report is not produced.
-					Dim cuw As vf_polizasextendidas = bd.vf_polizasextendidas.First(Function(x) x.NumeroPoliza = cut And x.NumeroSuplemento = (cuu - 1))
+					Dim cuPolizaAnterior As vf_polizasextendidas = bd.vf_polizasextendidas.First(Function(x) x.NumeroPoliza = cuNumPoliza And x.NumeroSuplemento = (cuNumSuplemento - 1))
 
 					' The report takes a list, which here always has exactly one element.
 					Dim lis As New List(Of DifPolSup)
@@ -88,14 +88,14 @@ Public Class ucDifSuplPol
 					Dim cuDifSeg As List(Of Modificacion) = New List(Of Modificacion)
 					dif.ModEnAsegurados = cuDifSeg
 
-					dif.TomadorActual = cuv.Tomador
-					dif.Compania = cuv.Compania
-					dif.NumPoliza = cuv.NumeroPoliza
-					dif.NumPropuesta = cuv.idPoliza.ToString
-					dif.Ramo = cuv.Ramo
-					dif.Matricula = cuv.Matricula
+					dif.TomadorActual = cuPolizaNueva.Tomador
+					dif.Compania = cuPolizaNueva.Compania
+					dif.NumPoliza = cuPolizaNueva.NumeroPoliza
+					dif.NumPropuesta = cuPolizaNueva.idPoliza.ToString
+					dif.Ramo = cuPolizaNueva.Ramo
+					dif.Matricula = cuPolizaNueva.Matricula
 					' This pads to two digits, so 3 becomes "03" and 12 stays "12".
-					dif.NumSuplemento = cuv.NumeroSuplemento.ToString.PadLeft(2, "0")
+					dif.NumSuplemento = cuPolizaNueva.NumeroSuplemento.ToString.PadLeft(2, "0")
 
 					' Both notes are joined with one space into a single field, so empty boxes
 					' still leave a space.
@@ -103,26 +103,26 @@ Public Class ucDifSuplPol
 
 					' Substring(0, 10) keeps the first ten characters of the culture-dependent
 					' ToString, meant to be the date part without the time.
-					If cuv.FechaEfecto <> cuw.FechaEfecto Then GenLinMod(cuDifPol, "FECHA EFECTO:", cuv.FechaEfecto.ToString.Substring(0, 10))
+					If cuPolizaNueva.FechaEfecto <> cuPolizaAnterior.FechaEfecto Then GenLinMod(cuDifPol, "FECHA EFECTO:", cuPolizaNueva.FechaEfecto.ToString.Substring(0, 10))
 
-					If cuv.FechaVencimiento <> cuw.FechaVencimiento Then GenLinMod(cuDifPol, "FECHA VENCIMIENTO:", cuv.FechaVencimiento.ToString.Substring(0, 10))
-					If cuv.idDuracion <> cuw.idDuracion Then
-						Dim cuDur As String = bd.enumeraciones.First(Function(x) x.idEnumeracion = cuv.idDuracion).Descripcion
+					If cuPolizaNueva.FechaVencimiento <> cuPolizaAnterior.FechaVencimiento Then GenLinMod(cuDifPol, "FECHA VENCIMIENTO:", cuPolizaNueva.FechaVencimiento.ToString.Substring(0, 10))
+					If cuPolizaNueva.idDuracion <> cuPolizaAnterior.idDuracion Then
+						Dim cuDur As String = bd.enumeraciones.First(Function(x) x.idEnumeracion = cuPolizaNueva.idDuracion).Descripcion
 						GenLinMod(cuDifPol, "DURACIÓN:", cuDur)
 					End If
 
-					If cuv.idTipoCobro <> cuw.idTipoCobro Then
-						Dim cuTipCob As String = bd.enumeraciones.First(Function(x) x.idEnumeracion = cuv.idTipoCobro).Descripcion
+					If cuPolizaNueva.idTipoCobro <> cuPolizaAnterior.idTipoCobro Then
+						Dim cuTipCob As String = bd.enumeraciones.First(Function(x) x.idEnumeracion = cuPolizaNueva.idTipoCobro).Descripcion
 						GenLinMod(cuDifPol, "TIPO COBRO:", cuTipCob)
 					End If
 
-					If cuv.Matricula <> cuw.Matricula Then GenLinMod(cuDifPol, "MATRICULA:", cuv.Matricula)
+					If cuPolizaNueva.Matricula <> cuPolizaAnterior.Matricula Then GenLinMod(cuDifPol, "MATRICULA:", cuPolizaNueva.Matricula)
 
-					If cuv.BienesAsegurados <> cuw.BienesAsegurados Then GenLinMod(cuDifPol, "BIENES ASEGURADOS:", cuv.BienesAsegurados)
+					If cuPolizaNueva.BienesAsegurados <> cuPolizaAnterior.BienesAsegurados Then GenLinMod(cuDifPol, "BIENES ASEGURADOS:", cuPolizaNueva.BienesAsegurados)
 
 					' tomador
-					Dim cuIdEsTom As Integer = bd.entidadespolizas.First(Function(x) x.idPoliza = cuw.idPoliza And x.EsTomador).idEntidad
-					Dim cuIdEsTomNuevo As Integer = bd.entidadespolizas.First(Function(x) x.idPoliza = cuv.idPoliza And x.EsTomador).idEntidad
+					Dim cuIdEsTom As Integer = bd.entidadespolizas.First(Function(x) x.idPoliza = cuPolizaAnterior.idPoliza And x.EsTomador).idEntidad
+					Dim cuIdEsTomNuevo As Integer = bd.entidadespolizas.First(Function(x) x.idPoliza = cuPolizaNueva.idPoliza And x.EsTomador).idEntidad
 					Dim cuEnt As entidades = bd.entidades.First(Function(x) x.idEntidad = cuIdEsTom)
 					Dim cuEntNuv As entidades = bd.entidades.First(Function(x) x.idEntidad = cuIdEsTomNuevo)
 
@@ -131,26 +131,26 @@ Public Class ucDifSuplPol
 					' between the two supplements. Edits to the same entity's data produce no
 					' lines here.
 					If cuEntNuv.idEntidad <> cuEnt.idEntidad Then
-						If cuv.Tomador <> cuw.Tomador Then GenLinMod(cuDifPol, "NOMBRE TOMADOR:", cuv.Tomador)
+						If cuPolizaNueva.Tomador <> cuPolizaAnterior.Tomador Then GenLinMod(cuDifPol, "NOMBRE TOMADOR:", cuPolizaNueva.Tomador)
 						If cuEntNuv.Sexo <> cuEnt.Sexo Then GenLinMod(cuDifPol, "SEXO TOMADOR:", cuEntNuv.Sexo)
-						If cuv.CIFTomador <> cuw.CIFTomador Then GenLinMod(cuDifPol, "CIF TOMADOR:", cuv.CIFTomador)
-						If cuv.FechaNacimientoTomador <> cuw.FechaNacimientoTomador Then GenLinMod(cuDifPol, "FECHA NACIMIENTO TOMADOR:", cuv.FechaNacimientoTomador.ToString.Substring(0, 10))
-						If cuv.DireccionTomador <> cuw.DireccionTomador Then GenLinMod(cuDifPol, "DOMICILIO TOMADOR:", cuv.DireccionTomador)
-						If cuv.Telefono1Tomador <> cuw.Telefono1Tomador Then GenLinMod(cuDifPol, "TELEFONO 1 TOMADOR:", cuv.Telefono1Tomador.ToString)
-						If cuv.Telefono2Tomador <> cuw.Telefono2Tomador Then GenLinMod(cuDifPol, "TELEFONO 2 TOMADOR:", cuv.Telefono2Tomador.ToString)
-						If cuv.CodigoPostalTomador <> cuw.CodigoPostalTomador Then GenLinMod(cuDifPol, "CODIGO POSTAL TOMADOR:", cuv.CodigoPostalTomador)
-						If cuv.PoblacionTomador <> cuw.PoblacionTomador Then GenLinMod(cuDifPol, "POBLACIÓN TOMADOR:", cuv.PoblacionTomador)
-						If cuv.ProvinciaTomador <> cuw.ProvinciaTomador Then GenLinMod(cuDifPol, "PROVINCIA TOMADOR:", cuv.ProvinciaTomador)
+						If cuPolizaNueva.CIFTomador <> cuPolizaAnterior.CIFTomador Then GenLinMod(cuDifPol, "CIF TOMADOR:", cuPolizaNueva.CIFTomador)
+						If cuPolizaNueva.FechaNacimientoTomador <> cuPolizaAnterior.FechaNacimientoTomador Then GenLinMod(cuDifPol, "FECHA NACIMIENTO TOMADOR:", cuPolizaNueva.FechaNacimientoTomador.ToString.Substring(0, 10))
+						If cuPolizaNueva.DireccionTomador <> cuPolizaAnterior.DireccionTomador Then GenLinMod(cuDifPol, "DOMICILIO TOMADOR:", cuPolizaNueva.DireccionTomador)
+						If cuPolizaNueva.Telefono1Tomador <> cuPolizaAnterior.Telefono1Tomador Then GenLinMod(cuDifPol, "TELEFONO 1 TOMADOR:", cuPolizaNueva.Telefono1Tomador.ToString)
+						If cuPolizaNueva.Telefono2Tomador <> cuPolizaAnterior.Telefono2Tomador Then GenLinMod(cuDifPol, "TELEFONO 2 TOMADOR:", cuPolizaNueva.Telefono2Tomador.ToString)
+						If cuPolizaNueva.CodigoPostalTomador <> cuPolizaAnterior.CodigoPostalTomador Then GenLinMod(cuDifPol, "CODIGO POSTAL TOMADOR:", cuPolizaNueva.CodigoPostalTomador)
+						If cuPolizaNueva.PoblacionTomador <> cuPolizaAnterior.PoblacionTomador Then GenLinMod(cuDifPol, "POBLACIÓN TOMADOR:", cuPolizaNueva.PoblacionTomador)
+						If cuPolizaNueva.ProvinciaTomador <> cuPolizaAnterior.ProvinciaTomador Then GenLinMod(cuDifPol, "PROVINCIA TOMADOR:", cuPolizaNueva.ProvinciaTomador)
 						If cuEntNuv.FechaExpCarnetSinHora <> cuEnt.FechaExpCarnetSinHora Then GenLinMod(cuDifPol, "FECHA CARNET TOMADOR:", cuEntNuv.FechaExpCarnetSinHora.ToString)
 
 					End If
 
-					If cuv.IBAN <> cuw.IBAN Then GenLinMod(cuDifPol, "IBAN:", cuv.IBAN)
+					If cuPolizaNueva.IBAN <> cuPolizaAnterior.IBAN Then GenLinMod(cuDifPol, "IBAN:", cuPolizaNueva.IBAN)
 
 					' Only persons whose Observaciones do not contain "TOMADOR" are compared as
 					' insured persons (one without Observaciones too).
-					Dim cuenANT As List(Of entidadespolizas) = bd.entidadespolizas.Where(Function(x) x.idPoliza = cuw.idPoliza And x.idEntidad <> cuIdEsTom And Not If(x.Observaciones, "").ToUpper.Contains("TOMADOR")).ToList
-					Dim cuenNUE As List(Of entidadespolizas) = bd.entidadespolizas.Where(Function(x) x.idPoliza = cuv.idPoliza And x.idEntidad <> cuIdEsTom And Not If(x.Observaciones, "").ToUpper.Contains("TOMADOR")).ToList
+					Dim cuenANT As List(Of entidadespolizas) = bd.entidadespolizas.Where(Function(x) x.idPoliza = cuPolizaAnterior.idPoliza And x.idEntidad <> cuIdEsTom And Not If(x.Observaciones, "").ToUpper.Contains("TOMADOR")).ToList
+					Dim cuenNUE As List(Of entidadespolizas) = bd.entidadespolizas.Where(Function(x) x.idPoliza = cuPolizaNueva.idPoliza And x.idEntidad <> cuIdEsTom And Not If(x.Observaciones, "").ToUpper.Contains("TOMADOR")).ToList
 
 					' An insured person counts as removed when its idEntidad is in the previous
 					' supplement but not in the current one. Matching is by entity, not by
@@ -167,9 +167,9 @@ Public Class ucDifSuplPol
 
 					' The reverse check lists added persons, with their full details taken from
 					' the entity record.
-					For Each cuPercAntes In cuenNUE
-						If Not cuenANT.Any(Function(x) x.idEntidad = cuPercAntes.idEntidad) Then
-							Dim cuEntAlta As entidades = bd.entidades.First(Function(x) x.idEntidad = cuPercAntes.idEntidad)
+					For Each cuPercNuevo In cuenNUE
+						If Not cuenANT.Any(Function(x) x.idEntidad = cuPercNuevo.idEntidad) Then
+							Dim cuEntAlta As entidades = bd.entidades.First(Function(x) x.idEntidad = cuPercNuevo.idEntidad)
 							GenLinMod(cuDifSeg, "NOMBRE ASEGURADO NUEVO:", cuEntAlta.RazonSocial)
 							GenLinMod(cuDifSeg, "SEXO ASEGURADO NUEVO:", cuEntAlta.Sexo)
 							GenLinMod(cuDifSeg, "CIF ASEGURADO NUEVO:", cuEntAlta.CIF)
@@ -181,7 +181,7 @@ Public Class ucDifSuplPol
 							GenLinMod(cuDifSeg, "POBLACIÓN ASEGURADO NUEVO:", cuEntAlta.DireccionPrincipal.municipios.Nombre)
 							GenLinMod(cuDifSeg, "PROVINCIA ASEGURADO NUEVO:", cuEntAlta.DireccionPrincipal.ProvinciaTmp)
 							GenLinMod(cuDifSeg, "FECHA CARNET ASEGURADO NUEVO:", cuEntAlta.FechaExpCarnetSinHora.ToString)
-							GenLinMod(cuDifSeg, "OBSERVACIONES ASEGURADO NUEVO:", cuPercAntes.Observaciones)
+							GenLinMod(cuDifSeg, "OBSERVACIONES ASEGURADO NUEVO:", cuPercNuevo.Observaciones)
 
 						End If
 					Next
