@@ -88,12 +88,12 @@ Public Class ucVentaCruzada
                 .Where(Function(x) x.enumeraciones.Codigo = "GRUPLA.VENCRU") _
                 .OrderBy(Function(y) y.Descripcion).ToList
 
-            Dim dov = New dxwPlantillas(ListaPlantillas)
+            Dim dialogo = New dxwPlantillas(ListaPlantillas)
 
             ' Cancelling the dialog closes the panel and returns Vacio, so the screen never opens
             ' without a template or campaign.
-            If dov.ShowDialog = True Then
-                Dim p = ListaPlantillas.First(Function(x) x.idPlantilla = dov.idPlantilla)
+            If dialogo.ShowDialog = True Then
+                Dim p = ListaPlantillas.First(Function(x) x.idPlantilla = dialogo.idPlantilla)
                 idPlantillaElegida = p.idPlantilla
                 If p.Codigo.NothingAVacio = "" Then
                     CodigoPlantilla = p.Codigo
@@ -119,10 +119,10 @@ Public Class ucVentaCruzada
                 .Where(Function(x) x.gruposenumeraciones.Grupo = "CAMPSMS") _
                 .OrderBy(Function(y) y.Codigo).ToList
 
-            Dim dov = New dxwCampannas(ListaCampannas)
+            Dim dialogo = New dxwCampannas(ListaCampannas)
 
-            If dov.ShowDialog = True Then
-                _Campanna = dov.Campaña
+            If dialogo.ShowDialog = True Then
+                _Campanna = dialogo.Campaña
 
                 ' A campaign name not yet in the list is saved as a new CAMPSMS enumeration before
                 ' it is used.
@@ -447,17 +447,17 @@ Inicio:
                         DXMessageBox.Show("Seleccione al menos un cliente con un email válido", "Atención")
                         Return
                     End If
-                    Dim dov As dxwEnvioCorreo
+                    Dim dialogo As dxwEnvioCorreo
                     ' With several recipients the "** VARIOS **" placeholder is shown. Each mail
                     ' then replaces it with the client's own address, unless the user changed it
                     ' in the dialog.
                     If Seleccion.Count = 1 Then
-                        dov = New dxwEnvioCorreo(Seleccion.First.Email, "", "", "Publicidad SELTEFEN", "", Plantilla.Descripcion)
+                        dialogo = New dxwEnvioCorreo(Seleccion.First.Email, "", "", "Publicidad SELTEFEN", "", Plantilla.Descripcion)
                     Else
-                        dov = New dxwEnvioCorreo("** VARIOS **", "", "", "Publicidad SELTEFEN", "", Plantilla.Descripcion)
+                        dialogo = New dxwEnvioCorreo("** VARIOS **", "", "", "Publicidad SELTEFEN", "", Plantilla.Descripcion)
                     End If
 
-                    If dov.ShowDialog Then
+                    If dialogo.ShowDialog Then
 
                         DXSplashScreen.Show(Of SplashScreenJalberen)()
                         DXSplashScreen.SetState("Generando correo, por favor espere ...")
@@ -474,21 +474,21 @@ Inicio:
                             ' list.
                             Dim PDFeStream = bdGestionSeltefen.CombinacionCorrespondencia.Utilidades.FusionaPlantillaENPDF(Plantilla.ficheros.Fichero, LisEntidades, False)
 
-                            Dim Destinatario = dov._Destinatarios
+                            Dim Destinatario = dialogo._Destinatarios
 
                             If Destinatario.ToUpper = "** VARIOS **" Then Destinatario = Cliente.Email
 
                             ' Escape is needed because $ is a regex metacharacter. $CLIENTE$
                             ' matches in any letter case.
-                            Dim Asunto = System.Text.RegularExpressions.Regex.Replace(dov._Asunto, System.Text.RegularExpressions.Regex.Escape("$CLIENTE$"), Cliente.RazonSocial, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                            Dim Asunto = System.Text.RegularExpressions.Regex.Replace(dialogo._Asunto, System.Text.RegularExpressions.Regex.Escape("$CLIENTE$"), Cliente.RazonSocial, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                             ' The body is sent as HTML, so CRLF line breaks become <br />.
-                            Dim CuerpoHTML = System.Text.RegularExpressions.Regex.Replace(dov._Cuerpo, System.Text.RegularExpressions.Regex.Escape("$CLIENTE$"), Cliente.RazonSocial, System.Text.RegularExpressions.RegexOptions.IgnoreCase).Replace(Chr(13) & Chr(10), "<br />")
+                            Dim CuerpoHTML = System.Text.RegularExpressions.Regex.Replace(dialogo._Cuerpo, System.Text.RegularExpressions.Regex.Escape("$CLIENTE$"), Cliente.RazonSocial, System.Text.RegularExpressions.RegexOptions.IgnoreCase).Replace(Chr(13) & Chr(10), "<br />")
 
                             ' The attachment is named after the CIF. The application code is the
                             ' one the search counts at NumeroCorreosVentaCruzada.
                             bdGestionSeltefen.correos.GeneraRegistroCorreoConAdjunto(bd, Asunto, CuerpoHTML, CuentaCorreo,
                                                                                         PDFeStream, Cliente.CIF & ".pdf", Asunto,
-                                                                                        Destinatario, dov._CC, dov._BCC, False, "", Cliente.idEntidad,
+                                                                                        Destinatario, dialogo._CC, dialogo._BCC, False, "", Cliente.idEntidad,
                                                                                         "ENTIDADES_VENTACRUZADA_" & CodigoPlantilla)
                         Next
                         DXSplashScreen.Close()
@@ -527,8 +527,8 @@ Inicio:
                     End If
 
 
-                    Dim dov = New dxwEnvioSMS(Seleccion.Count, Urldescarga)
-                    If dov.ShowDialog Then
+                    Dim dialogo = New dxwEnvioSMS(Seleccion.Count, Urldescarga)
+                    If dialogo.ShowDialog Then
 
                         ' Messages are only queued here and written in a single SaveChanges after
                         ' the loop.
@@ -540,7 +540,7 @@ Inicio:
                         .Destinatario = x.TelefonoMovilValido,
                         .FechaCreacion = AhoraMysql(bd),
                         .idUsuario = dsc.idUsuario,
-                        .Mensaje = dov._Mensaje
+                        .Mensaje = dialogo._Mensaje
                     })
                         Next
                         bd.SaveChanges()
