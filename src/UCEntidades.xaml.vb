@@ -114,14 +114,14 @@ Partial Public Class ucEntidades
                 If EsListado Then
                     le = ObtieneEntidadesListado()
                 Else
-                    Dim sw As String
+                    Dim expresion As String
                     ' The one-element array is passed as the parameter list of the dynamic Where
                     ' built from the search text.
                     Dim valores(0) As Object
                     If TextoBusqueda <> "" Then
-                        sw = tsWPF.Utilidades.Varias.GeneraExpresionBusqueda(TextoBusqueda, _CamposBusquedaNumericos, _CamposBusquedaAlfabeticos, Nothing, Nothing, "and")
+                        expresion = tsWPF.Utilidades.Varias.GeneraExpresionBusqueda(TextoBusqueda, _CamposBusquedaNumericos, _CamposBusquedaAlfabeticos, Nothing, Nothing, "and")
                         le = bd.entidades.Include("direcciones1.municipios.provincias").
-                                            Where(sw, valores).
+                                            Where(expresion, valores).
                                             Where(Function(x) x.CIF IsNot Nothing AndAlso x.CIF <> "").
                                             OrderBy(Function(x) x.RazonSocial).
                                             ToList
