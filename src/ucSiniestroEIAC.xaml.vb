@@ -82,8 +82,7 @@ Public Class ucSiniestroEIAC
         Return bd
     End Function
     Public Overrides Function ObtienePermisos() As tsWPF.Permisos
-        Dim permisos = Utilidades.ObtienePermisos(bd, "AP.SINIESTROS-SG", Utilidades.dsc.idUsuario)
-        Return permisos
+        Return Utilidades.ObtienePermisos(bd, "AP.SINIESTROS-SG", Utilidades.dsc.idUsuario)
     End Function
 
     Private Sub ucSiniestro_DespuesGuardar(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, OpcionGuardado As Integer) Handles Me.DespuesGuardar
