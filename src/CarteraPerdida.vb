@@ -53,12 +53,12 @@ Public Class CarteraPerdida
             ws.Cells("H" & fs).Value = If(p.CIFTomador, "")
             ws.Cells("I" & fs).Value = If(p.Matricula, "")
             ws.Cells("J" & fs).Value = If(p.BienesAsegurados, "")
-            ws.Cells("K" & fs).Value = CDate(p.FechaEfecto)
+            ws.Cells("K" & fs).Value = p.FechaEfecto
             ws.Cells("L" & fs).Value = CDate(p.FechaBaja)
             ws.Cells("M" & fs).Value = If(p.CausaBaja, "")
             If r IsNot Nothing Then
                 ws.Cells("N" & fs).Value = If(r.CodigoRecibo, "")
-                ws.Cells("O" & fs).Value = CDate(r.FechaEfecto)
+                ws.Cells("O" & fs).Value = r.FechaEfecto
                 If r.TotalRecibo IsNot Nothing Then ws.Cells("P" & fs).Value = CDbl(r.TotalRecibo)
                 If r.TotalComision IsNot Nothing Then ws.Cells("Q" & fs).Value = CDbl(r.TotalComision)
             End If
