@@ -85,10 +85,10 @@ Public Class ucAsiDevueltosBanco : Inherits tsUserControl
         ' and fails only after the fourth attempt.
         While True
             Try
-                Dim idEnumFechaEmisionPasadaBAnco = (From x In bd.enumeraciones Where x.Codigo = "TIPP.BA").First.idEnumeracion
+                Dim idTipoPagoBanco = (From x In bd.enumeraciones Where x.Codigo = "TIPP.BA").First.idEnumeracion
                 ' A receipt is pending when it has a bank return date, has no posting date or
                 ' posting entry, and its payment type is TIPP.BA.
-                q = From x In bd.vf_recibosextendidos Where x.FechaDevolucionBanco.HasValue And x.FechaAsientoDevueltoBanco.HasValue = False And x.idAsientoDevueltoBanco.HasValue = False And x.idTipoPago = idEnumFechaEmisionPasadaBAnco
+                q = From x In bd.vf_recibosextendidos Where x.FechaDevolucionBanco.HasValue And x.FechaAsientoDevueltoBanco.HasValue = False And x.idAsientoDevueltoBanco.HasValue = False And x.idTipoPago = idTipoPagoBanco
 
                 ' Sorting happens in memory, after the rows are loaded.
                 Return q.ToList.OrderBy(Function(x) x.Compania).ThenBy(Function(x) x.NumeroPoliza).ThenBy(Function(x) x.Tomador).ToList
@@ -145,30 +145,30 @@ Public Class ucAsiDevueltosBanco : Inherits tsUserControl
                             ' This cannot be Nothing here, because every date passed the check
                             ' above.
                             Dim Ejerciciodecontabilizacion = (From x In bd.ejercicioscontables Where x.FechaInicio <= FechaDevolucion And x.FechaFin >= FechaDevolucion And x.FechaCierre.HasValue = False).FirstOrDefault
-                            Dim Enum_NumGen = (From x In bd.enumeraciones Where x.Codigo = "DATEMP.IBANR").First
+                            Dim Enum_IBANR = (From x In bd.enumeraciones Where x.Codigo = "DATEMP.IBANR").First
                             Dim cl As IOrderedEnumerable(Of IGrouping(Of String, bdGestionSeltefen.vf_recibosextendidos)) = fe.GroupBy(Function(x) x.CodigoCia).OrderBy(Function(x) x.First.CodigoCia)
-                            Dim CuentasPendienteCobro As List(Of bdGestionSeltefen.cuentas) = (From x In Ejerciciodecontabilizacion.cuentas Where x.NumeroCuenta.StartsWith("4400") Or x.NumeroCuenta = Enum_NumGen.ValorAlfabetico2 And x.idEjercicio = Ejerciciodecontabilizacion.idEjercicio).ToList
-                            For Each ciaz In cl
+                            Dim CuentasPendienteCobro As List(Of bdGestionSeltefen.cuentas) = (From x In Ejerciciodecontabilizacion.cuentas Where x.NumeroCuenta.StartsWith("4400") Or x.NumeroCuenta = Enum_IBANR.ValorAlfabetico2 And x.idEjercicio = Ejerciciodecontabilizacion.idEjercicio).ToList
+                            For Each grupoCia In cl
                                 ' A receivable account is the prefix "4400" followed by the
                                 ' insurer code. For example, code "12" gives "440012". A missing
                                 ' one is created in the fiscal year of the date.
-                                Dim NumeroCuenta_PendienteCobro As String = "4400" & ciaz.First.CodigoCia
+                                Dim NumeroCuenta_PendienteCobro As String = "4400" & grupoCia.First.CodigoCia
                                 If CuentasPendienteCobro.Any(Function(x) x.NumeroCuenta = NumeroCuenta_PendienteCobro) = False Then
-                                    bdGestionSeltefen.cuentas.CreaCuenta(bd, Ejerciciodecontabilizacion.idEjercicio, NumeroCuenta_PendienteCobro, "RBOS A COBRAR " & ciaz.First.Compania, "")
+                                    bdGestionSeltefen.cuentas.CreaCuenta(bd, Ejerciciodecontabilizacion.idEjercicio, NumeroCuenta_PendienteCobro, "RBOS A COBRAR " & grupoCia.First.Compania, "")
                                 End If
                             Next
                             ' The list is read again from the context so that the lookups below
                             ' can find accounts created just above. First throws if an account is
                             ' still absent.
-                            CuentasPendienteCobro = (From x In bd.cuentas Where x.idEjercicio = Ejerciciodecontabilizacion.idEjercicio And (x.NumeroCuenta.StartsWith("4400") Or x.NumeroCuenta = Enum_NumGen.ValorAlfabetico2)).ToList
-                            Dim Enum_SiguienteDocumento = (From x In bd.enumeraciones Where x.Codigo = "TIPP.BA").First.idEnumeracion
+                            CuentasPendienteCobro = (From x In bd.cuentas Where x.idEjercicio = Ejerciciodecontabilizacion.idEjercicio And (x.NumeroCuenta.StartsWith("4400") Or x.NumeroCuenta = Enum_IBANR.ValorAlfabetico2)).ToList
+                            Dim idTipoPagoBanco = (From x In bd.enumeraciones Where x.Codigo = "TIPP.BA").First.idEnumeracion
                             Dim En_NumGen = (From x In bd.enumeraciones Where x.Codigo = "CONT.NUMGEN").First
 
-                            Dim CP = (From xx In bd.conceptosapuntes).ToList
+                            Dim Conceptos = (From xx In bd.conceptosapuntes).ToList
                             ' The counter goes up once per entry. Every line of the entry uses it
                             ' as the document number, and the update after saving uses it too.
                             En_NumGen.ValorNumerico1 += 1
-                            Dim lstr = (From x In bd.recibos Where x.FechaDevolucionBanco.HasValue And x.FechaAsientoDevueltoBanco.HasValue = False And x.idAsientoDevueltoBanco.HasValue = False And x.idTipoPago = Enum_SiguienteDocumento).ToList
+                            Dim lstr = (From x In bd.recibos Where x.FechaDevolucionBanco.HasValue And x.FechaAsientoDevueltoBanco.HasValue = False And x.idAsientoDevueltoBanco.HasValue = False And x.idTipoPago = idTipoPagoBanco).ToList
                             Dim asien As New bdGestionSeltefen.asientos
                             bd.asientos.AddObject(asien)
                             With asien
@@ -182,8 +182,8 @@ Public Class ucAsiDevueltosBanco : Inherits tsUserControl
                             ' receivable and a credit to the account numbered in ValorAlfabetico2
                             ' of DATEMP.IBANR. This keeps the entry balanced.
                             For Each grupoCia In cl
-                                Dim Nuevaparticular As New bdGestionSeltefen.apuntes
-                                With Nuevaparticular
+                                Dim ApunteDebe As New bdGestionSeltefen.apuntes
+                                With ApunteDebe
                                     .asientos = asien
                                     Dim NumeroCuenta_PendienteCobro As String = "4400" & grupoCia.First.CodigoCia
                                     .idCuenta = (From x In CuentasPendienteCobro Where x.NumeroCuenta = NumeroCuenta_PendienteCobro).First.idCuenta
@@ -193,23 +193,23 @@ Public Class ucAsiDevueltosBanco : Inherits tsUserControl
                                     .Debe = Math.Round(grupoCia.Sum(Function(x) x.TotalRecibo.Value), 2, MidpointRounding.AwayFromZero)
                                     .Haber = 0
                                     .Concepto = ("DEVUELTO BANCO " & grupoCia.First.Compania).Acortar(200)
-                                    .idConcepto = (From x In CP Where x.Codigo = "006").First.idConcepto
+                                    .idConcepto = (From x In Conceptos Where x.Codigo = "006").First.idConcepto
                                     .NumeroDocumento = En_NumGen.ValorNumerico1.ToString
                                 End With
-                                asien.apuntes.Add(Nuevaparticular)
+                                asien.apuntes.Add(ApunteDebe)
 
-                                Dim newpart As New bdGestionSeltefen.apuntes
-                                With newpart
+                                Dim ApunteHaber As New bdGestionSeltefen.apuntes
+                                With ApunteHaber
                                     .asientos = asien
-                                    Dim NumeroCuenta_Banco As String = Enum_NumGen.ValorAlfabetico2
+                                    Dim NumeroCuenta_Banco As String = Enum_IBANR.ValorAlfabetico2
                                     .idCuenta = (From x In CuentasPendienteCobro Where x.NumeroCuenta = NumeroCuenta_Banco).First.idCuenta
                                     .Haber = Math.Round(grupoCia.Sum(Function(x) x.TotalRecibo.Value), 2, MidpointRounding.AwayFromZero)
                                     .Debe = 0
                                     .Concepto = ("DEVUELTO BANCO " & grupoCia.First.Compania).Acortar(200)
-                                    .idConcepto = (From x In CP Where x.Codigo = "006").First.idConcepto
+                                    .idConcepto = (From x In Conceptos Where x.Codigo = "006").First.idConcepto
                                     .NumeroDocumento = En_NumGen.ValorNumerico1.ToString
                                 End With
-                                asien.apuntes.Add(newpart)
+                                asien.apuntes.Add(ApunteHaber)
                                 ' This is recomputed after each insurer, so it ends as the sum of
                                 ' all debit lines.
                                 asien.Importe = asien.apuntes.Sum(Function(x) x.Debe)
