@@ -182,12 +182,12 @@ Public Class ucLiquidacionAAgentesAgrario
             ' IBANs are validated for all agents up front. The SEPA file is built only after every
             ' ledger entry and invoice is saved, so a bad IBAN must stop the run here.
             Dim codigos_agentes_nopago = res.Select(Function(x) x.FirstOrDefault.idCodigoAgente).ToList
-            Dim datosageSP = (From x In bd.agentes Where codigos_agentes_nopago.Contains(x.idAgente)).ToList
-            Dim ageSP = datosageSP.Where(Function(x) Not IBANCorrecto(x.IBAN)).ToList
-            If ageSP.Count > 0 Then
+            Dim datosAgentes = (From x In bd.agentes Where codigos_agentes_nopago.Contains(x.idAgente)).ToList
+            Dim agentesIbanIncorrecto = datosAgentes.Where(Function(x) Not IBANCorrecto(x.IBAN)).ToList
+            If agentesIbanIncorrecto.Count > 0 Then
                 Dim msg As String = ""
-                For Each doc In ageSP
-                    msg += ", " & doc.Codigo
+                For Each agente In agentesIbanIncorrecto
+                    msg += ", " & agente.Codigo
                 Next
                 Throw New Exception("Los agentes " & msg.Substring(2) & "tienen un IBAN incorrecto")
             End If
@@ -535,14 +535,14 @@ Public Class ucLiquidacionAAgentesAgrario
             ' The ordering party's data comes from the DATEMP.* enumerations. For a Spanish IBAN,
             ' characters 5–8 are the bank code used to look up the BIC. For any other IBAN, the
             ' BIC is left unset.
-            Dim idaparejosenum = bd.enumeraciones.First(Function(x) x.Codigo = "DATEMP.IBANR").ValorAlfabetico1
-            Dim idbanco As bancos = Nothing
-            If idaparejosenum.Substring(0, 2) = "ES" Then
-                idbanco = bd.bancos.FirstOrDefault(Function(x) x.Codigo = idaparejosenum.Substring(4, 4))
+            Dim ibanOrdenante = bd.enumeraciones.First(Function(x) x.Codigo = "DATEMP.IBANR").ValorAlfabetico1
+            Dim banco As bancos = Nothing
+            If ibanOrdenante.Substring(0, 2) = "ES" Then
+                banco = bd.bancos.FirstOrDefault(Function(x) x.Codigo = ibanOrdenante.Substring(4, 4))
             End If
-            ord.IBAN = idaparejosenum
+            ord.IBAN = ibanOrdenante
 
-            If idbanco IsNot Nothing Then ord.BIC = idbanco.BIC
+            If banco IsNot Nothing Then ord.BIC = banco.BIC
 
 
             ord.CIF = bd.enumeraciones.First(Function(x) x.Codigo = "DATEMP.CIF").ValorAlfabeticoLargo
