@@ -101,22 +101,22 @@ Partial Public Class ucRemesaRecibos
 
         Dim Consulta As IQueryable(Of vf_recibosextendidos) = Nothing
         ' A failed query is retried. After the fourth failure the exception is passed to the caller.
-        Dim Tentativos As Integer = 0
+        Dim Intentos As Integer = 0
         While (True)
             Try
-                Dim idtipopTalon = (From x In bd.enumeraciones Where x.Codigo = "TIPP.BA").First.idEnumeracion
+                Dim idTipoPagoBanco = (From x In bd.enumeraciones Where x.Codigo = "TIPP.BA").First.idEnumeracion
 
                 ' Pending means direct-debit payment type, invoiced, not cancelled, unpaid, not
                 ' yet in a remittance, and with a positive total.
-                Consulta = From x In bd.vf_recibosextendidos Where x.idTipoPago = idtipopTalon And x.FechaFacturacion IsNot Nothing And x.FechaBaja Is Nothing And x.FechaPago Is Nothing And x.idRemesa Is Nothing And x.TotalRecibo > 0
+                Consulta = From x In bd.vf_recibosextendidos Where x.idTipoPago = idTipoPagoBanco And x.FechaFacturacion IsNot Nothing And x.FechaBaja Is Nothing And x.FechaPago Is Nothing And x.idRemesa Is Nothing And x.TotalRecibo > 0
                 If FechaFin IsNot Nothing Then Consulta = From x In Consulta Where x.FechaEfecto <= FechaFin
                 ' The sort runs in memory after loading, by insurer, policy and policyholder.
                 Dim lr = (From x In Consulta.ToList Order By x.Compania, x.NumeroPoliza, x.Tomador).ToList
 
                 Return lr
             Catch ex As Exception
-                Tentativos += 1
-                If Tentativos > 3 Then
+                Intentos += 1
+                If Intentos > 3 Then
                     Throw
                 End If
             End Try
@@ -166,9 +166,9 @@ Partial Public Class ucRemesaRecibos
             Dim FechaMandato = CDate(teFechaRemesa.EditValue)
 
             ' No receipt may carry a mandate date later than the remittance date.
-            Dim ImportesC = (From x As vf_recibosextendidos In lr Where x.FechaMandato > FechaMandato).Select(Function(x) x.CodigoRecibo).ToList
-            If ImportesC.Count > 0 Then
-                DXMessageBox.Show("Los siguientes recibos tienen una fecha de mandato superior a la de la remesa: " & String.Join(" ", ImportesC), "Atención")
+            Dim CodigosRecibos = (From x As vf_recibosextendidos In lr Where x.FechaMandato > FechaMandato).Select(Function(x) x.CodigoRecibo).ToList
+            If CodigosRecibos.Count > 0 Then
+                DXMessageBox.Show("Los siguientes recibos tienen una fecha de mandato superior a la de la remesa: " & String.Join(" ", CodigosRecibos), "Atención")
                 Exit Sub
             End If
 
@@ -180,35 +180,35 @@ Partial Public Class ucRemesaRecibos
             Dim ErrorLimite As String = ""
             For Each Cia In Agrupados
                 Dim CodigoCia = Cia.First.CodigoCia
-                Dim idcia = (From x In bd.companias Where x.Codigo = CodigoCia).First
+                Dim Compania = (From x In bd.companias Where x.Codigo = CodigoCia).First
 
                 ' A LimiteRemesa of zero or less means the insurer has no limit. Otherwise the
                 ' selected total is added to receipts already in bank remittances of this type
                 ' dated from the first day of the mandate month onward. For example, a limit of
                 ' 10,000.00 with 7,500.00 already remitted and 3,000.00 selected is reported as
                 ' exceeded by 500.00.
-                If (idcia.LimiteRemesa > 0) Then
+                If (Compania.LimiteRemesa > 0) Then
                     Dim Suma = Cia.Sum(Function(x) x.TotalRecibo.Value)
                     Dim FechaInicioMes As Date = New Date(FechaMandato.Year, FechaMandato.Month, 1)
-                    Dim idRecibos = (From x In bd.recibos Where x.polizassg.idCompania = idcia.idCompania AndAlso (x.idRemesa.HasValue AndAlso x.remesas.Fecha.Value >= FechaInicioMes AndAlso x.remesas.idTipo.Value = idtiprem))
+                    Dim idRecibos = (From x In bd.recibos Where x.polizassg.idCompania = Compania.idCompania AndAlso (x.idRemesa.HasValue AndAlso x.remesas.Fecha.Value >= FechaInicioMes AndAlso x.remesas.idTipo.Value = idtiprem))
                     Dim RecibosI = (From x In idRecibos Select x.TotalRecibo).ToList
                     Dim Suma2 = RecibosI.Sum(Function(x) x.Value)
 
-                    If Suma + Suma2 > idcia.LimiteRemesa Then
+                    If Suma + Suma2 > Compania.LimiteRemesa Then
                         ' The excess is rounded to 2 decimals, away from zero, before it is shown
                         ' as currency.
-                        Dim Sobrepasado = Math.Round(Suma + Suma2 - idcia.LimiteRemesa, 2, MidpointRounding.AwayFromZero)
-                        ErrorLimite = ErrorLimite & idcia.Nombre & " (Sobrepasado en " & Sobrepasado.ToString("c2") & ")" & vbCrLf
+                        Dim Sobrepasado = Math.Round(Suma + Suma2 - Compania.LimiteRemesa, 2, MidpointRounding.AwayFromZero)
+                        ErrorLimite = ErrorLimite & Compania.Nombre & " (Sobrepasado en " & Sobrepasado.ToString("c2") & ")" & vbCrLf
                     End If
                 End If
 
                 ' The CIF and the three-character Sufijo become the creditor's NIF and Sufijo in
                 ' the SEPA file.
-                If Not StringExtensions.EsCIFValido(idcia.CIF) Then
-                    ErrorLimite = ErrorLimite & idcia.Nombre & " (Cif incorrecto " & idcia.CIF & ")"
+                If Not StringExtensions.EsCIFValido(Compania.CIF) Then
+                    ErrorLimite = ErrorLimite & Compania.Nombre & " (Cif incorrecto " & Compania.CIF & ")"
                 End If
-                If idcia.Sufijo.Length <> 3 Then
-                    ErrorLimite = ErrorLimite & idcia.Nombre & " (Sufijo incorrecto " & idcia.Sufijo & ")"
+                If Compania.Sufijo.Length <> 3 Then
+                    ErrorLimite = ErrorLimite & Compania.Nombre & " (Sufijo incorrecto " & Compania.Sufijo & ")"
                 End If
             Next
 
@@ -224,10 +224,10 @@ Partial Public Class ucRemesaRecibos
                     If DXSplashScreen.IsActive = False Then DXSplashScreen.Show(Of SplashScreenJalberen)()
                     DXSplashScreen.SetState("Remesando Recibos ...")
 
-                    Dim reciposagrupados = Agrupados.ToList
+                    Dim RecibosAgrupados = Agrupados.ToList
                     ' The file is written before any database change, then read back at the end so
                     ' the stored bytes are exactly what was written.
-                    GeneraSEPA(reciposagrupados, fic.FileName, FechaMandato)
+                    GeneraSEPA(RecibosAgrupados, fic.FileName, FechaMandato)
 
                     Dim IBANR = (From x In bd.enumeraciones Where x.Codigo = "DATEMP.IBANR").First
                     Dim lCuentas = (From x In ej.cuentas Where x.NumeroCuenta.StartsWith("4400") Or x.NumeroCuenta.StartsWith("4190") Or x.NumeroCuenta.StartsWith("7050") Or x.NumeroCuenta = IBANR.ValorAlfabetico2).ToList
@@ -247,8 +247,8 @@ Partial Public Class ucRemesaRecibos
                     ' per-insurer lookups below work against the current set.
                     lCuentas = (From x In bd.cuentas Where x.idEjercicio = ej.idEjercicio And (x.NumeroCuenta.StartsWith("4400") Or x.NumeroCuenta.StartsWith("7050") Or x.NumeroCuenta.StartsWith("4190") Or x.NumeroCuenta = IBANR.ValorAlfabetico2)).ToList
 
-                    Dim idtipopTalon = (From x In bd.enumeraciones Where x.Codigo = "TIPP.BA").First.idEnumeracion
-                    Dim NortragaT = (From x In bd.enumeraciones Where x.Codigo = "SITR.RE").First.idEnumeracion
+                    Dim idTipoPagoBanco = (From x In bd.enumeraciones Where x.Codigo = "TIPP.BA").First.idEnumeracion
+                    Dim idSituacionRemesado = (From x In bd.enumeraciones Where x.Codigo = "SITR.RE").First.idEnumeracion
 
                     Dim Enumeracion = (From x In bd.enumeraciones Where x.Codigo = "CONT.NUMGEN").First
                     Dim Conceptos = bd.conceptosapuntes.ToList
@@ -275,10 +275,10 @@ Partial Public Class ucRemesaRecibos
                     ' This repeats the pending-receipt filter on the recibos table, because the
                     ' grid rows are view rows. It must stay in line with the filter in
                     ' ObtieneRecibos.
-                    Dim ConsultaRecibos = (From x In bd.recibos Where x.idTipoPago = idtipopTalon And x.FechaFacturacion IsNot Nothing And x.FechaBaja Is Nothing And x.FechaPago Is Nothing And x.idRemesa Is Nothing And x.TotalRecibo > 0)
+                    Dim ConsultaRecibos = (From x In bd.recibos Where x.idTipoPago = idTipoPagoBanco And x.FechaFacturacion IsNot Nothing And x.FechaBaja Is Nothing And x.FechaPago Is Nothing And x.idRemesa Is Nothing And x.TotalRecibo > 0)
                     If teFechaFin.EditValue IsNot Nothing Then
-                        Dim FechaLite = CDate(teFechaFin.EditValue)
-                        ConsultaRecibos = (From x In ConsultaRecibos Where x.FechaEfecto <= FechaLite)
+                        Dim FechaLimite = CDate(teFechaFin.EditValue)
+                        ConsultaRecibos = (From x In ConsultaRecibos Where x.FechaEfecto <= FechaLimite)
                     End If
 
                     Dim lRecibos = ConsultaRecibos.ToList
@@ -332,16 +332,16 @@ Partial Public Class ucRemesaRecibos
 
                         Dim fEmision = bbdd.AhoraMysql(bd)
                         For Each rs In Cia
-                            Dim idrecibo = (From x In lRecibos Where x.idRecibo = rs.idRecibo).FirstOrDefault
+                            Dim Recibo = (From x In lRecibos Where x.idRecibo = rs.idRecibo).FirstOrDefault
                             ' A selected receipt that falls outside the re-query, for example
                             ' because the date field changed, is fetched by id. A missing id
                             ' aborts the run.
-                            If idrecibo Is Nothing Then
-                                idrecibo = (From x In bd.recibos Where x.idRecibo = rs.idRecibo).FirstOrDefault
+                            If Recibo Is Nothing Then
+                                Recibo = (From x In bd.recibos Where x.idRecibo = rs.idRecibo).FirstOrDefault
                             End If
-                            If idrecibo Is Nothing Then Throw New Exception("No existe el recibo con id " & rs.idRecibo)
-                            idrecibo.idRemesa = [rem].idRemesa
-                            idrecibo.idSituacion = NortragaT
+                            If Recibo Is Nothing Then Throw New Exception("No existe el recibo con id " & rs.idRecibo)
+                            Recibo.idRemesa = [rem].idRemesa
+                            Recibo.idSituacion = idSituacionRemesado
                         Next
 
                         bd.SaveChanges()
@@ -393,19 +393,19 @@ Partial Public Class ucRemesaRecibos
             Dim lbancos = bd.bancos.ToList
             For Each Cia In RecibosAgrupados
                 Dim CodigoCia = Cia.First.CodigoCia
-                Dim idcia = (From x In bd.companias Where x.Codigo = CodigoCia).First
+                Dim Compania = (From x In bd.companias Where x.Codigo = CodigoCia).First
                 Dim da As New tsl5.Bancos.SEPA.DatosAcreedor
-                da.Nombre = idcia.Nombre
-                da.NIF = idcia.CIF
-                da.Sufijo = idcia.Sufijo
+                da.Nombre = Compania.Nombre
+                da.NIF = Compania.CIF
+                da.Sufijo = Compania.Sufijo
                 da.CuentaAbono.IBAN = IBANR.ValorAlfabetico1
                 Dim b = (From x In lbancos Where x.Codigo = da.CuentaAbono.EntidadBancariaEspaña).FirstOrDefault
                 If (b IsNot Nothing) AndAlso (b.BIC IsNot Nothing) Then da.CuentaAbono.BIC = b.BIC
                 da.CodigoPais = "ES"
-                da.CodigoPostal = If(idcia.direcciones Is Nothing, "", idcia.direcciones.CodigoPostal)
-                da.Direccion = If(idcia.direcciones Is Nothing, "", idcia.direcciones.Direccion.NothingAVacio)
-                da.Municipio = If(idcia.direcciones IsNot Nothing AndAlso idcia.direcciones.municipios IsNot Nothing, idcia.direcciones.municipios.Nombre, "")
-                da.Provincia = If(idcia.direcciones IsNot Nothing AndAlso idcia.direcciones.municipios IsNot Nothing, idcia.direcciones.municipios.provincias.Nombre, "")
+                da.CodigoPostal = If(Compania.direcciones Is Nothing, "", Compania.direcciones.CodigoPostal)
+                da.Direccion = If(Compania.direcciones Is Nothing, "", Compania.direcciones.Direccion.NothingAVacio)
+                da.Municipio = If(Compania.direcciones IsNot Nothing AndAlso Compania.direcciones.municipios IsNot Nothing, Compania.direcciones.municipios.Nombre, "")
+                da.Provincia = If(Compania.direcciones IsNot Nothing AndAlso Compania.direcciones.municipios IsNot Nothing, Compania.direcciones.municipios.provincias.Nombre, "")
 
 
                 da.FechaCobro = FechaRemesa
