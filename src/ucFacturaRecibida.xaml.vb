@@ -168,19 +168,19 @@ Public Class ucFacturaRecibida
                     ' Choosing a supplier reloads its entity so the read-only supplier panel shows
                     ' its details.
                     Case "idproveedor_nulable"
-                        Dim chx = CInt(e.Value)
-                        Dim r = (From x In bd.entidades Where x.idEntidad = chx).First
+                        Dim idProveedor = CInt(e.Value)
+                        Dim r = (From x In bd.entidades Where x.idEntidad = idProveedor).First
                         lgDatosProveedor.DataContext = r
                     Case Else
                 End Select
             End If
 
         Catch ex As Exception
-            Dim etid As String = "validando-"
-            If Not c Is Nothing Then etid &= c.NombreCampo
+            Dim claveError As String = "validando-"
+            If Not c Is Nothing Then claveError &= c.NombreCampo
             ' A failure becomes a critical validation error keyed "validando-" plus the field
             ' name, and the value is rejected.
-            ev = New ErrorValidacion(etid, sender, ex.Message, ex, DevExpress.XtraEditors.DXErrorProvider.ErrorType.Critical)
+            ev = New ErrorValidacion(claveError, sender, ex.Message, ex, DevExpress.XtraEditors.DXErrorProvider.ErrorType.Critical)
             e.IsValid = False
         End Try
 
@@ -209,36 +209,36 @@ Public Class ucFacturaRecibida
     ''' has none, and the payment date is set.
     ''' </summary>
     Private Sub ap_AntesGuardar(sender As Object, e As dx.Bars.ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, OpcionGuardado As Integer) Handles Me.AntesGuardar
-        Dim chx = DirectCast(DataContext, facturasrecibidas)
+        Dim factura = DirectCast(DataContext, facturasrecibidas)
         Dim ht As New Hashtable
-        If chx.detallesfacturasrecibidas.Count = 0 Then ht.Add("ALMACENAR-DETALLE_OBLIGATORIO", "Es obligatorio introducir al menos un artículo")
+        If factura.detallesfacturasrecibidas.Count = 0 Then ht.Add("ALMACENAR-DETALLE_OBLIGATORIO", "Es obligatorio introducir al menos un artículo")
 
         If ht.Count > 0 Then
             MensajesError = ht
             Cancelar = True
         Else
-            For Each recibo In chx.movimientoscaja
-                recibo.Tipo = 2
-                If Not recibo.idUsuario.HasValue Then recibo.idUsuario = dsc.idUsuario
+            For Each movimiento In factura.movimientoscaja
+                movimiento.Tipo = 2
+                If Not movimiento.idUsuario.HasValue Then movimiento.idUsuario = dsc.idUsuario
             Next
 
             ' A fully paid invoice takes the date of its latest receipt as FechaPago; any pending
             ' amount clears it.
-            If chx.ImportePendiente = 0 Then
-                chx.FechaPago = (From Mv In chx.movimientoscaja Order By Mv.Fecha Descending).First.Fecha
+            If factura.ImportePendiente = 0 Then
+                factura.FechaPago = (From Mv In factura.movimientoscaja Order By Mv.Fecha Descending).First.Fecha
             Else
-                chx.FechaPago = Nothing
+                factura.FechaPago = Nothing
             End If
 
             ' Slots 2 and 3 with no cuota lose their rate and base, so empty slots are stored as
             ' nulls.
-            If chx.CuotaIVA2 Is Nothing OrElse chx.CuotaIVA2 = 0 Then
-                chx.PorcentajeIVA2 = Nothing
-                chx.BaseImponible2 = Nothing
+            If factura.CuotaIVA2 Is Nothing OrElse factura.CuotaIVA2 = 0 Then
+                factura.PorcentajeIVA2 = Nothing
+                factura.BaseImponible2 = Nothing
             End If
-            If chx.CuotaIVA3 Is Nothing OrElse chx.CuotaIVA3 = 0 Then
-                chx.PorcentajeIVA3 = Nothing
-                chx.BaseImponible3 = Nothing
+            If factura.CuotaIVA3 Is Nothing OrElse factura.CuotaIVA3 = 0 Then
+                factura.PorcentajeIVA3 = Nothing
+                factura.BaseImponible3 = Nothing
             End If
         End If
 
