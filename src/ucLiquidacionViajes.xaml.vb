@@ -50,10 +50,10 @@ Public Class ucLiquidacionViajes
         cbCargoA.ItemsSource = (From X In bd.enumeraciones Where X.gruposenumeraciones.Grupo = "CCA" Order By X.Descripcion).ToList
 
         ' Copied to a local so the query compares against a plain value.
-        Dim fta = ra.idUsuario
+        Dim idUsuario = ra.idUsuario
         ' The current user is included even after leaving, so an already assigned departed user
         ' still appears in the list.
-        cbUsuarios.ItemsSource = (From x In bd.usuarios Where (x.idUsuario = fta Or x.FechaBaja Is Nothing) Order By x.Nombre).ToList
+        cbUsuarios.ItemsSource = (From x In bd.usuarios Where (x.idUsuario = idUsuario Or x.FechaBaja Is Nothing) Order By x.Nombre).ToList
 
         Dim Lp = Comun.ObtienePlantillas(bd, {"GRUPLA.LIQVIA"}, False)
         ContenedorAplicacion.cbPlantillaAImprimir.ItemsSource = Lp
@@ -88,9 +88,9 @@ Public Class ucLiquidacionViajes
             ra.idUsuario = Utilidades.dsc.idUsuario
             e = tsWPF.Comun.EstadosAplicacion.Nuevo
         Else
-            Dim ftb = _idLiquidacionViajes.Value
+            Dim idLiquidacionViajes = _idLiquidacionViajes.Value
             ' First throws if the id no longer exists.
-            ra = (From X In bd.liquidacionesviajes Where X.idLiquidacionesViajes = ftb).First
+            ra = (From X In bd.liquidacionesviajes Where X.idLiquidacionesViajes = idLiquidacionViajes).First
             e = tsWPF.Comun.EstadosAplicacion.Existente
         End If
         DataContext = ra
