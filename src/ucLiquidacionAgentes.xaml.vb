@@ -60,7 +60,7 @@ Public Class ucLiquidacionAgentes
         tvRecibos.ShowSearchPanel(False)
     End Sub
     Public Overrides Function EstableceDCPrincipal(Optional Background As Boolean = False, Optional FuerzaNuevo As Boolean = False, Optional Refrescar As Boolean = False) As EstadosAplicacion
-        Dim fte As String
+        Dim numeroLiquidacion As String
         If FuerzaNuevo OrElse Not _idLiquidacionAgentes.HasValue Then
             ra = New bdGestionSeltefen.liquidacionesagentes()
             ' A new settlement starts with this type. First throws if that enumeration code is
@@ -69,20 +69,20 @@ Public Class ucLiquidacionAgentes
             EstableceDCPrincipal = EstadosAplicacion.Insertar
         Else
             ' Copied to a local so the query compares against a plain Integer.
-            Dim ftd = _idLiquidacionAgentes.Value
-            ra = bd.liquidacionesagentes.First(Function(X) X.idLiquidacionAgente = ftd)
+            Dim idLiquidacion = _idLiquidacionAgentes.Value
+            ra = bd.liquidacionesagentes.First(Function(X) X.idLiquidacionAgente = idLiquidacion)
             EstableceDCPrincipal = EstadosAplicacion.Modificar
         End If
 
         Me.DataContext = ra
         gcRecibos.ItemsSource = ra.liquidacionesagenterecibos.ToList
-        fte = ra.idLiquidacionAgente.ToString
+        numeroLiquidacion = ra.idLiquidacionAgente.ToString
         ' numeroLiquidacion is compared as text, so the settlement id is first turned into a
         ' string. The ids are gathered into a list so the next query can match policies against
         ' them with Contains.
-        Dim ftf = bd.historicocomisiones.Where(Function(x) x.numeroLiquidacion = fte).Select(Function(x) x.polizasagrario).Select(Function(x) x.idPolizaAgrario).ToList
-        Dim tfg = bd.vf_polagrextendidas.Where(Function(x) ftf.Contains(x.idPolizaAgrario)).OrderByDescending(Function(x) x.fechaPoliza).ThenByDescending(Function(x) x.poliza).ToList
-        gcPolizasAgrario.ItemsSource = tfg
+        Dim idsPolizasAgrario = bd.historicocomisiones.Where(Function(x) x.numeroLiquidacion = numeroLiquidacion).Select(Function(x) x.polizasagrario).Select(Function(x) x.idPolizaAgrario).ToList
+        Dim polizas = bd.vf_polagrextendidas.Where(Function(x) idsPolizasAgrario.Contains(x.idPolizaAgrario)).OrderByDescending(Function(x) x.fechaPoliza).ThenByDescending(Function(x) x.poliza).ToList
+        gcPolizasAgrario.ItemsSource = polizas
 
         ' Records are matched on both idAplicacion and Aplicacion, because the same idAplicacion
         ' value can belong to another application's records.
