@@ -57,11 +57,11 @@ Public Class ucDetallesAgrupacionesRecibosSEPA
             ra = New detallesagrupacionrecibossepa
             estado = Comun.EstadosAplicacion.Nuevo
         Else
-            Dim param = _idAgrupacionRecibosSEPA.Value
+            Dim idAgrupacion = _idAgrupacionRecibosSEPA.Value
 
             ' First throws when no grouping has this id. bd is assigned only in ObtieneBD, so that
             ' must run before this query.
-            ra = (From X In bd.detallesagrupacionrecibossepa Where X.idAgrupacionRecibosSepa = param).First
+            ra = (From X In bd.detallesagrupacionrecibossepa Where X.idAgrupacionRecibosSepa = idAgrupacion).First
             estado = Comun.EstadosAplicacion.Edicion
         End If
         DataContext = ra
