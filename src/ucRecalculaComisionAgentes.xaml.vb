@@ -272,8 +272,8 @@ Public Class ucRecalculaComisionAgentes
                 DevExpress.Xpf.Core.DXMessageBox.Show("No se ha seleccionado ningún recibo", "Atención")
                 Return
             End If
-            Dim rbou As List(Of DiferenciaComision) = gc.ElementosSeleccionados.Cast(Of DiferenciaComision).ToList
-            If rbou.Count = 0 Then
+            Dim diferenciasSeleccionadas As List(Of DiferenciaComision) = gc.ElementosSeleccionados.Cast(Of DiferenciaComision).ToList
+            If diferenciasSeleccionadas.Count = 0 Then
                 DevExpress.Xpf.Core.DXMessageBox.Show("No se ha seleccionado ningún recibo", "Atención")
                 Return
             End If
@@ -283,7 +283,7 @@ Public Class ucRecalculaComisionAgentes
             Dim NumGen As enumeraciones = bd.enumeraciones.First(Function(x) x.Codigo = "CONT.NUMGEN")
             NumGen.ValorNumerico1 += 1
             bd.SaveChanges()
-            For Each dc In rbou
+            For Each dc In diferenciasSeleccionadas
                 Dim rb = rbos.First(Function(x) x.idRecibo = dc.idRecibo)
                 ' A receipt already in an agent settlement is left untouched and gets a pending
                 ' type 3 adjustment instead.
