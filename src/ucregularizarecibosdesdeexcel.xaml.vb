@@ -90,7 +90,7 @@ Public Class ucRegularizaRecibosDesdeExcel
 
                         ' The worksheet index is zero-based, so the default 0 is the first sheet.
                         ' Text that is not a number makes CInt throw.
-                        Dim SP1 As Integer = CInt(teNumHoja.EditValue.ToString)
+                        Dim NumeroHoja As Integer = CInt(teNumHoja.EditValue.ToString)
                         Dim CodigoRecibo As String = teColCodigoRecibo.EditValue.ToString
 
                         ' Each load opens a new context, so a settlement loaded earlier but not
@@ -129,7 +129,7 @@ Public Class ucRegularizaRecibosDesdeExcel
 
                                 ' The cell address is the column letter plus the row, for example
                                 ' "A" and 2 give "A2". Codes are uppercased before the lookup.
-                                cr = MiEXcel.Worksheets(SP1).Cells(CodigoRecibo & fila.ToString).Value.ToString.ToUpper
+                                cr = MiEXcel.Worksheets(NumeroHoja).Cells(CodigoRecibo & fila.ToString).Value.ToString.ToUpper
 
 
                                 ' First throws when no receipt has this code. The catch shows the
@@ -138,13 +138,13 @@ Public Class ucRegularizaRecibosDesdeExcel
 
 
                                 ' A code that repeats adds another line for the same receipt.
-                                Dim ligr As New liquidacionesagenterecibos With {.idRecibo = rec.idRecibo, .Importe = rec.LiquidoCia}
-                                Liq.liquidacionesagenterecibos.Add(ligr)
+                                Dim liquidacionRecibo As New liquidacionesagenterecibos With {.idRecibo = rec.idRecibo, .Importe = rec.LiquidoCia}
+                                Liq.liquidacionesagenterecibos.Add(liquidacionRecibo)
 
                                 Recibos.Add(rec)
 
                                 fila += 1
-                            Loop Until MiEXcel.Worksheets(SP1).Cells(CodigoRecibo & fila.ToString).Value.ToString = ""
+                            Loop Until MiEXcel.Worksheets(NumeroHoja).Cells(CodigoRecibo & fila.ToString).Value.ToString = ""
                             End Using
 
 
