@@ -68,7 +68,7 @@ Public Class ucRegularizaRecibosDesdeExcel
 
     End Function
 
-    Private Sub ucActAseguradosDesdeExcel_EjecutarAccion(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, idAccion As Integer) Handles Me.EjecutarAccion
+    Private Sub ucRegularizaRecibosDesdeExcel_EjecutarAccion(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, idAccion As Integer) Handles Me.EjecutarAccion
         Try
 
 
@@ -175,7 +175,7 @@ Public Class ucRegularizaRecibosDesdeExcel
 
     End Sub
 
-    Private Sub ucActAseguradosDesdeExcel_AntesGuardar(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, EliminacionManual As Integer) Handles Me.AntesGuardar
+    Private Sub ucRegularizaRecibosDesdeExcel_AntesGuardar(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, EliminacionManual As Integer) Handles Me.AntesGuardar
 
         DXSplashScreen.Show(Of SplashScreenJalberen)(WindowStartupLocation.CenterScreen)
         DXSplashScreen.SetState("Guardando Cambios ...")
@@ -183,7 +183,7 @@ Public Class ucRegularizaRecibosDesdeExcel
     End Sub
 
 
-    Private Sub ucActAseguradosDesdeExcel_DespuesGuardar(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, OpcionGuardado As Integer) Handles Me.DespuesGuardar
+    Private Sub ucRegularizaRecibosDesdeExcel_DespuesGuardar(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, OpcionGuardado As Integer) Handles Me.DespuesGuardar
 
         gc.ItemsSource = Nothing
 
