@@ -128,11 +128,11 @@ Public Class ucAgrupacionesRecibosSEPA
                 ' Search text is filtered through a generated Dynamic LINQ expression. The date
                 ' filters below are added to it.
                 If TextoBusqueda <> "" Then
-                    Dim gexad(0) As Object
+                    Dim parametros(0) As Object
                     Dim colv() As String = {""}
-                    Dim cexad As String = tsWPF.Utilidades.Varias.GeneraExpresionBusqueda(TextoBusqueda, Nothing, colv, Nothing, Nothing, "and")
+                    Dim expresion As String = tsWPF.Utilidades.Varias.GeneraExpresionBusqueda(TextoBusqueda, Nothing, colv, Nothing, Nothing, "and")
 
-                    r = bd.agrupacionrecibossepa.Where(cexad, gexad)
+                    r = bd.agrupacionrecibossepa.Where(expresion, parametros)
 
                 Else
                     r = bd.agrupacionrecibossepa.AsQueryable
@@ -223,12 +223,12 @@ Public Class ucAgrupacionesRecibosSEPA
     ''' Only empty dates are filled, from the first of January to today.
     ''' </summary>
     Private Sub cbIncluirTodos_Checked(sender As Object, e As RoutedEventArgs)
-        Dim ue = DateTime.Today
+        Dim hoy = DateTime.Today
         If teFechaFin.EditValue Is Nothing Then
-            teFechaFin.EditValue = ue
+            teFechaFin.EditValue = hoy
         End If
         If teFechaInicio.EditValue Is Nothing Then
-            teFechaInicio.EditValue = New Date(ue.Year, 1, 1)
+            teFechaInicio.EditValue = New Date(hoy.Year, 1, 1)
 
         End If
     End Sub
