@@ -214,7 +214,7 @@ Public Class ucAgrupacionesRecibosSEPA
 
     End Sub
 
-    Private Sub ucAlbaranesEntrega_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+    Private Sub ucAgrupacionesRecibosSEPA_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         teBusqueda.SelectAll()
 
     End Sub

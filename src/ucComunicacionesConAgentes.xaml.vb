@@ -62,7 +62,7 @@ Public Class ucComunicacionesConAgentes
 
 
     '****************************************************************************************************************************
-    Private Sub ucGeneracionComunicaciones_EjecutarAccion(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, idAccion As Integer) Handles Me.EjecutarAccion
+    Private Sub ucComunicacionesConAgentes_EjecutarAccion(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, idAccion As Integer) Handles Me.EjecutarAccion
         Select Case idAccion
             Case 1
                 Try
@@ -246,7 +246,7 @@ Public Class ucComunicacionesConAgentes
     '************************************************************************************************************************************
 
 
-    Private Sub ucGeneracionComunicaciones_Enlazar(Celda As DevExpress.Xpf.Grid.EditGridCellData, Defecto As Boolean) Handles Me.Enlazar
+    Private Sub ucComunicacionesConAgentes_Enlazar(Celda As DevExpress.Xpf.Grid.EditGridCellData, Defecto As Boolean) Handles Me.Enlazar
         Dim rec As vf_recibosextendidos = gc.CurrentItem
         Dim idCampo As String = Celda.Column.FieldName.ToLower
 

@@ -188,7 +188,7 @@ Public Class ucDiario
 		End If
 	End Sub
 
-	Private Sub ucpersona_ValidarControl(sender As Object, e As ValidationEventArgs, ByRef ev As ErrorValidacion, ByRef ValorOriginalCambiado As Object) Handles Me.ValidarControl
+	Private Sub ucDiario_ValidarControl(sender As Object, e As ValidationEventArgs, ByRef ev As ErrorValidacion, ByRef ValorOriginalCambiado As Object) Handles Me.ValidarControl
 		Try
 			Dim pr As PropiedadesTS = sender.parent.propiedadests
 			If pr IsNot Nothing Then

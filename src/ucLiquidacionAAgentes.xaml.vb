@@ -177,7 +177,7 @@ Public Class ucLiquidacionAAgentes
         Public Property ImporteIVA As Double
         Public Property TotalTransferidoAlAgente As Double
     End Class
-    Private Sub ucLiquidacionAgentes_AntesGuardar(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, EliminacionManual As Integer) Handles MyBase.AntesGuardar
+    Private Sub ucLiquidacionAAgentes_AntesGuardar(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, EliminacionManual As Integer) Handles MyBase.AntesGuardar
         Try
             ' Cancelling up front keeps the base save from running, because this handler does all
             ' the saving itself. Every early exit below leaves the base save cancelled.

@@ -137,7 +137,7 @@ Public Class ucLiquidacionCompania
         End Try
     End Sub
 
-    Private Sub ucLiquidacionCompanias_AntesGuardar(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Collections.Hashtable, EliminacionManual As Integer) Handles Me.AntesGuardar
+    Private Sub ucLiquidacionCompania_AntesGuardar(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Collections.Hashtable, EliminacionManual As Integer) Handles Me.AntesGuardar
         Try
             ' Cancelar is set first, so the base save never runs on any path. All persistence in
             ' this handler goes through bd.SaveChanges, and an early message exit writes nothing.

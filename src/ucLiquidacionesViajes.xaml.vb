@@ -61,7 +61,7 @@ Public Class ucLiquidacionesViajes
     Public Overrides Sub Cargado()
 
     End Sub
-    Private Sub ucAgentes_Enlazar(Celda As DevExpress.Xpf.Grid.EditGridCellData, Defecto As Boolean) Handles MyBase.Enlazar
+    Private Sub ucLiquidacionesViajes_Enlazar(Celda As DevExpress.Xpf.Grid.EditGridCellData, Defecto As Boolean) Handles MyBase.Enlazar
 
         ' Opens the first selected row, whichever cell was clicked.
         Dim idLiquidacion As Integer = CType(gc.SelectedItems(0), liquidacionesviajes).idLiquidacionesViajes

@@ -116,7 +116,7 @@ Public Class ucListadoPolAgrAgePlan
 
         Return oPermiso
     End Function
-    Private Sub ucInformeAgrario_EjecutarAccion(sender As Object, e As ItemClickEventArgs, idAccion As Integer) Handles Me.EjecutarAccion
+    Private Sub ucListadoPolAgrAgePlan_EjecutarAccion(sender As Object, e As ItemClickEventArgs, idAccion As Integer) Handles Me.EjecutarAccion
         Select Case idAccion
             Case 1  'Generar Listado Polizas Agrario Por PLAN
                 Try
@@ -322,7 +322,7 @@ Public Class ucListadoPolAgrAgePlan
                 End Try
         End Select
     End Sub
-    Private Sub ucInformeAgrario_Enlazar(Celda As EditGridCellData, Defecto As Boolean) Handles Me.Enlazar
+    Private Sub ucListadoPolAgrAgePlan_Enlazar(Celda As EditGridCellData, Defecto As Boolean) Handles Me.Enlazar
 
     End Sub
 End Class

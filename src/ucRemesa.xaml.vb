@@ -101,7 +101,7 @@ Public Class ucRemesa
         End Select
     End Sub
 
-    Private Sub ucRemesas_ValidarControl(sender As Object, e As DevExpress.Xpf.Editors.ValidationEventArgs, ByRef ErrorValidacion As ErrorValidacion, ByRef ValorOriginalCambiado As Object) Handles Me.ValidarControl
+    Private Sub ucRemesa_ValidarControl(sender As Object, e As DevExpress.Xpf.Editors.ValidationEventArgs, ByRef ErrorValidacion As ErrorValidacion, ByRef ValorOriginalCambiado As Object) Handles Me.ValidarControl
         Dim propTS As PropiedadesTS = sender.parent.propiedadests
     End Sub
 

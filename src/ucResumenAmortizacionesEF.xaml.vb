@@ -139,7 +139,7 @@ Inicio:
     ''' <summary>
     ''' Opens the record that matches the clicked column. Field names are compared in lower case.
     ''' </summary>
-    Private Sub ucAmortizacionesRecibos_Enlazar(Celda As DevExpress.Xpf.Grid.EditGridCellData, Defecto As Boolean) Handles Me.Enlazar
+    Private Sub ucResumenAmortizacionesEF_Enlazar(Celda As DevExpress.Xpf.Grid.EditGridCellData, Defecto As Boolean) Handles Me.Enlazar
         Dim columna As String
         columna = Celda.Column.FieldName.ToLower
 
@@ -164,7 +164,7 @@ Inicio:
         End Select
     End Sub
 
-    Private Sub ucAmortizacionesRecibos_EjecutarAccion(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, idAccion As Integer) Handles Me.EjecutarAccion
+    Private Sub ucResumenAmortizacionesEF_EjecutarAccion(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, idAccion As Integer) Handles Me.EjecutarAccion
         Try
             Select Case idAccion
                 Case 1
