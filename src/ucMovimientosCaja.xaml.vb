@@ -158,12 +158,12 @@ Public Class ucMovimientosCaja
                 ' every date.
                 If TextoBusqueda <> "" Then
 
-                    Dim evalueValues(0) As Object
+                    Dim parametros(0) As Object
                     Dim Condiciones As String = tsWPF.Utilidades.Varias.GeneraExpresionBusqueda(TextoBusqueda, _CamposBusquedaNumericos, _CamposBusquedaAlfabeticos, Nothing, Nothing, "and")
 
                     ' The cast to IQueryable is needed to reach the string Where overload of
                     ' System.Linq.Dynamic.
-                    data = CType(bd.movimientoscaja.Include("facturas.entidades").Include("facturasrecibidas.entidades").Include("cajas"), IQueryable(Of movimientoscaja)).Where(Condiciones, evalueValues)
+                    data = CType(bd.movimientoscaja.Include("facturas.entidades").Include("facturasrecibidas.entidades").Include("cajas"), IQueryable(Of movimientoscaja)).Where(Condiciones, parametros)
 
                 Else
                     data = bd.movimientoscaja.Include("facturas.entidades").Include("facturasrecibidas.entidades").Include("cajas").OrderByDescending(Function(x As movimientoscaja) x.Fecha)
