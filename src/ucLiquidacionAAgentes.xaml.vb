@@ -69,12 +69,12 @@ Public Class ucLiquidacionAAgentes
 
 
     Public Overrides Function ObtienePermisos() As tsWPF.Permisos
-        Dim psz As tsWPF.Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", bdGestionSeltefen.Utilidades.dsc.idUsuario)
+        Dim permisos As tsWPF.Permisos = bdGestionSeltefen.Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", bdGestionSeltefen.Utilidades.dsc.idUsuario)
         ' This screen neither deletes nor creates records directly; saving runs the settlement
         ' instead.
-        psz.Eliminar = False
-        psz.Nuevos = False
-        Return psz
+        permisos.Eliminar = False
+        permisos.Nuevos = False
+        Return permisos
     End Function
 
     Sub New()
@@ -90,12 +90,12 @@ Public Class ucLiquidacionAAgentes
         Dim item = CType(gc.CurrentItem, vf_recibosextendidos)
         Select Case Celda.Column.FieldName.ToLower
             Case "codigorecibo"
-                Dim rci = item.idRecibo
-                AbrirAp(New ucRecibo(rci, Nothing, Nothing), "")
+                Dim idRecibo = item.idRecibo
+                AbrirAp(New ucRecibo(idRecibo, Nothing, Nothing), "")
 
             Case "numeropoliza"
-                Dim ipz = item.idPoliza
-                AbrirAp(New ucPolizaSG(ipz, Nothing, Nothing), "")
+                Dim idPoliza = item.idPoliza
+                AbrirAp(New ucPolizaSG(idPoliza, Nothing, Nothing), "")
         End Select
     End Sub
 
@@ -263,15 +263,15 @@ Public Class ucLiquidacionAAgentes
             Dim fBaseLiquidacionGrupo As Byte() = bd.plantillas.First(Function(x) x.Codigo = "FACTURACIVA").ficheros.Fichero
             Dim EmailMaestro As String = bd.usuarios.First(Function(x) x.idUsuario = bdGestionSeltefen.Utilidades.dsc.idUsuario).email
             Dim correosenviados As New List(Of CorreoEnviado)
-            Dim eel_i As Integer = 0
-            Dim eel_total As Integer = AgentesAgrupados.Count
+            Dim contador As Integer = 0
+            Dim totalAgentes As Integer = AgentesAgrupados.Count
             Dim parametroPorcentajeIVA_TMP As Double? = bd.enumeraciones.First(Function(X) X.Codigo = "CONF.PIVA").ValorNumerico1
             Dim idseriefacturabase As Integer = bd.seriesfacturas.First(Function(x) x.Serie = "01").idSerieFactura
             Dim idseriefacturagrupo As Integer = bd.seriesfacturas.First(Function(x) x.Serie = "02").idSerieFactura
             For Each k In AgentesAgrupados
-                eel_i += 1
+                contador += 1
                 Dim objagente = TodosAgentes.First(Function(x) x.Codigo = k.First.CodigoAgente)
-                DXSplashScreen.SetState("Liquidando Recibos Agente " & objagente.Nombre & "(" & eel_i.ToString & "/" & eel_total.ToString & ")")
+                DXSplashScreen.SetState("Liquidando Recibos Agente " & objagente.Nombre & "(" & contador.ToString & "/" & totalAgentes.ToString & ")")
                 ' The agent's total is rounded to cents, away from zero, before VAT and
                 ' withholding are derived.
                 Dim ImporteTotal As Double = Math.Round(k.Sum(Function(x) x.ImporteALiquidarAgente), 2, MidpointRounding.AwayFromZero)
@@ -296,9 +296,9 @@ Public Class ucLiquidacionAAgentes
                 Dim TotalLiquidar_TMP As Double = Math.Round(BaseImponible_TMP + ImporteIVA_TMP - IRPF_TMP, 2, MidpointRounding.AwayFromZero)
 
                 '''''''''''''''''''''''''''''' Preparar el asiento
-                Dim ntfc As New asientos
-                bd.asientos.AddObject(ntfc)
-                With ntfc
+                Dim asiento As New asientos
+                bd.asientos.AddObject(asiento)
+                With asiento
                     .Fecha = FechaLiquidacion
                     .idEjercicio = ejercicio.idEjercicio
                     .Tipo = 0
@@ -309,33 +309,33 @@ Public Class ucLiquidacionAAgentes
                 '''''''''' Cuenta Seguros Generales
                 Dim lineaapunte As New apuntes
                 With lineaapunte
-                    .asientos = ntfc
+                    .asientos = asiento
                     .idCuenta = ObtieneCuentaAgente(bd, CuentasEjercicio, ejercicio.idEjercicio, objagente)
                     .Haber = Math.Round(TotalLiquidar_TMP, 2, MidpointRounding.AwayFromZero)
                     .Debe = 0
                     .Concepto = "LIQ SEG GENERALES " & objagente.Nombre
                     .idConcepto = ConceptosContables.First(Function(X) X.Codigo = "013").idConcepto
                 End With
-                ntfc.apuntes.Add(lineaapunte)
+                asiento.apuntes.Add(lineaapunte)
 
                 '''''''''' Cuenta RETENCIONES
                 If objagente.IRPF > 0 Then
                     Dim lineaapunteIRPF As New apuntes
                     With lineaapunteIRPF
-                        .asientos = ntfc
+                        .asientos = asiento
                         .idCuenta = CuentasEjercicio.First(Function(x) x.NumeroCuenta = "47500000").idCuenta
                         .Haber = IRPF_TMP
                         .Debe = 0
                         .Concepto = "LIQ SEG GENERALES " & objagente.Nombre
                         .idConcepto = ConceptosContables.First(Function(X) X.Codigo = "014").idConcepto
                     End With
-                    ntfc.apuntes.Add(lineaapunteIRPF)
+                    asiento.apuntes.Add(lineaapunteIRPF)
                 End If
 
                 '''''''''' Cuenta SERVICIOS PROFESIONALES
                 Dim lineaapunteAgente As New apuntes
                 With lineaapunteAgente
-                    .asientos = ntfc
+                    .asientos = asiento
                     ' Agents with withholding go to one services account, and those without go to
                     ' the other.
                     Dim tipocuenta As String = If(objagente.IRPF > 0, "62300001", "62300002")
@@ -346,34 +346,34 @@ Public Class ucLiquidacionAAgentes
                     .Concepto = "LIQ SEG GENERALES " & objagente.Nombre
                     .idConcepto = ConceptosContables.First(Function(X) X.Codigo = "013").idConcepto
                 End With
-                ntfc.apuntes.Add(lineaapunteAgente)
+                asiento.apuntes.Add(lineaapunteAgente)
 
                 '''''''''' Cuenta Agente 410000XXXX
                 Dim lineaapunteHOSP As New apuntes
                 With lineaapunteHOSP
-                    .asientos = ntfc
+                    .asientos = asiento
                     .idCuenta = ObtieneCuentaAgente(bd, CuentasEjercicio, ejercicio.idEjercicio, objagente)
                     .Debe = Math.Round(TotalLiquidar_TMP, 2, MidpointRounding.AwayFromZero)
                     .Haber = 0
                     .Concepto = "LIQ SEG GENERALES " & objagente.Nombre
                     .idConcepto = ConceptosContables.First(Function(X) X.Codigo = "028").idConcepto
                 End With
-                ntfc.apuntes.Add(lineaapunteHOSP)
+                asiento.apuntes.Add(lineaapunteHOSP)
 
                 '''''''''' Cuenta Bancaria
                 Dim lineaCaja As New apuntes
                 With lineaCaja
-                    .asientos = ntfc
+                    .asientos = asiento
                     .idCuenta = CuentasEjercicio.First(Function(x) x.NumeroCuenta = "57200001").idCuenta
                     .Haber = Math.Round(TotalLiquidar_TMP, 2, MidpointRounding.AwayFromZero)
                     .Debe = 0
                     .Concepto = "LIQ SEG GENERALES " & objagente.Nombre
                     .idConcepto = ConceptosContables.First(Function(X) X.Codigo = "028").idConcepto
                 End With
-                ntfc.apuntes.Add(lineaCaja)
+                asiento.apuntes.Add(lineaCaja)
 
                 ' The entry amount is the sum of its debits.
-                ntfc.Importe = Math.Round(ntfc.apuntes.Sum(Function(x) x.Debe), 2, MidpointRounding.AwayFromZero)
+                asiento.Importe = Math.Round(asiento.apuntes.Sum(Function(x) x.Debe), 2, MidpointRounding.AwayFromZero)
 
                 ' Saving here gives the entry its id, which the liquidation stores just below.
                 bd.SaveChanges()
@@ -394,7 +394,7 @@ Public Class ucLiquidacionAAgentes
                     .IRPF = IRPF_TMP
                     If ImporteIVA_TMP <> 0 Then .PorcentajeIVA = parametroPorcentajeIVA_TMP
                     .Importe = TotalLiquidar_TMP
-                    .idAsiento = ntfc.idAsiento
+                    .idAsiento = asiento.idAsiento
                     .FechaFactura = FechaFactura
                     .RazonSocial = objagente.Nombre
                     .CIF = objagente.CIF
@@ -579,11 +579,11 @@ Public Class ucLiquidacionAAgentes
             ordenante.ENELMISMODIA = True
 
             Dim listabeneficiarios As New List(Of tsl5.SEPA3414.Beneficiario)
-            Dim BENEFS As List(Of bdGestionSeltefen.agentes) = bd.agentes.ToList
+            Dim TodosAgentes As List(Of bdGestionSeltefen.agentes) = bd.agentes.ToList
             For Each pag In Pagos
                 ' Agents are re-read by code, and the transfer uses the stored IBAN, name and CIF.
                 ' Each payment's identification is its invoice number.
-                Dim agt As bdGestionSeltefen.agentes = BENEFS.First(Function(x) x.Codigo = pag.Agente.Codigo)
+                Dim agt As bdGestionSeltefen.agentes = TodosAgentes.First(Function(x) x.Codigo = pag.Agente.Codigo)
                 Dim beneficiario As New tsl5.SEPA3414.Beneficiario
                 beneficiario.BIC = ""
                 beneficiario.CIF = agt.CIF
