@@ -167,10 +167,10 @@ Public Class ucMovimientoCaja
                 ' Printing runs Guardar first. The receipt is built only when that call returns
                 ' False.
                 If Not Guardar(Nothing, Nothing, False, True) Then
-                    Dim cju As String = "RECIBO"
+                    Dim codigoPlantilla As String = "RECIBO"
                     ' The menu uses id 0 only to pick this case. The real template is found by its
                     ' code, and First throws if no RECIBO template exists.
-                    Dim idRecibo As Integer = (From x In bd.plantillas Where x.Codigo = cju Select idP = x.idPlantilla).First
+                    Dim idPlantillaRecibo As Integer = (From x In bd.plantillas Where x.Codigo = codigoPlantilla Select idP = x.idPlantilla).First
                     Dim mcs As New List(Of movimientoscaja)
                     ' An unset date is filled with server time, and FechaCreacion follows it. This
                     ' method does not save that change.
@@ -179,7 +179,7 @@ Public Class ucMovimientoCaja
                         mc.FechaCreacion = mc.Fecha
                     End If
                     mcs.Add(mc)
-                    FuncionesDinamicas.ImprimeDocumento(mcs, idRecibo)
+                    FuncionesDinamicas.ImprimeDocumento(mcs, idPlantillaRecibo)
                 End If
 
         End Select
