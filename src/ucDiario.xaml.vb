@@ -205,14 +205,14 @@ Public Class ucDiario
 							If ac Is Nothing Then
 								ev = New ErrorValidacion(CType(sender.parent.propiedadests, PropiedadesTS).NumeroObjeto, sender, "No existe ningún ejercicio abierto con la fecha indicada", Nothing, DevExpress.XtraEditors.DXErrorProvider.ErrorType.Critical)
 							Else
-								Dim acs As ejerciciosContables = lejerciciosc.FirstOrDefault(Function(x) x.FechaInicio <= ra.Fecha And x.FechaFin >= ra.Fecha)
+								Dim ejercicioActual As ejerciciosContables = lejerciciosc.FirstOrDefault(Function(x) x.FechaInicio <= ra.Fecha And x.FechaFin >= ra.Fecha)
 								' Moving lines to another year needs more than one line and a
 								' known current year.
-								If acs IsNot Nothing AndAlso ra.apuntes.Count > 1 Then
+								If ejercicioActual IsNot Nothing AndAlso ra.apuntes.Count > 1 Then
 									Dim ncs As String = ""
 									' When the year changes, every line's account number must
 									' exist in the new year before the entry is moved.
-									If acs.idEjercicio <> ac.idEjercicio Then
+									If ejercicioActual.idEjercicio <> ac.idEjercicio Then
 										For Each apu In ra.apuntes
 											Dim nc As String = apu.cuentas.NumeroCuenta
 											If Not bd.cuentas.Any(Function(x) x.NumeroCuenta = nc And x.idEjercicio = ac.idEjercicio) Then
@@ -457,8 +457,8 @@ Public Class ucDiario
 			If ap.TipoDocumento = tipoDocumentoApunte.Recibo Then
 				Dim r = bd.recibos.FirstOrDefault(Function(x) x.CodigoRecibo = ap.NumeroDocumento)
 				If r IsNot Nothing Then
-					Dim rlc As New ucRecibo(r.idRecibo, Nothing, Nothing)
-					AbrirAp(rlc, "")
+					Dim pantallaRecibo As New ucRecibo(r.idRecibo, Nothing, Nothing)
+					AbrirAp(pantallaRecibo, "")
 				Else
 					DXMessageBox.Show("El recibo no se encuentra", "Atención")
 				End If
@@ -516,8 +516,8 @@ Public Class ucDiario
 				' screen opens only when Guardar returns False.
 				Dim canc As Boolean = Not ContenedorAplicacion.btGuardar.IsEnabled
 				If canc OrElse Not Guardar(Nothing, Nothing, True, True, 0) Then
-					Dim acm As New ucAsientoModelo(Nothing, ra.idAsiento)
-					AbrirAp(acm, "")
+					Dim pantallaAsientoModelo As New ucAsientoModelo(Nothing, ra.idAsiento)
+					AbrirAp(pantallaAsientoModelo, "")
 				End If
 		End Select
 	End Sub
@@ -586,9 +586,9 @@ Public Class ucDiario
 					Dim ac As apuntes = gcApuntes.CurrentItem
 					' The account is copied from the last line, even if that line's account is
 					' empty.
-					Dim ul = ra.apuntes.LastOrDefault
-					If ul IsNot Nothing Then
-						ac.NumeroCuentaTmp = ul.NumeroCuentaTmp
+					Dim ultimoApunte = ra.apuntes.LastOrDefault
+					If ultimoApunte IsNot Nothing Then
+						ac.NumeroCuentaTmp = ultimoApunte.NumeroCuentaTmp
 						Dim cta As cuentas = bd.cuentas.FirstOrDefault(Function(x) x.NumeroCuenta = ac.NumeroCuentaTmp And x.idEjercicio = ra.idEjercicio)
 						If cta IsNot Nothing Then
 							ac.DescripcionCuentaTmp = cta.Denominacion
@@ -634,8 +634,8 @@ Public Class ucDiario
 				End If
 			Next
 			' The original exception stays as InnerException.
-			Dim exu As New Exception(s, ex)
-			ErrorNoControladoAp(Me, exu)
+			Dim excepcion As New Exception(s, ex)
+			ErrorNoControladoAp(Me, excepcion)
 		Catch ex2 As Exception
 			ErrorNoControladoAp(Me, ex2)
 		End Try
