@@ -39,12 +39,12 @@ Public Class ucPagoLiquidacionesCia
             With bd
                 ' First throws when no payment has this id, so a deleted payment fails here rather
                 ' than showing an empty form.
-                Dim bgf As pagosliquidacionescias = (From x In .pagosliquidacionescias Where x.idPago = _idPago).First
+                Dim pago As pagosliquidacionescias = (From x In .pagosliquidacionescias Where x.idPago = _idPago).First
                 ' ToList runs the query once, so the grid shows a fixed snapshot of the payment's
                 ' receipts, ordered by settlement.
-                gcRecibos.ItemsSource = (From x In .vf_liquidacionesrecibosextendidas Where x.idPagoLiquidacionCia = bgf.idPago Order By x.idLiquidacionCia).ToList
+                gcRecibos.ItemsSource = (From x In .vf_liquidacionesrecibosextendidas Where x.idPagoLiquidacionCia = pago.idPago Order By x.idLiquidacionCia).ToList
 
-                Me.DataContext = bgf
+                Me.DataContext = pago
                 Return EstadosAplicacion.Editando
             End With
         End If
