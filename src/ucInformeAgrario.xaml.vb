@@ -152,9 +152,9 @@ Public Class ucInformeAgrario
                     añoContable = tePeriodo.EditValue
                     lig = gc.ElementosSeleccionados.Cast(Of agentes)
 
-                    Dim dck As New List(Of Integer)
+                    Dim idsAgentes As New List(Of Integer)
                     For Each a In lig
-                        dck.Add(a.idAgente)
+                        idsAgentes.Add(a.idAgente)
                     Next
 
                     If Not DXSplashScreen.IsActive Then DXSplashScreen.Show(Of SplashScreenJalberen)()
@@ -162,22 +162,22 @@ Public Class ucInformeAgrario
 
                     ' Obtiene la Polizas a informar 
                     '-----------------------------
-                    Dim dcj As Integer = CInt(anoImpositivo)
-                    Dim dcl As Date = txtFechaMaxInlusionPoliza.EditValue
+                    Dim año As Integer = CInt(anoImpositivo)
+                    Dim fechaMaxima As Date = txtFechaMaxInlusionPoliza.EditValue
                     ' The whole filter runs in the database, and only policies with a proposal
-                    ' date on or before the cut-off are kept. With no agents selected, dck is
+                    ' date on or before the cut-off are kept. With no agents selected, idsAgentes is
                     ' empty and no policies match.
-                    p = (From x In bd.vf_polagrextendidas Where (x.anoContable = dcj AndAlso dck.Contains(x.idAgente)) AndAlso x.fechaPropuesta.HasValue AndAlso x.fechaPropuesta <= dcl).ToList
+                    p = (From x In bd.vf_polagrextendidas Where (x.anoContable = año AndAlso idsAgentes.Contains(x.idAgente)) AndAlso x.fechaPropuesta.HasValue AndAlso x.fechaPropuesta <= fechaMaxima).ToList
                     ' The period text must match the combo items exactly, including "4do
                     ' Trimestre", or no period filter is applied.
                     If añoContable <> "Año Completo" Then
                         Select Case añoContable
-                            Case "1er Trimestre" : p = (From x In p Where x.anoContable = dcj AndAlso x.trimestreContable = 1).ToList
-                            Case "2do Trimestre" : p = (From x In p Where x.anoContable = dcj AndAlso x.trimestreContable = 2).ToList
-                            Case "3er Trimestre" : p = (From x In p Where x.anoContable = dcj AndAlso x.trimestreContable = 3).ToList
-                            Case "4do Trimestre" : p = (From x In p Where x.anoContable = dcj AndAlso x.trimestreContable = 4).ToList
-                            Case "1er semestre" : p = (From x In p Where x.anoContable = dcj AndAlso (x.trimestreContable = 1 OrElse x.trimestreContable = 2)).ToList
-                            Case "2do semestre" : p = (From x In p Where x.anoContable = dcj AndAlso (x.trimestreContable = 3 OrElse x.trimestreContable = 4)).ToList
+                            Case "1er Trimestre" : p = (From x In p Where x.anoContable = año AndAlso x.trimestreContable = 1).ToList
+                            Case "2do Trimestre" : p = (From x In p Where x.anoContable = año AndAlso x.trimestreContable = 2).ToList
+                            Case "3er Trimestre" : p = (From x In p Where x.anoContable = año AndAlso x.trimestreContable = 3).ToList
+                            Case "4do Trimestre" : p = (From x In p Where x.anoContable = año AndAlso x.trimestreContable = 4).ToList
+                            Case "1er semestre" : p = (From x In p Where x.anoContable = año AndAlso (x.trimestreContable = 1 OrElse x.trimestreContable = 2)).ToList
+                            Case "2do semestre" : p = (From x In p Where x.anoContable = año AndAlso (x.trimestreContable = 3 OrElse x.trimestreContable = 4)).ToList
                         End Select
                     End If
 
