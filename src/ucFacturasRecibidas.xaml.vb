@@ -159,14 +159,14 @@ Public Class ucFacturasRecibidas: Inherits tsWPF.tsUserControl
 
                 ' Both date bounds are inclusive. An empty date editor leaves that side of the
                 ' range open.
-                Dim cir = Me.Dispatcher.Invoke(Of DateTime?)(Function() CType(Me.teFechaInicio.EditValue, DateTime?))
-                If cir.HasValue Then
-                    facturasits = From x In facturasits Where x.FechaFactura >= cir.Value
+                Dim fechaInicio = Me.Dispatcher.Invoke(Of DateTime?)(Function() CType(Me.teFechaInicio.EditValue, DateTime?))
+                If fechaInicio.HasValue Then
+                    facturasits = From x In facturasits Where x.FechaFactura >= fechaInicio.Value
                 End If
 
-                Dim cis = Me.Dispatcher.Invoke(Of DateTime?)(Function() CType(Me.teFechaFin.EditValue, DateTime?))
-                If cis.HasValue Then
-                    facturasits = From x In facturasits Where x.FechaFactura <= cis.Value
+                Dim fechaFin = Me.Dispatcher.Invoke(Of DateTime?)(Function() CType(Me.teFechaFin.EditValue, DateTime?))
+                If fechaFin.HasValue Then
+                    facturasits = From x In facturasits Where x.FechaFactura <= fechaFin.Value
                 End If
 
                 ' Results are sorted by invoice number whichever branch built the query, so the
