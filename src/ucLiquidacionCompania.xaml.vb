@@ -103,10 +103,10 @@ Public Class ucLiquidacionCompania
         Dim Lista As List(Of bdGestionSeltefen.vf_recibosextendidos_lc) = Nothing
         Dim NumGen As Integer = 0
         Try
-            Dim cav As Date = tsl5.bbdd.AhoraMysql(bd).Date
+            Dim Hoy As Date = tsl5.bbdd.AhoraMysql(bd).Date
             ' Selects receipts paid on or before today, invoiced, and not returned by the bank.
             ' The date comes from the database server, not from the local clock.
-            Lista = bd.vf_recibosextendidos_lc.Where(Function(x) x.FechaPago.HasValue AndAlso x.FechaPago.Value <= cav And x.FechaFacturacion.HasValue And x.FechaDevolucionBanco.HasValue = False).ToList()
+            Lista = bd.vf_recibosextendidos_lc.Where(Function(x) x.FechaPago.HasValue AndAlso x.FechaPago.Value <= Hoy And x.FechaFacturacion.HasValue And x.FechaDevolucionBanco.HasValue = False).ToList()
         Catch ex As Exception
             Throw New Exception(ex.Message, ex)
         End Try
