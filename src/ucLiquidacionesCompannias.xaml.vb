@@ -65,8 +65,8 @@ Public Class ucLiquidacionesCompannias
             Try
                 Dim args(0) As Object
                 If TextoBusqueda <> "" Then
-                    Dim wbe As String = tsWPF.Utilidades.Varias.GeneraExpresionBusqueda(TextoBusqueda, _CamposBusquedaNumericos,,,, "and")
-                    x = x.Where(wbe, args)
+                    Dim expresion As String = tsWPF.Utilidades.Varias.GeneraExpresionBusqueda(TextoBusqueda, _CamposBusquedaNumericos,,,, "and")
+                    x = x.Where(expresion, args)
                 End If
 
                 ' Newest first, with the id breaking ties so rows with the same date keep a stable
