@@ -75,10 +75,10 @@ Public Class dxwNuevaLiqAgObj
                     Dim idseriesiniva As Integer = (From x As seriesfacturas In bd.seriesfacturas Where x.Serie = "02").First.idSerieFactura
 
 
-                    Dim usarage As agentes = agentes.First(Function(x) x.idAgente = idagente)
+                    Dim agente As agentes = agentes.First(Function(x) x.idAgente = idagente)
                     Dim baseconiva As Double = 0
                     Dim iva As Double = 0
-                    If (usarage.SinAcreditacion = True) Then
+                    If (agente.SinAcreditacion = True) Then
                         ' For agents with SinAcreditacion the entered amount is VAT-inclusive and
                         ' VAT is split out of it. With porcIVA 21, 121.00 gives a base of 100.00
                         ' and VAT of 21.00. porcIVA must have a value here, or .Value throws.
@@ -93,7 +93,7 @@ Public Class dxwNuevaLiqAgObj
                     ' without VAT. With a base of 100.00 and IRPF 15 it is 15.00, so the total is
                     ' 100.00 + 21.00 - 15.00 = 106.00. An agent without IRPF is treated as having
                     ' no withholding.
-                    Dim irpfporc As Double = Math.Round(baseconiva * usarage.IRPF.GetValueOrDefault() / 100, 2, MidpointRounding.AwayFromZero)
+                    Dim irpfporc As Double = Math.Round(baseconiva * agente.IRPF.GetValueOrDefault() / 100, 2, MidpointRounding.AwayFromZero)
                     Dim total As Double = Math.Round(baseconiva + iva - irpfporc, 2, MidpointRounding.AwayFromZero)
 
                     ''''''Creamos el asiento
@@ -111,20 +111,20 @@ Public Class dxwNuevaLiqAgObj
                     Dim apunteagente As apuntes = New apuntes
                     With apunteagente
                         .asientos = asiento
-                        Dim numcuenta As String = usarage.CuentaContableC
+                        Dim numcuenta As String = agente.CuentaContableC
                         ' This call may create the agent account and add it to cuentas. The second
                         ' call below then finds it in the list instead of creating it again.
-                        .idCuenta = ObtieneCuentaAgente(bd, cuentas, ejercicio.idEjercicio, usarage)
+                        .idCuenta = ObtieneCuentaAgente(bd, cuentas, ejercicio.idEjercicio, agente)
                         .Haber = Math.Round(total, 2, MidpointRounding.AwayFromZero)
                         .Debe = 0
-                        .Concepto = "LIQ POR OBJETIVOS " & usarage.Nombre
+                        .Concepto = "LIQ POR OBJETIVOS " & agente.Nombre
                         .idConcepto = conceptos.First(Function(X) X.Codigo = "013").idConcepto
                     End With
                     ''''''''''
                     asiento.apuntes.Add(apunteagente)
 
                     ''''''''''''''''''''Obtenemos el apunte de la cuenta de la retencion
-                    If (usarage.IRPF.GetValueOrDefault() > 0) Then
+                    If (agente.IRPF.GetValueOrDefault() > 0) Then
                         Dim apunteirpf As apuntes = New apuntes
                         With apunteirpf
                             .asientos = asiento
@@ -132,7 +132,7 @@ Public Class dxwNuevaLiqAgObj
                             .idCuenta = cuentas.First(Function(X) X.NumeroCuenta = numcuenta).idCuenta
                             .Haber = irpfporc
                             .Debe = 0
-                            .Concepto = "LIQ POR OBJETIVOS " & usarage.Nombre
+                            .Concepto = "LIQ POR OBJETIVOS " & agente.Nombre
                             .idConcepto = conceptos.First(Function(X) X.Codigo = "014").idConcepto
                         End With
                         asiento.apuntes.Add(apunteirpf)
@@ -143,11 +143,11 @@ Public Class dxwNuevaLiqAgObj
                     With apunteCAgentes
                         .asientos = asiento
                         ' The expense account depends on whether the agent has withholding.
-                        Dim numcuenta As String = If(usarage.IRPF.GetValueOrDefault() > 0, "62300001", "62300002")
+                        Dim numcuenta As String = If(agente.IRPF.GetValueOrDefault() > 0, "62300001", "62300002")
                         .idCuenta = cuentas.First(Function(X) X.NumeroCuenta = numcuenta).idCuenta
                         .Debe = Math.Round(baseconiva + iva, 2, MidpointRounding.AwayFromZero)
                         .Haber = 0
-                        .Concepto = "LIQ POR OBJETIVOS " & usarage.Nombre
+                        .Concepto = "LIQ POR OBJETIVOS " & agente.Nombre
                         .idConcepto = conceptos.First(Function(X) X.Codigo = "013").idConcepto
                     End With
                     asiento.apuntes.Add(apunteCAgentes)
@@ -158,11 +158,11 @@ Public Class dxwNuevaLiqAgObj
                     ' the cash account 57200001.
                     With apunteagente1
                         .asientos = asiento
-                        Dim numcuenta As String = usarage.CuentaContableC
-                        .idCuenta = ObtieneCuentaAgente(bd, cuentas, ejercicio.idEjercicio, usarage)
+                        Dim numcuenta As String = agente.CuentaContableC
+                        .idCuenta = ObtieneCuentaAgente(bd, cuentas, ejercicio.idEjercicio, agente)
                         .Debe = Math.Round(total, 2, MidpointRounding.AwayFromZero)
                         .Haber = 0
-                        .Concepto = "LIQ POR OBJETIVOS " & usarage.Nombre
+                        .Concepto = "LIQ POR OBJETIVOS " & agente.Nombre
                         .idConcepto = conceptos.First(Function(X) X.Codigo = "028").idConcepto
                     End With
                     ''''''''''
@@ -176,7 +176,7 @@ Public Class dxwNuevaLiqAgObj
                         .idCuenta = cuentas.First(Function(X) X.NumeroCuenta = numcuenta).idCuenta
                         .Haber = Math.Round(total, 2, MidpointRounding.AwayFromZero)
                         .Debe = 0
-                        .Concepto = "LIQ POR OBJETIVOS " & usarage.Nombre
+                        .Concepto = "LIQ POR OBJETIVOS " & agente.Nombre
                         .idConcepto = conceptos.First(Function(X) X.Codigo = "028").idConcepto
                     End With
                     ''''''''''
@@ -193,7 +193,7 @@ Public Class dxwNuevaLiqAgObj
                     bd.liquidacionesagentes.AddObject(nuevaliquidacion)
                     With nuevaliquidacion
                         .idTipoLiquidacion = idtipo
-                        .idAgente = usarage.idAgente
+                        .idAgente = agente.idAgente
                         ' The settlement and invoice take the database server's time. The journal
                         ' entry uses the local date in fecha.
                         .Fecha = fechahoy
@@ -202,14 +202,14 @@ Public Class dxwNuevaLiqAgObj
                         .BrutoComisiones = baseimponible
                         .BaseImponible = baseconiva
                         .IVA = iva
-                        .PorcentajeIRPF = usarage.IRPF
+                        .PorcentajeIRPF = agente.IRPF
                         .IRPF = irpfporc
                         If iva <> 0 Then .PorcentajeIVA = porcIVA
                         .Importe = total
                         .idAsiento = asiento.idAsiento
                         .FechaFactura = fechahoy
-                        .RazonSocial = usarage.Nombre
-                        .CIF = usarage.CIF
+                        .RazonSocial = agente.Nombre
+                        .CIF = agente.CIF
                         .idSerieFactura = If(iva = 0, idseriesiniva, idserieiva)
                     End With
                     ' Runs only after every field, including the series, has been assigned.
@@ -217,33 +217,33 @@ Public Class dxwNuevaLiqAgObj
                     bd.SaveChanges()
 
                     'Preparamos la informacion para el correo
-                    Dim destinatario As String = usarage.Email
+                    Dim destinatario As String = agente.Email
                     Dim asunto As String = "Liquidaciones Por Objetivos (" & Now.Date.ToString("dd-MM-yyyy") & ")"
                     Dim cuerpo As String = "Distinguidos Sres., Adjunto le remitimos la factura correspondiente a la liquidación por objetivos. La factura asciende a " & total.ToString("c2") & "."
                     ''''Validamos que el agente tenga mail ''''
                     If Not destinatario.EsListaEmailsValida Then
                         destinatario = emailusuario
-                        asunto &= " (Agente " & usarage.Nombre & " sin correo)"
+                        asunto &= " (Agente " & agente.Nombre & " sin correo)"
                     End If
 
 
                     ' Read but not used further down.
-                    Dim pirpf As Double = If(usarage.IRPF.HasValue = False, 0, usarage.IRPF.Value)
-                    Dim camposmateriales As List(Of bdGestionSeltefen.CombinacionCorrespondencia.CombinacionCorrespondenciaFacturaAG) = bdGestionSeltefen.CombinacionCorrespondencia.Utilidades.ObtieneCCFacturaAG(nuevaliquidacion, False)
-                    Dim matfac As Byte() = Nothing
+                    Dim pirpf As Double = If(agente.IRPF.HasValue = False, 0, agente.IRPF.Value)
+                    Dim datosFactura As List(Of bdGestionSeltefen.CombinacionCorrespondencia.CombinacionCorrespondenciaFacturaAG) = bdGestionSeltefen.CombinacionCorrespondencia.Utilidades.ObtieneCCFacturaAG(nuevaliquidacion, False)
+                    Dim plantillaFactura As Byte() = Nothing
                     ' The template follows the same flag that decided whether VAT was split out.
-                    If (usarage.SinAcreditacion = True) Then
-                        matfac = sin
+                    If (agente.SinAcreditacion = True) Then
+                        plantillaFactura = sin
                     Else
-                        matfac = com
+                        plantillaFactura = com
                     End If
-                    Dim pdffacturaemision As Byte() = Informes.GeneraPDF(matfac, camposmateriales).ToArray
+                    Dim pdffacturaemision As Byte() = Informes.GeneraPDF(plantillaFactura, datosFactura).ToArray
                     Dim fichapdf As New Dictionary(Of String, Byte())
                     fichapdf.Add("Factura " & nuevaliquidacion.NumeroFactura & ".pdf", pdffacturaemision)
                     Dim zipfactura As Byte() = tsZIP.zip.ComprimirArchivos(fichapdf)
 
                     'GUARDAMOS EL ARCHIVO ZIP para POSTERIORMENTE adjuntarlo AL CORREO
-                    Dim ficheroadjunto As ficheros = New ficheros With {.idTipo = idtipoadjunto, .NombreFichero = "Liquidación Agente -" & Now.ToString("yyyyMMdd") & "-" & usarage.Codigo & ".zip", .Descripcion = "Liquidación Agente. " & usarage.Codigo, .Fecha = Utilidades.AhoraMysql(bd), .Fichero = zipfactura}
+                    Dim ficheroadjunto As ficheros = New ficheros With {.idTipo = idtipoadjunto, .NombreFichero = "Liquidación Agente -" & Now.ToString("yyyyMMdd") & "-" & agente.Codigo & ".zip", .Descripcion = "Liquidación Agente. " & agente.Codigo, .Fecha = Utilidades.AhoraMysql(bd), .Fichero = zipfactura}
                     bd.ficheros.AddObject(ficheroadjunto)
 
                     ' The saved file must have its idFichero before the mail record can reference
