@@ -130,8 +130,8 @@ Public Class ucConciliacionBancaria
                 For Each ap In apuntes
                     ap.ConciliacionActual_TMP = ra
                 Next
-                For Each ap In movimientos
-                    ap.ConciliacionActual_TMP = ra
+                For Each movimiento In movimientos
+                    movimiento.ConciliacionActual_TMP = ra
                 Next
                 gcApuntes.ItemsSource = apuntes
                 gcMovimientos.ItemsSource = movimientos
@@ -186,12 +186,12 @@ Public Class ucConciliacionBancaria
                 ' amount on both sides. For example, three entries of 50.00 match three movements
                 ' of 50.00, but two entries of 50.00 against three movements of 50.00 match
                 ' nothing.
-                Dim mac = grMovimientos.FirstOrDefault(Function(x) x.Count = ga.Count And x.Sum(Function(y) y.Importe) = ga.Sum(Function(z) z.Saldo))
-                If mac IsNot Nothing Then
+                Dim movimientosCoincidentes = grMovimientos.FirstOrDefault(Function(x) x.Count = ga.Count And x.Sum(Function(y) y.Importe) = ga.Sum(Function(z) z.Saldo))
+                If movimientosCoincidentes IsNot Nothing Then
                     ' Matched groups have the same size, so this counts pairs of entry and
                     ' movement once.
                     nc += ga.Count
-                    For Each m In mac
+                    For Each m In movimientosCoincidentes
                         m.Conciliado = True
                     Next
                     For Each a In ga
