@@ -261,14 +261,14 @@ Public Class ucRemesaRecibosAgentes
                 ' share it.
                 Dim idAgente As Integer? = r.Group.First.idAgente
                 Dim agente As bdGestionSeltefen.agentes = Me.bd.agentes.First(Function(x) x.idAgente = idAgente)
-                Dim destiano As String = agente.Email
+                Dim destinatario As String = agente.Email
                 msgAsunto = "Remesa Recibos Pendientes de Pago en su Cuenta de Agente (" & Now.Date.ToString("dd-MM-yyyy") & ")"
                 msg = "Distinguidos Sres., Adjunto le remitimos listado de recibos pendientes de pago que actualmente tienen en su cuenta de agente."
 
                 ' An invalid address list sends the mail to the current user instead, with the
                 ' agent named in the subject.
-                If Not tsl5.Extensiones.StringExtensions.EsListaEmailsValida(destiano) Then
-                    destiano = emailRemitente
+                If Not tsl5.Extensiones.StringExtensions.EsListaEmailsValida(destinatario) Then
+                    destinatario = emailRemitente
                     msgAsunto = msgAsunto & " (Agente " & agente.Nombre & " sin correo)"
                 End If
 
@@ -286,7 +286,7 @@ Public Class ucRemesaRecibosAgentes
                 ' reference the attachment.
                 Me.bd.SaveChanges()
 
-                bdGestionSeltefen.correos.GeneraRegistroCorreo(Me.bd, msgAsunto, msg, cuentaCorreo, destiano, "", "", fEnvio.idFichero, False, "", emailRemitente)
+                bdGestionSeltefen.correos.GeneraRegistroCorreo(Me.bd, msgAsunto, msg, cuentaCorreo, destinatario, "", "", fEnvio.idFichero, False, "", emailRemitente)
 
             Next
 
@@ -467,22 +467,22 @@ Public Class ucRemesaRecibosAgentes
 
                 Dim msg As String
                 Dim msgAsunto As String
-                Dim destiano As String = agente.Email
+                Dim destinatario As String = agente.Email
                 ' Remittances for agent code "1" go to a fixed mailbox instead of the agent's own
                 ' address.
                 If agente.Codigo = "1" Then
-                    destiano = "remesas@agencia.example"
+                    destinatario = "remesas@agencia.example"
                 End If
                 msgAsunto = "Remesa Recibos Cuenta Agente (" & Now.Date.ToString("dd-MM-yyyy") & ")"
                 msg = "Distinguidos Sres., Adjunto le remitimos remesa de recibos a su cuenta de agente."
-                Dim destianoCopia As String = emailRemitente
+                Dim destinatarioCopia As String = emailRemitente
 
                 ' With no valid agent address, the file goes to the current user and the subject
                 ' names the agent. The copy is dropped because that user is already the recipient.
-                If Not tsl5.Extensiones.StringExtensions.EsListaEmailsValida(destiano) Then
-                    destiano = emailRemitente
+                If Not tsl5.Extensiones.StringExtensions.EsListaEmailsValida(destinatario) Then
+                    destinatario = emailRemitente
                     msgAsunto = msgAsunto & " (Agente " & agente.Nombre & " sin correo)"
-                    destianoCopia = ""
+                    destinatarioCopia = ""
                 End If
 
                 Dim ldatos = (From x In r
@@ -497,7 +497,7 @@ Public Class ucRemesaRecibosAgentes
                 Me.bd.ficheros.AddObject(fEnvio)
                 Me.bd.SaveChanges()
 
-                bdGestionSeltefen.correos.GeneraRegistroCorreo(Me.bd, msgAsunto, msg, cuentaCorreo, destiano, "", destianoCopia, fEnvio.idFichero, False, "", emailRemitente)
+                bdGestionSeltefen.correos.GeneraRegistroCorreo(Me.bd, msgAsunto, msg, cuentaCorreo, destinatario, "", destinatarioCopia, fEnvio.idFichero, False, "", emailRemitente)
 
             Next
 
