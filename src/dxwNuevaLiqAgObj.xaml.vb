@@ -102,7 +102,7 @@ Public Class dxwNuevaLiqAgObj
                     With asiento
                         .Fecha = fecha
                         .idEjercicio = ejercicio.idEjercicio
-                        .Tipo = 0
+                        .Tipo = tiposasientos.Normal
                         .FechaIntroduccion = Now
                         .idUsuario = dsc.idUsuario
                     End With

@@ -119,7 +119,7 @@ Public Class ucBalanceSumasYSaldos
                     If IncluirAsientoRegularizacion Then
                         qapuntes = bd.apuntes.Include("asientos").AsQueryable()
                     Else
-                        qapuntes = bd.apuntes.Include("asientos").Where(Function(x) x.asientos.Tipo <> 2)
+                        qapuntes = bd.apuntes.Include("asientos").Where(Function(x) x.asientos.Tipo <> tiposasientos.Regularizacion)
                     End If
                     ' Only the date filter runs in the database. Grouping and all the sums run in
                     ' memory on this list.
@@ -152,7 +152,7 @@ Public Class ucBalanceSumasYSaldos
                     If IncluirAsientoRegularizacion Then
                         qapuntes = bd.apuntes.Include("asientos").AsQueryable()
                     Else
-                        qapuntes = bd.apuntes.Include("asientos").Where(Function(x) x.asientos.Tipo <> 2)
+                        qapuntes = bd.apuntes.Include("asientos").Where(Function(x) x.asientos.Tipo <> tiposasientos.Regularizacion)
                     End If
                     Dim lapuntes = qapuntes.Where(Function(x) x.asientos.Fecha >= FI And x.asientos.Fecha <= FechaFinCalculos).ToList
                     ' For example, with Nivel 3 the account "43000012" is summed under "430".

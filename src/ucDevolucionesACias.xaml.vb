@@ -224,7 +224,7 @@ Partial Public Class ucDevolucionesACias
                     With asi
                         .Fecha = FechaDevolucionCia
                         .idEjercicio = ejcActual.idEjercicio
-                        .Tipo = 0
+                        .Tipo = tiposasientos.Normal
                         .FechaIntroduccion = Now
                         .idUsuario = dsc.idUsuario
                     End With

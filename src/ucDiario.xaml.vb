@@ -108,7 +108,7 @@ Public Class ucDiario
 			End If
 			ra.ejercicioscontables = ac
 			ra.idEjercicio = ac.idEjercicio
-			ra.Tipo = 0
+			ra.Tipo = tiposasientos.Normal
 			ra.Punteado = False
 			r = EstadosAplicacion.Nuevo
 			ra.usuarios = bd.usuarios.First(Function(x) x.idUsuario = Utilidades.dsc.idUsuario)

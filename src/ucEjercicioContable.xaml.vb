@@ -308,10 +308,10 @@ Public Class ucEjercicioContable
             ' earlier would keep its old number in memory and, given the same number back, would not be
             ' saved. Only types 0, 1 and 2 get a number back, so entries of any other type stay without one.
             bd.ExecuteStoreCommand("UPDATE ASIENTOS SET NumeroAsiento=null where idEjercicio={0};", efct.idEjercicio)
-            Dim afcta As bdGestionSeltefen.asientos = bd.asientos.FirstOrDefault(Function(x) x.idEjercicio = efct.idEjercicio And x.Tipo = 1)
-            Dim afctc As bdGestionSeltefen.asientos = bd.asientos.FirstOrDefault(Function(x) x.idEjercicio = efct.idEjercicio And x.Tipo = 2)
+            Dim afcta As bdGestionSeltefen.asientos = bd.asientos.FirstOrDefault(Function(x) x.idEjercicio = efct.idEjercicio And x.Tipo = bdGestionSeltefen.tiposasientos.Apertura)
+            Dim afctc As bdGestionSeltefen.asientos = bd.asientos.FirstOrDefault(Function(x) x.idEjercicio = efct.idEjercicio And x.Tipo = bdGestionSeltefen.tiposasientos.Cierre)
 
-            Dim la As List(Of bdGestionSeltefen.asientos) = bd.asientos.Where(Function(x) x.idEjercicio = efct.idEjercicio And x.Tipo = 0).OrderBy(Function(x) x.Fecha).ThenBy(Function(x) x.idAsiento).ToList
+            Dim la As List(Of bdGestionSeltefen.asientos) = bd.asientos.Where(Function(x) x.idEjercicio = efct.idEjercicio And x.Tipo = bdGestionSeltefen.tiposasientos.Normal).OrderBy(Function(x) x.Fecha).ThenBy(Function(x) x.idAsiento).ToList
             Dim nA As Integer = 0
             ' Numbering order is: opening entry, then ordinary entries, then closing entry.
             ' Example: one opening, three ordinary and one closing entry become 1, 2–4 and 5.
@@ -362,8 +362,8 @@ Public Class ucEjercicioContable
                 DevExpress.Xpf.Core.DXMessageBox.Show("Alguno de los ejerccicios implicados ya están cerrados. Si desea volverlo a cerrar primero debe quitar dicha fecha.", "Atención")
                 Exit Sub
             End If
-            Dim afctc As bdGestionSeltefen.asientos = bd.asientos.FirstOrDefault(Function(x) x.idEjercicio = efct.idEjercicio And x.Tipo = 2)
-            Dim afcta As bdGestionSeltefen.asientos = bd.asientos.FirstOrDefault(Function(x) x.idEjercicio = efctN.idEjercicio And x.Tipo = 1)
+            Dim afctc As bdGestionSeltefen.asientos = bd.asientos.FirstOrDefault(Function(x) x.idEjercicio = efct.idEjercicio And x.Tipo = bdGestionSeltefen.tiposasientos.Cierre)
+            Dim afcta As bdGestionSeltefen.asientos = bd.asientos.FirstOrDefault(Function(x) x.idEjercicio = efctN.idEjercicio And x.Tipo = bdGestionSeltefen.tiposasientos.Apertura)
             ' If either entry already exists, answering No leaves both years untouched.
             If Not afctc Is Nothing OrElse Not afcta Is Nothing Then
                 QuiereDestruirYcrear = DevExpress.Xpf.Core.DXMessageBox.Show("Ya existe un asiento de regularización/apertura en los ejercicios implicados. ¿Desea eliminar dichos asientos y generarlos de nuevo?", "Atención", MessageBoxButton.YesNo) = MessageBoxResult.Yes
@@ -391,7 +391,7 @@ Public Class ucEjercicioContable
                     .Fecha = efct.FechaFin
                     .idEjercicio = efct.idEjercicio
                     .idUsuario = bdGestionSeltefen.Utilidades.dsc.idUsuario
-                    .Tipo = 2
+                    .Tipo = bdGestionSeltefen.tiposasientos.Cierre
                 End With
                 For Each pcta In lctasA
                     Dim fa As New bdGestionSeltefen.apuntes
@@ -464,7 +464,7 @@ Public Class ucEjercicioContable
                     .Fecha = efctN.FechaInicio
                     .idEjercicio = efctN.idEjercicio
                     .idUsuario = bdGestionSeltefen.Utilidades.dsc.idUsuario
-                    .Tipo = 1
+                    .Tipo = bdGestionSeltefen.tiposasientos.Apertura
                 End With
 
                 For Each pcta In lctasB

@@ -253,7 +253,7 @@ Public Class ucFacturacionRecibos
         With ast
             .Fecha = FechaActual
             .idEjercicio = ejercicio.idEjercicio
-            .Tipo = 0
+            .Tipo = tiposasientos.Normal
             .FechaIntroduccion = Now
             .idUsuario = Utilidades.dsc.idUsuario
         End With

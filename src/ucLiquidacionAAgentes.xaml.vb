@@ -301,7 +301,7 @@ Public Class ucLiquidacionAAgentes
                 With asiento
                     .Fecha = FechaLiquidacion
                     .idEjercicio = ejercicio.idEjercicio
-                    .Tipo = 0
+                    .Tipo = tiposasientos.Normal
                     .FechaIntroduccion = Now
                     .idUsuario = bdGestionSeltefen.Utilidades.dsc.idUsuario
                 End With

@@ -259,7 +259,7 @@ Public Class ucLiquidacionAAgentesAgrario
                 With asi
                     .Fecha = hoy
                     .idEjercicio = ejercicio.idEjercicio
-                    .Tipo = 0
+                    .Tipo = tiposasientos.Normal
                     .FechaIntroduccion = Now
                     .idUsuario = Utilidades.dsc.idUsuario
                 End With

@@ -285,7 +285,7 @@ Public Class ucPagosLiquidacionesCias
                     With Asiento
                         .Fecha = Fecha
                         .idEjercicio = Ejercicio.idEjercicio
-                        .Tipo = 0
+                        .Tipo = tiposasientos.Normal
                         .FechaIntroduccion = Now
                         .idUsuario = dsc.idUsuario
                     End With

@@ -289,7 +289,7 @@ Partial Public Class ucRemesaRecibos
                     With asiento
                         .Fecha = Now
                         .idEjercicio = ej.idEjercicio
-                        .Tipo = 0
+                        .Tipo = tiposasientos.Normal
                         .FechaIntroduccion = Now
                         .idUsuario = bdGestionSeltefen.Utilidades.dsc.idUsuario
                     End With

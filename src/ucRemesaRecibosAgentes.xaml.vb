@@ -395,7 +395,7 @@ Public Class ucRemesaRecibosAgentes
             With asiento
                 .Fecha = fechaRemesa
                 .idEjercicio = ejercicio.idEjercicio
-                .Tipo = 0
+                .Tipo = bdGestionSeltefen.tiposasientos.Normal
                 .FechaIntroduccion = Now
                 .idUsuario = bdGestionSeltefen.Utilidades.dsc.idUsuario
             End With
