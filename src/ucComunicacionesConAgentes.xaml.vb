@@ -174,7 +174,7 @@ Public Class ucComunicacionesConAgentes
                                 }
                                 With g
                                     .idRecibo = r.idRecibo
-                                    .FormaComunicacion = 4
+                                    .FormaComunicacion = FormaComunicacionEnum.SMS
                                     .Tipo = TipoGestionEnum.Solicitud_Datos_Asegurados
                                     .GestionesRealizadas = TipoGestionEnum.Solicitud_Datos_Asegurados.ToString.Replace("_", " ")
                                     .Fecha = AhoraMysql(bd)

@@ -25,7 +25,7 @@ Public Class ucMovimientoCaja
         ' FuerzaNuevo is set. Otherwise the stored id is loaded.
         If (Estado = Comun.EstadosAplicacion.Nuevo Or Not _idMovimiento.HasValue) Or FuerzaNuevo Then
             mc = New movimientoscaja
-            mc.Tipo = 4
+            mc.Tipo = TipoMovimientoEnum.Traspaso
             DataContext = mc
             _idMovimiento = Nothing
             ' First throws if the current user has no row in usuarios.
@@ -192,7 +192,7 @@ Public Class ucMovimientoCaja
                 Dim mc As movimientoscaja = DataContext
 
                 If ObtienePermisos.Modificar Then
-                    If mc.FechaSupervision IsNot Nothing Or mc.idMovimientoCierre IsNot Nothing Or mc.Tipo = 9 Then
+                    If mc.FechaSupervision IsNot Nothing Or mc.idMovimientoCierre IsNot Nothing Or mc.Tipo = TipoMovimientoEnum.Cierre Then
                         EstableceSoloLectura(False)
                         ContenedorAplicacion.btGuardar.IsEnabled = True
                         ContenedorAplicacion.btGuardarYBuscar.IsEnabled = True

@@ -193,7 +193,7 @@ Public Class ucPagosLiquidacionesCias
                 ' All checks run before anything is written, so a rejected selection leaves no
                 ' entry, mail or file behind.
                 For Each Pago In GrupoPagos
-                    If Pago.companias.FormaLiquidacion = 0 And Not tsl5.Bancos.Genericas.IBANCorrecto(Pago.companias.IBANLiquidacion) Then
+                    If Pago.companias.FormaLiquidacion = companias.FormaLiquidacionEnum.Transferencia And Not tsl5.Bancos.Genericas.IBANCorrecto(Pago.companias.IBANLiquidacion) Then
                         Throw New Exception($"La compañía {Pago.companias.Nombre} no tiene un IBAN Válido")
                     End If
                 Next
@@ -221,7 +221,7 @@ Public Class ucPagosLiquidacionesCias
                 ' These codes identify companies with FormaLiquidacion = 1. Their pagos are
                 ' settled on the account rather than by transfer.
                 Dim Compañías = (From c In bd.companias
-                                Where c.FormaLiquidacion = 1 Select c.Codigo).ToList
+                                Where c.FormaLiquidacion = companias.FormaLiquidacionEnum.Compensacion Select c.Codigo).ToList
 
                 ' Any pago whose company is not FormaLiquidacion = 1 counts as a bank transfer.
                 ' The IBAN check above applies to FormaLiquidacion = 0.
