@@ -172,9 +172,9 @@ Public Class ucAmortizacionesRecibos
             Case "tomador"
                 ' The policyholder is found by CIF and the first matching entity opens; with no
                 ' CIF or no match nothing opens.
-                Dim esa As String = CType(gc.CurrentItem, bdGestionSeltefen.ve_amortizacionrecibos).CIFTomador
-                If Not esa Is Nothing AndAlso esa <> "" Then
-                    Dim ent As entidades = bd.entidades.FirstOrDefault(Function(x) x.CIF = esa)
+                Dim cif As String = CType(gc.CurrentItem, bdGestionSeltefen.ve_amortizacionrecibos).CIFTomador
+                If Not cif Is Nothing AndAlso cif <> "" Then
+                    Dim ent As entidades = bd.entidades.FirstOrDefault(Function(x) x.CIF = cif)
                     If Not ent Is Nothing Then
                         FuncionesDinamicas.AbrirAp(New ucEntidad(ent.idEntidad), "")
                     End If

@@ -79,9 +79,9 @@ Partial Public Class ucCajas
     '' Eventos
     '' ********************************************************************************************************************
     Private Sub ap_Enlazar(Celda As DevExpress.Xpf.Grid.EditGridCellData, Defecto As Boolean) Handles Me.Enlazar
-        ' With no current row, caj is Nothing and reading idCaja throws.
-        Dim caj As cajas = (Me.gc.CurrentItem)
-        Dim idcaja As Integer = caj.idCaja
+        ' With no current row, caja is Nothing and reading idCaja throws.
+        Dim caja As cajas = (Me.gc.CurrentItem)
+        Dim idcaja As Integer = caja.idCaja
         AbrirAp(New ucCaja(idcaja), Me.OtrosParametros)
     End Sub
 

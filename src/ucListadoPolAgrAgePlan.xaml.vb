@@ -49,10 +49,10 @@ Public Class ucListadoPolAgrAgePlan
         GridSeleccion = gc
     End Sub
     Public Function ObtieneAgentes(ByRef DataContext As Object, BackGround As Boolean) As List(Of agentes)
-        Dim odc As List(Of agentes) = Nothing
+        Dim lAgentes As List(Of agentes) = Nothing
         ' Agents are listed by name. This reads the field bd, not the DataContext argument.
-        odc = bd.agentes.OrderBy(Function(x) x.Nombre).ToList
-        Return odc
+        lAgentes = bd.agentes.OrderBy(Function(x) x.Nombre).ToList
+        Return lAgentes
     End Function
     ''' <summary>
     ''' This is Async Sub, so callers do not wait for the agent list. When run in the background,

@@ -118,11 +118,11 @@ Public Class ucRemesas
         remesa = gc.CurrentItem
         Select Case Celda.Column.FieldName.ToLower
             Case "idremesa"
-                Dim nr As Integer = remesa.idRemesa
-                AbrirAp(New ucRemesa(nr), OtrosParametros)
+                Dim idRemesa As Integer = remesa.idRemesa
+                AbrirAp(New ucRemesa(idRemesa), OtrosParametros)
             Case "idasiento"
-                Dim idCliente As Integer = remesa.idAsiento
-                AbrirAp(New ucDiario(idCliente), OtrosParametros)
+                Dim idAsiento As Integer = remesa.idAsiento
+                AbrirAp(New ucDiario(idAsiento), OtrosParametros)
             Case "ficheros.nombrefichero"
                 Dim idFicheroRemesa As Integer = remesa.idFichero
                 ' First throws when no file row matches idFichero.
