@@ -127,7 +127,7 @@ Public Class ucEjercicioContable
     Private Sub ap_ValidarControl(sender As Object, e As DevExpress.Xpf.Editors.ValidationEventArgs, ByRef ev As tsWPF.ErrorValidacion, ByRef ValorOriginalCambiado As Object) Handles Me.ValidarControl
         Dim ps As tsWPF.PropiedadesTS = sender.parent.propiedadests
         If Not ps Is Nothing Then
-            Dim gp As bdGestionSeltefen.ejercicioscontables = DataContext
+            Dim ejercicio As bdGestionSeltefen.ejercicioscontables = DataContext
         End If
     End Sub
 
