@@ -156,7 +156,6 @@ Public Class ucAgrupacionesRecibosSEPA
             Catch ex As Exception
                 intentos += 1
                 If intentos > 3 Then
-                    r = Nothing
                     Throw
                 Else
                     Continue Do

@@ -91,7 +91,6 @@ Public Class ucExtractosBancarios
             Catch exec As Exception
                 Reintentos += 1
                 If Reintentos > 3 Then
-                    ex = Nothing
                     Throw
                 End If
             End Try

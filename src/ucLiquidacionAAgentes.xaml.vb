@@ -114,7 +114,6 @@ Public Class ucLiquidacionAAgentes
             Catch ex As Exception
                 i += 1
                 If i > 3 Then
-                    lst = Nothing
                     Throw New Exception(ex.Message, ex)
                 End If
             End Try

@@ -115,7 +115,6 @@ Public Class ucLiquidacionAAgentesAgrario
             Catch ex As Exception
                 err += 1
                 If err > 3 Then
-                    rnlc = Nothing
                     Throw New Exception(ex.Message, ex)
                 End If
             End Try

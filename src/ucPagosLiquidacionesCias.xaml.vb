@@ -119,7 +119,6 @@ Public Class ucPagosLiquidacionesCias
             Catch ex As Exception
                 Reintento += 1
                 If Reintento > 3 Then
-                    PagosLiquidacionesCompanias = Nothing
                     Throw
                 Else
                     Continue Do

@@ -125,7 +125,6 @@ Inicio:
         Catch ex As Exception
             Intentos += 1
             If Intentos > 3 Then
-                rs = Nothing
                 Throw
             Else : GoTo Inicio
             End If
