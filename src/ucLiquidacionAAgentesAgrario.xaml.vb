@@ -105,12 +105,12 @@ Public Class ucLiquidacionAAgentesAgrario
     ''' wrapped, keeping the original as the inner exception.
     ''' </summary>
     Public Function ObtieneComisiones(ByRef DataContext As Object, ByRef Background As Boolean) As List(Of historicocomisiones)
-        Dim rnlc As List(Of historicocomisiones) = Nothing
+        Dim comisiones As List(Of historicocomisiones) = Nothing
         Dim err As Integer = 0
         Do
             Try
 
-                rnlc = bd.ObtieneComisionesPendientesLiquidacionAgentesAgrario
+                comisiones = bd.ObtieneComisionesPendientesLiquidacionAgentesAgrario
                 Exit Do
             Catch ex As Exception
                 err += 1
@@ -120,7 +120,7 @@ Public Class ucLiquidacionAAgentesAgrario
             End Try
         Loop
 
-        Return rnlc
+        Return comisiones
     End Function
     Private Sub ucLiquidacionAAgentesAgrario_AntesGuardar(sender As Object, e As ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, EliminacionManual As Integer) Handles Me.AntesGuardar
 
