@@ -227,8 +227,6 @@ Public Class dxwNuevaLiqAgObj
                     End If
 
 
-                    ' Read but not used further down.
-                    Dim pirpf As Double = If(agente.IRPF.HasValue = False, 0, agente.IRPF.Value)
                     Dim datosFactura As List(Of bdGestionSeltefen.CombinacionCorrespondencia.CombinacionCorrespondenciaFacturaAG) = bdGestionSeltefen.CombinacionCorrespondencia.Utilidades.ObtieneCCFacturaAG(nuevaliquidacion, False)
                     Dim plantillaFactura As Byte() = Nothing
                     ' The template follows the same flag that decided whether VAT was split out.

@@ -198,7 +198,6 @@ Public Class ucFacturaRecibida
         Select Case EstadoNuevo
             Case tsWPF.Comun.EstadosAplicacion.Normal
 
-                Dim are = DirectCast(DataContext, facturasrecibidas)
 
         End Select
     End Sub

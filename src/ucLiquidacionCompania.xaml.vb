@@ -101,7 +101,6 @@ Public Class ucLiquidacionCompania
     End Sub
     Public Function ObtieneRecibos() As List(Of bdGestionSeltefen.vf_recibosextendidos_lc)
         Dim Lista As List(Of bdGestionSeltefen.vf_recibosextendidos_lc) = Nothing
-        Dim NumGen As Integer = 0
         Try
             Dim Hoy As Date = tsl5.bbdd.AhoraMysql(bd).Date
             ' Selects receipts paid on or before today, invoiced, and not returned by the bank.
