@@ -131,8 +131,7 @@ Public Class ucDiario
 
 
 	Public Overrides Function ObtienePermisos() As tsWPF.Permisos
-		Dim rr = Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", Utilidades.dsc.idUsuario)
-		Return rr
+		Return Utilidades.ObtienePermisos(bd, "AP.CONTABILIDAD", Utilidades.dsc.idUsuario)
 	End Function
 
 

@@ -111,9 +111,7 @@ Partial Public Class ucRemesaRecibos
                 Consulta = From x In bd.vf_recibosextendidos Where x.idTipoPago = idTipoPagoBanco And x.FechaFacturacion IsNot Nothing And x.FechaBaja Is Nothing And x.FechaPago Is Nothing And x.idRemesa Is Nothing And x.TotalRecibo > 0
                 If FechaFin IsNot Nothing Then Consulta = From x In Consulta Where x.FechaEfecto <= FechaFin
                 ' The sort runs in memory after loading, by insurer, policy and policyholder.
-                Dim lr = (From x In Consulta.ToList Order By x.Compania, x.NumeroPoliza, x.Tomador).ToList
-
-                Return lr
+                Return (From x In Consulta.ToList Order By x.Compania, x.NumeroPoliza, x.Tomador).ToList
             Catch ex As Exception
                 Intentos += 1
                 If Intentos > 3 Then
