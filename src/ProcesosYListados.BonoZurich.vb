@@ -105,9 +105,9 @@ Partial Public Class ProcesosYListados
                 ' empty.
                 Dim fila As Integer = 2
 
-                Dim _idVGA = (From x In gen.companias Where x.Codigo = "0013").First.idCompania
+                Dim idZurich = (From x In gen.companias Where x.Codigo = "0013").First.idCompania
 
-                Dim polizas As List(Of bd.polizassg) = (From x In gen.polizassg.Include("entidadespolizas") Where x.idCompania = _idVGA).ToList
+                Dim polizas As List(Of bd.polizassg) = (From x In gen.polizassg.Include("entidadespolizas") Where x.idCompania = idZurich).ToList
 
                 Do
                     DevExpress.Xpf.Core.DXSplashScreen.SetState("Rellenando excel fila " & fila.ToString)
@@ -132,32 +132,32 @@ Partial Public Class ProcesosYListados
 
                     If Listapolizas.Count > 0 Then
                         For cont = 0 To Listapolizas.Count - 1
-                            Dim __Listapolizas As bd.polizassg = Listapolizas(cont)
-                            Dim __tel As String = workbook.Worksheets(0).Cells("AB" & fila.ToString).Value.ToString.Trim
+                            Dim polizaEncontrada As bd.polizassg = Listapolizas(cont)
+                            Dim telefono As String = workbook.Worksheets(0).Cells("AB" & fila.ToString).Value.ToString.Trim
 
                             ' Phones containing "/" or "+" are never stored. Every operand is
                             ' evaluated here, since And does not short-circuit.
-                            If __tel <> "" And __Listapolizas.EntidadPolizaTomador IsNot Nothing And Not __tel.Contains("/") And Not __tel.Contains("+") Then
+                            If telefono <> "" And polizaEncontrada.EntidadPolizaTomador IsNot Nothing And Not telefono.Contains("/") And Not telefono.Contains("+") Then
                                 If cont = 0 Then
                                     sol = True
                                 End If
 
                                 ' Fills the first empty slot. When both slots are already filled,
                                 ' Telefono1 is overwritten. The value is cut to 20 characters.
-                                If __Listapolizas.EntidadPolizaTomador.Telefono1.NothingAVacio = "" Then
-                                    __Listapolizas.EntidadPolizaTomador.Telefono1 = __tel.Acortar(20)
-                                ElseIf __Listapolizas.EntidadPolizaTomador.Telefono2.NothingAVacio = "" Then
-                                    __Listapolizas.EntidadPolizaTomador.Telefono2 = __tel.Acortar(20)
+                                If polizaEncontrada.EntidadPolizaTomador.Telefono1.NothingAVacio = "" Then
+                                    polizaEncontrada.EntidadPolizaTomador.Telefono1 = telefono.Acortar(20)
+                                ElseIf polizaEncontrada.EntidadPolizaTomador.Telefono2.NothingAVacio = "" Then
+                                    polizaEncontrada.EntidadPolizaTomador.Telefono2 = telefono.Acortar(20)
                                 Else
-                                    __Listapolizas.EntidadPolizaTomador.Telefono1 = __tel.Acortar(20)
+                                    polizaEncontrada.EntidadPolizaTomador.Telefono1 = telefono.Acortar(20)
                                 End If
                             End If
 
-                            If __Listapolizas.EntidadPolizaTomador IsNot Nothing AndAlso __Listapolizas.EntidadPolizaTomador.Email.NothingAVacio.Trim = "" Then
+                            If polizaEncontrada.EntidadPolizaTomador IsNot Nothing AndAlso polizaEncontrada.EntidadPolizaTomador.Email.NothingAVacio.Trim = "" Then
                                 Dim correo As String = workbook.Worksheets(0).Cells("AC" & fila.ToString).Value.ToString.Trim.Acortar(100)
 
-                                If correo <> "" AndAlso __Listapolizas.EntidadPolizaTomador.Email = "" AndAlso correo.EsEmailValido Then
-                                    __Listapolizas.EntidadPolizaTomador.Email = correo
+                                If correo <> "" AndAlso polizaEncontrada.EntidadPolizaTomador.Email = "" AndAlso correo.EsEmailValido Then
+                                    polizaEncontrada.EntidadPolizaTomador.Email = correo
                                     If cont = 0 Then
                                         sol = True
                                     End If
@@ -173,7 +173,7 @@ Partial Public Class ProcesosYListados
                             Dim _IBAN As String = workbook.Worksheets(0).Cells("AD" & fila.ToString).Value.ToString.Trim.Acortar(45)
                             If _IBAN <> "" AndAlso tsl5.Bancos.Genericas.IBANCorrecto(_IBAN) Then
 
-                                __Listapolizas.IBAN = _IBAN
+                                polizaEncontrada.IBAN = _IBAN
                                 If cont = 0 Then
                                     sol = True
                                 End If
@@ -184,10 +184,10 @@ Partial Public Class ProcesosYListados
                                 ' policy. AF to AI then show its values after the update.
                                 workbook.Worksheets(0).Cells("AE" & fila.ToString).Value = If(sol, "SI", "NO")
 
-                                workbook.Worksheets(0).Cells("AF" & fila.ToString).Value = __Listapolizas.EntidadPolizaTomador.Telefono1.NothingAVacio.Trim()
-                                workbook.Worksheets(0).Cells("AG" & fila.ToString).Value = __Listapolizas.EntidadPolizaTomador.Telefono2.NothingAVacio.Trim()
-                                workbook.Worksheets(0).Cells("AH" & fila.ToString).Value = __Listapolizas.EntidadPolizaTomador.Email.NothingAVacio.Trim
-                                workbook.Worksheets(0).Cells("AI" & fila.ToString).Value = __Listapolizas.IBAN.NothingAVacio.Trim
+                                workbook.Worksheets(0).Cells("AF" & fila.ToString).Value = polizaEncontrada.EntidadPolizaTomador.Telefono1.NothingAVacio.Trim()
+                                workbook.Worksheets(0).Cells("AG" & fila.ToString).Value = polizaEncontrada.EntidadPolizaTomador.Telefono2.NothingAVacio.Trim()
+                                workbook.Worksheets(0).Cells("AH" & fila.ToString).Value = polizaEncontrada.EntidadPolizaTomador.Email.NothingAVacio.Trim
+                                workbook.Worksheets(0).Cells("AI" & fila.ToString).Value = polizaEncontrada.IBAN.NothingAVacio.Trim
                             End If
                         Next
                     End If
