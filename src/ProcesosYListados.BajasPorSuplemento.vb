@@ -21,23 +21,23 @@ Partial Public Class ProcesosYListados
     Public Shared Sub GeneraExcelRecibosUltimaBajaSupl()
         Try
             Using gc = gestionseltefenEntities.NuevoContextoCN(False, False, Nothing, True, Nothing)
-            Dim epe As Date? = Now.AddMonths(-1)
-            Dim epf As Date? = Now
+            Dim fechaInicio As Date? = Now.AddMonths(-1)
+            Dim fechaFin As Date? = Now
             Dim dxwdlgFechas As dxwIntervaloFechas
             Dim DialogResultTmp As Boolean?
 
             ' The dialog shows again while it is accepted with either date empty; cancelling
             ' leaves the loop and ends with no output.
             Do
-                dxwdlgFechas = New dxwIntervaloFechas(epe, epf, "Introduzca Intervalo Fechas de Efecto", False, False)
+                dxwdlgFechas = New dxwIntervaloFechas(fechaInicio, fechaFin, "Introduzca Intervalo Fechas de Efecto", False, False)
                 DialogResultTmp = dxwdlgFechas.ShowDialog
             Loop While DialogResultTmp = True AndAlso Not (dxwdlgFechas.FechaInicial.HasValue And dxwdlgFechas.FechaFinal.HasValue)
 
             If DialogResultTmp = True Then
-                epe = dxwdlgFechas.FechaInicial
+                fechaInicio = dxwdlgFechas.FechaInicial
                 ' The end bound moves one day forward so receipts timed during the last chosen day
                 ' still pass the filter.
-                epf = dxwdlgFechas.FechaFinal.Value.AddDays(1)
+                fechaFin = dxwdlgFechas.FechaFinal.Value.AddDays(1)
                 Call DXSplashScreen.Show(Of SplashScreenJalberen)(startuplocation:=WindowStartupLocation.CenterScreen)
                 Call DXSplashScreen.SetState("Generando Listado ...")
 
@@ -48,7 +48,7 @@ Partial Public Class ProcesosYListados
                 ' Policies are loaded with the receipts because the loop reads each receipt's
                 ' policy number and company.
                 Dim Recibos = gc.recibos.Include("polizassg") _
-                              .Where(Function(x) x.FechaEfecto >= epe And x.FechaEfecto <= epf And x.idCausaBaja.HasValue AndAlso x.idCausaBaja = ePendRecibo).ToList
+                              .Where(Function(x) x.FechaEfecto >= fechaInicio And x.FechaEfecto <= fechaFin And x.idCausaBaja.HasValue AndAlso x.idCausaBaja = ePendRecibo).ToList
 
                 Dim ListaFinal As New List(Of recibos)
                 For Each r In Recibos

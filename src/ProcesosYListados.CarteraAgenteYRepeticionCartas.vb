@@ -30,7 +30,7 @@ Partial Public Class ProcesosYListados
 
 		Try
 
-			Using gea As New bdGestionSeltefen.gestionseltefenEntities
+			Using bd As New bdGestionSeltefen.gestionseltefenEntities
 
 			' The default range is the whole previous calendar year.
 			Dim finicial As Date? = New Date(Now.Year - 1, 1, 1)
@@ -55,7 +55,7 @@ Partial Public Class ProcesosYListados
 				DevExpress.Xpf.Core.DXSplashScreen.Show(Of SplashScreenJalberen)(startupLocation:=Windows.WindowStartupLocation.CenterScreen)
 				DevExpress.Xpf.Core.DXSplashScreen.SetState("Generando Listado ...")
 
-				Dim [to] = From x In gea.recibos Where x.idAgente = idAgente AndAlso (x.FechaEfecto >= finicial AndAlso x.FechaEfecto <= ffinal) AndAlso x.enumeraciones1.ValorNumerico1 = 1
+				Dim [to] = From x In bd.recibos Where x.idAgente = idAgente AndAlso (x.FechaEfecto >= finicial AndAlso x.FechaEfecto <= ffinal) AndAlso x.enumeraciones1.ValorNumerico1 = 1
 				' Every amount is read through .Value, so each matching receipt must have all of
 				' them set.
 				Dim datos = (From x In [to]
@@ -117,7 +117,7 @@ Partial Public Class ProcesosYListados
 
 		Try
 
-			Using gea As New bdGestionSeltefen.gestionseltefenEntities
+			Using bd As New bdGestionSeltefen.gestionseltefenEntities
 
 
 			Dim finicial As Date? = Date.Today
@@ -144,7 +144,7 @@ Partial Public Class ProcesosYListados
 				' <= Fecha < D+1 00:00.
 				ffinal = dd.FechaFinal.Value.Date.AddDays(1)
 
-				Dim gestionesGW As List(Of bdGestionSeltefen.gestionesrecibos) = (From x In gea.gestionesrecibos Where x.Fecha >= finicial AndAlso x.Fecha < ffinal AndAlso x.Tipo = TipoGeneracion).ToList
+				Dim gestionesGW As List(Of bdGestionSeltefen.gestionesrecibos) = (From x In bd.gestionesrecibos Where x.Fecha >= finicial AndAlso x.Fecha < ffinal AndAlso x.Tipo = TipoGeneracion).ToList
 
 				'Para cada gestión, si el tomador no tiene teléfono móvil válido y tiene dirección postal, añadimos su pdf a la lista de bytes.
 				Dim lbytes As New List(Of Byte())

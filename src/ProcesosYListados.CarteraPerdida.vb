@@ -81,13 +81,13 @@ Partial Public Class ProcesosYListados
 
                 ' The base name carries only the years of the range, such as
                 ' CarteraPerdida-2023-2024.
-                Dim np = tsl5.Utilidades.ObtieneFicheroNoExistente(GestionSeltefen.Comun.RutaTemporal,
+                Dim rutaFichero = tsl5.Utilidades.ObtieneFicheroNoExistente(GestionSeltefen.Comun.RutaTemporal,
                                                                    "CarteraPerdida" & "-" & cf.FechaInicial.Value.Year.ToString & "-" & cf.FechaFinal.Value.Year.ToString, "xlsx")
 
-                IO.File.WriteAllBytes(np, excel)
+                IO.File.WriteAllBytes(rutaFichero, excel)
 
                 ' Opens the file with whatever program is registered for .xlsx.
-                Process.Start(np)
+                Process.Start(rutaFichero)
             End If
             End Using
         Catch ex As Exception
@@ -127,11 +127,11 @@ Partial Public Class ProcesosYListados
                     Exit Sub
                 End If
 
-                Dim np = tsl5.Utilidades.ObtieneFicheroNoExistente(GestionSeltefen.Comun.RutaTemporal,
+                Dim rutaFichero = tsl5.Utilidades.ObtieneFicheroNoExistente(GestionSeltefen.Comun.RutaTemporal,
                                                                    "CarteraPerdidaNueva" & "-" & cf.Fecha.Value.Year.ToString, "xlsx")
 
-                IO.File.WriteAllBytes(np, excel)
-                Process.Start(np)
+                IO.File.WriteAllBytes(rutaFichero, excel)
+                Process.Start(rutaFichero)
             End If
             End Using
         Catch ex As Exception

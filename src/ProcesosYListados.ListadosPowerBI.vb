@@ -42,11 +42,11 @@ Partial Public Class ProcesosYListados
 
                     ' All filters must be added to qry before this call, because the query is
                     ' handed over here.
-                    Dim cnsr = ctx.Obtiene_ve_recibos(qry, "", Nothing)
+                    Dim recibosConsulta = ctx.Obtiene_ve_recibos(qry, "", Nothing)
 
                     ' The whole list is built before the file is written, so a failure while
                     ' reading data leaves no partial file.
-                    Dim liste = (From cns In cnsr Select (New ReciboPowerBI(cns))).ToList
+                    Dim liste = (From cns In recibosConsulta Select (New ReciboPowerBI(cns))).ToList
 
                     tsWPF.Utilidades.Varias.IEnumerableAExcel(liste, dlgSave.FileName)
 

@@ -73,8 +73,8 @@ Partial Public Class ProcesosYListados
 
             If lpss.Count > 0 Then
                 Dim ldg = lpss.Select(Function(x) x.AListadoGenerico).ToList()
-                Dim aee As Byte() = tsWPF.Utilidades.Varias.IEnumerableAExcel(ldg)
-                IO.File.WriteAllBytes(nombreFichero, aee)
+                Dim bytesExcel As Byte() = tsWPF.Utilidades.Varias.IEnumerableAExcel(ldg)
+                IO.File.WriteAllBytes(nombreFichero, bytesExcel)
 
                 DXSplashScreen.Close()
                 Process.Start(nombreFichero)

@@ -24,13 +24,13 @@ Partial Public Class ProcesosYListados
                 ' from the whole last chosen day, including any time of day. For 1 to 31 March, ff
                 ' is 1 April.
                 ff = dp.FechaFinal.Value.AddDays(1)
-                Dim codC = dp.idCia
+                Dim idCia = dp.idCia
 
                 DXSplashScreen.Show(Of tsWPF.SplashScreenJalberen)(WindowStartupLocation.CenterScreen)
                 DXSplashScreen.SetState("Generando Listado ...")
                 ' The file name uses the start year of the range.
                 Dim fichero As String = tsl5.Utilidades.ObtieneFicheroNoExistente(Comun.RutaTemporal, "Sobrecomisiones-" & dp.FechaInicial.Value.Year.ToString, "xlsx")
-                Dim c1 = cn.recibos.Where(Function(r) r.polizassg.idCompania = codC And r.FechaFacturacion >= fi And r.FechaFacturacion < ff And (r.FechaBaja.HasValue = False))
+                Dim c1 = cn.recibos.Where(Function(r) r.polizassg.idCompania = idCia And r.FechaFacturacion >= fi And r.FechaFacturacion < ff And (r.FechaBaja.HasValue = False))
 
                 Dim l1 = c1.Select(Function(x) New With {x.CodigoRecibo, x.FechaFacturacion,
                                                          .TotalComision = x.TotalComision.Value, .Sobrecomision = x.Sobrecomision.Value,
