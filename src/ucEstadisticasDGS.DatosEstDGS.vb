@@ -13,7 +13,7 @@ Partial Public Class ucEstadisticasDGS
     ''' </summary>
     Friend Function ObtieneDatosEstDGS(ByVal lr As List(Of vf_recibosextendidos), ByVal lpa As List(Of polizasagrario), Optional ByVal Oficina As String = "", Optional ByVal idCia As Integer = 0, Optional ByVal Provincias As List(Of String) = Nothing) As DatosEstDGS
         Try
-            Dim RetorData As New DatosEstDGS
+            Dim resultado As New DatosEstDGS
 
             Dim lrpf As List(Of vf_recibosextendidos)
             Dim lrpj As List(Of vf_recibosextendidos)
@@ -56,11 +56,11 @@ Partial Public Class ucEstadisticasDGS
                 lppf = lppf.Where(Function(X) X.idCia = idCia).ToList
                 lppj = lppj.Where(Function(X) X.idCia = idCia).ToList
 
-                RetorData.Compañia = lCias.First(Function(x) x.idCompania = idCia).Nombre
-                RetorData.CodigoDGS = lCias.First(Function(x) x.idCompania = idCia).CodigoDGS.NothingAVacio
+                resultado.Compañia = lCias.First(Function(x) x.idCompania = idCia).Nombre
+                resultado.CodigoDGS = lCias.First(Function(x) x.idCompania = idCia).CodigoDGS.NothingAVacio
             Else
                 ' CodigoDGS is left unset when no insurer is chosen.
-                RetorData.Compañia = "TODAS"
+                resultado.Compañia = "TODAS"
             End If
 
             ' Nothing means all provinces. An empty list removes every row.
@@ -76,10 +76,10 @@ Partial Public Class ucEstadisticasDGS
                 ' Only the first province in the list decides the autonomous community shown.
                 Dim sProvincia As String = Provincias.FirstOrDefault
                 If Provincias.Count > 0 Then
-                    RetorData.ComunidadAutonoma = bd.provincias.First(Function(x) x.CodigoProvincia = sProvincia).ComunidadAutonoma
+                    resultado.ComunidadAutonoma = bd.provincias.First(Function(x) x.CodigoProvincia = sProvincia).ComunidadAutonoma
                 End If
             Else
-                RetorData.ComunidadAutonoma = "TODAS"
+                resultado.ComunidadAutonoma = "TODAS"
             End If
 
             ' The PF and PJ lists are split on opposite CIF tests, so they never share a row and
@@ -90,70 +90,70 @@ Partial Public Class ucEstadisticasDGS
             ' Receipts are grouped by policy number, so several receipts of one policy count once.
             ' Each agricultural policy counts once. Three receipts of policy A, two of B and four
             ' agricultural policies give 6.
-            RetorData.NumeroPolizas = lrt.GroupBy(Function(x) x.CiaNumeroPoliza).Count + lp.Count
+            resultado.NumeroPolizas = lrt.GroupBy(Function(x) x.CiaNumeroPoliza).Count + lp.Count
 
-            RetorData.NumeroPolizasPF = lrpf.GroupBy(Function(x) x.CiaNumeroPoliza).Count + lppf.Count
-            RetorData.NumeroPolizasPJ = lrpj.GroupBy(Function(x) x.CiaNumeroPoliza).Count + lppj.Count
+            resultado.NumeroPolizasPF = lrpf.GroupBy(Function(x) x.CiaNumeroPoliza).Count + lppf.Count
+            resultado.NumeroPolizasPJ = lrpj.GroupBy(Function(x) x.CiaNumeroPoliza).Count + lppj.Count
 
             ' Every row must have an insurer id, otherwise Value throws.
             Dim ids1() As Integer = lrt.GroupBy(Function(x) x.idCompania).Select(Function(x) x.First().idCompania.Value).ToArray
             Dim ids2() As Integer = lp.GroupBy(Function(x) x.idCia).Select(Function(x) x.First().idCia.Value).ToArray
 
-            RetorData.idsCias = ids1.Union(ids2.Except(ids1).ToArray).ToArray
+            resultado.idsCias = ids1.Union(ids2.Except(ids1).ToArray).ToArray
             ' This counts distinct insurers across both sources. For example, receipts for {1, 2}
             ' and policies for {2, 5} give 3.
-            RetorData.NumeroEntidadesTotal = ids1.Count + ids2.Except(ids1).Count
+            resultado.NumeroEntidadesTotal = ids1.Count + ids2.Except(ids1).Count
 
             ' PrimaNeta must be set on every receipt and primaComercialNeta on every agricultural
             ' policy. Each figure is rounded to cents on its own, half away from zero, so PF plus
             ' PJ can differ from the total by a cent.
-            RetorData.PrimasDevengadasTotal = Math.Round(lrt.Sum(Function(x) x.PrimaNeta.Value) + lp.Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
-            RetorData.PrimasDevengadasPF = Math.Round(lrpf.Sum(Function(x) x.PrimaNeta.Value) + lppf.Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
-            RetorData.PrimasDevengadasPJ = Math.Round(lrpj.Sum(Function(x) x.PrimaNeta.Value) + lppj.Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.PrimasDevengadasTotal = Math.Round(lrt.Sum(Function(x) x.PrimaNeta.Value) + lp.Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.PrimasDevengadasPF = Math.Round(lrpf.Sum(Function(x) x.PrimaNeta.Value) + lppf.Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.PrimasDevengadasPJ = Math.Round(lrpj.Sum(Function(x) x.PrimaNeta.Value) + lppj.Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
 
             ' Life premiums come only from receipts. Agricultural policies are always counted as
             ' non-life, as the next block shows.
-            RetorData.PrimasVida = Math.Round(lrt.Where(Function(x) RamosVida.Contains(x.idRamo.Value)).Sum(Function(x) x.PrimaNeta.Value), 2, MidpointRounding.AwayFromZero)
-            RetorData.PrimasVidaPF = Math.Round(lrpf.Where(Function(x) RamosVida.Contains(x.idRamo.Value)).Sum(Function(x) x.PrimaNeta.Value), 2, MidpointRounding.AwayFromZero)
-            RetorData.PrimasVidaPJ = Math.Round(lrpj.Where(Function(x) RamosVida.Contains(x.idRamo.Value)).Sum(Function(x) x.PrimaNeta.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.PrimasVida = Math.Round(lrt.Where(Function(x) RamosVida.Contains(x.idRamo.Value)).Sum(Function(x) x.PrimaNeta.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.PrimasVidaPF = Math.Round(lrpf.Where(Function(x) RamosVida.Contains(x.idRamo.Value)).Sum(Function(x) x.PrimaNeta.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.PrimasVidaPJ = Math.Round(lrpj.Where(Function(x) RamosVida.Contains(x.idRamo.Value)).Sum(Function(x) x.PrimaNeta.Value), 2, MidpointRounding.AwayFromZero)
             ' The PF and PJ shares use the overall total as denominator, so they add up to the
             ' overall share. With life 250 out of a total of 1000, the share is 25.00. With PF
             ' life 100, the PF share is 10.00.
-            RetorData.PorcentajeVidaTotal = Math.Round((RetorData.PrimasVida * 100) / RetorData.PrimasDevengadasTotal, 2, MidpointRounding.AwayFromZero)
-            RetorData.PorcentajeVidaPF = Math.Round((RetorData.PrimasVidaPF * 100) / RetorData.PrimasDevengadasTotal, 2, MidpointRounding.AwayFromZero)
-            RetorData.PorcentajeVidaPJ = Math.Round((RetorData.PrimasVidaPJ * 100) / RetorData.PrimasDevengadasTotal, 2, MidpointRounding.AwayFromZero)
+            resultado.PorcentajeVidaTotal = Math.Round((resultado.PrimasVida * 100) / resultado.PrimasDevengadasTotal, 2, MidpointRounding.AwayFromZero)
+            resultado.PorcentajeVidaPF = Math.Round((resultado.PrimasVidaPF * 100) / resultado.PrimasDevengadasTotal, 2, MidpointRounding.AwayFromZero)
+            resultado.PorcentajeVidaPJ = Math.Round((resultado.PrimasVidaPJ * 100) / resultado.PrimasDevengadasTotal, 2, MidpointRounding.AwayFromZero)
 
-            RetorData.PrimasNoVida = Math.Round(lrt.Where(Function(x) Not RamosVida.Contains(x.idRamo.Value)).Sum(Function(x) x.PrimaNeta.Value) + lp.Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
-            RetorData.PrimasNoVidaPF = Math.Round(lrpf.Where(Function(x) Not RamosVida.Contains(x.idRamo.Value)).Sum(Function(x) x.PrimaNeta.Value) + lppf.Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
-            RetorData.PrimasNoVidaPJ = Math.Round(lrpj.Where(Function(x) Not RamosVida.Contains(x.idRamo.Value)).Sum(Function(x) x.PrimaNeta.Value) + lppj.Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
-            RetorData.PorcentajeNoVidaTotal = Math.Round((RetorData.PrimasNoVida * 100) / RetorData.PrimasDevengadasTotal, 2, MidpointRounding.AwayFromZero)
-            RetorData.PorcentajeNoVidaPF = Math.Round((RetorData.PrimasNoVidaPF * 100) / RetorData.PrimasDevengadasTotal, 2, MidpointRounding.AwayFromZero)
-            RetorData.PorcentajeNoVidaPJ = Math.Round((RetorData.PrimasNoVidaPJ * 100) / RetorData.PrimasDevengadasTotal, 2, MidpointRounding.AwayFromZero)
+            resultado.PrimasNoVida = Math.Round(lrt.Where(Function(x) Not RamosVida.Contains(x.idRamo.Value)).Sum(Function(x) x.PrimaNeta.Value) + lp.Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.PrimasNoVidaPF = Math.Round(lrpf.Where(Function(x) Not RamosVida.Contains(x.idRamo.Value)).Sum(Function(x) x.PrimaNeta.Value) + lppf.Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.PrimasNoVidaPJ = Math.Round(lrpj.Where(Function(x) Not RamosVida.Contains(x.idRamo.Value)).Sum(Function(x) x.PrimaNeta.Value) + lppj.Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.PorcentajeNoVidaTotal = Math.Round((resultado.PrimasNoVida * 100) / resultado.PrimasDevengadasTotal, 2, MidpointRounding.AwayFromZero)
+            resultado.PorcentajeNoVidaPF = Math.Round((resultado.PrimasNoVidaPF * 100) / resultado.PrimasDevengadasTotal, 2, MidpointRounding.AwayFromZero)
+            resultado.PorcentajeNoVidaPJ = Math.Round((resultado.PrimasNoVidaPJ * 100) / resultado.PrimasDevengadasTotal, 2, MidpointRounding.AwayFromZero)
 
-            RetorData.RedPropiaTotal = Math.Round(lrt.Where(Function(x) x.idAgente = idAgSevilla OrElse x.idAgente = idAgAntequera).Sum(Function(x) x.PrimaNeta.Value) + lp.Where(Function(x) x.idAgente = idAgSevilla OrElse x.idAgente = idAgAntequera).Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
-            RetorData.RedPropiaPF = Math.Round(lrpf.Where(Function(x) x.idAgente = idAgSevilla OrElse x.idAgente = idAgAntequera).Sum(Function(x) x.PrimaNeta.Value) + lppf.Where(Function(x) x.idAgente = idAgSevilla OrElse x.idAgente = idAgAntequera).Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
-            RetorData.RedPropiaPJ = Math.Round(lrpj.Where(Function(x) x.idAgente = idAgSevilla OrElse x.idAgente = idAgAntequera).Sum(Function(x) x.PrimaNeta.Value) + lppj.Where(Function(x) x.idAgente = idAgSevilla OrElse x.idAgente = idAgAntequera).Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.RedPropiaTotal = Math.Round(lrt.Where(Function(x) x.idAgente = idAgSevilla OrElse x.idAgente = idAgAntequera).Sum(Function(x) x.PrimaNeta.Value) + lp.Where(Function(x) x.idAgente = idAgSevilla OrElse x.idAgente = idAgAntequera).Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.RedPropiaPF = Math.Round(lrpf.Where(Function(x) x.idAgente = idAgSevilla OrElse x.idAgente = idAgAntequera).Sum(Function(x) x.PrimaNeta.Value) + lppf.Where(Function(x) x.idAgente = idAgSevilla OrElse x.idAgente = idAgAntequera).Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.RedPropiaPJ = Math.Round(lrpj.Where(Function(x) x.idAgente = idAgSevilla OrElse x.idAgente = idAgAntequera).Sum(Function(x) x.PrimaNeta.Value) + lppj.Where(Function(x) x.idAgente = idAgSevilla OrElse x.idAgente = idAgAntequera).Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
 
             ' External partners are everything that is not own network, obtained by subtraction.
             ' Any agent other than the two own-network agents lands here.
-            RetorData.ColaboradoresExternosTotal = Math.Round(RetorData.PrimasDevengadasTotal - RetorData.RedPropiaTotal, 2, MidpointRounding.AwayFromZero)
-            RetorData.ColaboradoresExternosPF = Math.Round(RetorData.PrimasDevengadasPF - RetorData.RedPropiaPF, 2, MidpointRounding.AwayFromZero)
-            RetorData.ColaboradoresExternosPJ = Math.Round(RetorData.PrimasDevengadasPJ - RetorData.RedPropiaPJ, 2, MidpointRounding.AwayFromZero)
+            resultado.ColaboradoresExternosTotal = Math.Round(resultado.PrimasDevengadasTotal - resultado.RedPropiaTotal, 2, MidpointRounding.AwayFromZero)
+            resultado.ColaboradoresExternosPF = Math.Round(resultado.PrimasDevengadasPF - resultado.RedPropiaPF, 2, MidpointRounding.AwayFromZero)
+            resultado.ColaboradoresExternosPJ = Math.Round(resultado.PrimasDevengadasPJ - resultado.RedPropiaPJ, 2, MidpointRounding.AwayFromZero)
 
             ' Other brokers are always reported as zero.
-            RetorData.OtrosCorredoresTotal = 0
-            RetorData.OtrosCorredoresPF = 0
-            RetorData.OtrosCorredoresPJ = 0
+            resultado.OtrosCorredoresTotal = 0
+            resultado.OtrosCorredoresPF = 0
+            resultado.OtrosCorredoresPJ = 0
 
             ' Receipts with no payment type count as immediate cover. Agricultural policies never
             ' do, so all their premium ends up in the subtraction below.
-            RetorData.CoberturaInmediataTotal = Math.Round(lrt.Where(Function(x) Not (x.idTipoPago.HasValue AndAlso x.idTipoPago = idCobroCia)).Sum(Function(x) x.PrimaNeta.Value), 2, MidpointRounding.AwayFromZero)
-            RetorData.CoberturaInmediataPF = Math.Round(lrpf.Where(Function(x) Not (x.idTipoPago.HasValue AndAlso x.idTipoPago = idCobroCia)).Sum(Function(x) x.PrimaNeta.Value), 2, MidpointRounding.AwayFromZero)
-            RetorData.CoberturaInmediataPJ = Math.Round(lrpj.Where(Function(x) Not (x.idTipoPago.HasValue AndAlso x.idTipoPago = idCobroCia)).Sum(Function(x) x.PrimaNeta.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.CoberturaInmediataTotal = Math.Round(lrt.Where(Function(x) Not (x.idTipoPago.HasValue AndAlso x.idTipoPago = idCobroCia)).Sum(Function(x) x.PrimaNeta.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.CoberturaInmediataPF = Math.Round(lrpf.Where(Function(x) Not (x.idTipoPago.HasValue AndAlso x.idTipoPago = idCobroCia)).Sum(Function(x) x.PrimaNeta.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.CoberturaInmediataPJ = Math.Round(lrpj.Where(Function(x) Not (x.idTipoPago.HasValue AndAlso x.idTipoPago = idCobroCia)).Sum(Function(x) x.PrimaNeta.Value), 2, MidpointRounding.AwayFromZero)
 
-            RetorData.SinCoberturaInmediataTotal = Math.Round(RetorData.PrimasDevengadasTotal - RetorData.CoberturaInmediataTotal, 2, MidpointRounding.AwayFromZero)
-            RetorData.SinCoberturaInmediataPF = Math.Round(RetorData.PrimasDevengadasPF - RetorData.CoberturaInmediataPF, 2, MidpointRounding.AwayFromZero)
-            RetorData.SinCoberturaInmediataPJ = Math.Round(RetorData.PrimasDevengadasPJ - RetorData.CoberturaInmediataPJ, 2, MidpointRounding.AwayFromZero)
+            resultado.SinCoberturaInmediataTotal = Math.Round(resultado.PrimasDevengadasTotal - resultado.CoberturaInmediataTotal, 2, MidpointRounding.AwayFromZero)
+            resultado.SinCoberturaInmediataPF = Math.Round(resultado.PrimasDevengadasPF - resultado.CoberturaInmediataPF, 2, MidpointRounding.AwayFromZero)
+            resultado.SinCoberturaInmediataPJ = Math.Round(resultado.PrimasDevengadasPJ - resultado.CoberturaInmediataPJ, 2, MidpointRounding.AwayFromZero)
 
             ' This query is not materialized and is evaluated again each time it is used. The
             ' result stays the same because the source lists no longer change.
@@ -165,16 +165,16 @@ Partial Public Class ucEstadisticasDGS
 
             ' Every agricultural policy counts as new production, so insurers found only in
             ' agricultural policies are added to those with new-production receipts.
-            RetorData.NumeroEntidadesNuevaProduccion = idsNPf.Count + ids2.Except(idsNPf).Count
+            resultado.NumeroEntidadesNuevaProduccion = idsNPf.Count + ids2.Except(idsNPf).Count
 
             ' All agricultural policies are added here, whatever their type, just as they are in
             ' the overall count.
-            RetorData.NumeroPolizasNPPF = lrpfNP.GroupBy(Function(x) x.CiaNumeroPoliza).Count + lppf.Count
-            RetorData.NumeroPolizasNPPJ = lrpjNP.GroupBy(Function(x) x.CiaNumeroPoliza).Count + lppj.Count
+            resultado.NumeroPolizasNPPF = lrpfNP.GroupBy(Function(x) x.CiaNumeroPoliza).Count + lppf.Count
+            resultado.NumeroPolizasNPPJ = lrpjNP.GroupBy(Function(x) x.CiaNumeroPoliza).Count + lppj.Count
 
-            RetorData.PrimasDevengadasNuevaProduccion = Math.Round(lrNP.Sum(Function(x) x.PrimaNeta.Value) + lp.Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
-            RetorData.PrimasDevengadasNuevaProduccionPF = Math.Round(lrpfNP.Sum(Function(x) x.PrimaNeta.Value) + lppf.Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
-            RetorData.PrimasDevengadasNuevaProduccionPJ = Math.Round(lrpjNP.Sum(Function(x) x.PrimaNeta.Value) + lppj.Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.PrimasDevengadasNuevaProduccion = Math.Round(lrNP.Sum(Function(x) x.PrimaNeta.Value) + lp.Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.PrimasDevengadasNuevaProduccionPF = Math.Round(lrpfNP.Sum(Function(x) x.PrimaNeta.Value) + lppf.Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.PrimasDevengadasNuevaProduccionPJ = Math.Round(lrpjNP.Sum(Function(x) x.PrimaNeta.Value) + lppj.Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
 
             Dim wPrimaVida As Double = Math.Round(lrNP.Where(Function(x) RamosVida.Contains(x.idRamo.Value)).Sum(Function(x) x.PrimaNeta.Value), 2, MidpointRounding.AwayFromZero)
             Dim wPrimaVidaPF As Double = Math.Round(lrpfNP.Where(Function(x) RamosVida.Contains(x.idRamo.Value)).Sum(Function(x) x.PrimaNeta.Value), 2, MidpointRounding.AwayFromZero)
@@ -182,9 +182,9 @@ Partial Public Class ucEstadisticasDGS
             ' The PF and PJ life shares are divided by the overall new-production premiums, not by
             ' their group's own premiums. Adding the PF and PJ figures therefore gives roughly the
             ' overall share.
-            RetorData.PorcentajeVidaNuevaProduccion = Math.Round((wPrimaVida * 100) / RetorData.PrimasDevengadasNuevaProduccion, 2, MidpointRounding.AwayFromZero)
-            RetorData.PorcentajeVidaNuevaProduccionPF = Math.Round((wPrimaVidaPF * 100) / RetorData.PrimasDevengadasNuevaProduccion, 2, MidpointRounding.AwayFromZero)
-            RetorData.PorcentajeVidaNuevaProduccionPJ = Math.Round((wPrimaVidaPJ * 100) / RetorData.PrimasDevengadasNuevaProduccion, 2, MidpointRounding.AwayFromZero)
+            resultado.PorcentajeVidaNuevaProduccion = Math.Round((wPrimaVida * 100) / resultado.PrimasDevengadasNuevaProduccion, 2, MidpointRounding.AwayFromZero)
+            resultado.PorcentajeVidaNuevaProduccionPF = Math.Round((wPrimaVidaPF * 100) / resultado.PrimasDevengadasNuevaProduccion, 2, MidpointRounding.AwayFromZero)
+            resultado.PorcentajeVidaNuevaProduccionPJ = Math.Round((wPrimaVidaPJ * 100) / resultado.PrimasDevengadasNuevaProduccion, 2, MidpointRounding.AwayFromZero)
 
             Dim wPrimaNoVida As Double = Math.Round(lrNP.Where(Function(x) Not RamosVida.Contains(x.idRamo.Value)).Sum(Function(x) x.PrimaNeta.Value) + lp.Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
             Dim wPrimaNoVidaPF As Double = Math.Round(lrpfNP.Where(Function(x) Not RamosVida.Contains(x.idRamo.Value)).Sum(Function(x) x.PrimaNeta.Value) + lppf.Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
@@ -193,49 +193,49 @@ Partial Public Class ucEstadisticasDGS
             ' Unlike the life shares above, the PF and PJ non-life new-production shares are
             ' divided by their own group's new-production premiums, so each is a share within its
             ' group. With PF non-life 300 out of PF premiums 400, the PF figure is 75.00.
-            RetorData.PorcentajeNoVidaNuevaProduccion = Math.Round((wPrimaNoVida * 100) / RetorData.PrimasDevengadasNuevaProduccion, 2, MidpointRounding.AwayFromZero)
-            RetorData.PorcentajeNoVidaNuevaProduccionPF = Math.Round((wPrimaNoVidaPF * 100) / RetorData.PrimasDevengadasNuevaProduccionPF, 2, MidpointRounding.AwayFromZero)
-            RetorData.PorcentajeNoVidaNuevaProduccionPJ = Math.Round((wPrimaNoVidaPJ * 100) / RetorData.PrimasDevengadasNuevaProduccionPJ, 2, MidpointRounding.AwayFromZero)
+            resultado.PorcentajeNoVidaNuevaProduccion = Math.Round((wPrimaNoVida * 100) / resultado.PrimasDevengadasNuevaProduccion, 2, MidpointRounding.AwayFromZero)
+            resultado.PorcentajeNoVidaNuevaProduccionPF = Math.Round((wPrimaNoVidaPF * 100) / resultado.PrimasDevengadasNuevaProduccionPF, 2, MidpointRounding.AwayFromZero)
+            resultado.PorcentajeNoVidaNuevaProduccionPJ = Math.Round((wPrimaNoVidaPJ * 100) / resultado.PrimasDevengadasNuevaProduccionPJ, 2, MidpointRounding.AwayFromZero)
 
-            RetorData.RedPropiaNuevaProduccion = Math.Round(lrNP.Where(Function(x) x.idAgente = idAgSevilla OrElse x.idAgente = idAgAntequera).Sum(Function(x) x.PrimaNeta.Value) + lp.Where(Function(x) x.idAgente = idAgSevilla OrElse x.idAgente = idAgAntequera).Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
-            RetorData.RedPropiaNuevaProduccionPF = Math.Round(lrpfNP.Where(Function(x) x.idAgente = idAgSevilla OrElse x.idAgente = idAgAntequera).Sum(Function(x) x.PrimaNeta.Value) + lppf.Where(Function(x) x.idAgente = idAgSevilla OrElse x.idAgente = idAgAntequera).Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
-            RetorData.RedPropiaNuevaProduccionPJ = Math.Round(lrpjNP.Where(Function(x) x.idAgente = idAgSevilla OrElse x.idAgente = idAgAntequera).Sum(Function(x) x.PrimaNeta.Value) + lppj.Where(Function(x) x.idAgente = idAgSevilla OrElse x.idAgente = idAgAntequera).Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.RedPropiaNuevaProduccion = Math.Round(lrNP.Where(Function(x) x.idAgente = idAgSevilla OrElse x.idAgente = idAgAntequera).Sum(Function(x) x.PrimaNeta.Value) + lp.Where(Function(x) x.idAgente = idAgSevilla OrElse x.idAgente = idAgAntequera).Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.RedPropiaNuevaProduccionPF = Math.Round(lrpfNP.Where(Function(x) x.idAgente = idAgSevilla OrElse x.idAgente = idAgAntequera).Sum(Function(x) x.PrimaNeta.Value) + lppf.Where(Function(x) x.idAgente = idAgSevilla OrElse x.idAgente = idAgAntequera).Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.RedPropiaNuevaProduccionPJ = Math.Round(lrpjNP.Where(Function(x) x.idAgente = idAgSevilla OrElse x.idAgente = idAgAntequera).Sum(Function(x) x.PrimaNeta.Value) + lppj.Where(Function(x) x.idAgente = idAgSevilla OrElse x.idAgente = idAgAntequera).Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
 
-            RetorData.ColaboradoresExternosNuevaProduccion = Math.Round(RetorData.PrimasDevengadasNuevaProduccion - RetorData.RedPropiaNuevaProduccion, 2, MidpointRounding.AwayFromZero)
-            RetorData.ColaboradoresExternosNuevaProduccionPF = Math.Round(RetorData.PrimasDevengadasNuevaProduccionPF - RetorData.RedPropiaNuevaProduccionPF, 2, MidpointRounding.AwayFromZero)
-            RetorData.ColaboradoresExternosNuevaProduccionPJ = Math.Round(RetorData.PrimasDevengadasNuevaProduccionPJ - RetorData.RedPropiaNuevaProduccionPJ, 2, MidpointRounding.AwayFromZero)
+            resultado.ColaboradoresExternosNuevaProduccion = Math.Round(resultado.PrimasDevengadasNuevaProduccion - resultado.RedPropiaNuevaProduccion, 2, MidpointRounding.AwayFromZero)
+            resultado.ColaboradoresExternosNuevaProduccionPF = Math.Round(resultado.PrimasDevengadasNuevaProduccionPF - resultado.RedPropiaNuevaProduccionPF, 2, MidpointRounding.AwayFromZero)
+            resultado.ColaboradoresExternosNuevaProduccionPJ = Math.Round(resultado.PrimasDevengadasNuevaProduccionPJ - resultado.RedPropiaNuevaProduccionPJ, 2, MidpointRounding.AwayFromZero)
 
-            RetorData.OtrosCorredoresNuevaProduccion = 0
-            RetorData.OtrosCorredoresNuevaProduccionPF = 0
-            RetorData.OtrosCorredoresNuevaProduccionPJ = 0
+            resultado.OtrosCorredoresNuevaProduccion = 0
+            resultado.OtrosCorredoresNuevaProduccionPF = 0
+            resultado.OtrosCorredoresNuevaProduccionPJ = 0
 
-            RetorData.CoberturaInmediataNuevaProduccion = Math.Round(lrNP.Where(Function(x) Not (x.idTipoPago.HasValue AndAlso x.idTipoPago = idCobroCia)).Sum(Function(x) x.PrimaNeta.Value), 2, MidpointRounding.AwayFromZero)
-            RetorData.CoberturaInmediataNuevaProduccionPF = Math.Round(lrpfNP.Where(Function(x) Not (x.idTipoPago.HasValue AndAlso x.idTipoPago = idCobroCia)).Sum(Function(x) x.PrimaNeta.Value), 2, MidpointRounding.AwayFromZero)
-            RetorData.CoberturaInmediataNuevaProduccionPJ = Math.Round(lrpjNP.Where(Function(x) Not (x.idTipoPago.HasValue AndAlso x.idTipoPago = idCobroCia)).Sum(Function(x) x.PrimaNeta.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.CoberturaInmediataNuevaProduccion = Math.Round(lrNP.Where(Function(x) Not (x.idTipoPago.HasValue AndAlso x.idTipoPago = idCobroCia)).Sum(Function(x) x.PrimaNeta.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.CoberturaInmediataNuevaProduccionPF = Math.Round(lrpfNP.Where(Function(x) Not (x.idTipoPago.HasValue AndAlso x.idTipoPago = idCobroCia)).Sum(Function(x) x.PrimaNeta.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.CoberturaInmediataNuevaProduccionPJ = Math.Round(lrpjNP.Where(Function(x) Not (x.idTipoPago.HasValue AndAlso x.idTipoPago = idCobroCia)).Sum(Function(x) x.PrimaNeta.Value), 2, MidpointRounding.AwayFromZero)
 
-            RetorData.SinCoberturaInmediataNuevaProduccion = Math.Round(RetorData.PrimasDevengadasNuevaProduccion - RetorData.CoberturaInmediataNuevaProduccion, 2, MidpointRounding.AwayFromZero)
-            RetorData.SinCoberturaInmediataNuevaProduccionPF = Math.Round(RetorData.PrimasDevengadasNuevaProduccionPF - RetorData.CoberturaInmediataNuevaProduccionPF, 2, MidpointRounding.AwayFromZero)
-            RetorData.SinCoberturaInmediataNuevaProduccionPJ = Math.Round(RetorData.PrimasDevengadasNuevaProduccionPJ - RetorData.CoberturaInmediataNuevaProduccionPJ, 2, MidpointRounding.AwayFromZero)
+            resultado.SinCoberturaInmediataNuevaProduccion = Math.Round(resultado.PrimasDevengadasNuevaProduccion - resultado.CoberturaInmediataNuevaProduccion, 2, MidpointRounding.AwayFromZero)
+            resultado.SinCoberturaInmediataNuevaProduccionPF = Math.Round(resultado.PrimasDevengadasNuevaProduccionPF - resultado.CoberturaInmediataNuevaProduccionPF, 2, MidpointRounding.AwayFromZero)
+            resultado.SinCoberturaInmediataNuevaProduccionPJ = Math.Round(resultado.PrimasDevengadasNuevaProduccionPJ - resultado.CoberturaInmediataNuevaProduccionPJ, 2, MidpointRounding.AwayFromZero)
 
             ' TotalComision and ComisionAgente must be set on every receipt. Agricultural policies
             ' without a commission value are skipped instead.
-            RetorData.ComisionesCompañiaTotal = Math.Round(lrt.Sum(Function(x) x.TotalComision.Value) + lp.Where(Function(x) x.totalComisiones.HasValue).Sum(Function(x) x.totalComisiones.Value), 2, MidpointRounding.AwayFromZero)
-            RetorData.ComisionesCompañiaPF = Math.Round(lrpf.Where(Function(x) Not x.CIFTomador.EsCIFValido).Sum(Function(x) x.TotalComision.Value) + lppf.Where(Function(x) x.totalComisiones.HasValue).Sum(Function(x) x.totalComisiones.Value), 2, MidpointRounding.AwayFromZero)
-            RetorData.ComisionesCompañiaPJ = Math.Round(lrpj.Where(Function(x) x.CIFTomador.EsCIFValido).Sum(Function(x) x.TotalComision.Value) + lppj.Where(Function(x) x.totalComisiones.HasValue).Sum(Function(x) x.totalComisiones.Value), 2, MidpointRounding.AwayFromZero)
-            RetorData.ComisionesAgenteTotal = Math.Round(lrt.Sum(Function(x) x.ComisionAgente.Value) + lp.Where(Function(x) x.comisionesComisionAgente.HasValue).Sum(Function(x) x.comisionesComisionAgente.Value), 2, MidpointRounding.AwayFromZero)
-            RetorData.ComisionesAgentePF = Math.Round(lrpf.Where(Function(x) Not x.CIFTomador.EsCIFValido).Sum(Function(x) x.ComisionAgente.Value) + lppf.Where(Function(x) x.comisionesComisionAgente.HasValue).Sum(Function(x) x.comisionesComisionAgente.Value), 2, MidpointRounding.AwayFromZero)
-            RetorData.ComisionesAgentePJ = Math.Round(lrpj.Where(Function(x) x.CIFTomador.EsCIFValido).Sum(Function(x) x.ComisionAgente.Value) + lppj.Where(Function(x) x.comisionesComisionAgente.HasValue).Sum(Function(x) x.comisionesComisionAgente.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.ComisionesCompañiaTotal = Math.Round(lrt.Sum(Function(x) x.TotalComision.Value) + lp.Where(Function(x) x.totalComisiones.HasValue).Sum(Function(x) x.totalComisiones.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.ComisionesCompañiaPF = Math.Round(lrpf.Where(Function(x) Not x.CIFTomador.EsCIFValido).Sum(Function(x) x.TotalComision.Value) + lppf.Where(Function(x) x.totalComisiones.HasValue).Sum(Function(x) x.totalComisiones.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.ComisionesCompañiaPJ = Math.Round(lrpj.Where(Function(x) x.CIFTomador.EsCIFValido).Sum(Function(x) x.TotalComision.Value) + lppj.Where(Function(x) x.totalComisiones.HasValue).Sum(Function(x) x.totalComisiones.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.ComisionesAgenteTotal = Math.Round(lrt.Sum(Function(x) x.ComisionAgente.Value) + lp.Where(Function(x) x.comisionesComisionAgente.HasValue).Sum(Function(x) x.comisionesComisionAgente.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.ComisionesAgentePF = Math.Round(lrpf.Where(Function(x) Not x.CIFTomador.EsCIFValido).Sum(Function(x) x.ComisionAgente.Value) + lppf.Where(Function(x) x.comisionesComisionAgente.HasValue).Sum(Function(x) x.comisionesComisionAgente.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.ComisionesAgentePJ = Math.Round(lrpj.Where(Function(x) x.CIFTomador.EsCIFValido).Sum(Function(x) x.ComisionAgente.Value) + lppj.Where(Function(x) x.comisionesComisionAgente.HasValue).Sum(Function(x) x.comisionesComisionAgente.Value), 2, MidpointRounding.AwayFromZero)
 
             ' New-production commissions include the commissions of every agricultural policy.
-            RetorData.ComisionesCompañiaNPTotal = Math.Round(lrNP.Sum(Function(x) x.TotalComision.Value) + lp.Where(Function(x) x.totalComisiones.HasValue).Sum(Function(x) x.totalComisiones.Value), 2, MidpointRounding.AwayFromZero)
-            RetorData.ComisionesCompañiaNPPF = Math.Round(lrpfNP.Where(Function(x) Not x.CIFTomador.EsCIFValido).Sum(Function(x) x.TotalComision.Value) + lppf.Where(Function(x) x.totalComisiones.HasValue).Sum(Function(x) x.totalComisiones.Value), 2, MidpointRounding.AwayFromZero)
-            RetorData.ComisionesCompañiaNPPJ = Math.Round(lrpjNP.Where(Function(x) x.CIFTomador.EsCIFValido).Sum(Function(x) x.TotalComision.Value) + lppj.Where(Function(x) x.totalComisiones.HasValue).Sum(Function(x) x.totalComisiones.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.ComisionesCompañiaNPTotal = Math.Round(lrNP.Sum(Function(x) x.TotalComision.Value) + lp.Where(Function(x) x.totalComisiones.HasValue).Sum(Function(x) x.totalComisiones.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.ComisionesCompañiaNPPF = Math.Round(lrpfNP.Where(Function(x) Not x.CIFTomador.EsCIFValido).Sum(Function(x) x.TotalComision.Value) + lppf.Where(Function(x) x.totalComisiones.HasValue).Sum(Function(x) x.totalComisiones.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.ComisionesCompañiaNPPJ = Math.Round(lrpjNP.Where(Function(x) x.CIFTomador.EsCIFValido).Sum(Function(x) x.TotalComision.Value) + lppj.Where(Function(x) x.totalComisiones.HasValue).Sum(Function(x) x.totalComisiones.Value), 2, MidpointRounding.AwayFromZero)
 
-            RetorData.ComisionesAgenteNPTotal = Math.Round(lrNP.Sum(Function(x) x.ComisionAgente.Value) + lp.Where(Function(x) x.comisionesComisionAgente.HasValue).Sum(Function(x) x.comisionesComisionAgente.Value), 2, MidpointRounding.AwayFromZero)
-            RetorData.ComisionesAgenteNPPF = Math.Round(lrpfNP.Where(Function(x) Not x.CIFTomador.EsCIFValido).Sum(Function(x) x.ComisionAgente.Value) + lppf.Where(Function(x) x.comisionesComisionAgente.HasValue).Sum(Function(x) x.comisionesComisionAgente.Value), 2, MidpointRounding.AwayFromZero)
-            RetorData.ComisionesAgenteNPPJ = Math.Round(lrpjNP.Where(Function(x) x.CIFTomador.EsCIFValido).Sum(Function(x) x.ComisionAgente.Value) + lppj.Where(Function(x) x.comisionesComisionAgente.HasValue).Sum(Function(x) x.comisionesComisionAgente.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.ComisionesAgenteNPTotal = Math.Round(lrNP.Sum(Function(x) x.ComisionAgente.Value) + lp.Where(Function(x) x.comisionesComisionAgente.HasValue).Sum(Function(x) x.comisionesComisionAgente.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.ComisionesAgenteNPPF = Math.Round(lrpfNP.Where(Function(x) Not x.CIFTomador.EsCIFValido).Sum(Function(x) x.ComisionAgente.Value) + lppf.Where(Function(x) x.comisionesComisionAgente.HasValue).Sum(Function(x) x.comisionesComisionAgente.Value), 2, MidpointRounding.AwayFromZero)
+            resultado.ComisionesAgenteNPPJ = Math.Round(lrpjNP.Where(Function(x) x.CIFTomador.EsCIFValido).Sum(Function(x) x.ComisionAgente.Value) + lppj.Where(Function(x) x.comisionesComisionAgente.HasValue).Sum(Function(x) x.comisionesComisionAgente.Value), 2, MidpointRounding.AwayFromZero)
 
-            Return RetorData
+            Return resultado
         Catch ex As Exception
             ' The original exception is kept as the inner exception, with its stack trace. Callers
             ' always receive the base Exception type with the same message.

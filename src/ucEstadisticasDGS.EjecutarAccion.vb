@@ -343,9 +343,9 @@ Partial Public Class ucEstadisticasDGS
 					Dim lcca = (bd.provincias.GroupBy(Function(x) x.ComunidadAutonoma).Select(Function(x) x.FirstOrDefault.ComunidadAutonoma)).ToList
 
 					nLinea = 5
-					For Each uccaa In lcca
+					For Each comunidad In lcca
 						' This runs one provincias query for each community.
-						Dim lprov = bd.provincias.Where(Function(x) x.ComunidadAutonoma = uccaa).Select(Function(x) x.CodigoProvincia).ToList
+						Dim lprov = bd.provincias.Where(Function(x) x.ComunidadAutonoma = comunidad).Select(Function(x) x.CodigoProvincia).ToList
 						Dim gesDGSca = ObtieneDatosEstDGS(lRecibos, lPolizas, "", 0, lprov)
 						' A community is skipped whenever its total is zero, including when its
 						' premiums cancel out. Rows therefore stay contiguous and have no gaps.
