@@ -31,67 +31,67 @@ Partial Public Class UtilidadesXMLCorredores
         ' query per policy.
         Me.lpas = (From x In bd.polizasagrario.Include("agentes.direcciones").Include("companias").Include("entidades1.direcciones1") Where x.anoContable IsNot Nothing AndAlso x.anoContable = AnnoAct).ToList
 
-        Dim lm, ld As List(Of vf_recibosextendidos)
-        Dim lmp, ldp As List(Of polizasagrario)
+        Dim lrPF, lrPJ As List(Of vf_recibosextendidos)
+        Dim lpPF, lpPJ As List(Of polizasagrario)
         ' The two CIF tests are complements, so each receipt lands in exactly one list:
-        ' individuals (lm) or companies (ld).
-        lm = lrs.Where(Function(x) Not x.CIFTomador.EsCIFValido).ToList
-        ld = lrs.Where(Function(x) x.CIFTomador.EsCIFValido).ToList
+        ' individuals (lrPF) or companies (lrPJ).
+        lrPF = lrs.Where(Function(x) Not x.CIFTomador.EsCIFValido).ToList
+        lrPJ = lrs.Where(Function(x) x.CIFTomador.EsCIFValido).ToList
 
-        lmp = Me.lpas.Where(Function(x) Not x.entidades1.CIF.EsCIFValido).ToList
-        ldp = Me.lpas.Where(Function(x) x.entidades1.CIF.EsCIFValido).ToList
+        lpPF = Me.lpas.Where(Function(x) Not x.entidades1.CIF.EsCIFValido).ToList
+        lpPJ = Me.lpas.Where(Function(x) x.entidades1.CIF.EsCIFValido).ToList
 
 
 #Region "Prima total PF recibos"
         RamosVida = (From x In bd.ramos Where x.enumeraciones1.Descripcion.StartsWith("VIDA") Select X.idRamo).ToList
         lCias = bd.companias.ToList
-        Dim sumMesasPF = (From x In lm Where RamosVida.Contains(x.idRamo)
+        Dim primaVidaPF = (From x In lrPF Where RamosVida.Contains(x.idRamo)
                           Select x.PrimaNeta).Sum
-        Dim SumDepAdmPF = (From x In ld Where RamosVida.Contains(x.idRamo)
+        Dim primaVidaPJ = (From x In lrPJ Where RamosVida.Contains(x.idRamo)
                            Select x.PrimaNeta).Sum
 
-        Dim sumPF = lm.Sum(Function(x) x.PrimaNeta)
+        Dim sumPF = lrPF.Sum(Function(x) x.PrimaNeta)
 
-        Dim SumMesasPFP = (From x In lmp Select x.primaComercialNeta).Sum
-        Dim totalpf = sumPF + SumMesasPFP
+        Dim primaAgrariaPF = (From x In lpPF Select x.primaComercialNeta).Sum
+        Dim totalpf = sumPF + primaAgrariaPF
         ' This is non-life premium for individuals: receipts plus agricultural premiums, minus
         ' life receipts. Example: 1000 in receipts with 300 life, plus 200 agricultural, gives
         ' 900.
-        PrimaTotalPF = totalpf - sumMesasPF
+        PrimaTotalPF = totalpf - primaVidaPF
 #End Region
 #Region "Prima total PJ recibos"
 
-        Dim SumDepAdmPJ = (From x In ld Select x.PrimaNeta).Sum
-        Dim SumDepAdmPJp = (From x In ldp Select x.primaComercialNeta).Sum
-        Dim totalpj = SumDepAdmPJ + SumDepAdmPJp
-        PrimaTotalPJ = totalpj - SumDepAdmPF
+        Dim sumPJ = (From x In lrPJ Select x.PrimaNeta).Sum
+        Dim primaAgrariaPJ = (From x In lpPJ Select x.primaComercialNeta).Sum
+        Dim totalpj = sumPJ + primaAgrariaPJ
+        PrimaTotalPJ = totalpj - primaVidaPJ
 
 #End Region
 
 #Region "Prima Total PF Ente recibos"
-        Dim sumDepEnteEx = (From x In lm Where (x.idTipo = idTRE Or x.idTipo = idTRES Or x.idTipo = idTREX) And RamosVida.Contains(x.idRamo)
+        Dim primaVidaNuevaProduccionPF = (From x In lrPF Where (x.idTipo = idTRE Or x.idTipo = idTRES Or x.idTipo = idTREX) And RamosVida.Contains(x.idRamo)
                             Select x.PrimaNeta).Sum
-        Dim sumDepAdmEnteEx = (From x In ld Where (x.idTipo = idTRE Or x.idTipo = idTRES Or x.idTipo = idTREX) And RamosVida.Contains(x.idRamo)
+        Dim primaVidaNuevaProduccionPJ = (From x In lrPJ Where (x.idTipo = idTRE Or x.idTipo = idTRES Or x.idTipo = idTREX) And RamosVida.Contains(x.idRamo)
                                Select x.PrimaNeta).Sum
-        Dim sumMesasEnte = (From x In lm Where x.idTipo = idTRE Or x.idTipo = idTRES Or x.idTipo = idTREX
+        Dim primaNuevaProduccionPF = (From x In lrPF Where x.idTipo = idTRE Or x.idTipo = idTRES Or x.idTipo = idTREX
                             Select x.PrimaNeta).Sum
-        Dim sumDepAdmEnte = (From x In ld Where x.idTipo = idTRE Or x.idTipo = idTRES Or x.idTipo = idTREX
+        Dim primaNuevaProduccionPJ = (From x In lrPJ Where x.idTipo = idTRE Or x.idTipo = idTRES Or x.idTipo = idTREX
                              Select x.PrimaNeta).Sum
 
 #End Region
 
 #Region "PrimaTotalNPPPF"
-        Dim SumMesasNPP = (From x In lmp Select x.primaComercialNeta).Sum
-        Dim SumDepAdmNPP = (From x In ldp Select x.primaComercialNeta).Sum
-        Dim totalnppf = sumMesasEnte + SumMesasNPP
+        Dim primaAgrariaNuevaProduccionPF = (From x In lpPF Select x.primaComercialNeta).Sum
+        Dim primaAgrariaNuevaProduccionPJ = (From x In lpPJ Select x.primaComercialNeta).Sum
+        Dim totalnppf = primaNuevaProduccionPF + primaAgrariaNuevaProduccionPF
         ' This is the TRC-type receipts plus agricultural premiums, minus the life TRC-type
         ' receipts.
-        PrimaTotalNPPF = totalnppf - sumDepEnteEx
-        Dim totalnppj = sumDepAdmEnte + SumDepAdmNPP
-        PrimaTotalNPPJ = totalnppj - sumDepAdmEnteEx
+        PrimaTotalNPPF = totalnppf - primaVidaNuevaProduccionPF
+        Dim totalnppj = primaNuevaProduccionPJ + primaAgrariaNuevaProduccionPJ
+        PrimaTotalNPPJ = totalnppj - primaVidaNuevaProduccionPJ
 #End Region
 
-        Dim tipoAsiento As Integer = 2
+        Dim tipoAsiento As Integer = tiposasientos.Cierre
         Dim fechaIni = New Date(AnnoAct, 1, 1)
         Dim fechaFin = New Date(AnnoAct, 12, 31)
         ' Account numbers are strings, so the prefix test takes every account starting with 6
