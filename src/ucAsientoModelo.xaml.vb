@@ -109,8 +109,8 @@ Public Class ucAsientoModelo : Inherits tsUserControl
             Me.gcApuntesModelos.ItemsSource = ra.apuntesmodelo
             Return Comun.EstadosAplicacion.Nuevo
         Else
-            Dim lo_id = _idAsiento.Value
-            ra = bd.asientosmodelos.First(Function(X) X.idAsientoModelo = lo_id)
+            Dim idAsientoModelo = _idAsiento.Value
+            ra = bd.asientosmodelos.First(Function(X) X.idAsientoModelo = idAsientoModelo)
 
             Me.DataContext = ra
             Me.gcApuntesModelos.ItemsSource = ra.apuntesmodelo

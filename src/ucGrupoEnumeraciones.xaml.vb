@@ -53,19 +53,19 @@ Public Class ucGrupoEnumeraciones
     End Sub
 
     Public Overrides Function EstableceDCPrincipal(Optional Background As Boolean = False, Optional FuerzaNuevo As Boolean = False, Optional Refrescar As Boolean = False) As tsWPF.Comun.EstadosAplicacion
-        Dim ee As tsWPF.Comun.EstadosAplicacion
+        Dim estado As tsWPF.Comun.EstadosAplicacion
         If FuerzaNuevo OrElse Not _idGrupo.HasValue Then
             ra = New gruposenumeraciones
-            ee = tsWPF.Comun.EstadosAplicacion.Nuevo
+            estado = tsWPF.Comun.EstadosAplicacion.Nuevo
         Else
-            Dim gse As Integer = _idGrupo
-            ra = (From X In bd.gruposenumeraciones Where X.idGrupoEnumeracion = gse).First
-            ee = tsWPF.Comun.EstadosAplicacion.Modificar
+            Dim idGrupo As Integer = _idGrupo
+            ra = (From X In bd.gruposenumeraciones Where X.idGrupoEnumeracion = idGrupo).First
+            estado = tsWPF.Comun.EstadosAplicacion.Modificar
         End If
         Me.DataContext = ra
         gcEnumeraciones.ItemsSource = ra.enumeraciones
 
-        Return ee
+        Return estado
     End Function
 
     Public Overrides Function ObtieneBD() As Object

@@ -88,9 +88,9 @@ Public Class ucPermiso
             p = New bdGestionSeltefen.permisos
             e = EstadosAplicacion.NuevoRegistro
         Else
-            Dim gsc As Integer = _idPermiso.Value
+            Dim idPermiso As Integer = _idPermiso.Value
             ' First throws if no permiso has this id.
-            p = (From per In bd.permisos Where per.idPermiso = gsc).First
+            p = (From per In bd.permisos Where per.idPermiso = idPermiso).First
             e = EstadosAplicacion.EdicionRegistro
         End If
         Me.DataContext = p

@@ -55,9 +55,9 @@ Public Class ucRamoDGS
 			ra = New ramosdgs
 			Estado = Comun.EstadosAplicacion.Nuevo
 		Else
-			Dim cIng = _idRamoDGS.Value
+			Dim idRamoDGS = _idRamoDGS.Value
 			' First throws if no record has this key.
-			ra = bd.ramosdgs.First(Function(X) X.idRamoDGS = cIng)
+			ra = bd.ramosdgs.First(Function(X) X.idRamoDGS = idRamoDGS)
 			Estado = Comun.EstadosAplicacion.Edición
 		End If
 
