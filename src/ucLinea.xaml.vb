@@ -60,10 +60,10 @@ Public Class ucLinea
             l = New planeslineas
             Estado = Comun.EstadosAplicacion.Nuevo '-> Actua como nuevo
         Else
-            Dim w As New wp
-            w.fsz = _idLinea.Value
+            Dim clave As New ClaveLinea
+            clave.idPlanLineas = _idLinea.Value
             ' First throws when no line has this key, and there is no fallback to a new record.
-            l = (From x In bd.planeslineas Where x.idPlanLineas = w.fsz).First
+            l = (From x In bd.planeslineas Where x.idPlanLineas = clave.idPlanLineas).First
             Estado = Comun.EstadosAplicacion.Modificando
         End If
         Me.DataContext = l
@@ -111,7 +111,7 @@ Public Class ucLinea
 
     End Sub
 
-    Friend NotInheritable Class wp
-        Public fsz As Integer
+    Friend NotInheritable Class ClaveLinea
+        Public idPlanLineas As Integer
     End Class
 End Class
