@@ -46,17 +46,17 @@ Public Class ucCambioContrasenna
 
     Private Sub ucCambioContrasenna_AntesGuardar(sender As Object, e As ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, EliminacionManual As Integer) Handles Me.AntesGuardar
         Dim usuario As usuarios = Me.DataContext
-        Dim cact As String = TryCast(pbeContraseñaActual.EditValue, String)
-        Dim cre As String = TryCast(pbeContraseña.EditValue, String)
-        Dim crere As String = TryCast(pbeRepeticion.EditValue, String)
+        Dim contraseñaActual As String = TryCast(pbeContraseñaActual.EditValue, String)
+        Dim contraseñaNueva As String = TryCast(pbeContraseña.EditValue, String)
+        Dim contraseñaRepetida As String = TryCast(pbeRepeticion.EditValue, String)
         Dim MensError As New Hashtable
 
-        If cre <> "" Or cact <> "" Or crere <> "" Then
-            If tsl5.crypt.SHA1("GarsaNor." & cact) <> usuario.SHA1Passwd Then
+        If contraseñaNueva <> "" Or contraseñaActual <> "" Or contraseñaRepetida <> "" Then
+            If tsl5.crypt.SHA1("GarsaNor." & contraseñaActual) <> usuario.SHA1Passwd Then
                 MensError.Add("ALMACENAR-CONTRASEÑA_ACTUAL_INCORRECTA", "La contraseña actual no es correcta")
             End If
-            If cre <> "" Then
-                If cre <> crere Then
+            If contraseñaNueva <> "" Then
+                If contraseñaNueva <> contraseñaRepetida Then
                     MensError.Add("ALMACENAR-CONTRASEÑA_NO_COINCIDE", "La contraseña no coincide con la repetición")
                 End If
             Else
@@ -66,15 +66,15 @@ Public Class ucCambioContrasenna
                 MensajesError = MensError
                 Cancelar = True
             Else
-                Dim NuevoHash As String = tsl5.crypt.SHA1("GarsaNor." & cre)
+                Dim NuevoHash As String = tsl5.crypt.SHA1("GarsaNor." & contraseñaNueva)
                 usuario.SHA1Passwd = NuevoHash
                 ' The user keeps the group chosen on the user screen; group 1 only when it has none, as ucUsuario does.
                 If usuario.idGrupobd = 0 Then usuario.idGrupobd = 1
             End If
         End If
         Dim dwi As dxwInicio = Comun.dwi
-        Dim scatu As ScaleTransform = TryCast(dwi.DockLayoutManager1.LayoutTransform, ScaleTransform)
-        If Not scatu Is Nothing Then usuario.Escala = scatu.ScaleX
+        Dim escala As ScaleTransform = TryCast(dwi.DockLayoutManager1.LayoutTransform, ScaleTransform)
+        If Not escala Is Nothing Then usuario.Escala = escala.ScaleX
 
 
     End Sub
@@ -83,8 +83,8 @@ Public Class ucCambioContrasenna
 
     Public Overrides Function EstableceDCPrincipal(Optional Background As Boolean = False, Optional FuerzaNuevo As Boolean = False, Optional Refrescar As Boolean = False) As tsWPF.Comun.EstadosAplicacion
 
-        Dim gsd As Integer = Utilidades.dsc.idUsuario
-        Dim usuario = (From p In bd.usuarios Where p.idUsuario = gsd).First
+        Dim idUsuario As Integer = Utilidades.dsc.idUsuario
+        Dim usuario = (From p In bd.usuarios Where p.idUsuario = idUsuario).First
         Me.DataContext = usuario
         Return tsWPF.Comun.EstadosAplicacion.Modificar
 
