@@ -32,10 +32,10 @@ Public Class Informes
             Try
                 ' The "Fecha" parameter is optional. If it is missing, First throws and the empty
                 ' Catch ignores it. A failure reading the database time is ignored the same way.
-                Dim pepe = xr.Parameters.Cast(Of Object).Select(Function(p) DirectCast(p, DevExpress.XtraReports.Parameters.Parameter)).First(Function(p) p.Name = "Fecha")
+                Dim parametroFecha = xr.Parameters.Cast(Of Object).Select(Function(p) DirectCast(p, DevExpress.XtraReports.Parameters.Parameter)).First(Function(p) p.Name = "Fecha")
                 ' This uses the database time, while the byte-array paths use the local Today.
-                pepe.Value = bdGestionSeltefen.Utilidades.AhoraMysql(bd)
-                pepe.Visible = False
+                parametroFecha.Value = bdGestionSeltefen.Utilidades.AhoraMysql(bd)
+                parametroFecha.Visible = False
             Catch ex As Exception
 
             End Try
@@ -66,9 +66,9 @@ Public Class Informes
             End Using
 
             Try
-                Dim pepe = xr.Parameters.Cast(Of Object).Select(Function(p) DirectCast(p, DevExpress.XtraReports.Parameters.Parameter)).First(Function(p) p.Name = "Fecha")
-                pepe.Value = bdGestionSeltefen.Utilidades.AhoraMysql(bd)
-                pepe.Visible = False
+                Dim parametroFecha = xr.Parameters.Cast(Of Object).Select(Function(p) DirectCast(p, DevExpress.XtraReports.Parameters.Parameter)).First(Function(p) p.Name = "Fecha")
+                parametroFecha.Value = bdGestionSeltefen.Utilidades.AhoraMysql(bd)
+                parametroFecha.Visible = False
             Catch ex As Exception
 
             End Try
@@ -124,9 +124,9 @@ Public Class Informes
         End Using
 
         Try
-            Dim pepe = xr.Parameters.Cast(Of Object).Select(Function(p) DirectCast(p, DevExpress.XtraReports.Parameters.Parameter)).First(Function(p) p.Name = "Fecha")
-            pepe.Value = Today
-            pepe.Visible = False
+            Dim parametroFecha = xr.Parameters.Cast(Of Object).Select(Function(p) DirectCast(p, DevExpress.XtraReports.Parameters.Parameter)).First(Function(p) p.Name = "Fecha")
+            parametroFecha.Value = Today
+            parametroFecha.Visible = False
         Catch ex As Exception
 
         End Try
@@ -155,9 +155,9 @@ Public Class Informes
             xr = DevExpress.XtraReports.UI.XtraReport.FromStream(sw.BaseStream, True)
         End Using
         Try
-            Dim pepe = xr.Parameters.Cast(Of Object).Select(Function(p) DirectCast(p, DevExpress.XtraReports.Parameters.Parameter)).First(Function(p) p.Name = "Fecha")
-            pepe.Value = Today
-            pepe.Visible = False
+            Dim parametroFecha = xr.Parameters.Cast(Of Object).Select(Function(p) DirectCast(p, DevExpress.XtraReports.Parameters.Parameter)).First(Function(p) p.Name = "Fecha")
+            parametroFecha.Value = Today
+            parametroFecha.Visible = False
         Catch ex As Exception
 
         End Try
@@ -177,9 +177,9 @@ Public Class Informes
         End Using
 
         Try
-            Dim pepe = xr.Parameters.Cast(Of Object).Select(Function(p) DirectCast(p, DevExpress.XtraReports.Parameters.Parameter)).First(Function(p) p.Name = "Fecha")
-            pepe.Value = Today
-            pepe.Visible = False
+            Dim parametroFecha = xr.Parameters.Cast(Of Object).Select(Function(p) DirectCast(p, DevExpress.XtraReports.Parameters.Parameter)).First(Function(p) p.Name = "Fecha")
+            parametroFecha.Value = Today
+            parametroFecha.Visible = False
         Catch ex As Exception
 
         End Try
