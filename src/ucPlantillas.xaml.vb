@@ -74,7 +74,7 @@ Public Class ucPlantillas
 
             Dim grupos = (From e In bd.enumeraciones Where e.gruposenumeraciones.Grupo = "GRUPLA").ToList()
             Dim grupoPermitidos As New List(Of enumeraciones)
-            Dim gth As New List(Of Integer)
+            Dim idsGrupos As New List(Of Integer)
 
             ' Groups are checked one by one against the user's permissions using each group's own
             ' Codigo.
@@ -82,7 +82,7 @@ Public Class ucPlantillas
 
                 Dim permisoGrupo = Utilidades.ObtienePermisos(bd, gru.Codigo, Utilidades.dsc.idUsuario)
                 If permisoGrupo.Modificar Then
-                    gth.Add(gru.idEnumeracion)
+                    idsGrupos.Add(gru.idEnumeracion)
                     grupoPermitidos.Add(gru)
                 End If
 
@@ -97,7 +97,7 @@ Public Class ucPlantillas
                 plas = bd.plantillas.ToList()
             Else
                 ' Templates with no group never match this filter.
-                plas = bd.plantillas.Where(Function(x) gth.Contains(x.idGrupo)).ToList()
+                plas = bd.plantillas.Where(Function(x) idsGrupos.Contains(x.idGrupo)).ToList()
             End If
 
             gc.DataContext = bd
@@ -410,7 +410,7 @@ Public Class ucPlantillas
                 ' Spreadsheet templates keep their content in the linked ficheros row, not in
                 ' Plantilla.Plantilla as the rich-text groups do.
                 Case "GRUPLA.XLS", "GRUPLA.XLSX", "GRUPLA.CSV"
-                    Dim xlfor As IO.MemoryStream
+                    Dim msExcel As IO.MemoryStream
                     Dim fogXls As tsWPF.VentanaVisorExcel
 
                     Select Case Me.PlantillaActual.enumeraciones.Codigo
@@ -438,12 +438,12 @@ Public Class ucPlantillas
                     ' saving. Anything else is written back in the same format the group selects.
                     If fogXls.ShowDialog Then
 
-                        xlfor = New IO.MemoryStream()
+                        msExcel = New IO.MemoryStream()
 
                         Dim libroExcel As DevExpress.Spreadsheet.IWorkbook = fogXls.SpreadsheetControl.Document
 
-                        libroExcel.SaveDocument(xlfor, docFormat)
-                        GuardarFichero(xlfor)
+                        libroExcel.SaveDocument(msExcel, docFormat)
+                        GuardarFichero(msExcel)
 
                     End If
 
@@ -647,10 +647,10 @@ Public Class ucPlantillas
 
         ' The counter starts at 1 and rises until the name is unused. If "Copia 1 Recibo" exists,
         ' the copy becomes "Copia 2 Recibo". Each pass reads every template from the database.
-        Dim dds As Integer = 1
+        Dim numeroCopia As Integer = 1
         Do
-            pl.Descripcion = "Copia " & dds.ToString & " " & plantillaACopiar.Descripcion
-            dds += 1
+            pl.Descripcion = "Copia " & numeroCopia.ToString & " " & plantillaACopiar.Descripcion
+            numeroCopia += 1
         Loop While bd.plantillas.ToList().Any(Function(x) x.Descripcion = pl.Descripcion)
 
         pl.idGrupo = plantillaACopiar.idGrupo
