@@ -322,7 +322,7 @@ Public Class dxwInicio
 			Dim idSerieFacturacion = 2
 			Dim TipoFactura As Integer = 1
 			Dim UltimaFechaFactura As Date = Estado.Fecha1.Value
-			Dim ottr = 0
+			Dim facturasConError = 0
 
 			Dim fac = (From l In bd.liquidacionesagentes
 					  Where l.idSerieFactura.HasValue And l.FechaFactura.HasValue AndAlso l.FechaFactura.Value >= UltimaFechaFactura AndAlso l.FechaFactura.Value < Ultimo AndAlso l.seriesfacturas.TipoVerifactu.HasValue AndAlso Not (From r In bd.registrosverifactu
@@ -334,9 +334,9 @@ Public Class dxwInicio
 
 			Dim est = 3
 
-			ottr = bd.registrosverifactu.Where(Function(x) x.Estado = est And x.idRegistroCorreccion Is Nothing).Count()
+			facturasConError = bd.registrosverifactu.Where(Function(x) x.Estado = est And x.idRegistroCorreccion Is Nothing).Count()
 
-			If ottr > 0 Then alerta += $"; Fras. Con Errores: {ottr.ToString}"
+			If facturasConError > 0 Then alerta += $"; Fras. Con Errores: {facturasConError.ToString}"
 
 			If alerta.StartsWith("; ") Then alerta = alerta.Substring(2)
 
