@@ -22,10 +22,10 @@ Public Class dxwAgregarNuevoCodigoPostal
         If _CodigoPostal.NothingAVacio <> "" Then
             If _CodigoPostal.Length = 5 Then
                 ' The first two digits select the province, e.g. "28001" gives "28".
-                Dim edr = _CodigoPostal.Substring(0, 2)
-                If bd.provincias.FirstOrDefault(Function(x) x.CodigoProvincia = edr) IsNot Nothing Then
-                    teProvincia.EditValue = bd.provincias.First(Function(x) x.CodigoProvincia = edr).Nombre
-                    cbMunicipio.ItemsSource = bd.municipios.Where(Function(x) x.CodigoProvincia = edr).OrderBy(Function(x) x.Nombre).ToList
+                Dim codigoProvincia = _CodigoPostal.Substring(0, 2)
+                If bd.provincias.FirstOrDefault(Function(x) x.CodigoProvincia = codigoProvincia) IsNot Nothing Then
+                    teProvincia.EditValue = bd.provincias.First(Function(x) x.CodigoProvincia = codigoProvincia).Nombre
+                    cbMunicipio.ItemsSource = bd.municipios.Where(Function(x) x.CodigoProvincia = codigoProvincia).OrderBy(Function(x) x.Nombre).ToList
                     cbMunicipio.Focus()
                 Else
                     DXMessageBox.Show("El código postal es erróneo", "Atención")

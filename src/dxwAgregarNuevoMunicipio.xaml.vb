@@ -43,8 +43,8 @@ Public Class dxwAgregarNuevoMunicipio
                 If _CodigoPostal.Length <> 5 Then Throw New PKICOAS.TSException("El código postal es erróneo", "ERROR_COMUN.CODIGO_ERRONEO", Nothing)
                 ' The first two characters pick the province, e.g. "28001" looks up
                 ' CodigoProvincia "28". An unknown prefix rejects the code.
-                Dim edp As String = _CodigoPostal.Substring(0, 2)
-                Dim prov As bdGestionSeltefen.provincias = bd.provincias.FirstOrDefault(Function(x) x.CodigoProvincia = edp)
+                Dim codigoProvincia As String = _CodigoPostal.Substring(0, 2)
+                Dim prov As bdGestionSeltefen.provincias = bd.provincias.FirstOrDefault(Function(x) x.CodigoProvincia = codigoProvincia)
                 If prov Is Nothing Then Throw New PKICOAS.TSException("El código postal no pertenece a ninguna provincia", "ERROR_COMUN.PROVINCIA_ERRONEA", Nothing)
                 Dim mun As String = teMunicipio.EditValue
                 If mun.NothingAVacio = "" Then Throw New Exception("El municipio es obligatorio")
@@ -69,8 +69,8 @@ Public Class dxwAgregarNuevoMunicipio
         ' The live preview does not trim, unlike Accept. Any value that is not five characters, or
         ' whose prefix is unknown, clears the province box.
         If v IsNot Nothing AndAlso v.Length = 5 Then
-            Dim edq As String = v.Substring(0, 2)
-            Dim prov As bdGestionSeltefen.provincias = bd.provincias.FirstOrDefault(Function(x) x.CodigoProvincia = edq)
+            Dim codigoProvincia As String = v.Substring(0, 2)
+            Dim prov As bdGestionSeltefen.provincias = bd.provincias.FirstOrDefault(Function(x) x.CodigoProvincia = codigoProvincia)
             If prov IsNot Nothing Then
                 cbProvincia.EditValue = prov.Nombre
             Else
