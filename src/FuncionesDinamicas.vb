@@ -38,7 +38,7 @@ Partial Public Class FuncionesDinamicas
     End Function
 
     Friend Shared Function EstableceModoSuperUsuario(Aplicacion As tsUserControl) As Boolean
-        Dim bitacoraAParametro As Boolean = False
+        Dim modoSuperUsuario As Boolean = False
 
         ' Only receipts and SG policies can switch to super-user mode. Every other module always
         ' gets False.
@@ -48,11 +48,11 @@ Partial Public Class FuncionesDinamicas
             ' The user is asked only if their SUPERUSUARIO permission has Otros set. A No answer
             ' also returns False.
             If permisos.Otros Then
-                bitacoraAParametro = DevExpress.Xpf.Core.DXMessageBox.Show("Atención, ¿Desea realizar cambios en modo Super Usuario?", "Atención",
+                modoSuperUsuario = DevExpress.Xpf.Core.DXMessageBox.Show("Atención, ¿Desea realizar cambios en modo Super Usuario?", "Atención",
                                             MessageBoxButton.YesNo) = MessageBoxResult.Yes
             End If
         End If
-        Return bitacoraAParametro
+        Return modoSuperUsuario
     End Function
 
     Private Shared Sub DelegadoEliminarPlantilla(ByVal idDiseño As Integer)
