@@ -77,8 +77,7 @@ Partial Public Class FuncionesDinamicas
         End If
     End Sub
     Friend Shared Function AbrirVentanaAP(VentanaPrincipal As DependencyObject, uc As tsUserControl) As dxwGenerica
-        Dim ventana As dxwGenerica = uc.AbreVentanaGenerica(Nothing, AddressOf Diseño, New tsWPF.tsUserControl.ErrorNoControlado(AddressOf ErrorNoControladoAp), "", Nothing)
-        Return ventana
+        Return uc.AbreVentanaGenerica(Nothing, AddressOf Diseño, New tsWPF.tsUserControl.ErrorNoControlado(AddressOf ErrorNoControladoAp), "", Nothing)
     End Function
     Friend Shared Sub AbrirUcCL(Aplicacion As tsWPF.IApCabLin, DocumentGroup As DevExpress.Xpf.Docking.DocumentGroup, TagsApARefrescar() As String, dcfg As tsl5.Datos.DatosConfiguracionCliente, dcn As tsl5.Datos.DatosConexionCliente, NumeroBD As Integer, dsc As tsl5.Datos.DatosSesionCliente, OtrosParametros As String, ValorCampoIndice As Object, Optional SoloUnNuevo As Boolean = True)
         tsWPF.ApCabLin.AbrirUcCL(Aplicacion, DocumentGroup, TagsApARefrescar, dcfg, dcn, NumeroBD, dsc, OtrosParametros, ValorCampoIndice, SoloUnNuevo, Nothing, AddressOf Diseño, AddressOf ErrorNoControladoApCL)
