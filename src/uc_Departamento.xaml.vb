@@ -81,8 +81,7 @@ Public Class ucDepartamento
         Return bd
     End Function
     Overrides Function ObtienePermisos() As tsWPF.Permisos
-        Dim resul = Utilidades.ObtienePermisos(bd, "AP.CALIDAD", Utilidades.dsc.idUsuario)
-        Return resul
+        Return Utilidades.ObtienePermisos(bd, "AP.CALIDAD", Utilidades.dsc.idUsuario)
     End Function
 
     Private Sub BtConcepto_DefaultButtonClick(sender As Object, e As RoutedEventArgs)
