@@ -38,7 +38,7 @@ Public Class dxwAgentes
         Me.Close()
     End Sub
 
-    Private Sub dxwMunicipios_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+    Private Sub dxwAgentes_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         Try
             ' Lists only agents without FechaBaja, sorted by Nombre. ToList runs the query once,
             ' on load.

@@ -10,7 +10,7 @@ Public Class dxwAgregarNuevoMunicipio
     Friend _CodigoMunicipio As String
     Private bd As bdGestionSeltefen.gestionseltefenEntities
 
-    Private Sub dxwAgregarNuevoCodigoPostal_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+    Private Sub dxwAgregarNuevoMunicipio_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         teCodigoPostal.Focus()
     End Sub
 

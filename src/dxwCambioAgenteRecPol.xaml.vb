@@ -7,7 +7,7 @@ Imports bdGestionSeltefen
 Public Class dxwCambioAgenteRecPol
 
     Dim bd As gestionseltefenEntities = gestionseltefenEntities.NuevoContexto
-    Private Sub dxwAgregarNuevoCodigoPostal_Loaded(sender As Object, e As Windows.RoutedEventArgs) Handles Me.Loaded
+    Private Sub dxwCambioAgenteRecPol_Loaded(sender As Object, e As Windows.RoutedEventArgs) Handles Me.Loaded
         ' Any agent can be the source, but only agents without FechaBaja can receive; both combos
         ' yield Codigo.
         cbAgeAnt.ItemsSource = (From x In bd.agentes Order By x.Nombre)

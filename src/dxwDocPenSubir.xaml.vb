@@ -15,7 +15,7 @@ Public Class dxwDocPenSubir
 
     Dim bd As gestionseltefenEntities = gestionseltefenEntities.NuevoContexto
 
-    Private Sub dxwAgregarNuevoCodigoPostal_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+    Private Sub dxwDocPenSubir_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         ' Document types are enumerations of group DOCRAM; the combo's value is their id, the
         ' type documentosasolicitar.idTipo names.
         cbTipDoc.ItemsSource = (From x In bd.enumeraciones Where x.gruposenumeraciones.Grupo = "DOCRAM" Order By x.Descripcion)
