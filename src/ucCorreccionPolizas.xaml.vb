@@ -58,7 +58,7 @@ Public Class ucCorreccionPolizas
 
     End Sub
 
-    Private Sub ucAgentes_Enlazar(Celda As EditGridCellData, Defecto As Boolean) Handles Me.Enlazar
+    Private Sub ucCorreccionPolizas_Enlazar(Celda As EditGridCellData, Defecto As Boolean) Handles Me.Enlazar
 
         ' Opens only the first selected row and needs at least one selected.
         Dim idPoliza As Integer = gc.SelectedItems(0).idPoliza

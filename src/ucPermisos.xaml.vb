@@ -41,7 +41,7 @@ Public Class ucPermisos
     End Sub
 
 
-    Private Sub ucAgentes_Enlazar(ByVal Celda As DevExpress.Xpf.Grid.EditGridCellData, Defecto As Boolean) Handles Me.Enlazar
+    Private Sub ucPermisos_Enlazar(ByVal Celda As DevExpress.Xpf.Grid.EditGridCellData, Defecto As Boolean) Handles Me.Enlazar
         ' This needs a current row. idPermiso is read late-bound from it.
         Dim id As Integer = gc.CurrentItem.idPermiso
         AbrirAp(New ucPermiso(id), "")

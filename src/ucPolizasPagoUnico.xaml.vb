@@ -212,7 +212,7 @@ Partial Public Class ucPolizasPagoUnico : Inherits tsWPF.tsUserControl
 	Private Sub BtBuscar_Click(sender As Object, e As RoutedEventArgs)
 		ObtienePolizasAsync(False)
 	End Sub
-	Private Sub ucPolizasSG_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+	Private Sub ucPolizasPagoUnico_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
 		teBusqueda.SelectAll()
 		HabilitarRefresco = True
 	End Sub

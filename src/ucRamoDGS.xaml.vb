@@ -85,7 +85,7 @@ Public Class ucRamoDGS
 		Return p
 	End Function
 
-	Private Sub ucRamo_DespuesGuardar(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, OpcionGuardado As Integer) Handles Me.DespuesGuardar
+	Private Sub ucRamoDGS_DespuesGuardar(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, OpcionGuardado As Integer) Handles Me.DespuesGuardar
 		' Keep the saved key so a later reload opens this record in edit state.
 		_idRamoDGS = ra.idRamoDGS
 		' Each policy linked to an insurer row takes that row's broker line; this runs after the

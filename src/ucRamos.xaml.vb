@@ -71,7 +71,7 @@ Partial Public Class ucRamos
     Public Overrides Sub Cargado()
     End Sub
 
-    Private Sub ucAgentes_Enlazar(Celda As DevExpress.Xpf.Grid.EditGridCellData, Defecto As Boolean) Handles Me.Enlazar
+    Private Sub ucRamos_Enlazar(Celda As DevExpress.Xpf.Grid.EditGridCellData, Defecto As Boolean) Handles Me.Enlazar
         ' Only the first selected row is opened, and a row must be selected.
         Dim idRamo = CType(gc.SelectedItems(0), bdGestionSeltefen.ramos).idRamo
         FuncionesDinamicas.AbrirAp(New ucRamo(idRamo), "")

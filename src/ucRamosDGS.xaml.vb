@@ -44,7 +44,7 @@ Public Class ucRamosDGS
         InitializeComponent()
     End Sub
     Private bd As gestionseltefenEntities
-    Private Sub ucAgentes_Enlazar(Celda As EditGridCellData, Defecto As Boolean) Handles MyBase.Enlazar
+    Private Sub ucRamosDGS_Enlazar(Celda As EditGridCellData, Defecto As Boolean) Handles MyBase.Enlazar
         Dim cor = CType(gc.SelectedItems(0), ramosdgs)
         Dim idRamoDGS As Integer = cor.idRamoDGS
         AbrirAp(New ucRamoDGS(idRamoDGS), "")

@@ -87,7 +87,7 @@ Partial Public Class ucUsuarios
     End Sub
 
 
-    Private Sub ucAgentes_Enlazar(Celda As DevExpress.Xpf.Grid.EditGridCellData, Defecto As Boolean) Handles Me.Enlazar
+    Private Sub ucUsuarios_Enlazar(Celda As DevExpress.Xpf.Grid.EditGridCellData, Defecto As Boolean) Handles Me.Enlazar
 
         Dim idUsuario As Integer = gc.CurrentItem.idUsuario
         FuncionesDinamicas.AbrirAp(New ucUsuario(idUsuario), "")
