@@ -58,9 +58,9 @@ Public Class ucBancos
 
     Public Overrides Function EstableceDCPrincipal(Optional Background As Boolean = False, Optional FuerzaNuevo As Boolean = False, Optional Refrescar As Boolean = False) As EstadosAplicacion
         ' The query stays deferred and only runs when the grid enumerates it.
-        Dim buros = From b In bd.bancos Select b
+        Dim consultaBancos = From b In bd.bancos Select b
 
-        gc.ItemsSource = buros
+        gc.ItemsSource = consultaBancos
 
         Return EstadosAplicacion.Libre
     End Function

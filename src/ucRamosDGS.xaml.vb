@@ -45,8 +45,8 @@ Public Class ucRamosDGS
     End Sub
     Private bd As gestionseltefenEntities
     Private Sub ucRamosDGS_Enlazar(Celda As EditGridCellData, Defecto As Boolean) Handles MyBase.Enlazar
-        Dim cor = CType(gc.SelectedItems(0), ramosdgs)
-        Dim idRamoDGS As Integer = cor.idRamoDGS
+        Dim ramoDGS = CType(gc.SelectedItems(0), ramosdgs)
+        Dim idRamoDGS As Integer = ramoDGS.idRamoDGS
         AbrirAp(New ucRamoDGS(idRamoDGS), "")
     End Sub
     Public Overrides Function EstableceDCPrincipal(Optional Background As Boolean = False, Optional FuerzaNuevo As Boolean = False, Optional Refrescar As Boolean = False) As Comun.EstadosAplicacion
