@@ -42,17 +42,17 @@ Partial Public Class ucExcelConsejoCierreAno
         Try
 
             For Each c In cuentas
-                CType(wb.Worksheets(1).Cells("C" & i.ToString), CellRange).Value = c.Denominacion
+                wb.Worksheets(1).Cells("C" & i.ToString).Value = c.Denominacion
                 ' A non-empty label replaces the account name on every row. Nothing compares equal
                 ' to "" here, so it keeps the names.
                 If Denominacion <> "" Then
-                    CType(wb.Worksheets(1).Cells("C" & i.ToString), CellRange).Value = Denominacion
+                    wb.Worksheets(1).Cells("C" & i.ToString).Value = Denominacion
                 End If
-                CType(wb.Worksheets(1).Cells("D" & i.ToString), CellRange).Value = Math.Abs(c.TotalPresupuestado)
+                wb.Worksheets(1).Cells("D" & i.ToString).Value = Math.Abs(c.TotalPresupuestado)
                 ' Thousands separators, no decimals, then a space: 1234567.8 shows as "1,234,568 "
                 ' in an en-US culture.
                 wb.Worksheets(1).Cells("D" & i.ToString).NumberFormat = "#,##0 " & Chr(34) & Chr(34)
-                CType(wb.Worksheets(1).Cells("E" & i.ToString), CellRange).Value = Math.Abs(c.TotalSaldoAntesCierre)
+                wb.Worksheets(1).Cells("E" & i.ToString).Value = Math.Abs(c.TotalSaldoAntesCierre)
                 wb.Worksheets(1).Cells("E" & i.ToString).NumberFormat = "#,##0 " & Chr(34) & Chr(34)
                 wb.Worksheets(1).Rows(i.ToString).Height = 71
                 i += 1
