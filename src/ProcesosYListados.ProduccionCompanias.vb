@@ -55,9 +55,9 @@ Partial Public Class ProcesosYListados
                                       seltefen = grupo.Sum(Function(y) y.SeltefenComisionTotal)
                                   Select compnia, rec, total_recibos, Total_comision, comision_agente, seltefen
 
-                ' The totals are read first; aq, built with arguments, can only be made in memory.
-                Dim listaRetorno As List(Of aq(Of String, Integer, Double, Double, Double, Double)) = consulta.AsEnumerable().
-                    Select(Function(x) New aq(Of String, Integer, Double, Double, Double, Double)(x.compnia, x.rec, x.total_recibos, x.Total_comision, x.comision_agente, x.seltefen)).
+                ' The totals are read first; ResumenComisionesCompania, built with arguments, can only be made in memory.
+                Dim listaRetorno As List(Of ResumenComisionesCompania(Of String, Integer, Double, Double, Double, Double)) = consulta.AsEnumerable().
+                    Select(Function(x) New ResumenComisionesCompania(Of String, Integer, Double, Double, Double, Double)(x.compnia, x.rec, x.total_recibos, x.Total_comision, x.comision_agente, x.seltefen)).
                     OrderBy(Function(x) x.Compañía).ToList
 
                 Dim bytesExcel As Byte() = tsWPF.Utilidades.Varias.IEnumerableAExcel(listaRetorno)

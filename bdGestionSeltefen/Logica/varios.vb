@@ -28,7 +28,7 @@ End Class
 
 Partial Public Class enumeraciones
     ' Row of the per-insurer commissions summary (ProcesosYListados).
-    Public Class aq(Of T1, T2, T3, T4, T5, T6)
+    Public Class ResumenComisionesCompania(Of T1, T2, T3, T4, T5, T6)
         Public Sub New(Compañía As T1, Numero_Recibos As T2, Total_Recibos As T3, Total_Comision As T4, Comision_Agente As T5, Seltefen_Comision_Total As T6)
             Me.Compañía = Compañía
             Me.Numero_Recibos = Numero_Recibos
