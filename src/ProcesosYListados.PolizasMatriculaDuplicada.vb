@@ -41,7 +41,7 @@ Partial Public Class ProcesosYListados
           'linq que busca en recibos de la poliza y recorre el grupo(listado de polizas matricula duplicada) y recibos de cada 
           'poliza para encontrar coincidencias
           For Each recibo In lstRecibosPoliza
-            If ListRecibosOtraPoliza.Any(Function(z) z.vencord = recibo.vencord AndAlso z.Imploex = recibo.Imploex) Then
+            If ListRecibosOtraPoliza.Any(Function(z) z.VencimientoTexto = recibo.VencimientoTexto AndAlso z.ImporteTexto = recibo.ImporteTexto) Then
               'existe un recibo igual con una de las otras polizas del grupo(polizas duplicadas)
               Resul.Add(Poliza)
               ' Stops after the first match, so each policy is added at most once.

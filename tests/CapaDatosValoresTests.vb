@@ -103,7 +103,7 @@ Public Class CapaDatosValoresTests
             bd.SaveChanges()
             idRecibo = r.idRecibo
             Assert.Equal("Pendiente_de_cobro", r.Estado.ToString())
-            Assert.Equal({"20310305", "100.50"}, {r.vencord, r.Imploex})
+            Assert.Equal({"20310305", "100.50"}, {r.VencimientoTexto, r.ImporteTexto})
             Assert.Equal(1.2D, r.DiferenciaComision)
             ' F6 keeps it for a settled receipt (type 3) and F1 takes it back from the agent.
             bd.regularizacionespagosagentes.AddObject(New regularizacionespagosagentes With {.idRecibo = r.idRecibo, .idAgente = ag.idAgente, .Importe = CDbl(r.DiferenciaComision), .Tipo = 3, .FechaCreacion = Now})

@@ -109,13 +109,13 @@ Partial Public Class recibos
     End Property
 
     ' K10 (duplicate plates): the due date as yyyyMMdd and the total with two decimals.
-    <NotMapped> Public ReadOnly Property vencord As String
+    <NotMapped> Public ReadOnly Property VencimientoTexto As String
         Get
             Return FechaVencimiento.ToString("yyyyMMdd")
         End Get
     End Property
 
-    <NotMapped> Public ReadOnly Property Imploex As String
+    <NotMapped> Public ReadOnly Property ImporteTexto As String
         Get
             Return TotalRecibo.GetValueOrDefault().ToString("0.00", Globalization.CultureInfo.InvariantCulture)
         End Get
