@@ -38,7 +38,7 @@ Public Class EIAC_Polizas
         pe.Poliza = bd.polizassg.Where(Function(x) x.NumeroPoliza = num AndAlso x.idCompania = idCia).OrderByDescending(Function(x) x.NumeroSuplemento).FirstOrDefault()
         If pe.Poliza Is Nothing AndAlso Not bd.agentes.Any(Function(x) x.Codigo = pe.Agente) Then Return "PÓLIZA NUEVA SIN AGENTE CONOCIDO: " & pe.Agente
         If String.IsNullOrEmpty(pe.TomadorNif) Then Return "TOMADOR SIN NIF"
-        ' The branch of the insurer's own code for it (ramosdgscompania, as B8 maps it), else the branch of that code.
+        ' The branch of the insurer's own code for it (ramosdgscompania, as ucRamoDGS maps it), else the branch of that code.
         Dim rc = bd.ramosdgscompania.FirstOrDefault(Function(x) x.CodigoEntidad = codigo AndAlso x.idCompania = idCia)
         pe.Ramo = If(rc Is Nothing, bd.ramos.FirstOrDefault(Function(x) x.Codigo = codigo), bd.ramos.FirstOrDefault(Function(x) x.idRamo = rc.idRamoSeltefen))
         pe.Corregible = True

@@ -8,8 +8,8 @@ Imports System.Reflection
 ' decimals, flags are S/N. A field that does not read is a malformed record (FormatException naming the field).
 '   EIAC policies (ficheroscompanias Tipo 1), into PolizaEIAC_Seltefen: CamposPolizaEIAC.
 '   EIAC receipts (Tipo 2 and 12), into ReciboAIncorporar (Recibo.* into its recibos): CamposReciboEIAC.
-'   CASER agrarian policies (H2), into polizasagrario: CamposPolizaCaser.
-'   CASER agrarian commissions (H2), into historicocomisiones: CamposComisionCaser.
+'   CASER agrarian policies, into polizasagrario: CamposPolizaCaser.
+'   CASER agrarian commissions, into historicocomisiones: CamposComisionCaser.
 Public Module RegistrosFicheros
     Public ReadOnly CamposPolizaEIAC As String() = {"NumeroPoliza", "NumeroSuplemento", "CodigoRamo", "FormaPago", "FechaEfecto", "FechavtoProx", "FechaBaja",
         "TomadorNif", "TomadorNombre", "TomadorApellidos", "DomicilioRisgo", "Agente", "FaseP", "Impagado", "NumeroRecibos", "PrimaNetaAnual", "PrimaTotalAnual",

@@ -84,7 +84,7 @@ Partial Public Class gestionseltefenEntities
     ' Agent commissions waiting to be settled: receipts with an agent and a commission that are collected (FechaPago),
     ' not cancelled nor returned by the bank and in no agent settlement yet; plus one row per regularisation not yet
     ' settled (idLiquidacionAgente empty), marked EsRetornoComision_TMP, for the regularisation's agent, and its amount given
-    ' back: of every type, F6's commission difference (what the agent holds over the recalculated commission) too.
+    ' back: of every type, the commission recalculation's difference (what the agent holds over the recalculated commission) too.
     Public Function ObtieneRecibosPendientesLiquidacionAgentes() As List(Of vf_recibosextendidos)
         Dim vista = QueryableExtensions.AsNoTracking(vf_recibosextendidos)
         Dim pendientes = vista.Where(Function(r) r.idAgente.HasValue AndAlso r.ComisionAgente.HasValue AndAlso r.ComisionAgente <> 0 AndAlso r.FechaPago.HasValue AndAlso

@@ -84,7 +84,8 @@ Partial Public Class gestionseltefenEntities
         Return ctx
     End Function
 
-    ' Context for reports and exports, and for the processes that update what they read (C15, C18, D5, D6): it saves
+    ' Context for reports and exports, and for the processes that update what they read (insureds from a workbook, Zurich's bonus, Patria Hispania's receipts,
+    ' receipts regularised from a workbook): it saves
     ' unless asked to be read-only.
     Public Shared Function NuevoContextoCN(Optional RegistraLogs As Boolean = False, Optional SoloLectura As Boolean = False, Optional Conjuntos As String = Nothing, Optional FuerzaSeleccion As Boolean = False, Optional Aplicacion As Object = Nothing) As gestionseltefenEntities
         Return NuevoContexto(RegistraLogs, SoloLectura, True, Conjuntos, FuerzaSeleccion, Aplicacion)
@@ -132,7 +133,7 @@ Partial Public Class gestionseltefenEntities
         For Each p In PropiedadesConjuntos()
             mb.RegisterEntityType(p.PropertyType.GetGenericArguments(0))
         Next
-        ' An entry's lines go with it (I1 deletes the old closing and opening entries to generate them again).
+        ' An entry's lines go with it (the fiscal year screen deletes the old closing and opening entries to generate them again).
         mb.Entity(Of asientos)().HasMany(Function(a) a.apuntes).WithRequired(Function(p) p.asientos).HasForeignKey(Function(p) p.idAsiento).WillCascadeOnDelete(True)
         ' A record deleted from its screen takes the rows that screen keeps as its parts: a receipt its notes (ucRecibo
         ' refuses only a billed one), an entity its relations with others (ucEntidad refuses for policies and claims), a

@@ -1,4 +1,4 @@
-' One detail per SEPA grouping: the E4 detail opens it by idAgrupacionRecibosSepa, and its receipts are those whose
+' One detail per SEPA grouping: the grouping's detail screen opens it by idAgrupacionRecibosSepa, and its receipts are those whose
 ' recibos.idAgrupacionRecibosSepa is that grouping.
 Partial Public Class detallesagrupacionrecibossepa
     Public Property idDetalleAgrupacion As Integer

@@ -31,7 +31,7 @@ Partial Public Class entidades
     Public Property EsContrarioSiniestro As Boolean
     Public Property EsProveedor As Boolean
     Public Property EsTaller As Boolean
-    ' The dates without their time, as the supplement differences (C11) print them.
+    ' The dates without their time, as the supplement differences print them.
     <NotMapped> Public ReadOnly Property FechaExpCarnetSinHora As String
         Get
             Return If(FechaExpedicionCarnet.HasValue, FechaExpedicionCarnet.Value.ToShortDateString(), "")

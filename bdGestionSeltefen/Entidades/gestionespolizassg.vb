@@ -10,7 +10,7 @@ Partial Public Class gestionespolizassg
     <XmlIgnore> <ForeignKey("idPoliza")> Public Overridable Property polizassg As polizassg
 End Class
 
-' The policy's notes, the C1 "Gestiones" tab.
+' The policy's notes, the policy screen's "Gestiones" tab.
 Partial Public Class polizassg
     <XmlIgnore> <InverseProperty("polizassg")> Public Overridable Property gestionespolizassg As ICollection(Of gestionespolizassg) = New HashSet(Of gestionespolizassg)
 End Class

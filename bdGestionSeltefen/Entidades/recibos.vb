@@ -87,7 +87,7 @@ Partial Public Class recibos
         End Get
     End Property
 
-    ' F6: the agent's commission on the receipt less the one the agent's conditions give now. The conditions are those of
+    ' The agent's commission on the receipt less the one the agent's conditions give now. The conditions are those of
     ' comisionesagentes for the insurer and line, else for the line, else for the insurer, else the agent's general ones;
     ' the rate is the one up to the limit or above it by net premium. The base is the total commission when negative,
     ' otherwise BaseComisionAgente (the total when 0) capped at the total.
@@ -108,7 +108,7 @@ Partial Public Class recibos
         End Get
     End Property
 
-    ' K10 (duplicate plates): the due date as yyyyMMdd and the total with two decimals.
+    ' For the duplicate plates list: the due date as yyyyMMdd and the total with two decimals.
     <NotMapped> Public ReadOnly Property VencimientoTexto As String
         Get
             Return FechaVencimiento.ToString("yyyyMMdd")

@@ -1,7 +1,7 @@
 Partial Public Class polizasagrario
-    ' H2: CASER's agrarian policy file (RegistrosFicheros.CamposPolizaCaser). Each record adds the policy or, when its number
+    ' CASER's agrarian policy file (RegistrosFicheros.CamposPolizaCaser). Each record adds the policy or, when its number
     ' (poliza) is already there, updates it; its company, agent, sub-agent and plan line by code, its policyholder by CIF
-    ' (added when missing), who is also its insured (entidades1, whose CIF J1 and J2 read) while it has none; a new policy
+    ' (added when missing), who is also its insured (entidades1, whose CIF the DGS returns read) while it has none; a new policy
     ' has no collected commissions yet (0). A record left out changes nothing. Saves, and returns the messages of the
     ' records left out.
     Public Shared Function IncorporaPolizasCaser(bd As gestionseltefenEntities, contenido As String) As List(Of String)
@@ -36,7 +36,7 @@ Partial Public Class polizasagrario
         Return errores
     End Function
 
-    ' H2: CASER's commission file (RegistrosFicheros.CamposComisionCaser). Each record adds a historicocomisiones row to the
+    ' CASER's commission file (RegistrosFicheros.CamposComisionCaser). Each record adds a historicocomisiones row to the
     ' policy of its number, for the policy's agent, with the file's name and the incorporation time (as ucPolizaAgrario
     ' writes its rows), and adds its amounts to the policy's collected commissions. A row the file already brought (same
     ' file, policy, date and total) is left out, as is one of an unknown policy. Saves, and returns the messages.

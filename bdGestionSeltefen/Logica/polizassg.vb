@@ -136,7 +136,7 @@ Partial Public Class polizassg
         ProvinciaTomadorTmp = Nothing
     End Sub
 
-    ' After a new supplement is saved (C1), the one it replaces (the previous number of the same policy and insurer) is
+    ' After a new supplement is saved (ucPolizaSG), the one it replaces (the previous number of the same policy and insurer) is
     ' superseded: TieneSuplementoPosterior, and unless already cancelled, FechaBaja on the new one's effect date with
     ' cause CABA.SUPL (the cancellation a rejected supplement later offers to undo). Saved by the caller.
     Public Sub MarcaSuplementoAnteriorSustituido(bd As gestionseltefenEntities)
@@ -178,7 +178,7 @@ Partial Public Class polizassg
         End Using
     End Function
 
-    ' C8 (Pólizas pagadas en compañía): policies paid at the insurer (TIPP.CIA) whose dates cannot be right: expiry not
+    ' Pólizas pagadas en compañía (ucComprobacionPolPagCIA): policies paid at the insurer (TIPP.CIA) whose dates cannot be right: expiry not
     ' after the start, or start after the cancellation. The screen's grid shows the policies themselves.
     Public Shared Function ListadoPolizasCIAsFechasInexistentes(bd As gestionseltefenEntities) As IEnumerable
         Dim idCia = bd.enumeraciones.Where(Function(x) x.Codigo = "TIPP.CIA").Select(Function(x) x.idEnumeracion).FirstOrDefault()

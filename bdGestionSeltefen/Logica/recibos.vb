@@ -70,7 +70,7 @@ Partial Public Class recibos
         End Using
     End Function
 
-    ' E8 (ucGeneraApuntesContado): each chosen cash receipt that is billed (E1 bills it), still without payment date and
+    ' ucGeneraApuntesContado: each chosen cash receipt that is billed (ucFacturacionRecibos bills it), still without payment date and
     ' without an entry applied passes from the insurer's receipts to collect to the account of the policyholder who paid
     ' it (entidades.CuentaContable, which the receipt screen demands for TIPP.PE): one entry, Debe that account / Haber
     ' 4400+cía for the total, applied to the receipt, and the receipt gets the payment date, which takes it off the list.
@@ -190,7 +190,7 @@ Partial Public Class recibos
         Return tipos.FirstOrDefault(Function(x) x.Codigo = "TRC." & tipo OrElse String.Equals(x.Descripcion, tipo, StringComparison.OrdinalIgnoreCase))
     End Function
 
-    ' Saves what the import screens (D4) and IncorporaRecibosPatriaHispania (D5) read: the new receipts (of their policy,
+    ' Saves what the import screens and IncorporaRecibosPatriaHispania read: the new receipts (of their policy,
     ' code insurer/number, with the record's amounts, its total as net premium when it brings none and 0 for the other
     ' amounts it lacks, and the commissions of the rate lists as ucRecibo applies them; a policy without duration gets the
     ' annual one, of periodicidades, from a receipt of a year), the cancelled codes (CABA.CIE), the updated ones (dates and

@@ -6,7 +6,7 @@ Partial Public Class pagosliquidacionescias
 End Class
 
 Partial Public Class companias
-    ' The insurer's id under the names the lists and dialogs read (K1, K4, the DGS declaration).
+    ' The insurer's id under the names the lists and dialogs read (production by agents, over-commissions, the DGS declaration).
     <NotMapped> Public ReadOnly Property id As Integer
         Get
             Return idCompania

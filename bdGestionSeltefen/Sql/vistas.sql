@@ -222,7 +222,7 @@ SELECT l.idLiquidacionCia AS idliquidacioncia, l.idPagoLiquidacionCia, c.idCompa
        (SELECT COUNT(*) FROM liquidacionescompaniasrecibos lr WHERE lr.idLiquidacionCia = l.idLiquidacionCia) AS NumeroRecibos
 FROM liquidacionescompanias l
 LEFT JOIN pagosliquidacionescias pg ON pg.idPago = l.idPagoLiquidacionCia
--- The insurer of its payment, else (a settlement without payment, such as E11's DEVUELTO) that of its receipts' policy.
+-- The insurer of its payment, else (a settlement without payment, such as a return to the insurers' DEVUELTO) that of its receipts' policy.
 LEFT JOIN companias c ON c.idCompania = COALESCE(pg.idCia, (SELECT MIN(p.idCompania) FROM liquidacionescompaniasrecibos lr
   JOIN recibos r ON r.idRecibo = lr.idRecibo JOIN polizassg p ON p.idPoliza = r.idPoliza WHERE lr.idLiquidacionCia = l.idLiquidacionCia))
 LEFT JOIN enumeraciones e ON e.idEnumeracion = l.idTipoLiquidacion;
