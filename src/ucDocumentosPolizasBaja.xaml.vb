@@ -115,7 +115,6 @@ Public Class ucDocumentosPolizasBaja
                 If TextoBusqueda <> "" Then
                     Dim Params(0) As Object
 
-                    Dim Operador As String = "and"
                     Dim s As String
                     ' The text is turned into a Dynamic LINQ condition over idPoliza and the text
                     ' fields, joined with "and". These match the fields listed next to the search
@@ -221,33 +220,33 @@ Public Class ucDocumentosPolizasBaja
         ObtienePolizasAsync(False)
     End Sub
 
-    Private Sub ucPolizasSG_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+    Private Sub ucDocumentosPolizasBaja_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         Me.teBusqueda.SelectAll()
         Me.HabilitarRefresco = True
     End Sub
 
-    Private Sub ucDocumentosPolizasSG_AntesGuardar(sender As Object, e As ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, EliminacionManual As Integer) Handles Me.AntesGuardar
+    Private Sub ucDocumentosPolizasBaja_AntesGuardar(sender As Object, e As ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, EliminacionManual As Integer) Handles Me.AntesGuardar
         Dim bd2 As gestionseltefenEntities = Nothing
         Try
             ' Only modified rows of the view entity set are handled. The set name is compared in
             ' lower case.
-            Dim ff As IEnumerable(Of ObjectStateEntry) = bd.ObjectStateManager.GetObjectStateEntries(EntityState.Modified).Where(Function(x) x.EntitySet.Name.ToLower = "vf_documentospolizassgextendidas")
+            Dim modificados As IEnumerable(Of ObjectStateEntry) = bd.ObjectStateManager.GetObjectStateEntries(EntityState.Modified).Where(Function(x) x.EntitySet.Name.ToLower = "vf_documentospolizassgextendidas")
             bd2 = gestionseltefenEntities.NuevoContexto(True, False, True, Nothing, True, Nothing)
             bd2.Aplicacion = Me
 
-            For Each f As ObjectStateEntry In ff
-                Dim fp As vf_documentospolizassgextendidas = CType(f.Entity, vf_documentospolizassgextendidas)
+            For Each f As ObjectStateEntry In modificados
+                Dim documentoVista As vf_documentospolizassgextendidas = CType(f.Entity, vf_documentospolizassgextendidas)
                 Dim docu As documentospolizassg
 
                 ' The view row's values are copied onto the documentospolizassg row loaded in bd2.
 
 
-                docu = bd2.documentospolizassg.First(Function(x) x.idDocumento = fp.idDocumento)
+                docu = bd2.documentospolizassg.First(Function(x) x.idDocumento = documentoVista.idDocumento)
                 ' FicheroModificado_TMP marks a file change. A set Fichero_TMP means attach or
                 ' replace, and Nothing means remove.
-                If fp.FicheroModificado_TMP Then
+                If documentoVista.FicheroModificado_TMP Then
                     Dim idtipo As Integer
-                    If fp.Fichero_TMP IsNot Nothing Then
+                    If documentoVista.Fichero_TMP IsNot Nothing Then
 
 
                         ' A document with no file gets a new ficheros row. Otherwise the existing
@@ -258,8 +257,8 @@ Public Class ucDocumentosPolizasBaja
                         End If
 
                         idtipo = bd2.enumeraciones.First(Function(x) x.Codigo = "TIPFIC.DOCPOL").idEnumeracion
-                        docu.ficheros.Fichero = fp.Fichero_TMP
-                        docu.ficheros.NombreFichero = fp.NombreFichero
+                        docu.ficheros.Fichero = documentoVista.Fichero_TMP
+                        docu.ficheros.NombreFichero = documentoVista.NombreFichero
                         docu.ficheros.Fecha = tsl5.bbdd.AhoraMysql(bd)
                         docu.ficheros.Descripcion = docu.Descripcion
                         docu.ficheros.idTipo = idtipo
@@ -284,16 +283,16 @@ Public Class ucDocumentosPolizasBaja
                 End If
                 ' Review fields are copied for every modified row, whether or not its file
                 ' changed.
-                docu.idUsuarioAdjuntaFichero = fp.idUsuarioAdjuntaFichero
-                docu.idUsuarioComprueba = fp.idUsuarioComprueba
-                docu.FechaComprobacion = fp.FechaComprobacion
+                docu.idUsuarioAdjuntaFichero = documentoVista.idUsuarioAdjuntaFichero
+                docu.idUsuarioComprueba = documentoVista.idUsuarioComprueba
+                docu.FechaComprobacion = documentoVista.FechaComprobacion
 
                 ' Each row is saved on its own. If a later row fails, rows already saved stay
                 ' saved, and the error is shown without stopping the cancel below.
                 bd2.SaveChanges()
                 ' Once saved, the view row is reset to Unchanged so bd no longer treats it as
                 ' modified. A row whose save failed stays modified and can be saved again.
-                bd.ObjectStateManager.ChangeObjectState(fp, EntityState.Unchanged)
+                bd.ObjectStateManager.ChangeObjectState(documentoVista, EntityState.Unchanged)
             Next
 
         Catch ex As Exception
@@ -309,7 +308,7 @@ Public Class ucDocumentosPolizasBaja
         Cancelar = True
     End Sub
 
-    ' C10: marks the current document's file for deletion on Guardar (AntesGuardar above deletes it).
+    ' Marks the current document's file for deletion on Guardar (AntesGuardar above deletes it).
     Private Sub QuitarDocumento(sender As Object, e As RoutedEventArgs)
         Dim d = TryCast(gcDocumentos.CurrentItem, vf_documentospolizassgextendidas)
         If d Is Nothing OrElse d.idFichero Is Nothing Then Exit Sub
@@ -322,26 +321,26 @@ Public Class ucDocumentosPolizasBaja
     Private Sub VerDocumento(sender As Object, e As RoutedEventArgs)
         Try
             If gcDocumentos.CurrentItem IsNot Nothing Then
-                Dim coche As vf_documentospolizassgextendidas = DirectCast(gcDocumentos.CurrentItem, vf_documentospolizassgextendidas)
+                Dim documento As vf_documentospolizassgextendidas = DirectCast(gcDocumentos.CurrentItem, vf_documentospolizassgextendidas)
 
-                If coche IsNot Nothing Then
+                If documento IsNot Nothing Then
                     ' A file picked but not yet saved is opened from memory.
-                    If coche.Fichero_TMP IsNot Nothing Then
-                        Dim f As String = tsl5.Utilidades.ObtieneDirectorioAleatorio & "\" & coche.NombreFichero
-                        tsl5.Utilidades.ByteArrayAFichero(coche.Fichero_TMP, f, True)
+                    If documento.Fichero_TMP IsNot Nothing Then
+                        Dim f As String = tsl5.Utilidades.ObtieneDirectorioAleatorio & "\" & documento.NombreFichero
+                        tsl5.Utilidades.ByteArrayAFichero(documento.Fichero_TMP, f, True)
                         Process.Start(f)
 
                     Else
-                        If coche.idFichero IsNot Nothing Then
-                            Dim fich As ficheros = bd.ficheros.First(Function(x) x.idFichero = coche.idFichero)
+                        If documento.idFichero IsNot Nothing Then
+                            Dim fich As ficheros = bd.ficheros.First(Function(x) x.idFichero = documento.idFichero)
 
                             ' The loaded bytes are cached in Fichero_TMP without setting
                             ' FicheroModificado_TMP, so viewing a file does not mark it for
                             ' saving.
-                            coche.Fichero_TMP = fich.Fichero
-                            coche.NombreFichero = fich.NombreFichero
-                            Dim f As String = tsl5.Utilidades.ObtieneDirectorioAleatorio & "\" & coche.NombreFichero
-                            tsl5.Utilidades.ByteArrayAFichero(coche.Fichero_TMP, f, True)
+                            documento.Fichero_TMP = fich.Fichero
+                            documento.NombreFichero = fich.NombreFichero
+                            Dim f As String = tsl5.Utilidades.ObtieneDirectorioAleatorio & "\" & documento.NombreFichero
+                            tsl5.Utilidades.ByteArrayAFichero(documento.Fichero_TMP, f, True)
                             Process.Start(f)
 
                         End If
