@@ -163,7 +163,7 @@ Public Class ucDocumentosPolizasSG
         ObtienePolizasAsync(False)
     End Sub
 
-    Private Sub ucPolizasSG_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+    Private Sub ucDocumentosPolizasSG_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         teBusqueda.SelectAll()
         HabilitarRefresco = True
     End Sub
@@ -251,19 +251,19 @@ Public Class ucDocumentosPolizasSG
             For Each EntidadModificada In lModificados
 
                 'Desconectamos la copia del origen
-                Dim e_cl As vf_documentospolizassgextendidas = CType(EntidadModificada.Entity, vf_documentospolizassgextendidas)
+                Dim documentoVista As vf_documentospolizassgextendidas = CType(EntidadModificada.Entity, vf_documentospolizassgextendidas)
                 ' First throws if the document row no longer exists, and the catch below reports
                 ' it.
-                Dim dpSG As documentospolizassg = bdDocumentos.documentospolizassg.First(Function(x) x.idDocumento = e_cl.idDocumento)
+                Dim dpSG As documentospolizassg = bdDocumentos.documentospolizassg.First(Function(x) x.idDocumento = documentoVista.idDocumento)
 
-                If e_cl.FicheroModificado_TMP Then
-                    If e_cl.Fichero_TMP IsNot Nothing Then
+                If documentoVista.FicheroModificado_TMP Then
+                    If documentoVista.Fichero_TMP IsNot Nothing Then
                         ' A document with no stored file gets a new ficheros row the first time
                         ' one is attached.
                         If dpSG.ficheros Is Nothing Then dpSG.ficheros = New ficheros
                         Dim idEnumeracion As Integer = bdDocumentos.enumeraciones.First(Function(x) x.Codigo = "TIPFIC.DOCPOL").idEnumeracion
-                        dpSG.ficheros.Fichero = e_cl.Fichero_TMP
-                        dpSG.ficheros.NombreFichero = e_cl.NombreFichero
+                        dpSG.ficheros.Fichero = documentoVista.Fichero_TMP
+                        dpSG.ficheros.NombreFichero = documentoVista.NombreFichero
                         dpSG.ficheros.Fecha = bbdd.AhoraMysql(bd)
                         dpSG.ficheros.Descripcion = dpSG.Descripcion
                         dpSG.ficheros.idTipo = idEnumeracion
@@ -276,16 +276,16 @@ Public Class ucDocumentosPolizasSG
                     End If
                 End If
 
-                dpSG.idUsuarioAdjuntaFichero = e_cl.idUsuarioAdjuntaFichero
-                dpSG.idUsuarioComprueba = e_cl.idUsuarioComprueba
-                dpSG.FechaComprobacion = e_cl.FechaComprobacion
+                dpSG.idUsuarioAdjuntaFichero = documentoVista.idUsuarioAdjuntaFichero
+                dpSG.idUsuarioComprueba = documentoVista.idUsuarioComprueba
+                dpSG.FechaComprobacion = documentoVista.FechaComprobacion
 
                 ' Each document is committed on its own. A failure on one row stops the loop, but
                 ' rows saved before it stay saved.
                 bdDocumentos.SaveChanges()
                 ' Marking the view row Unchanged keeps the main context from trying to persist it
                 ' after its values are copied and saved above.
-                bd.ObjectStateManager.ChangeObjectState(e_cl, EntityState.Unchanged)
+                bd.ObjectStateManager.ChangeObjectState(documentoVista, EntityState.Unchanged)
 
             Next
 
@@ -302,7 +302,7 @@ Public Class ucDocumentosPolizasSG
         Cancelar = True
     End Sub
 
-    ' C9: attaches or replaces the current document's file on Guardar (AntesGuardar above stores it).
+    ' Attaches or replaces the current document's file on Guardar (AntesGuardar above stores it).
     Private Sub AdjuntarDocumento(sender As Object, e As RoutedEventArgs)
         Dim d = TryCast(gcDocumentos.CurrentItem, vf_documentospolizassgextendidas)
         Dim ofd As New Microsoft.Win32.OpenFileDialog
