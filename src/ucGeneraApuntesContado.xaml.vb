@@ -72,13 +72,13 @@ Public Class ucGeneraApuntesContado
         InitializeComponent()
 
         ' Inicialice cualquier otra inicialización después de la llamada a InitializeComponent().
-        AddHandler AntesGuardar, AddressOf ucFacturacionRecibos_AntesGuardar
+        AddHandler AntesGuardar, AddressOf ucGeneraApuntesContado_AntesGuardar
 
     End Sub
 
-    ' The selected cash receipts get their cash entry and payment date (recibos.ContabilizaRecibosContado; E1 bills
-    ' them); the container's own save never runs.
-    Private Sub ucFacturacionRecibos_AntesGuardar(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, OpcionGuardado As Integer)
+    ' The selected cash receipts get their cash entry and payment date (recibos.ContabilizaRecibosContado;
+    ' ucFacturacionRecibos bills them); the container's own save never runs.
+    Private Sub ucGeneraApuntesContado_AntesGuardar(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, OpcionGuardado As Integer)
         Cancelar = True
         Try
             Dim recs As List(Of vf_recibosextendidos) = If(gc.ItemsSource Is Nothing, New List(Of vf_recibosextendidos), gc.ElementosSeleccionados.Cast(Of vf_recibosextendidos).ToList)
@@ -127,11 +127,11 @@ Start:
         Try
             ' VB's And binds tighter than Or, so this keeps the "TIPP.PE" type plus any "TIPP"
             ' group type whose ValorNumerico1 is 1.
-            Dim bss = (From x In bd.enumeraciones Where (x.Codigo = "TIPP.PE" Or (x.gruposenumeraciones.Grupo = "TIPP") And x.ValorNumerico1 = 1) Select x.idEnumeracion).ToList
+            Dim idsTiposPago = (From x In bd.enumeraciones Where (x.Codigo = "TIPP.PE" Or (x.gruposenumeraciones.Grupo = "TIPP") And x.ValorNumerico1 = 1) Select x.idEnumeracion).ToList
 
             ' Only receipts with no remittance and no payment date whose payment type is in that
             ' list; an empty list matches no receipt.
-            v = From x In bd.vf_recibosextendidos Where x.idRemesa Is Nothing And x.FechaPago Is Nothing And (bss).Contains(x.idTipoPago)
+            v = From x In bd.vf_recibosextendidos Where x.idRemesa Is Nothing And x.FechaPago Is Nothing And (idsTiposPago).Contains(x.idTipoPago)
         Catch ex As Exception
             ' Each failure bumps r, so four attempts run before the fourth error is rethrown with
             ' the original as inner exception.
