@@ -54,17 +54,17 @@ Public Class CapaDatosValoresTests
         End Using
     End Sub
 
-    ' D11's letter reprints and B5's portfolio workbook (ProcesosYListados.CarteraAgenteYRepeticionCartas) open New gestionseltefenEntities() and query it:
+    ' The letter reprints and the agent's portfolio workbook (ProcesosYListados.CarteraAgenteYRepeticionCartas) open New gestionseltefenEntities() and query it:
     ' the letters of a type and dates with their receipt's policy, and the agent's portfolio receipts of a period.
     <Fact>
-    Public Sub New_gestionseltefenEntities_consulta_las_cartas_de_D11_y_la_cartera_de_B5()
+    Public Sub New_gestionseltefenEntities_consulta_las_cartas_repetidas_y_la_cartera_del_agente()
         Dim idRecibo, idAgente As Integer
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim p As New polizassg With {.NumeroPoliza = "P" & sufijo, .agentes = New agentes With {.Codigo = "A" & sufijo, .Nombre = "Agente"}, .companias = NuevaCompania(bd),
                 .ramos = New ramos With {.Codigo = "R" & sufijo}, .FechaEfecto = #1/1/2030#, .FechaVencimiento = #1/1/2031#, .FechaModificacion = Now, .idTipoCobro = Id(bd, "TCO.A")}
             Dim r As New recibos With {.CodigoRecibo = "R" & sufijo, .polizassg = p, .agentes = p.agentes, .idTipo = Id(bd, "TRC.C"), .FechaEfecto = #1/1/2030#, .FechaVencimiento = #1/1/2031#,
                 .FechaInicio = #1/1/2030#, .FechaModificacion = Now, .TotalRecibo = 100, .PrimaNeta = 80, .BonificacionORecargo = 0, .Consorcio = 1, .Impuesto = 5, .BaseComisionAgente = 10, .ComisionAgente = 4}
-            ' D1's notes grid adds a note to the receipt's notes, which are saved with it.
+            ' The receipt screen's notes grid adds a note to the receipt's notes, which are saved with it.
             r.gestionesrecibos.Add(New gestionesrecibos With {.Fecha = #3/2/2030 10:00:00 AM#, .Tipo = TipoGestionEnum.Imperativo})
             bd.recibos.AddObject(r)
             bd.SaveChanges()
@@ -78,13 +78,14 @@ Public Class CapaDatosValoresTests
             Dim c = (From x In gea.recibos Where x.idAgente = idAgente AndAlso (x.FechaEfecto >= desde AndAlso x.FechaEfecto <= hasta) AndAlso x.enumeraciones1.ValorNumerico1 = 1
                      Select New With {.PrimaNeta = x.PrimaNeta.Value, .ComisionAgente = x.ComisionAgente.Value}).ToList
             Assert.Equal({80.0, 4.0}, {c.Single.PrimaNeta, c.Single.ComisionAgente})
-            ' D1: the receipt, not billed, deleted from ucRecibo with its note shown, takes it.
+            ' The receipt, not billed, deleted from ucRecibo with its note shown, takes it.
             gea.DeleteObject(g.recibos) : gea.SaveChanges()
             Assert.False(gea.gestionesrecibos.Any(Function(x) x.idRecibo = idRecibo))
         End Using
     End Sub
 
-    ' E2/E14 (IBANCorrecto, saved and in the view), C19 (Estado, CausaBaja), K10 (vencord, Imploex) and F6: the agent holds
+    ' The remittance and the refund transfers (IBANCorrecto, saved and in the view), AXA's receipt situation (Estado,
+    ' CausaBaja), the duplicate policies lists (vencord, Imploex) and the commission recalculation: the agent holds
     ' 6.00 of a commission that the agent's 40% on the total commission of 12 makes 4.80, and gives back the 1.20.
     <Fact>
     Public Sub El_recibo_calcula_IBAN_correcto_estado_causa_de_baja_claves_y_diferencia_de_comision()
@@ -105,7 +106,7 @@ Public Class CapaDatosValoresTests
             Assert.Equal("Pendiente_de_cobro", r.Estado.ToString())
             Assert.Equal({"20310305", "100.50"}, {r.VencimientoTexto, r.ImporteTexto})
             Assert.Equal(1.2D, r.DiferenciaComision)
-            ' F6 keeps it for a settled receipt (type 3) and F1 takes it back from the agent.
+            ' The recalculation keeps it for a settled receipt (type 3) and the agents' settlement takes it back from the agent.
             bd.regularizacionespagosagentes.AddObject(New regularizacionespagosagentes With {.idRecibo = r.idRecibo, .idAgente = ag.idAgente, .Importe = CDbl(r.DiferenciaComision), .Tipo = 3, .FechaCreacion = Now})
             bd.SaveChanges()
             Assert.Equal(-1.2, bd.ObtieneRecibosPendientesLiquidacionAgentes().Single(Function(x) x.idRecibo = r.idRecibo AndAlso x.EsRetornoComision_TMP).ImporteALiquidarAgente, 6)
@@ -129,7 +130,8 @@ Public Class CapaDatosValoresTests
         End Using
     End Sub
 
-    ' E9/E10 add a settlement to a new or to an open payment and E13 pays ImportePago: the settlements plus the adjustment.
+    ' The insurer settlements and uncollected receipts add a settlement to a new or to an open payment, and its payment
+    ' pays ImportePago: the settlements plus the adjustment.
     <Fact>
     Public Sub El_pago_a_la_compania_suma_sus_liquidaciones_al_guardar()
         Dim idPago As Integer
@@ -154,12 +156,13 @@ Public Class CapaDatosValoresTests
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim pc = bd.pagosliquidacionescias.First(Function(x) x.idPago = idPago)
             Assert.Equal({50.15D, 55.15D}, {pc.ImporteLiquidaciones, CDec(pc.ImportePago)})
-            Assert.Equal({pc.idCia, pc.idCia}, {pc.companias.id, pc.companias.idCia.Value}) ' K1, K4
+            Assert.Equal({pc.idCia, pc.idCia}, {pc.companias.id, pc.companias.idCia.Value}) ' production by agents, over-commissions
         End Using
     End Sub
 
-    ' I1 closes the accounts with a balance (TotalSaldo), the reports read the balance before closing, C20 the budget, and I9
-    ' matches each line's amount (Saldo); the renumbering of I1 first empties the entries' numbers.
+    ' The year's closing takes the accounts with a balance (TotalSaldo), the reports read the balance before closing, the
+    ' board's workbook the budget, and the bank reconciliation matches each line's amount (Saldo); the fiscal year's
+    ' renumbering first empties the entries' numbers.
     <Fact>
     Public Sub Las_cuentas_y_los_apuntes_dan_sus_saldos()
         Dim idEjercicio As Integer
@@ -188,13 +191,13 @@ Public Class CapaDatosValoresTests
             Assert.Equal({0D, 150D, 15D}, {c.TotalSaldo, c.TotalSaldoAntesCierre, c.TotalPresupuestado})
             Assert.Equal(150D, grupo.TotalSaldoAntesCierre)
             Assert.Equal(150D, vf_cuentas.Obtiene_vf_cuentas(bd, idEjercicio, 3).First(Function(x) x.NumeroCuenta = "600").TotalSaldoAntesCierre)
-            ' I1's opening reads level 8: the 8-digit accounts beside a longer one.
+            ' The year's opening reads level 8: the 8-digit accounts beside a longer one.
             Assert.Equal({"43000000", "57200001", "60000001"}, vf_cuentas.Obtiene_vf_cuentas(bd, idEjercicio, 8).Select(Function(x) x.NumeroCuenta))
             Assert.Equal({-150D, 150D}, l.First(Function(x) x.NumeroCuenta = "57200001").apuntes.OrderBy(Function(x) x.asientos.Tipo).Select(Function(x) x.Saldo))
         End Using
     End Sub
 
-    ' F1, F2 and F4 number the invoice with ObtieneNumeroFactura before saving it: the next number of its series and year.
+    ' The agents' settlements (commissions, agrarian, bonuses) number the invoice with ObtieneNumeroFactura before saving it: the next number of its series and year.
     <Fact>
     Public Sub ObtieneNumeroFactura_da_el_siguiente_numero_de_la_serie()
         Using bd = gestionseltefenEntities.NuevoContexto()

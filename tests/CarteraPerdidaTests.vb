@@ -2,7 +2,7 @@ Imports bdGestionSeltefen
 Imports DevExpress.Spreadsheet
 Imports GestionSeltefen
 
-' K7, the lost-portfolio workbook (CarteraPerdida, called by ProcesosYListados.GeneraExcelCarteraPerdidaEF/EFAnt after
+' The lost-portfolio workbook (CarteraPerdida, called by ProcesosYListados.GeneraExcelCarteraPerdidaEF/EFAnt after
 ' their date dialogs), read back with the Spreadsheet stand-in. Each test's policies are cancelled in a year of its own.
 <Collection("BD")>
 Public Class CarteraPerdidaTests

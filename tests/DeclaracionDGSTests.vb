@@ -4,7 +4,7 @@ Imports System.Xml.Serialization
 Imports bdGestionSeltefen
 Imports GestionSeltefen
 
-' J2, the DGS annual broker return (XML J0805), through the program's own classes: UtilidadesXMLCorredores and the
+' The DGS annual broker return (XML J0805), through the program's own classes: UtilidadesXMLCorredores and the
 ' Shared rellenarDatos builders. Each test declares a year of its own, so only its rows fall in it.
 <Collection("BD")>
 Public Class DeclaracionDGSTests

@@ -1,6 +1,6 @@
 Imports bdGestionSeltefen
 
-' Accounting jobs of the data layer (I1 years, account listings, payments to insurers, received invoices), called as the screens call them.
+' Accounting jobs of the data layer (fiscal years, account listings, payments to insurers, received invoices), called as the screens call them.
 <Collection("BD")>
 Public Class EjerciciosTests
     Private ReadOnly sufijo As String = Guid.NewGuid().ToString("N").Substring(0, 8)

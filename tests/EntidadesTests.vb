@@ -1,6 +1,6 @@
 Imports bdGestionSeltefen
 
-' Persons and companies (B9) as ucEntidad reads them through the data layer.
+' Persons and companies as ucEntidad reads them through the data layer.
 <Collection("BD")>
 Public Class EntidadesTests
     Private ReadOnly sufijo As String = Guid.NewGuid().ToString("N").Substring(0, 8)

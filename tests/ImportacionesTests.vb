@@ -1,7 +1,7 @@
 Imports bdGestionSeltefen
 
-' The imports of insurers' files (C12, D4, D5, H2) through the data layer's calls, on files written in the layout of
-' RegistrosFicheros. Each test adds its own insurer (code = suffix), agent, branch and policy.
+' The imports of insurers' files (EIAC policies and receipts, Patria Hispania, CASER) through the data layer's calls, on
+' files written in the layout of RegistrosFicheros. Each test adds its own insurer (code = suffix), agent, branch and policy.
 <Collection("BD")>
 Public Class ImportacionesTests
     Private ReadOnly sufijo As String = Guid.NewGuid().ToString("N").Substring(0, 8)
@@ -33,11 +33,11 @@ Public Class ImportacionesTests
     End Function
 
     <Fact>
-    Public Sub C12_las_polizas_EIAC_crean_la_nueva_con_su_tomador_una_vez_su_suplemento_por_el_codigo_de_la_compania_anulan_la_existente_y_rechazan_el_registro_mal_formado()
+    Public Sub Las_polizas_EIAC_crean_la_nueva_con_su_tomador_una_vez_su_suplemento_por_el_codigo_de_la_compania_anulan_la_existente_y_rechazan_el_registro_mal_formado()
         Dim idRamoCia As Integer
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim p = NuevaPoliza(bd)
-            ' The insurer's branch code X (B8's row) stands for branch Q.
+            ' The insurer's branch code X (a DGS branch row) stands for branch Q.
             Dim q As New ramos With {.Codigo = "Q" & sufijo}
             bd.ramos.AddObject(q)
             bd.SaveChanges()
@@ -75,7 +75,7 @@ Public Class ImportacionesTests
     End Sub
 
     <Fact>
-    Public Sub D4_los_recibos_EIAC_incorporan_el_nuevo_con_comision_anulan_el_anulado_y_separan_duplicados_y_mal_formados()
+    Public Sub Los_recibos_EIAC_incorporan_el_nuevo_con_comision_anulan_el_anulado_y_separan_duplicados_y_mal_formados()
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim p = NuevaPoliza(bd)
             For Each n In {"1", "2", "3"}
@@ -98,17 +98,18 @@ Public Class ImportacionesTests
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim r = bd.recibos.Single(Function(x) x.CodigoRecibo = sufijo & "/5")
             Assert.Equal({121.0, 100.0, 10.0}, {r.TotalRecibo.Value, r.PrimaNeta.Value, r.TotalComision.Value})
-            Assert.Equal({0D, 1D, 20D, 0D}, {r.BonificacionORecargo.Value, r.Consorcio.Value, r.Impuesto.Value, r.Sobrecomision.Value}) ' D3, B5, K4 read them with .Value
+            Assert.Equal({0D, 1D, 20D, 0D}, {r.BonificacionORecargo.Value, r.Consorcio.Value, r.Impuesto.Value, r.Sobrecomision.Value}) ' the receipt export, the agent's portfolio and the over-commissions read them with .Value
             Assert.Equal(111D, r.LiquidoCia)
             Assert.Equal(Id(bd, "CABA.CIE"), bd.recibos.Single(Function(x) x.CodigoRecibo = sufijo & "/2").idCausaBaja)
             Assert.True(bd.ficheroscompanias.Single(Function(x) x.NombreFichero = "F" & sufijo).FechaProcesado.HasValue)
         End Using
     End Sub
 
-    ' D5 hands GuardaRecibosEIAC the rows it reads (number only, type CARTERA, total, policy) with its rate lists: the total is
-    ' the net premium and the amounts the row lacks are 0 (D3, B5, K4 and F6 read them with .Value), also without a rate.
+    ' IncorporaRecibosPatriaHispania hands GuardaRecibosEIAC the rows it reads (number only, type CARTERA, total, policy)
+    ' with its rate lists: the total is the net premium and the amounts the row lacks are 0 (the receipt export, the agent's
+    ' portfolio, the over-commissions and the commission recalculation read them with .Value), also without a rate.
     <Fact>
-    Public Sub D5_los_recibos_de_Patria_Hispania_se_guardan_con_el_codigo_de_la_compania_y_sus_comisiones()
+    Public Sub Los_recibos_de_Patria_Hispania_se_guardan_con_el_codigo_de_la_compania_y_sus_comisiones()
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim p = NuevaPoliza(bd)
             Dim fila As New ReciboAIncorporar With {.Correcto = True, .Código_Recibo = "000000007", .Tipo = "CARTERA", .Poliza = p, .Total_Recibo = 200,
@@ -132,10 +133,10 @@ Public Class ImportacionesTests
     End Sub
 
     ' A refused record (G's with a bad year) leaves the policy as it was when the next one (N) is saved; a new policy has
-    ' 0 collected commissions until its commissions arrive (H1 shows their percentages).
-    ' The policyholder is also the insured, whose CIF the DGS returns (J1, J2) read.
+    ' 0 collected commissions until its commissions arrive (the agrarian policy shows their percentages).
+    ' The policyholder is also the insured, whose CIF the DGS returns read.
     <Fact>
-    Public Sub H2_los_ficheros_de_CASER_crean_o_actualizan_la_poliza_y_suman_sus_comisiones_una_vez()
+    Public Sub Los_ficheros_de_CASER_crean_o_actualizan_la_poliza_y_suman_sus_comisiones_una_vez()
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim p = NuevaPoliza(bd)
             Dim pol = $"G{sufijo};{sufijo};01/04/2030;2030;1;A{sufijo};;B12345674;Cooperativa;;1000;30;70"

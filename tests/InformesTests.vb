@@ -24,7 +24,7 @@ Public Class InformesTests
             New CombinacionCorrespondenciaRecibos With {.CodigoRecibo = "R2-" & sufijo, .Tomador = "Luis Gil", .TotalRecibo = 80}}
     End Function
 
-    ' E13/E14: the listing of payments the data layer renders from the template's code.
+    ' The insurer settlement payments and the refund transfers: the listing of payments the data layer renders from the template's code.
     <Fact>
     Public Sub Un_informe_de_plantilla_da_un_pdf_con_su_nombre_su_fecha_y_los_valores_de_cada_fila()
         Using bd = gestionseltefenEntities.NuevoContexto()
@@ -41,7 +41,7 @@ Public Class InformesTests
         End Using
     End Sub
 
-    ' C13, frmRecibos: the merged letters, one document for all rows or one per row (a page each here).
+    ' The cross-selling and frmRecibos: the merged letters, one document for all rows or one per row (a page each here).
     <Fact>
     Public Sub La_combinacion_da_un_pdf_con_los_campos_de_cada_fila_en_uno_o_en_un_documento_por_fila()
         Dim carta = Text.Encoding.UTF8.GetBytes("Carta de recibos")

@@ -1,6 +1,6 @@
 Imports bdGestionSeltefen
 
-' Master screens (B1, B6, B9 addresses; A10 departments) as their saves reach the data layer.
+' Master screens (agents', insurers' and persons' addresses; quality departments) as their saves reach the data layer.
 <Collection("BD")>
 Public Class PantallasMaestrosTests
     Private ReadOnly sufijo As String = Guid.NewGuid().ToString("N").Substring(0, 8)

@@ -1,7 +1,7 @@
 Imports bdGestionSeltefen
 
-' The non-WPF parts of the movement screens: the cash entries of E8 (ucGeneraApuntesContado) and the supplement a new one
-' supersedes after the policy screen's save (C1). Each test adds its own insurer, policy and receipt (random suffix) and
+' The non-WPF parts of the movement screens: the cash entries of ucGeneraApuntesContado and the supplement a new one
+' supersedes after the policy screen's save. Each test adds its own insurer, policy and receipt (random suffix) and
 ' signs as a user of its own (Utilidades.dsc, given back afterwards).
 <Collection("BD")>
 Public Class PantallasMovimientosTests

@@ -1,6 +1,6 @@
 Imports bdGestionSeltefen
 
-' Policy jobs of the data layer (C1 documents to request, C8 check of dates, C16 SEPA mandates), called as the screens call them.
+' Policy jobs of the data layer (the policy's documents to request, the check of dates of policies paid at the insurer, SEPA mandates), called as the screens call them.
 <Collection("BD")>
 Public Class PolizasTests
     Private ReadOnly sufijo As String = Guid.NewGuid().ToString("N").Substring(0, 8)

@@ -1,7 +1,8 @@
 Imports bdGestionSeltefen
 
-' Data-layer rules as their screens call them (B3, B7, E15, the entry types of I1/E6) and the view columns that jobs'
-' non-WPF code reads. Each test adds its own rows, told apart by a random suffix.
+' Data-layer rules as their screens call them (an agent's portfolio change, the branch merge, the accounting of receipts
+' paid at the agent, the entry types of the fiscal years and the bank returns) and the view columns that jobs' non-WPF
+' code reads. Each test adds its own rows, told apart by a random suffix.
 <Collection("BD")>
 Public Class ReglasYVistasTests
     Private ReadOnly sufijo As String = Guid.NewGuid().ToString("N").Substring(0, 8)
@@ -96,7 +97,7 @@ Public Class ReglasYVistasTests
     End Sub
 
     <Fact>
-    Public Sub Los_tipos_de_asiento_son_los_de_I1_y_el_de_devueltos_de_banco_es_de_los_que_se_numeran()
+    Public Sub Los_tipos_de_asiento_son_los_del_ejercicio_contable_y_el_de_devueltos_de_banco_es_de_los_que_se_numeran()
         Dim nombres = tiposasientos.ListadoTiposAsientos.Cast(Of tiposasientos)().ToDictionary(Function(t) t.idTipoAsiento, Function(t) t.Descripcion)
         Assert.StartsWith("Cierre", nombres(2))
         Assert.Equal("Normal", nombres(CInt(enumeraciones.TS_SG_ASIENTOS_TIPO.devueltosBanco)))

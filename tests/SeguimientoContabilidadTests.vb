@@ -10,16 +10,16 @@ Public Class SeguimientoContabilidadTests
     <Fact>
     Public Sub Las_pantallas_de_contabilidad_encuentran_en_la_semilla_lo_que_toman_con_First()
         Using bd = gestionseltefenEntities.NuevoContexto()
-            ' I1: a new fiscal year takes the first accounting company not dropped.
+            ' A new fiscal year takes the first accounting company not dropped.
             Assert.True(bd.empresascontables.Any(Function(x) x.FechaBaja.HasValue = False))
-            ' I2: both journal listings print the CONTA.DIACUEN template.
+            ' The chart of accounts: both journal listings print the CONTA.DIACUEN template.
             Assert.NotNull(bd.plantillas.First(Function(x) x.Codigo = "CONTA.DIACUEN").ficheros)
-            ' I6: the account level of each menu row is one the screen groups by (Substring fails on a longer one).
+            ' The trial balance: the account level of each menu row is one the screen groups by (Substring fails on a longer one).
             Dim niveles = bdGestionSeltefen.cuentas.ListadoGruposCuentas.Cast(Of Integer).ToList
             Dim filas = bd.menus.Where(Function(m) m.Accion.Contains("<PAR>ucBalanceSumasYSaldos</PAR>")).ToList
             Assert.NotEmpty(filas)
             Assert.All(filas, Sub(m) Assert.Contains(CInt(tsWPF.Rutinas.Ttagi(m.Accion, "OPAR", "|")), niveles))
-            ' I1 action 3 (BALSIT): each cell names a field GeneraInformeContable fills, at an address of its workbook's sheet,
+            ' The fiscal year's action 3 (BALSIT): each cell names a field GeneraInformeContable fills, at an address of its workbook's sheet,
             ' and each balance adds up accounts.
             Dim balsit = bd.informescontables.First(Function(x) x.Codigo = "BALSIT")
             Dim wb As New DevExpress.Spreadsheet.Workbook
@@ -30,12 +30,12 @@ Public Class SeguimientoContabilidadTests
                 wb.Worksheets(ce.Hoja).Cells(ce.Columna & ce.Fila.ToString).Value = 1
                 If ce.NombreCampo.ToLower.StartsWith("totalsaldo") Then Assert.NotEmpty(ce.cuentasceldasinformescontables)
             Next
-            ' E2 and E6 post the bank side to the account in DATEMP.IBANR's ValorAlfabetico2.
+            ' The remittance and the bank returns post the bank side to the account in DATEMP.IBANR's ValorAlfabetico2.
             Assert.False(String.IsNullOrEmpty(bd.enumeraciones.First(Function(x) x.Codigo = "DATEMP.IBANR").ValorAlfabetico2))
         End Using
     End Sub
 
-    ' I1 "genera asiento de regularización y de apertura" run again: the old closing entry is deleted with DeleteObject, its
+    ' The fiscal year's "genera asiento de regularización y de apertura" run again: the old closing entry is deleted with DeleteObject, its
     ' lines not loaded.
     <Fact>
     Public Sub Al_borrar_un_asiento_se_borran_sus_apuntes()

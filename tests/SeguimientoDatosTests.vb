@@ -1,6 +1,6 @@
 Imports bdGestionSeltefen
 
-' Values that jobs read from the data layer, followed from their readers (K1). Each test adds its own rows, told apart
+' Values that jobs read from the data layer, followed from their readers (the production by agents). Each test adds its own rows, told apart
 ' by a random suffix.
 <Collection("BD")>
 Public Class SeguimientoDatosTests
@@ -9,10 +9,10 @@ Public Class SeguimientoDatosTests
     Public Sub New(bd As BaseDatosPrueba)
     End Sub
 
-    ' K1 sums each agent's receipts with .Value (ProcesosYListados.ProduccionAgentes); a receipt imported without commission (D4/D5 for
+    ' The production by agents sums each agent's receipts with .Value (ProcesosYListados.ProduccionAgentes); a receipt imported without commission (EIAC or Patria Hispania import for
     ' an insurer with no rate, as ucRecibo leaves it) counts 0 instead of stopping the listing.
     <Fact>
-    Public Sub K1_suma_los_recibos_sin_comision_como_cero()
+    Public Sub La_produccion_por_agentes_suma_los_recibos_sin_comision_como_cero()
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim p As New polizassg With {.NumeroPoliza = "K" & sufijo, .agentes = New agentes With {.Codigo = "A" & sufijo, .Nombre = "Agente"},
                 .companias = New companias With {.Codigo = sufijo, .Nombre = "Cía", .FechaAlta = Today}, .ramos = New ramos With {.Codigo = "R" & sufijo},

@@ -51,7 +51,7 @@ Public Class SemillaTests
                     End Try
                 End If
             Next
-            ' The options the screens convert: D10's generation type and I6's account level.
+            ' The options the screens convert: the agents' communications' generation type and the trial balance's account level.
             Dim tipo As recibos.TipoGeneracionEnum = tsl5.Utilidades.Ttagi(opciones.Single(Function(m) m.Accion.Contains("ucComunicacionesConAgentes")).Accion, "OPAR")
             Assert.Equal(recibos.TipoGeneracionEnum.Correo_Solicitud_Datos_Asegurados, tipo)
             Assert.All(opciones.Where(Function(m) m.Accion.Contains("ucBalanceSumasYSaldos")), Sub(m) Assert.True(CInt(tsWPF.Rutinas.Ttagi(m.Accion, "OPAR", "|")) > 0))
@@ -62,44 +62,45 @@ Public Class SemillaTests
     Public Sub Los_codigos_que_leen_los_trabajos_tienen_sus_valores()
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim e = Function(c As String) bd.enumeraciones.First(Function(x) x.Codigo = c)
-            ' K2, K3, B5: new business (0) and portfolio (1); J1 and J2 take E, ES and EX as new business.
+            ' The own network's and the insurers' production and the agent's portfolio: new business (0) and portfolio (1); the
+            ' DGS returns take E, ES and EX as new business.
             Assert.Equal({0R, 0R, 0R, 1R}, {"TRC.E", "TRC.ES", "TRC.EX", "TRC.C"}.Select(Function(c) e(c).ValorNumerico1.Value))
             Assert.All(bd.enumeraciones.Where(Function(x) x.gruposenumeraciones.Grupo = "TEMAS").ToList, Sub(t) Assert.False(String.IsNullOrEmpty(t.ValorAlfabetico1)))
             Assert.True(e("CONF.VERIFACTU").Fecha1.HasValue)
             Assert.NotNull(e("DATEMP.CIF").ValorAlfabetico1)
-            ' B14: the recipients the screen switches on, each with its letter.
+            ' The claim action types: the recipients the screen switches on, each with its letter.
             Dim destinos = bd.enumeraciones.Where(Function(x) x.gruposenumeraciones.Grupo = "TGS-DEST").Select(Function(x) x.Codigo).ToList
             Assert.All(destinos, Sub(d) Assert.NotNull(bd.plantillas.First(Function(p) p.Codigo = d.Replace("TGS-DEST.", "TSG-DEST.")).Plantilla))
             Assert.Equal(5, destinos.Count)
-            ' G1: the actions a claim records when it is opened, closed and reopened, with the recipient its rows are checked by.
+            ' The actions a claim records when it is opened, closed and reopened, with the recipient its rows are checked by.
             For Each c In {"FESTRO", "FIN", "REAPERTURA"}
                 Assert.True(bd.tiposgestionsiniestros.Any(Function(x) x.Codigo = c And x.idDestinatario.HasValue), c)
             Next
-            ' G1: a letter type per recipient, whose file the letter button merges.
+            ' The claims: a letter type per recipient, whose file the letter button merges.
             Assert.Equal(5, bd.tiposgestionsiniestros.Where(Function(x) x.TienePlantilla And x.ficheros.Fichero IsNot Nothing).Select(Function(x) x.idDestinatario).Distinct.Count)
-            ' G1: the groups its description picker lists by the claim's fault.
+            ' The claims: the groups its description picker lists by the claim's fault.
             For Each g In {"DESSIN", "DESSINCA", "DESSINCC"}
                 Assert.True(bd.enumeraciones.Any(Function(x) x.gruposenumeraciones.Grupo = g), g)
             Next
-            ' C7, B8, B9; C3's SME branches.
+            ' The policy correction, the DGS branches and the persons; the SME branches of the cooperatives' workbook.
             Assert.True(bd.ramos.Any(Function(x) x.Codigo = "1") And bd.ramos.Any(Function(x) x.Codigo = "9999") And bd.agentes.Any(Function(x) x.Codigo = "3"))
             Assert.Equal(3, bd.ramos.Count(Function(x) x.Codigo = "3-3" Or x.Codigo = "3-3-1" Or x.Codigo = "3-3-2"))
-            Assert.Equal(0, bd.agentes.First(Function(x) x.Codigo = "3").LimiteCondicionesGenerales.Value) ' F6 reads it with .Value
-            ' C1's save of a policy reads its branch's family.
+            Assert.Equal(0, bd.agentes.First(Function(x) x.Codigo = "3").LimiteCondicionesGenerales.Value) ' the commission recalculation reads it with .Value
+            ' The policy screen's save reads its branch's family.
             Assert.All(bd.ramos.Where(Function(x) x.Codigo = "9999" Or x.Codigo.StartsWith("3-3")).ToList, Sub(r) Assert.StartsWith("FAMRAM.", r.enumeraciones.Codigo))
-            ' C13: the SMS campaigns are numbered, as the screen numbers a new one after the highest.
+            ' The cross-selling: the SMS campaigns are numbered, as the screen numbers a new one after the highest.
             Assert.All(bd.enumeraciones.Where(Function(x) x.gruposenumeraciones.Grupo = "CAMPSMS").ToList, Sub(c) Assert.True(Integer.TryParse(c.Codigo.Split("."c)(1), Nothing), c.Codigo))
-            ' J2's declarant section: the company's name.
+            ' The brokers' annual return's declarant section: the company's name.
             Assert.NotNull(e("DATEMP.RAZONSOCIAL").ValorAlfabeticoLargo)
-            ' J1, J2 (the own offices), C17/C18 and D5 (the insurers they take by code).
+            ' The DGS returns (the own offices), the Zurich bonus and the Patria Hispania receipts (the insurers they take by code).
             Assert.Equal(4, bd.agentes.Count(Function(x) x.Codigo = "1" Or x.Codigo = "2") + bd.companias.Count(Function(x) x.Codigo = "0013" Or x.Codigo = "0037"))
-            ' J1: one family for each order the RAMOS sheet reads; J2 takes the life ones by their name.
+            ' The DGS statistics: one family for each order the RAMOS sheet reads; the annual return takes the life ones by their name.
             Dim familias = bd.enumeraciones.Where(Function(x) x.gruposenumeraciones.Grupo = "FAMDGS").ToList
             For Each orden In Enumerable.Range(1, 7).Concat(Enumerable.Range(12, 14))
                 Assert.Equal(1, familias.Where(Function(f) f.ValorNumerico1 = orden).Count)
             Next
             Assert.All(familias.Where(Function(f) f.ValorNumerico1 >= 24), Sub(f) Assert.StartsWith("VIDA", f.Descripcion))
-            ' J1, J2, addresses: every province, in a community with its DGS code.
+            ' The DGS returns, addresses: every province, in a community with its DGS code.
             Dim provincias = bd.provincias.ToList.Where(Function(p) p.CodigoProvincia.Length = 2 AndAlso IsNumeric(p.CodigoProvincia)).ToList
             Assert.Equal(Enumerable.Range(1, 52).Select(Function(n) n.ToString("00")), provincias.Select(Function(p) p.CodigoProvincia).OrderBy(Function(c) c))
             Dim sevilla = provincias.Single(Function(p) p.CodigoProvincia = "41")
@@ -119,9 +120,9 @@ Public Class SemillaTests
             Assert.Equal("Captura.jpg", err.FicheroAdjunto)
             Dim eiac = bd.enumeraciones.First(Function(x) x.Codigo = "CONF.EMAILEIAC").ValorAlfabetico1
             Assert.True(bd.correos.Any(Function(c) c.Destinatario = eiac))
-            ' E13 mails its listing of the settlements paid to insurers to the accounting address.
+            ' The insurer settlement payment mails its listing of the settlements paid to insurers to the accounting address.
             Assert.Contains("@", bd.enumeraciones.First(Function(x) x.Codigo = "CONF.EMAILCONTA").ValorAlfabeticoLargo)
-            ' A8 (ucPlantillas): the groups whose permission lets the user edit them.
+            ' ucPlantillas: the groups whose permission lets the user edit them.
             Dim u = PrimerUsuario(bd)
             Assert.All(bd.enumeraciones.Where(Function(x) x.gruposenumeraciones.Grupo = "GRUPLA").ToList, Sub(g) Assert.True(Utilidades.ObtienePermisos(bd, g.Codigo, u.idUsuario).Modificar, g.Codigo))
         End Using
@@ -144,7 +145,7 @@ Public Class SemillaTests
                     wb.Worksheets(hoja).Cells("C5").Value = 1
                 Next
             Next
-            ' A8 (ucPlantillas) opens each template with the editor of its group.
+            ' ucPlantillas opens each template with the editor of its group.
             Dim seeded = {"FACTURASIVA", "RECIBO", "CONTA.DIACUEN", "ESTDGS", "CR.CB.CL", "IMPRECGENC", "TSG-DEST.AGENTE", "TSG-DEST.compania"}
             Assert.Equal(seeded.Length, bd.plantillas.Count(Function(p) seeded.Contains(p.Codigo) AndAlso p.idGrupo.HasValue))
             Dim balance As New DevExpress.Spreadsheet.Workbook

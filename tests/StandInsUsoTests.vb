@@ -8,7 +8,7 @@ Public Class StandInsUsoTests
     Public Sub New(bd As BaseDatosPrueba)
     End Sub
 
-    ' D1 (ucRecibos.ObtieneRecibos), in the program's culture (es-ES): an amount typed in the search box finds the
+    ' ucRecibos.ObtieneRecibos, in the program's culture (es-ES): an amount typed in the search box finds the
     ' receipts of that total (a Double? column) or Consorcio (a Decimal? one).
     <Fact>
     Public Sub Buscar_recibos_por_importe_compara_en_el_tipo_de_la_columna()
@@ -36,7 +36,7 @@ Public Class StandInsUsoTests
         End Try
     End Sub
 
-    ' D13 (ucMensajes.ObtieneMensajes): its numeric search fields are one blank name, which is no field: a number typed
+    ' ucMensajes.ObtieneMensajes: its numeric search fields are one blank name, which is no field: a number typed
     ' is looked for in the text fields.
     <Fact>
     Public Sub Buscar_mensajes_con_un_campo_numerico_en_blanco_busca_en_los_de_texto()

@@ -90,7 +90,7 @@ Public Class VistasTests
             Dim s As New siniestros With {.polizassg = c.Poliza, .FechaAlta = Now, .FechaModificacion = Now, .idTramitacion = Id(bd, "TIPTRA.CONVENCIONAL"), .MatriculaContrario = "Z" & sufijo}
             bd.siniestros.AddObject(s)
             bd.SaveChanges()
-            ' G1 after its save: the other party typed without a street is created as ucSiniestro_DespuesGuardar does.
+            ' The claim after its save: the other party typed without a street is created as ucSiniestro_DespuesGuardar does.
             s.entidades = New entidades With {.RazonSocial = "Contrario " & sufijo, .EsContrarioSiniestro = True}
             bd.entidades.AddObject(s.entidades)
             bd.GuardarCambios()
@@ -119,22 +119,22 @@ Public Class VistasTests
             Assert.Equal(idRecibo, ve.Single.idRecibo)
             Assert.Equal("Compañía " & sufijo, ve.Single.Compania)
             Assert.Empty(bd.Obtiene_ve_recibos(bd.recibos.Where(Function(x) x.idRecibo = idRecibo), "Tomador.Contains(@0)", New Object() {"nadie"}))
-            ' G1's list searches its claims by these fields: the claim is found by the other party's plate, with its policy.
+            ' The claims list searches its claims by these fields: the claim is found by the other party's plate, with its policy.
             Dim Valores As Object() = Nothing
             Dim Exp = tsWPF.Utilidades.Varias.GeneraExpresionBusqueda("Z" & sufijo, {"idSiniestro"}, Nothing, {"Tomador", "CIFTomador", "NumeroPoliza", "Matricula", "MatriculaContrario", "ReferenciaSeltefenHP", "ReferenciaCompania"}, Nothing, Valores, Nothing, "and")
             Dim sv = System.Linq.Dynamic.DynamicQueryable.Where(bd.vf_siniestrosextendidos, Exp, Valores).Single
             Assert.Equal({"P" & sufijo, "T" & sufijo, "C" & sufijo.Substring(0, 4) & "-P" & sufijo & "-0"}, {sv.NumeroPoliza, sv.CIFTomador, sv.ReferenciaSeltefenHP})
-            ' G1's letter merges the claim with its policy's and policyholder's fields, the address among them.
+            ' The claim's letter merges the claim with its policy's and policyholder's fields, the address among them.
             Dim cc = CombinacionCorrespondencia.Utilidades.ObtieneCCSiniestros(bd.siniestros.Where(Function(x) x.idSiniestro = sv.idSiniestro).ToList).Single
             Assert.Equal({"Calle Mayor 1", "14001", "957 000 000", "t@x.es", "Ramo " & sufijo}, {cc.Direccion, cc.CodigoPostal, cc.Telefono, cc.Email, cc.Ramo})
             Assert.Equal(New Date?(New Date(2024, 1, 1)), cc.FechaEfecto)
         End Using
     End Sub
 
-    ' D10 asks each agent, and each sub-agent apart, for the data its live receipts' policyholders lack (its query compares
-    ' them with ""); E12 lists a settlement without payment (E11's DEVUELTO) with the insurer of its receipts' policy.
+    ' The communications with agents ask each agent, and each sub-agent apart, for the data its live receipts' policyholders lack (its query compares
+    ' them with ""); the insurer settlements list shows a settlement without payment (a return to the insurers' DEVUELTO) with the insurer of its receipts' policy.
     <Fact>
-    Public Sub D10_y_E12_leen_en_las_vistas_los_datos_que_faltan_el_subagente_del_recibo_y_la_compania_sin_pago()
+    Public Sub Las_comunicaciones_con_agentes_y_las_liquidaciones_a_companias_leen_en_las_vistas_los_datos_que_faltan_el_subagente_del_recibo_y_la_compania_sin_pago()
         Dim idSub, idLiq, idCia As Integer
         Dim ids As New List(Of Integer)
         Using bd = gestionseltefenEntities.NuevoContexto()
@@ -300,7 +300,7 @@ Public Class VistasTests
             idRecibo = r.idRecibo : idPoliza = c.Poliza.idPoliza
             LiquidaACompania(bd, r, "TIPLIQ.LIQUIDACION")
             Dim a As New amortizacionrecibos With {.recibos = r, .FechaAlta = Today, .FechaInicioAmortizacion = Today, .FechaFinAmortizacion = Today.AddMonths(12)}
-            ' D12: two monthly parts not yet applied; the ledger account of their fiscal year flagged for the receipt's insurer.
+            ' The receipt amortisation: two monthly parts not yet applied; the ledger account of their fiscal year flagged for the receipt's insurer.
             a.detallesamortizacionrecibos.Add(New detallesamortizacionrecibos With {.Mes = 219601, .ValorAmortizado = 60, .ValorAcumulado = 60, .ValorResidual = 40D})
             a.detallesamortizacionrecibos.Add(New detallesamortizacionrecibos With {.Mes = 219602, .ValorAmortizado = 40, .ValorAcumulado = 100, .ValorResidual = 0D})
             bd.amortizacionrecibos.AddObject(a)
@@ -314,7 +314,7 @@ Public Class VistasTests
             Assert.Equal("T" & sufijo, va.CIFTomador)
             Assert.Equal(100.0, va.ValorAmortizado.Value, 6)
             Assert.Equal(0D, va.ValorResidual.Value)
-            ' D12's summary lists the parts of the months asked for (to mark them applied), with the insurer's account.
+            ' The amortisations' summary lists the parts of the months asked for (to mark them applied), with the insurer's account.
             Assert.Equal(1, bd.Obtiene_ve_detallesamortizacionrecibos(#1/1/2196#, #1/31/2196#).Count(Function(x) x.idAmortizacion = idAmortizacion))
             Dim vd = bd.Obtiene_ve_detallesamortizacionrecibos(#1/1/2196#, #2/29/2196#).Where(Function(x) x.idAmortizacion = idAmortizacion).ToList
             Assert.Equal(2, vd.Count)
