@@ -1,17 +1,17 @@
 Imports bdGestionSeltefen
 
-' Jobs followed from their menu rows (w1). Each test adds its own rows, told apart by a random suffix.
+' Jobs followed from their menu rows. Each test adds its own rows, told apart by a random suffix.
 <Collection("BD")>
-Public Class SeguimientoTrabajosW1Tests
+Public Class SeguimientoTrabajosMenuTests
     Private ReadOnly sufijo As String = Guid.NewGuid().ToString("N").Substring(0, 8)
 
     Public Sub New(bd As BaseDatosPrueba)
     End Sub
 
-    ' D6 (ucRegularizaRecibosDesdeExcel) saves a regularisation settlement of receipts of any agents, with no agent of
-    ' its own; F3 lists it in vf_liquidacionesagentesverifactu.
+    ' ucRegularizaRecibosDesdeExcel saves a regularisation settlement of receipts of any agents, with no agent of
+    ' its own; the agent settlements list shows it from vf_liquidacionesagentesverifactu.
     <Fact>
-    Public Sub D6_la_regularizacion_sin_agente_se_guarda_y_se_lista()
+    Public Sub La_regularizacion_sin_agente_se_guarda_y_se_lista()
         Using bd = gestionseltefenEntities.NuevoContextoCN()
             Dim p As New polizassg With {.NumeroPoliza = "D" & sufijo, .agentes = New agentes With {.Codigo = "A" & sufijo, .Nombre = "Agente"},
                 .companias = New companias With {.Codigo = sufijo, .Nombre = "Cía", .FechaAlta = Today}, .ramos = New ramos With {.Codigo = "R" & sufijo},
@@ -29,9 +29,9 @@ Public Class SeguimientoTrabajosW1Tests
         End Using
     End Sub
 
-    ' H1 (ucPolizaAgrario): the Gestiones tab lists the policy's gestionespolizasagrario; a row added there is kept.
+    ' ucPolizaAgrario: the Gestiones tab lists the policy's gestionespolizasagrario; a row added there is kept.
     <Fact>
-    Public Sub H1_las_gestiones_de_la_poliza_agraria_se_guardan_con_ella()
+    Public Sub Las_gestiones_de_la_poliza_agraria_se_guardan_con_ella()
         Dim id As Integer
         Using bd = gestionseltefenEntities.NuevoContexto()
             Dim p As New polizasagrario With {.poliza = "H" & sufijo, .agentes = New agentes With {.Codigo = "H" & sufijo},
