@@ -99,11 +99,11 @@ Public Class ReglasYVistasTests
     <Fact>
     Public Sub Los_tipos_de_asiento_son_los_del_ejercicio_contable_y_el_de_devueltos_de_banco_es_de_los_que_se_numeran()
         Dim nombres = tiposasientos.ListadoTiposAsientos.Cast(Of tiposasientos)().ToDictionary(Function(t) t.idTipoAsiento, Function(t) t.Descripcion)
-        Assert.StartsWith("Cierre", nombres(2))
+        Assert.StartsWith("Cierre", nombres(tiposasientos.Cierre))
         Assert.Equal("Normal", nombres(CInt(enumeraciones.TS_SG_ASIENTOS_TIPO.devueltosBanco)))
         Dim e As New ejercicioscontables
-        Dim cierre As New asientos With {.Tipo = 2}
-        e.asientos.Add(New asientos With {.Tipo = 0}) : e.asientos.Add(cierre)
+        Dim cierre As New asientos With {.Tipo = tiposasientos.Cierre}
+        e.asientos.Add(New asientos With {.Tipo = tiposasientos.Normal}) : e.asientos.Add(cierre)
         Assert.Same(cierre, e.AsientoRegularizacion)
     End Sub
 

@@ -180,7 +180,7 @@ Public Class VistasTests
             Dim la As New liquidacionesagentes With {.idAgente = c.Agente.idAgente, .idTipoLiquidacion = Id(bd, "TIPLIQAG.LIQUIDACION"), .Fecha = Now, .ReferenciaHP = "*NUEVO*"}
             la.liquidacionesagenterecibos.Add(New liquidacionesagenterecibos With {.idRecibo = liquidado.idRecibo, .Importe = 10})
             bd.liquidacionesagentes.AddObject(la)
-            Dim reg As New regularizacionespagosagentes With {.idRecibo = liquidado.idRecibo, .idAgente = c.Agente.idAgente, .Importe = 10, .Tipo = 1,
+            Dim reg As New regularizacionespagosagentes With {.idRecibo = liquidado.idRecibo, .idAgente = c.Agente.idAgente, .Importe = 10, .Tipo = RegularizacionesAgentesTipos.DEVOLUCION_PAGO,
                 .Concepto = "RECIBO LIQ DESCOBRADO", .FechaCreacion = Now}
             bd.regularizacionespagosagentes.AddObject(reg)
             bd.SaveChanges()
