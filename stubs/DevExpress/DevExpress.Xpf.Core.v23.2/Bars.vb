@@ -18,9 +18,9 @@ Namespace DevExpress.Xpf.Bars
 
     Public Class BarItem
         Inherits FrameworkContentElement
-        Public Shared ReadOnly CommandProperty As DependencyProperty = R("Command", GetType(ICommand), GetType(BarItem))
-        Public Shared ReadOnly ContentProperty As DependencyProperty = R("Content", GetType(Object), GetType(BarItem))
-        Public Shared ReadOnly IsVisibleProperty As DependencyProperty = R("IsVisible", GetType(Boolean), GetType(BarItem), True)
+        Public Shared ReadOnly CommandProperty As DependencyProperty = Registra("Command", GetType(ICommand), GetType(BarItem))
+        Public Shared ReadOnly ContentProperty As DependencyProperty = Registra("Content", GetType(Object), GetType(BarItem))
+        Public Shared ReadOnly IsVisibleProperty As DependencyProperty = Registra("IsVisible", GetType(Boolean), GetType(BarItem), True)
         Public Event ItemClick As ItemClickEventHandler
         Public Property Command As ICommand
             Get
@@ -60,7 +60,7 @@ Namespace DevExpress.Xpf.Bars
 
     Public Class BarCheckItem
         Inherits BarItem
-        Public Shared ReadOnly IsCheckedProperty As DependencyProperty = R("IsChecked", GetType(Boolean?), GetType(BarCheckItem), False, True)
+        Public Shared ReadOnly IsCheckedProperty As DependencyProperty = Registra("IsChecked", GetType(Boolean?), GetType(BarCheckItem), False, True)
         Public Property IsChecked As Boolean?
             Get
                 Return GetValue(IsCheckedProperty)
@@ -87,7 +87,7 @@ Namespace DevExpress.Xpf.Bars
 
     Public Class BarEditItem
         Inherits BarItem
-        Public Shared ReadOnly EditValueProperty As DependencyProperty = R("EditValue", GetType(Object), GetType(BarEditItem), twoWay:=True)
+        Public Shared ReadOnly EditValueProperty As DependencyProperty = Registra("EditValue", GetType(Object), GetType(BarEditItem), twoWay:=True)
         Public Property EditValue As Object
             Get
                 Return GetValue(EditValueProperty)

@@ -12,7 +12,7 @@ Namespace DevExpress.Xpf.Core
 
     Public Class DXTabControl
         Inherits TabControl
-        Public Shared ReadOnly SelectedTabIndexProperty As DependencyProperty = R("SelectedTabIndex", GetType(Integer), GetType(DXTabControl), twoWay:=True, changed:=Sub(d, e) CType(d, DXTabControl).SelectedIndex = CInt(e.NewValue))
+        Public Shared ReadOnly SelectedTabIndexProperty As DependencyProperty = Registra("SelectedTabIndex", GetType(Integer), GetType(DXTabControl), twoWay:=True, changed:=Sub(d, e) CType(d, DXTabControl).SelectedIndex = CInt(e.NewValue))
         Public Property SelectedTabIndex As Integer
             Get
                 Return SelectedIndex
@@ -110,7 +110,7 @@ Namespace DevExpress.Xpf.Core
     End Class
 
     Public NotInheritable Class ThemeManager
-        Public Shared ReadOnly ThemeNameProperty As DependencyProperty = A("ThemeName", GetType(String), GetType(ThemeManager))
+        Public Shared ReadOnly ThemeNameProperty As DependencyProperty = RegistraAdjunta("ThemeName", GetType(String), GetType(ThemeManager))
         Public Shared Function GetThemeName(o As DependencyObject) As String
             Return o.GetValue(ThemeNameProperty)
         End Function
@@ -120,7 +120,7 @@ Namespace DevExpress.Xpf.Core
     End Class
 
     Public NotInheritable Class DXSerializer
-        Public Shared ReadOnly SerializationIDProperty As DependencyProperty = A("SerializationID", GetType(String), GetType(DXSerializer))
+        Public Shared ReadOnly SerializationIDProperty As DependencyProperty = RegistraAdjunta("SerializationID", GetType(String), GetType(DXSerializer))
         Public Shared Function GetSerializationID(o As DependencyObject) As String
             Return o.GetValue(SerializationIDProperty)
         End Function

@@ -25,7 +25,7 @@ Namespace DevExpress.Xpf.Docking
 
     Public Class BaseLayoutItem
         Inherits ContentControl
-        Public Shared ReadOnly CaptionProperty As DependencyProperty = R("Caption", GetType(Object), GetType(BaseLayoutItem))
+        Public Shared ReadOnly CaptionProperty As DependencyProperty = Registra("Caption", GetType(Object), GetType(BaseLayoutItem))
         Public Property Caption As Object
             Get
                 Return GetValue(CaptionProperty)

@@ -132,10 +132,10 @@ Namespace DevExpress.Xpf.Editors
 
     Public Class BaseEdit
         Inherits Control
-        Public Shared ReadOnly EditValueProperty As DependencyProperty = R("EditValue", GetType(Object), GetType(BaseEdit), twoWay:=True, changed:=Sub(d, e) CType(d, BaseEdit).OnEditValueChanged(e.OldValue, e.NewValue))
-        Public Shared ReadOnly IsReadOnlyProperty As DependencyProperty = R("IsReadOnly", GetType(Boolean), GetType(BaseEdit))
-        Public Shared ReadOnly ReadOnlyProperty As DependencyProperty = R("ReadOnly", GetType(Boolean), GetType(BaseEdit), changed:=Sub(d, e) d.SetValue(IsReadOnlyProperty, e.NewValue))
-        Public Shared ReadOnly ShowEditorProperty As DependencyProperty = A("ShowEditor", GetType(Boolean), GetType(BaseEdit), True)
+        Public Shared ReadOnly EditValueProperty As DependencyProperty = Registra("EditValue", GetType(Object), GetType(BaseEdit), twoWay:=True, changed:=Sub(d, e) CType(d, BaseEdit).OnEditValueChanged(e.OldValue, e.NewValue))
+        Public Shared ReadOnly IsReadOnlyProperty As DependencyProperty = Registra("IsReadOnly", GetType(Boolean), GetType(BaseEdit))
+        Public Shared ReadOnly ReadOnlyProperty As DependencyProperty = Registra("ReadOnly", GetType(Boolean), GetType(BaseEdit), changed:=Sub(d, e) d.SetValue(IsReadOnlyProperty, e.NewValue))
+        Public Shared ReadOnly ShowEditorProperty As DependencyProperty = RegistraAdjunta("ShowEditor", GetType(Boolean), GetType(BaseEdit), True)
         Public Shared Function GetShowEditor(o As DependencyObject) As Boolean
             Return o.GetValue(ShowEditorProperty)
         End Function
@@ -265,7 +265,7 @@ Namespace DevExpress.Xpf.Editors
 
     Public Class TextEditBase
         Inherits BaseEdit
-        Public Shared ReadOnly TextProperty As DependencyProperty = R("Text", GetType(String), GetType(TextEditBase), twoWay:=True, changed:=Sub(d, e) CType(d, TextEditBase).SyncFromText())
+        Public Shared ReadOnly TextProperty As DependencyProperty = Registra("Text", GetType(String), GetType(TextEditBase), twoWay:=True, changed:=Sub(d, e) CType(d, TextEditBase).SyncFromText())
         ' Drawn as a TextBox on Text (which follows EditValue).
         Private Shared ReadOnly PlantillaTexto As ControlTemplate = Plantilla(GetType(TextEditBase), Parte(GetType(TextBox), "PART_Texto",
             TextBox.TextProperty, Enlace("Text", True), TextBox.IsReadOnlyProperty, Enlace("IsReadOnly")))
@@ -455,9 +455,9 @@ Namespace DevExpress.Xpf.Editors
 
     Public Class LookUpEditBase
         Inherits PopupBaseEdit
-        Public Shared ReadOnly ItemsSourceProperty As DependencyProperty = R("ItemsSource", GetType(Object), GetType(LookUpEditBase))
-        Public Shared ReadOnly SelectedItemProperty As DependencyProperty = R("SelectedItem", GetType(Object), GetType(LookUpEditBase), twoWay:=True, changed:=Sub(d, e) CType(d, LookUpEditBase).Elige(True))
-        Public Shared ReadOnly SelectedIndexProperty As DependencyProperty = R("SelectedIndex", GetType(Integer), GetType(LookUpEditBase), -1, True)
+        Public Shared ReadOnly ItemsSourceProperty As DependencyProperty = Registra("ItemsSource", GetType(Object), GetType(LookUpEditBase))
+        Public Shared ReadOnly SelectedItemProperty As DependencyProperty = Registra("SelectedItem", GetType(Object), GetType(LookUpEditBase), twoWay:=True, changed:=Sub(d, e) CType(d, LookUpEditBase).Elige(True))
+        Public Shared ReadOnly SelectedIndexProperty As DependencyProperty = Registra("SelectedIndex", GetType(Integer), GetType(LookUpEditBase), -1, True)
         ' Drawn as a ComboBox on ItemsSource (Items when it has none), its choice two-way on EditValue (set in OnApplyTemplate)
         ' and kept in step with SelectedItem both ways (Elige, and the list's SelectionChanged).
         Private Shared ReadOnly PlantillaLista As ControlTemplate = Plantilla(GetType(LookUpEditBase), Parte(GetType(ComboBox), "PART_Lista",
@@ -569,7 +569,7 @@ Namespace DevExpress.Xpf.Editors
 
     Public Class DateEdit
         Inherits PopupBaseEdit
-        Public Shared ReadOnly DateTimeProperty As DependencyProperty = R("DateTime", GetType(DateTime), GetType(DateEdit), twoWay:=True, changed:=Sub(d, e) CType(d, DateEdit).EditValue = e.NewValue)
+        Public Shared ReadOnly DateTimeProperty As DependencyProperty = Registra("DateTime", GetType(DateTime), GetType(DateEdit), twoWay:=True, changed:=Sub(d, e) CType(d, DateEdit).EditValue = e.NewValue)
         ' Drawn as a DatePicker on EditValue.
         Private Shared ReadOnly PlantillaFecha As ControlTemplate = Plantilla(GetType(DateEdit), Parte(GetType(DatePicker), "PART_Fecha",
             DatePicker.SelectedDateProperty, Enlace("EditValue", True), UIElement.IsEnabledProperty, Enlace("IsReadOnly", conversor:=New Niega)))
@@ -634,7 +634,7 @@ Namespace DevExpress.Xpf.Editors
 
     Public Class CheckEdit
         Inherits BaseEdit
-        Public Shared ReadOnly IsCheckedProperty As DependencyProperty = R("IsChecked", GetType(Boolean?), GetType(CheckEdit), False, True, Sub(d, e) CType(d, CheckEdit).EditValue = e.NewValue)
+        Public Shared ReadOnly IsCheckedProperty As DependencyProperty = Registra("IsChecked", GetType(Boolean?), GetType(CheckEdit), False, True, Sub(d, e) CType(d, CheckEdit).EditValue = e.NewValue)
         Public Shared ReadOnly CheckedEvent As RoutedEvent = EventManager.RegisterRoutedEvent("Checked", RoutingStrategy.Bubble, GetType(RoutedEventHandler), GetType(CheckEdit))
         Public Shared ReadOnly UncheckedEvent As RoutedEvent = EventManager.RegisterRoutedEvent("Unchecked", RoutingStrategy.Bubble, GetType(RoutedEventHandler), GetType(CheckEdit))
         ' Drawn as a CheckBox on IsChecked (which follows EditValue).
@@ -716,8 +716,8 @@ Namespace DevExpress.Xpf.Editors
     Public Class ButtonInfo
         Inherits ButtonInfoBase
         Public Shared ReadOnly ClearCommand As ICommand = New RoutedCommand("Clear", GetType(ButtonInfo))
-        Public Shared ReadOnly CommandProperty As DependencyProperty = R("Command", GetType(ICommand), GetType(ButtonInfo))
-        Public Shared ReadOnly ContentProperty As DependencyProperty = R("Content", GetType(Object), GetType(ButtonInfo))
+        Public Shared ReadOnly CommandProperty As DependencyProperty = Registra("Command", GetType(ICommand), GetType(ButtonInfo))
+        Public Shared ReadOnly ContentProperty As DependencyProperty = Registra("Content", GetType(Object), GetType(ButtonInfo))
         Public Event Click As RoutedEventHandler
         Public Property Command As ICommand
             Get
@@ -764,7 +764,7 @@ Namespace DevExpress.Xpf.Editors
 
     Public Class FormatInfo
         Inherits DependencyObject
-        Public Shared ReadOnly ForegroundProperty As DependencyProperty = R("Foreground", GetType(Brush), GetType(FormatInfo))
+        Public Shared ReadOnly ForegroundProperty As DependencyProperty = Registra("Foreground", GetType(Brush), GetType(FormatInfo))
         Public Property Foreground As Brush
             Get
                 Return GetValue(ForegroundProperty)
@@ -831,7 +831,7 @@ End Namespace
 Namespace DevExpress.Xpf.Editors.Settings
     Public Class BaseEditSettings
         Inherits FrameworkContentElement
-        Public Shared ReadOnly DisplayTextConverterProperty As DependencyProperty = R("DisplayTextConverter", GetType(System.Windows.Data.IValueConverter), GetType(BaseEditSettings))
+        Public Shared ReadOnly DisplayTextConverterProperty As DependencyProperty = Registra("DisplayTextConverter", GetType(System.Windows.Data.IValueConverter), GetType(BaseEditSettings))
         Public Property DisplayTextConverter As System.Windows.Data.IValueConverter
             Get
                 Return GetValue(DisplayTextConverterProperty)
@@ -894,7 +894,7 @@ Namespace DevExpress.Xpf.Editors.Settings
 
     Public Class LookUpEditSettingsBase
         Inherits PopupBaseEditSettings
-        Public Shared ReadOnly ItemsSourceProperty As DependencyProperty = R("ItemsSource", GetType(Object), GetType(LookUpEditSettingsBase))
+        Public Shared ReadOnly ItemsSourceProperty As DependencyProperty = Registra("ItemsSource", GetType(Object), GetType(LookUpEditSettingsBase))
         Public Property ItemsSource As Object
             Get
                 Return GetValue(ItemsSourceProperty)

@@ -18,11 +18,11 @@ Imports System.Windows.Markup
 <Assembly: XmlnsDefinition("http://schemas.devexpress.com/winfx/2008/xaml/office", "DevExpress.Xpf.Office.UI")>
 
 Friend Module DPs
-    Function R(name As String, t As Type, owner As Type, Optional def As Object = Nothing, Optional twoWay As Boolean = False, Optional changed As PropertyChangedCallback = Nothing) As DependencyProperty
+    Function Registra(name As String, t As Type, owner As Type, Optional def As Object = Nothing, Optional twoWay As Boolean = False, Optional changed As PropertyChangedCallback = Nothing) As DependencyProperty
         If def Is Nothing AndAlso t.IsValueType Then def = Activator.CreateInstance(t)
         Return DependencyProperty.Register(name, t, owner, New FrameworkPropertyMetadata(def, If(twoWay, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, FrameworkPropertyMetadataOptions.None), changed))
     End Function
-    Function A(name As String, t As Type, owner As Type, Optional def As Object = Nothing) As DependencyProperty
+    Function RegistraAdjunta(name As String, t As Type, owner As Type, Optional def As Object = Nothing) As DependencyProperty
         If def Is Nothing AndAlso t.IsValueType Then def = Activator.CreateInstance(t)
         Return DependencyProperty.RegisterAttached(name, t, owner, New FrameworkPropertyMetadata(def))
     End Function

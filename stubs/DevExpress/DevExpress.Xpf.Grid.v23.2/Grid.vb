@@ -14,7 +14,7 @@ Imports DevExpress.Xpf.Editors.Settings
 <Assembly: XmlnsDefinition("http://schemas.devexpress.com/winfx/2008/xaml/grid", "DevExpress.Xpf.Grid.LookUp")>
 
 Friend Module DPs
-    Function R(name As String, t As Type, owner As Type, Optional def As Object = Nothing, Optional twoWay As Boolean = False, Optional changed As PropertyChangedCallback = Nothing) As DependencyProperty
+    Function Registra(name As String, t As Type, owner As Type, Optional def As Object = Nothing, Optional twoWay As Boolean = False, Optional changed As PropertyChangedCallback = Nothing) As DependencyProperty
         If def Is Nothing AndAlso t.IsValueType Then def = Activator.CreateInstance(t)
         Return DependencyProperty.Register(name, t, owner, New FrameworkPropertyMetadata(def, If(twoWay, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, FrameworkPropertyMetadataOptions.None), changed))
     End Function
@@ -234,11 +234,11 @@ Namespace DevExpress.Xpf.Grid
 
     Public Class GridColumnBase
         Inherits FrameworkContentElement
-        Public Shared ReadOnly EditSettingsProperty As DependencyProperty = R("EditSettings", GetType(BaseEditSettings), GetType(GridColumnBase))
-        Public Shared ReadOnly VisibleProperty As DependencyProperty = R("Visible", GetType(Boolean), GetType(GridColumnBase), True)
-        Public Shared ReadOnly ReadOnlyProperty As DependencyProperty = R("ReadOnly", GetType(Boolean), GetType(GridColumnBase))
-        Public Shared ReadOnly HeaderProperty As DependencyProperty = R("Header", GetType(Object), GetType(GridColumnBase))
-        Public Shared ReadOnly ActualHorizontalHeaderContentAlignmentProperty As DependencyProperty = R("ActualHorizontalHeaderContentAlignment", GetType(HorizontalAlignment), GetType(GridColumnBase))
+        Public Shared ReadOnly EditSettingsProperty As DependencyProperty = Registra("EditSettings", GetType(BaseEditSettings), GetType(GridColumnBase))
+        Public Shared ReadOnly VisibleProperty As DependencyProperty = Registra("Visible", GetType(Boolean), GetType(GridColumnBase), True)
+        Public Shared ReadOnly ReadOnlyProperty As DependencyProperty = Registra("ReadOnly", GetType(Boolean), GetType(GridColumnBase))
+        Public Shared ReadOnly HeaderProperty As DependencyProperty = Registra("Header", GetType(Object), GetType(GridColumnBase))
+        Public Shared ReadOnly ActualHorizontalHeaderContentAlignmentProperty As DependencyProperty = Registra("ActualHorizontalHeaderContentAlignment", GetType(HorizontalAlignment), GetType(GridColumnBase))
         Public Event Validate As GridCellValidationEventHandler
         Public Property EditSettings As BaseEditSettings
             Get
@@ -332,11 +332,11 @@ Namespace DevExpress.Xpf.Grid
         Public Const NewItemRowHandle As Integer = -2147483647
         Public Const InvalidRowHandle As Integer = -2147483648
         Public Const AutoFilterRowHandle As Integer = -2147483646
-        Public Shared ReadOnly ItemsSourceProperty As DependencyProperty = R("ItemsSource", GetType(Object), GetType(DataControlBase))
-        Public Shared ReadOnly CurrentItemProperty As DependencyProperty = R("CurrentItem", GetType(Object), GetType(DataControlBase), twoWay:=True)
-        Public Shared ReadOnly SelectedItemProperty As DependencyProperty = R("SelectedItem", GetType(Object), GetType(DataControlBase), twoWay:=True)
-        Public Shared ReadOnly CurrentColumnProperty As DependencyProperty = R("CurrentColumn", GetType(GridColumn), GetType(DataControlBase), twoWay:=True)
-        Public Shared ReadOnly FilterStringProperty As DependencyProperty = R("FilterString", GetType(String), GetType(DataControlBase), twoWay:=True)
+        Public Shared ReadOnly ItemsSourceProperty As DependencyProperty = Registra("ItemsSource", GetType(Object), GetType(DataControlBase))
+        Public Shared ReadOnly CurrentItemProperty As DependencyProperty = Registra("CurrentItem", GetType(Object), GetType(DataControlBase), twoWay:=True)
+        Public Shared ReadOnly SelectedItemProperty As DependencyProperty = Registra("SelectedItem", GetType(Object), GetType(DataControlBase), twoWay:=True)
+        Public Shared ReadOnly CurrentColumnProperty As DependencyProperty = Registra("CurrentColumn", GetType(GridColumn), GetType(DataControlBase), twoWay:=True)
+        Public Shared ReadOnly FilterStringProperty As DependencyProperty = Registra("FilterString", GetType(String), GetType(DataControlBase), twoWay:=True)
         Public Property ItemsSource As Object
             Get
                 Return GetValue(ItemsSourceProperty)
@@ -426,7 +426,7 @@ Namespace DevExpress.Xpf.Grid
 
     Public Class GridControl
         Inherits GridDataControlBase
-        Public Shared ReadOnly ViewProperty As DependencyProperty = R("View", GetType(GridViewBase), GetType(GridControl), changed:=Sub(d, e) CType(d, GridControl).Attach(e.OldValue, e.NewValue))
+        Public Shared ReadOnly ViewProperty As DependencyProperty = Registra("View", GetType(GridViewBase), GetType(GridControl), changed:=Sub(d, e) CType(d, GridControl).Attach(e.OldValue, e.NewValue))
         Public Event CustomColumnDisplayText As CustomColumnDisplayTextEventHandler
         Public Sub New()
             AddHandler Columns.CollectionChanged, AddressOf ColumnsChanged
@@ -947,10 +947,10 @@ Namespace DevExpress.Xpf.Grid
 
     Public Class DataViewBase
         Inherits Control
-        Public Shared ReadOnly FocusedRowHandleProperty As DependencyProperty = R("FocusedRowHandle", GetType(Integer), GetType(DataViewBase), DataControlBase.InvalidRowHandle, True)
-        Public Shared ReadOnly AllowEditingProperty As DependencyProperty = R("AllowEditing", GetType(Boolean), GetType(DataViewBase), True)
-        Public Shared ReadOnly SearchStringProperty As DependencyProperty = R("SearchString", GetType(String), GetType(DataViewBase), twoWay:=True)
-        Public Shared ReadOnly FindFilterTextProperty As DependencyProperty = R("FindFilterText", GetType(String), GetType(DataViewBase))
+        Public Shared ReadOnly FocusedRowHandleProperty As DependencyProperty = Registra("FocusedRowHandle", GetType(Integer), GetType(DataViewBase), DataControlBase.InvalidRowHandle, True)
+        Public Shared ReadOnly AllowEditingProperty As DependencyProperty = Registra("AllowEditing", GetType(Boolean), GetType(DataViewBase), True)
+        Public Shared ReadOnly SearchStringProperty As DependencyProperty = Registra("SearchString", GetType(String), GetType(DataViewBase), twoWay:=True)
+        Public Shared ReadOnly FindFilterTextProperty As DependencyProperty = Registra("FindFilterText", GetType(String), GetType(DataViewBase))
         Public Property FindFilterText As String
             Get
                 Return GetValue(FindFilterTextProperty)
@@ -1148,7 +1148,7 @@ Namespace DevExpress.Xpf.Grid
         Public Property AllowPerPixelScrolling As Boolean
         Public Property BestFitMaxRowCount As Integer = -1
         ' Where set, the drawn table has a new-item row (GridControl.PonFuente).
-        Public Shared ReadOnly NewItemRowPositionProperty As DependencyProperty = R("NewItemRowPosition", GetType(NewItemRowPosition), GetType(TableView), changed:=Sub(d, e) TryCast(CType(d, TableView).DataControl, GridControl)?.PonFuente())
+        Public Shared ReadOnly NewItemRowPositionProperty As DependencyProperty = Registra("NewItemRowPosition", GetType(NewItemRowPosition), GetType(TableView), changed:=Sub(d, e) TryCast(CType(d, TableView).DataControl, GridControl)?.PonFuente())
         Public Property NewItemRowPosition As NewItemRowPosition
             Get
                 Return GetValue(NewItemRowPositionProperty)
@@ -1159,7 +1159,7 @@ Namespace DevExpress.Xpf.Grid
         End Property
         Public Property ShowAutoFilterRow As Boolean
         Public Property FixedLineWidth As Double
-        Public Shared ReadOnly FixedLineColorProperty As DependencyProperty = R("FixedLineColor", GetType(Brush), GetType(TableView))
+        Public Shared ReadOnly FixedLineColorProperty As DependencyProperty = Registra("FixedLineColor", GetType(Brush), GetType(TableView))
         Public Property FixedLineColor As Brush
             Get
                 Return GetValue(FixedLineColorProperty)
@@ -1179,7 +1179,7 @@ Namespace DevExpress.Xpf.Grid
     ' The cell a column's CellTemplate is drawn in: its content is the cell's data, EditValue the row's field.
     Public Class GridCellContentPresenter
         Inherits ContentControl
-        Public Shared ReadOnly EditValueProperty As DependencyProperty = R("EditValue", GetType(Object), GetType(GridCellContentPresenter))
+        Public Shared ReadOnly EditValueProperty As DependencyProperty = Registra("EditValue", GetType(Object), GetType(GridCellContentPresenter))
         Public Property EditValue As Object
             Get
                 Return GetValue(EditValueProperty)
