@@ -679,7 +679,7 @@ Namespace DevExpress.Xpf.Grid
         Private Sub FilaElegida(sender As Object, e As SelectionChangedEventArgs)
             If e.OriginalSource IsNot tabla Then Return
             Dim fila = tabla.SelectedItem
-            If View IsNot Nothing AndAlso Not Equals(GetRow(View.FocusedRowHandle), fila) Then View.Enfoca(Asa(fila))
+            If View IsNot Nothing AndAlso Not Equals(GetRow(View.FocusedRowHandle), fila) Then View.Enfoca(ManejadorFila(fila))
             If SelectedItems IsNot Nothing Then
                 SelectedItems.Clear()
                 For Each o In tabla.SelectedItems
@@ -705,7 +705,7 @@ Namespace DevExpress.Xpf.Grid
             columnasTabla.TryGetValue(e.Column, c)
             If c IsNot Nothing Then SetCurrentValue(CurrentColumnProperty, c)
             valorAntes = p.GetValue(o) : campoAntes = p : dueñoAntes = o
-            If View IsNot Nothing AndAlso Not View.OnShowingEditor(New ShowingEditorEventArgs(Asa(e.Row.Item), c, valorAntes)) Then e.Cancel = True
+            If View IsNot Nothing AndAlso Not View.OnShowingEditor(New ShowingEditorEventArgs(ManejadorFila(e.Row.Item), c, valorAntes)) Then e.Cancel = True
         End Sub
         Private valorAntes As Object, campoAntes As ComponentModel.PropertyDescriptor, dueñoAntes As Object
         Private enEventos As Boolean
@@ -737,7 +737,7 @@ Namespace DevExpress.Xpf.Grid
             Dim fila = e.Row.Item
             Dim valor = LeeCampo(fila, c.FieldName)
             If Equals(valor, valorAntes) Then Return
-            Dim h = Asa(fila)
+            Dim h = ManejadorFila(fila)
             enEventos = True
             Try
                 If Not c.OnValidate(New GridCellValidationEventArgs(valor, h, fila, c, valorAntes)) Then
@@ -757,7 +757,7 @@ Namespace DevExpress.Xpf.Grid
         Private Sub AcabaFila(sender As Object, e As DataGridRowEditEndingEventArgs)
             Dim tv = TryCast(View, GridViewBase)
             If e.Cancel OrElse e.EditAction <> DataGridEditAction.Commit OrElse tv Is Nothing Then Return
-            Dim fila = e.Row.Item, h = Asa(fila)
+            Dim fila = e.Row.Item, h = ManejadorFila(fila)
             enEventos = True
             Try
                 If Not tv.ValidaFila(New GridRowValidationEventArgs(fila, h, fila)) Then e.Cancel = True : Return
@@ -792,7 +792,7 @@ Namespace DevExpress.Xpf.Grid
         End Sub
         ' The row handle of a row of the table: NewItemRowHandle for the row being added (or added and not among the
         ' rows a query gives again), else its place in the rows.
-        Friend Function Asa(fila As Object) As Integer
+        Friend Function ManejadorFila(fila As Object) As Integer
             Dim i = If(fila Is Nothing, -1, Rows().IndexOf(fila))
             Dim v = TryCast(tabla?.Items, ComponentModel.IEditableCollectionView)
             If fila IsNot Nothing AndAlso fila Is FilaNueva AndAlso (i < 0 OrElse (v IsNot Nothing AndAlso v.CurrentAddItem Is fila)) Then Return NewItemRowHandle
