@@ -507,7 +507,7 @@ Namespace DevExpress.Xpf.Grid
             If tabla Is Nothing Then Return
             Dim s = ItemsSource
             Dim pos = If(TryCast(View, TableView)?.NewItemRowPosition, NewItemRowPosition.None)
-            Dim t = If(s Is Nothing OrElse TypeOf s Is IList OrElse TypeOf s Is ComponentModel.IListSource, Nothing, CType(s, Object).GetType().GetInterfaces().FirstOrDefault(Function(i) i.IsGenericType AndAlso i.GetGenericTypeDefinition() Is GetType(ICollection(Of ))))
+            Dim t = If(s Is Nothing OrElse TypeOf s Is IList OrElse TypeOf s Is ComponentModel.IListSource, Nothing, s.GetType().GetInterfaces().FirstOrDefault(Function(i) i.IsGenericType AndAlso i.GetGenericTypeDefinition() Is GetType(ICollection(Of ))))
             If pos <> NewItemRowPosition.None AndAlso t IsNot Nothing Then s = Activator.CreateInstance(GetType(Espejo(Of )).MakeGenericType(t.GetGenericArguments()(0)), New Object() {s})
             tabla.CanUserAddRows = pos <> NewItemRowPosition.None
             If tabla.ItemsSource IsNot s Then tabla.ItemsSource = s
@@ -1112,7 +1112,7 @@ Namespace DevExpress.Xpf.Grid
                 l = CType(l, ComponentModel.IListSource).GetList()
             End If
             If l IsNot Nothing Then
-                Dim t = CType(l, Object).GetType().GetInterfaces().FirstOrDefault(Function(i) i.IsGenericType AndAlso i.GetGenericTypeDefinition() Is GetType(ICollection(Of )))
+                Dim t = l.GetType().GetInterfaces().FirstOrDefault(Function(i) i.IsGenericType AndAlso i.GetGenericTypeDefinition() Is GetType(ICollection(Of )))
                 If t IsNot Nothing AndAlso Not CBool(t.GetProperty("IsReadOnly").GetValue(l)) Then
                     Dim fila = Activator.CreateInstance(t.GetGenericArguments()(0))
                     t.GetMethod("Add").Invoke(l, {fila})
