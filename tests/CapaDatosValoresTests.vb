@@ -85,7 +85,7 @@ Public Class CapaDatosValoresTests
     End Sub
 
     ' The remittance and the refund transfers (IBANCorrecto, saved and in the view), AXA's receipt situation (Estado,
-    ' CausaBaja), the duplicate policies lists (vencord, Imploex) and the commission recalculation: the agent holds
+    ' CausaBaja), the duplicate policies lists (VencimientoTexto, ImporteTexto) and the commission recalculation: the agent holds
     ' 6.00 of a commission that the agent's 40% on the total commission of 12 makes 4.80, and gives back the 1.20.
     <Fact>
     Public Sub El_recibo_calcula_IBAN_correcto_estado_causa_de_baja_claves_y_diferencia_de_comision()
