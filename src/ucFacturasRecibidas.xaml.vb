@@ -135,7 +135,7 @@ Public Class ucFacturasRecibidas: Inherits tsWPF.tsUserControl
     Private _CamposBusquedaNumericos() As String = {"idFactura"}
     Private _CamposBusquedaAlfabeticos() As String = {"entidades.RazonSocial", "entidades.CIF", "NumeroFactura"}
 
-    Public Function ObtieneFacturasRecibidas(ByRef DataContext As Object, TextoBusqueda As String) As List(Of facturasrecibidas)
+    Public Function ObtieneFacturasRecibidas(ByRef DataContext As Object, TextoBusqueda As String, FechaInicio As DateTime?, FechaFin As DateTime?) As List(Of facturasrecibidas)
 
         Dim facturasits As IQueryable(Of facturasrecibidas)
         Dim retorno As New List(Of facturasrecibidas)
@@ -159,14 +159,12 @@ Public Class ucFacturasRecibidas: Inherits tsWPF.tsUserControl
 
                 ' Both date bounds are inclusive. An empty date editor leaves that side of the
                 ' range open.
-                Dim fechaInicio = Me.Dispatcher.Invoke(Of DateTime?)(Function() CType(Me.teFechaInicio.EditValue, DateTime?))
-                If fechaInicio.HasValue Then
-                    facturasits = From x In facturasits Where x.FechaFactura >= fechaInicio.Value
+                If FechaInicio.HasValue Then
+                    facturasits = From x In facturasits Where x.FechaFactura >= FechaInicio.Value
                 End If
 
-                Dim fechaFin = Me.Dispatcher.Invoke(Of DateTime?)(Function() CType(Me.teFechaFin.EditValue, DateTime?))
-                If fechaFin.HasValue Then
-                    facturasits = From x In facturasits Where x.FechaFactura <= fechaFin.Value
+                If FechaFin.HasValue Then
+                    facturasits = From x In facturasits Where x.FechaFactura <= FechaFin.Value
                 End If
 
                 ' Results are sorted by invoice number whichever branch built the query, so the
@@ -204,16 +202,18 @@ Public Class ucFacturasRecibidas: Inherits tsWPF.tsUserControl
 
             Dim retorno As New List(Of bd.facturasrecibidas)
             Dim TextoBusqueda = tsl5.Extensiones.ObjetExtensions.ObjetoNothingAVacio(Me.teBusqueda.EditValue)
+            Dim FechaInicio = CType(Me.teFechaInicio.EditValue, DateTime?)
+            Dim FechaFin = CType(Me.teFechaFin.EditValue, DateTime?)
 
             If Background Then
                 Me.ContenedorAplicacion.IsEnabled = False
                 ' In background mode the query runs on a worker thread. The container stays
                 ' disabled until the Finally re-enables it.
-                Await Task.Run(Sub() retorno = ObtieneFacturasRecibidas(bd, TextoBusqueda))
+                Await Task.Run(Sub() retorno = ObtieneFacturasRecibidas(bd, TextoBusqueda, FechaInicio, FechaFin))
             Else
                 If Not DXSplashScreen.IsActive Then DXSplashScreen.Show(Of SplashScreenJalberen)(WindowStartupLocation.CenterScreen, Nothing, SplashScreenClosingMode.Default)
                 DXSplashScreen.SetState("Buscando Facturas Recibidas ...")
-                retorno = ObtieneFacturasRecibidas(bd, TextoBusqueda)
+                retorno = ObtieneFacturasRecibidas(bd, TextoBusqueda, FechaInicio, FechaFin)
             End If
 
             Me.gc.ItemsSource = retorno

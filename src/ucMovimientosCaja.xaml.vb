@@ -144,7 +144,7 @@ Public Class ucMovimientosCaja
 
 #Region "Busquedas"
 
-    Public Function ObtieneMovimientosCaja(ByRef DataContext As Object, BackGround As Boolean, TextoBusqueda As String) As List(Of movimientoscaja)
+    Public Function ObtieneMovimientosCaja(ByRef DataContext As Object, BackGround As Boolean, TextoBusqueda As String, FechaDesde As Date?, FechaHasta As Date?, IncluirTodos As Boolean?) As List(Of movimientoscaja)
         Dim data As IQueryable(Of movimientoscaja)
         Dim resultado As New List(Of movimientoscaja)
         Dim cont As Integer = 0
@@ -169,12 +169,12 @@ Public Class ucMovimientosCaja
                     data = bd.movimientoscaja.Include("facturas.entidades").Include("facturasrecibidas.entidades").Include("cajas").OrderByDescending(Function(x As movimientoscaja) x.Fecha)
 
 
-                    Dim FechaInicio As Date? = Me.Dispatcher.Invoke(Of Date?)(Function() CType(teFechaInicio.EditValue, Date?))
+                    Dim FechaInicio As Date? = FechaDesde
                     If FechaInicio IsNot Nothing Then
                         data = data.Where(Function(x As movimientoscaja) x.Fecha >= FechaInicio.Value)
                     End If
 
-                    Dim FechaFin As Date? = Me.Dispatcher.Invoke(Of Date?)(Function() CType(teFechaFin.EditValue, Date?))
+                    Dim FechaFin As Date? = FechaHasta
                     If FechaFin IsNot Nothing Then
                         ' The upper bound is exclusive, so one day is added to include the whole
                         ' end day. For example, an end date of the 10th gives Fecha < 11th 00:00,
@@ -187,7 +187,7 @@ Public Class ucMovimientosCaja
                 ' IsChecked is three-state and starts as Nothing. Not Nothing is Nothing, and If
                 ' treats that as False. So only an explicit False limits the list to rows without
                 ' idMovimientoCierre.
-                If Not Me.Dispatcher.Invoke(Of Boolean?)(Function() cbIncluirTodos.IsChecked) Then
+                If Not IncluirTodos Then
                     data = data.Where(Function(x As movimientoscaja) x.idMovimientoCierre Is Nothing)
                 End If
 
@@ -221,19 +221,22 @@ reintento:
 
             Dim data As New List(Of movimientoscaja)
             Dim Buscar As String = ObjetExtensions.ObjetoNothingAVacio(teBusqueda.EditValue)
+            Dim FechaInicio As Date? = teFechaInicio.EditValue
+            Dim FechaFin As Date? = teFechaFin.EditValue
+            Dim IncluirTodos As Boolean? = cbIncluirTodos.IsChecked
 
             ' In the background path the container stays disabled until Finally re-enables it.
             If Background Then
                 ContenedorAplicacion.IsEnabled = False
                 Await Task.Run(Sub()
 
-                                   data = ObtieneMovimientosCaja(bd, Background, Buscar)
+                                   data = ObtieneMovimientosCaja(bd, Background, Buscar, FechaInicio, FechaFin, IncluirTodos)
                                End Sub)
             Else
                 ' The splash is only shown if not already active, to avoid a second instance.
                 If Not DXSplashScreen.IsActive Then DXSplashScreen.Show(Of tsWPF.SplashScreenJalberen)()
                 DXSplashScreen.SetState("Buscando Movimientos Caja ...")
-                data = ObtieneMovimientosCaja(bd, Background, Buscar)
+                data = ObtieneMovimientosCaja(bd, Background, Buscar, FechaInicio, FechaFin, IncluirTodos)
 
             End If
 
