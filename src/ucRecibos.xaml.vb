@@ -1,4 +1,4 @@
-Imports tsWPF
+﻿Imports tsWPF
 Imports System.Data.Objects.SqlClient
 Imports DevExpress.Xpf.Editors
 Imports System.Windows.Controls
@@ -107,25 +107,25 @@ Public Class ucRecibos
 				ap_EjecutarAccion(Nothing, Nothing, 1)
 			Case Key.F11
 				ValidaControlObjetoActual()
-				ap_EjecutarAccion(Nothing, Nothing, 3)
+				ap_EjecutarAccion(Nothing, Nothing, 4)
 			Case Key.F12
 				ValidaControlObjetoActual()
-				ap_EjecutarAccion(Nothing, Nothing, 4)
+				ap_EjecutarAccion(Nothing, Nothing, 5)
 			' WPF reports F10 and Alt-modified keys as Key.System, with the real key in SystemKey.
 			' Setting Handled keeps the key from reaching the window.
 			Case Key.System
 				Select Case e.SystemKey
 					Case Key.F10
 						ValidaControlObjetoActual()
-						ap_EjecutarAccion(Nothing, Nothing, 2)
+						ap_EjecutarAccion(Nothing, Nothing, 3)
 						e.Handled = True
 					Case Key.F11
 						ValidaControlObjetoActual()
-						ap_EjecutarAccion(Nothing, Nothing, 3)
+						ap_EjecutarAccion(Nothing, Nothing, 4)
 						e.Handled = True
 					Case Key.F12
 						ValidaControlObjetoActual()
-						ap_EjecutarAccion(Nothing, Nothing, 4)
+						ap_EjecutarAccion(Nothing, Nothing, 5)
 						e.Handled = True
 				End Select
 
