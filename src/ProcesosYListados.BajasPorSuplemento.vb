@@ -48,7 +48,7 @@ Partial Public Class ProcesosYListados
                 ' Policies are loaded with the receipts because the loop reads each receipt's
                 ' policy number and company.
                 Dim Recibos = gc.recibos.Include("polizassg") _
-                              .Where(Function(x) x.FechaEfecto >= fechaInicio And x.FechaEfecto <= fechaFin And x.idCausaBaja.HasValue AndAlso x.idCausaBaja = ePendRecibo).ToList
+                              .Where(Function(x) x.FechaEfecto >= fechaInicio And x.FechaEfecto < fechaFin And x.idCausaBaja.HasValue AndAlso x.idCausaBaja = ePendRecibo).ToList
 
                 Dim ListaFinal As New List(Of recibos)
                 For Each r In Recibos

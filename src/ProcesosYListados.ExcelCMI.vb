@@ -64,10 +64,9 @@ Partial Public Class ProcesosYListados
                 Next
                 ' Hoja Polizas
                 numFila = 2
-                ' The policy filter uses "<=" against the same bound, so it also takes policies
-                ' dated at the start of the following day. ToList runs first, so the sorting
-                ' happens in memory.
-                Dim lp = (From x In db.vf_polagrextendidas Where (x.fechaPoliza >= fechaDesde And x.fechaPoliza <= fechaHasta) AndAlso x.totalComisiones <> 0 AndAlso x.CodigoAgente <> "1" And x.CodigoAgente <> "2").ToList.OrderBy(Function(x) x.fechaPoliza)
+                ' The policy filter uses the same exclusive bound. ToList runs first, so the
+                ' sorting happens in memory.
+                Dim lp = (From x In db.vf_polagrextendidas Where (x.fechaPoliza >= fechaDesde And x.fechaPoliza < fechaHasta) AndAlso x.totalComisiones <> 0 AndAlso x.CodigoAgente <> "1" And x.CodigoAgente <> "2").ToList.OrderBy(Function(x) x.fechaPoliza)
                 For Each p In lp
                     ss.Worksheets(2).Cells("A" + numFila.ToString).Value = p.poliza
                     ss.Worksheets(2).Cells("B" + numFila.ToString).Value = p.fechaPoliza.Value
