@@ -184,9 +184,9 @@ Partial Public Class ProcesosYListados
                                 ' policy. AF to AI then show its values after the update.
                                 workbook.Worksheets(0).Cells("AE" & fila.ToString).Value = If(sol, "SI", "NO")
 
-                                workbook.Worksheets(0).Cells("AF" & fila.ToString).Value = polizaEncontrada.EntidadPolizaTomador.Telefono1.NothingAVacio.Trim()
-                                workbook.Worksheets(0).Cells("AG" & fila.ToString).Value = polizaEncontrada.EntidadPolizaTomador.Telefono2.NothingAVacio.Trim()
-                                workbook.Worksheets(0).Cells("AH" & fila.ToString).Value = polizaEncontrada.EntidadPolizaTomador.Email.NothingAVacio.Trim
+                                workbook.Worksheets(0).Cells("AF" & fila.ToString).Value = (polizaEncontrada.EntidadPolizaTomador?.Telefono1).NothingAVacio.Trim()
+                                workbook.Worksheets(0).Cells("AG" & fila.ToString).Value = (polizaEncontrada.EntidadPolizaTomador?.Telefono2).NothingAVacio.Trim()
+                                workbook.Worksheets(0).Cells("AH" & fila.ToString).Value = (polizaEncontrada.EntidadPolizaTomador?.Email).NothingAVacio.Trim
                                 workbook.Worksheets(0).Cells("AI" & fila.ToString).Value = polizaEncontrada.IBAN.NothingAVacio.Trim
                             End If
                         Next
