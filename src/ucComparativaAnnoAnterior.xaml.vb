@@ -165,17 +165,16 @@ Public Class ucComparativaAnnoAnterior
                             ' VARIOS stands for more than one receipt in that year, so no single
                             ' code is shown.
                             .CodigoReciboAnterior = If(RecibosAnteriores.Count = 1, RecibosAnteriores.OrderByDescending(Function(x) x.FechaEfecto).First.CodigoRecibo(), "VARIOS")
-                            ' A null TotalRecibo throws here and aborts the whole list; a receipt without
-                            ' commission counts 0. AwayFromZero rounds
+                            ' A receipt without total or commission counts 0. AwayFromZero rounds
                             ' 2.345 up to 2.35, not to the even 2.34.
-                            .TotalReciboAnterior = Math.Round(RecibosAnteriores.Sum(Function(x) x.TotalRecibo.Value), 2, MidpointRounding.AwayFromZero)
+                            .TotalReciboAnterior = Math.Round(RecibosAnteriores.Sum(Function(x) x.TotalRecibo.GetValueOrDefault), 2, MidpointRounding.AwayFromZero)
                             .TotalComisionAnterior = Math.Round(RecibosAnteriores.Sum(Function(x) x.TotalComision.GetValueOrDefault), 2, MidpointRounding.AwayFromZero)
                         Else
                             .Tipo = "PRODUCCIÓN"
                         End If
                         .CodigoRecibo = If(RecibosActual1.Count = 1, RecibosActual1.OrderByDescending(Function(x) x.FechaEfecto).First.CodigoRecibo(), "VARIOS")
                         .NumeroPoliza = RecibosActual1.OrderByDescending(Function(x) x.FechaEfecto).First.NumeroPoliza
-                        .TotalRecibo = Math.Round(RecibosActual1.Sum(Function(x) x.TotalRecibo.Value), 2, MidpointRounding.AwayFromZero)
+                        .TotalRecibo = Math.Round(RecibosActual1.Sum(Function(x) x.TotalRecibo.GetValueOrDefault), 2, MidpointRounding.AwayFromZero)
                         .TotalComision = Math.Round(RecibosActual1.Sum(Function(x) x.TotalComision.GetValueOrDefault), 2, MidpointRounding.AwayFromZero)
                     Else
                         .NumeroPoliza = ""
@@ -187,7 +186,7 @@ Public Class ucComparativaAnnoAnterior
                         ' receipt is previous, so First has an element here.
                         .NumeroPolizaAnterior = RecibosAnteriores.OrderByDescending(Function(x) x.FechaEfecto).First.NumeroPoliza
                         .CodigoReciboAnterior = If(RecibosAnteriores.Count = 1, RecibosAnteriores.OrderByDescending(Function(x) x.FechaEfecto).First.CodigoRecibo(), "VARIOS")
-                        .TotalReciboAnterior = Math.Round(RecibosAnteriores.Sum(Function(x) x.TotalRecibo.Value), 2, MidpointRounding.AwayFromZero)
+                        .TotalReciboAnterior = Math.Round(RecibosAnteriores.Sum(Function(x) x.TotalRecibo.GetValueOrDefault), 2, MidpointRounding.AwayFromZero)
                         .TotalComisionAnterior = Math.Round(RecibosAnteriores.Sum(Function(x) x.TotalComision.GetValueOrDefault), 2, MidpointRounding.AwayFromZero)
 
                         .Tipo = "CARTERA PERDIDA"
