@@ -50,6 +50,7 @@ Public Class ucGruposEnumeraciones
 						 Where g.Oculto = False
 			DataContext = grupos
 			gc.ItemsSource = grupos
+			Return Comun.EstadosAplicacion.Listado
 
 		Catch ex As Exception
 			If DevExpress.Xpf.Core.DXSplashScreen.IsActive Then
