@@ -202,7 +202,13 @@ Public Class ucBalanceSumasYSaldos
 
     End Sub
     Private Sub ApLineas_Enlazar(Celda As DevExpress.Xpf.Grid.EditGridCellData, Defecto As Boolean) Handles Me.Enlazar
-        Dim idCuenta = DirectCast(gc.CurrentItem, cuentas).idCuenta
+        ' The row is a balance line: its account is the one with that number in the fiscal year of
+        ' the start date. A summed group with no account of its own opens nothing.
+        Dim numeroCuenta = DirectCast(gc.CurrentItem, CuentaBalanceSumasYSaldos).Cuenta
+        Dim FechaInicio As DateTime = deFechaInicio.EditValue
+        Dim cuenta = bd.cuentas.FirstOrDefault(Function(x) x.NumeroCuenta = numeroCuenta AndAlso x.ejercicioscontables.FechaInicio <= FechaInicio AndAlso FechaInicio <= x.ejercicioscontables.FechaFin)
+        If cuenta Is Nothing Then Exit Sub
+        Dim idCuenta = cuenta.idCuenta
         Dim us As New ucCuenta(idCuenta)
         FuncionesDinamicas.AbrirAp(New ucCuenta(idCuenta), OtrosParametros)
 
