@@ -209,10 +209,10 @@ Partial Public Class UtilidadesXMLCorredores
             Dim dNPNVidaPJ = Math.Round(lrs_JuridicasRC.Where(Function(x) Not RamosVida.Contains(x.idRamo.Value)).Sum(Function(x) x.PrimaNeta.Value) + lps_Juridicas.Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
 
             d.PorcentajeNoVidaNuevaProduccion = Math.Round((dNPNVida * 100) / d.PrimasDevengadasNuevaProduccion, 2, MidpointRounding.AwayFromZero)
-            ' Unlike the life shares above, the PF and PJ non-life shares are divided by their own
-            ' group's new-production total, not by the overall one.
-            d.PorcentajeNoVidaNuevaProduccionPF = Math.Round((dNPNVidaPF * 100) / d.PrimasDevengadasNuevaProduccionPF, 2, MidpointRounding.AwayFromZero)
-            d.PorcentajeNoVidaNuevaProduccionPJ = Math.Round((dNPNVidaPJ * 100) / d.PrimasDevengadasNuevaProduccionPJ, 2, MidpointRounding.AwayFromZero)
+            ' As the life shares above, the PF and PJ non-life shares are divided by the overall
+            ' new-production total.
+            d.PorcentajeNoVidaNuevaProduccionPF = Math.Round((dNPNVidaPF * 100) / d.PrimasDevengadasNuevaProduccion, 2, MidpointRounding.AwayFromZero)
+            d.PorcentajeNoVidaNuevaProduccionPJ = Math.Round((dNPNVidaPJ * 100) / d.PrimasDevengadasNuevaProduccion, 2, MidpointRounding.AwayFromZero)
 
             d.RedPropiaNuevaProduccion = Math.Round(lrs_UnionRC.Where(Function(x) x.idAgente = idAgSevilla Or x.idAgente = idAgAntequera).Sum(Function(x) x.PrimaNeta.Value) + lps_Union.Where(Function(x) x.idAgente = idAgSevilla Or x.idAgente = idAgAntequera).Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
             d.RedPropiaNuevaProduccionPF = Math.Round(lrs_NaturalesRC.Where(Function(x) x.idAgente = idAgSevilla Or x.idAgente = idAgAntequera).Sum(Function(x) x.PrimaNeta.Value) + lps_Naturales.Where(Function(x) x.idAgente = idAgSevilla Or x.idAgente = idAgAntequera).Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)

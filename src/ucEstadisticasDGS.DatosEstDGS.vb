@@ -190,12 +190,11 @@ Partial Public Class ucEstadisticasDGS
             Dim wPrimaNoVidaPF As Double = Math.Round(lrpfNP.Where(Function(x) Not RamosVida.Contains(x.idRamo.Value)).Sum(Function(x) x.PrimaNeta.Value) + lppf.Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
             Dim wPrimaNoVidaPJ As Double = Math.Round(lrpjNP.Where(Function(x) Not RamosVida.Contains(x.idRamo.Value)).Sum(Function(x) x.PrimaNeta.Value) + lppj.Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
 
-            ' Unlike the life shares above, the PF and PJ non-life new-production shares are
-            ' divided by their own group's new-production premiums, so each is a share within its
-            ' group. With PF non-life 300 out of PF premiums 400, the PF figure is 75.00.
+            ' As the life shares above, the PF and PJ non-life new-production shares are divided
+            ' by the overall new-production premiums.
             resultado.PorcentajeNoVidaNuevaProduccion = Math.Round((wPrimaNoVida * 100) / resultado.PrimasDevengadasNuevaProduccion, 2, MidpointRounding.AwayFromZero)
-            resultado.PorcentajeNoVidaNuevaProduccionPF = Math.Round((wPrimaNoVidaPF * 100) / resultado.PrimasDevengadasNuevaProduccionPF, 2, MidpointRounding.AwayFromZero)
-            resultado.PorcentajeNoVidaNuevaProduccionPJ = Math.Round((wPrimaNoVidaPJ * 100) / resultado.PrimasDevengadasNuevaProduccionPJ, 2, MidpointRounding.AwayFromZero)
+            resultado.PorcentajeNoVidaNuevaProduccionPF = Math.Round((wPrimaNoVidaPF * 100) / resultado.PrimasDevengadasNuevaProduccion, 2, MidpointRounding.AwayFromZero)
+            resultado.PorcentajeNoVidaNuevaProduccionPJ = Math.Round((wPrimaNoVidaPJ * 100) / resultado.PrimasDevengadasNuevaProduccion, 2, MidpointRounding.AwayFromZero)
 
             resultado.RedPropiaNuevaProduccion = Math.Round(lrNP.Where(Function(x) x.idAgente = idAgSevilla OrElse x.idAgente = idAgAntequera).Sum(Function(x) x.PrimaNeta.Value) + lp.Where(Function(x) x.idAgente = idAgSevilla OrElse x.idAgente = idAgAntequera).Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)
             resultado.RedPropiaNuevaProduccionPF = Math.Round(lrpfNP.Where(Function(x) x.idAgente = idAgSevilla OrElse x.idAgente = idAgAntequera).Sum(Function(x) x.PrimaNeta.Value) + lppf.Where(Function(x) x.idAgente = idAgSevilla OrElse x.idAgente = idAgAntequera).Sum(Function(x) x.primaComercialNeta.Value), 2, MidpointRounding.AwayFromZero)

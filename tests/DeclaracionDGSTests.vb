@@ -246,6 +246,11 @@ Public Class DeclaracionDGSTests
         Assert.Equal(Clave, d.D_MOD00_DATOS_COMPLEMENTARIOS.CLAVE)
         ' An unset optional date (the declarant's policy dates are not configured) is left out, not written as 0001-01-01.
         Assert.DoesNotContain("<DFECINIPOLIZA>", texto)
+        ' The non-life new-business shares of individuals and companies are over all new business: 100 + 50 + 300.
+        Using bd = gestionseltefenEntities.NuevoContexto()
+            Dim n = New UtilidadesXMLCorredores(bd, año).ObtieneDatosEstDGS()
+            Assert.Equal((22.22, 66.67), (n.PorcentajeNoVidaNuevaProduccionPF, n.PorcentajeNoVidaNuevaProduccionPJ))
+        End Using
     End Sub
 
     <Fact>
