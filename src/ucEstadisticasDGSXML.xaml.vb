@@ -197,9 +197,9 @@ Public Class ucEstadisticasDGSXML
     ''' left unflagged and skipped by the serializer.
     ''' </summary>
     Private Function CrearXMLModeloDeclaracion(datosAgente As bdGestionSeltefen.agentes) As DEC_ANUAL_DE_CORREDORES
-        ' Fixed date, not the year typed on screen. It yields "2024-10-10T00:00:00", using the
-        ' culture's time separator for ":".
-        Dim periodoDeclarado = New DateTime(2024, 10, 10).ToString("yyyy-MM-dd\T00:00:00")
+        ' The year typed on screen, on 10 October. For 2024 it yields "2024-10-10T00:00:00", using
+        ' the culture's time separator for ":".
+        Dim periodoDeclarado = New DateTime(CInt(teAño.Text), 10, 10).ToString("yyyy-MM-dd\T00:00:00")
         Dim datosXML1 = New DEC_ANUAL_DE_CORREDORES
 
         datosXML1.D_MOD00_DATOS_COMPLEMENTARIOS = Complementarios.rellenarDatos(bd, periodoDeclarado, codigoXML)

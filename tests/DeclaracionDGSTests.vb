@@ -131,7 +131,7 @@ Public Class DeclaracionDGSTests
         Try
             Dim u As New UtilidadesXMLCorredores(bd, año)
             Dim agente = bd.agentes.Include("direcciones").First(Function(x) x.Codigo = "2")
-            Dim t = New DateTime(2024, 10, 10).ToString("yyyy-MM-dd\T00:00:00")
+            Dim t = New DateTime(año, 10, 10).ToString("yyyy-MM-dd\T00:00:00")
             Dim d As New DEC_ANUAL_DE_CORREDORES
             d.D_MOD00_DATOS_COMPLEMENTARIOS = Complementarios.rellenarDatos(bd, t, Clave)
             d.D_MOD01_02_DECLARACION = {Modelo2Declaracion.rellenarDatos(bd, agente, t, Clave)}
@@ -242,7 +242,7 @@ Public Class DeclaracionDGSTests
         Assert.Equal({150D, 500D, 150D, 300D, 2D, 2D, 65D, 26D}, {v.NVALPRIMASVT_PF, v.NVALPRIMASVT_PJ, v.NVALPRIMASNP_PF, v.NVALPRIMASNP_PJ, v.NVALPOLIZASVT_PF, v.NVALPOLIZASVT_PJ, v.NVALCOMISION_PER, v.NVALCOMISION_ABO})
         Dim ramos = d.D_MOD22_23_DISTRIBUCION_CARTERA_RAMOS.Where(Function(x) x.NCODRAMO = año * 10 + 2 OrElse x.NCODRAMO = año * 10 + 1).ToList
         Assert.Equal(4, ramos.Count)
-        Assert.All(d.D_MOD24_DISTRIBUCION_TERRITORIAL_CCAA, Sub(x) Assert.Equal(New Date(2024, 10, 10), x.TRIMESTRE))
+        Assert.All(d.D_MOD24_DISTRIBUCION_TERRITORIAL_CCAA, Sub(x) Assert.Equal(New Date(año, 10, 10), x.TRIMESTRE))
         Assert.Equal(Clave, d.D_MOD00_DATOS_COMPLEMENTARIOS.CLAVE)
         ' An unset optional date (the declarant's policy dates are not configured) is left out, not written as 0001-01-01.
         Assert.DoesNotContain("<DFECINIPOLIZA>", texto)
