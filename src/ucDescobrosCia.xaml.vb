@@ -175,10 +175,11 @@ reintento:
     End Function
 
     Private Sub ucDescobrosCia_AntesGuardar(sender As Object, e As ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, EliminacionManual As Integer) Handles Me.AntesGuardar
+        Dim transaccion As System.Data.Common.DbTransaction = Nothing
         Try
             ' The base save is always cancelled, because this handler writes everything itself
-            ' through bd.SaveChanges. An exception part-way through leaves the earlier saves in
-            ' place.
+            ' through bd.SaveChanges. From the generation number on, the saves share one
+            ' transaction, so an exception part-way through undoes them all.
             Cancelar = True
             Dim rs As List(Of bd.vf_recibosextendidos) = gc.ElementosSeleccionados.OfType(Of bd.vf_recibosextendidos).ToList
             If rs.Count = 0 Then
@@ -229,6 +230,8 @@ reintento:
             ' is reserved for this run. Every company settlement below shares it, and the final
             ' UPDATE uses it too.
             NumLiq.ValorNumerico1 += 1
+            If bd.Connection.State <> System.Data.ConnectionState.Open Then bd.Connection.Open()
+            transaccion = bd.Connection.BeginTransaction()
             bd.SaveChanges()
 
             Dim Companias As List(Of bd.companias) = bd.companias.ToList
@@ -375,6 +378,9 @@ reintento:
 
             '' '@comentario = Blanqueamos todos los registros temporales que hemos creado del número de generación que acabamos de generar
             bd.ExecuteStoreCommand("UPDATE registrosactualizados  SET FechaCreacion=Now() where FechaCreacion Is null and NumeroGeneracion={0};", NumLiq.ValorNumerico1)
+            transaccion.Commit()
+            transaccion = Nothing
+            bd.Connection.Close()
 
             '' '@comentario = Refrescamos los recibos 
             ObtieneRecibosAsync(bd, False)
@@ -383,6 +389,14 @@ reintento:
 
             If DXSplashScreen.IsActive Then DXSplashScreen.Close()
         Catch ex As Exception
+            If transaccion IsNot Nothing Then
+                transaccion.Rollback()
+                bd.Connection.Close()
+                ' The rolled-back rows are dropped from the context, so a retry reads them as stored.
+                For Each entrada In bd.ObjectStateManager.GetObjectStateEntries(System.Data.Entity.EntityState.Added Or System.Data.Entity.EntityState.Modified Or System.Data.Entity.EntityState.Unchanged).Where(Function(x) Not x.IsRelationship).ToList
+                    bd.Detach(entrada.Entity)
+                Next
+            End If
             If DXSplashScreen.IsActive Then DXSplashScreen.Close()
             FuncionesDinamicas.ErrorNoControladoAp(Me, ex)
             DXMessageBox.Show(ex.Message, "Error")
