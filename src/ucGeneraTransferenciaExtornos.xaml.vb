@@ -181,6 +181,7 @@ Public Class ucGeneraTransferenciaExtornos
 
     Private Sub ucRemesaRecibos_AntesGuardar(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, EliminacionManual As Integer) Handles Me.AntesGuardar
 
+        Dim transaccion As System.Data.Common.DbTransaction = Nothing
         Try
             ' Always cancels the base save, on every path including errors; this handler does all
             ' the writing itself.
@@ -234,14 +235,17 @@ Public Class ucGeneraTransferenciaExtornos
                 If Not DXSplashScreen.IsActive Then DXSplashScreen.Show(Of SplashScreenJalberen)(startupLocation:=WindowStartupLocation.CenterScreen)
                 DXSplashScreen.SetState("Generando fichero transferencia de extornos ...")
                 Dim fechageneracion As Date = Now
-                ' The generation counter is incremented and committed before any receipt is
-                ' touched. A run that fails later still uses up its number. The new value numbers
-                ' the PDF and is the key for the final UPDATE.
+                ' The generation counter is incremented and saved before any receipt is touched.
+                ' From here to the final UPDATE the saves share one transaction, so a run that
+                ' fails undoes them all. The new value numbers the PDF and is the key for the
+                ' final UPDATE.
                 Dim contadorGeneracion = (From x In bd.enumeraciones Where x.Codigo = "CONT.NUMGEN").First
                 With contadorGeneracion
                     .ValorNumerico1 += 1
                 End With
 
+                If bd.Connection.State <> System.Data.ConnectionState.Open Then bd.Connection.Open()
+                transaccion = bd.Connection.BeginTransaction()
                 bd.SaveChanges()
 
                 For Each z As vf_recibosextendidos In lp
@@ -311,8 +315,11 @@ Public Class ucGeneraTransferenciaExtornos
                 Process.Start(FicheroPDF)
 
                 ' Stamps a creation date on registrosactualizados rows with this run's generation
-                ' number and none yet. It relies on the counter value committed above.
+                ' number and none yet. It relies on the counter value saved above.
                 bd.ExecuteStoreCommand("UPDATE registrosactualizados  SET FechaCreacion=Now() where FechaCreacion Is null and NumeroGeneracion={0};", contadorGeneracion.ValorNumerico1)
+                transaccion.Commit()
+                transaccion = Nothing
+                bd.Connection.Close()
 
                 If DXSplashScreen.IsActive Then DXSplashScreen.Close()
 
@@ -320,6 +327,14 @@ Public Class ucGeneraTransferenciaExtornos
 
 
         Catch ex As Exception
+            If transaccion IsNot Nothing Then
+                transaccion.Rollback()
+                bd.Connection.Close()
+                ' The rolled-back rows are dropped from the context, so a retry reads them as stored.
+                For Each entrada In bd.ObjectStateManager.GetObjectStateEntries(System.Data.Entity.EntityState.Added Or System.Data.Entity.EntityState.Modified Or System.Data.Entity.EntityState.Unchanged).Where(Function(x) Not x.IsRelationship).ToList
+                    bd.Detach(entrada.Entity)
+                Next
+            End If
             If DXSplashScreen.IsActive Then DXSplashScreen.Close()
             ErrorNoControladoAp(Me, ex)
             DXMessageBox.Show(ex.Message, "Error")
