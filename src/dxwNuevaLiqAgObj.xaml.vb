@@ -8,8 +8,8 @@ Imports tsl5.Extensiones.StringExtensions
 Public Class dxwNuevaLiqAgObj
 
     ''' <summary>
-    ''' One context serves the window until an attempt fails, when it is replaced. Each SaveChanges
-    ''' commits separately, with no transaction spanning the steps.
+    ''' One context serves the window until an attempt fails, when it is replaced. The saves of an
+    ''' attempt share one transaction.
     ''' </summary>
     Private bd As gestionseltefenEntities = gestionseltefenEntities.NuevoContexto(False, False, True, Nothing, True, Nothing)
 
@@ -25,6 +25,7 @@ Public Class dxwNuevaLiqAgObj
     End Sub
 
     Private Sub btAceptar_Click(sender As Object, e As RoutedEventArgs)
+        Dim transaccion As System.Data.Common.DbTransaction = Nothing
         Try
             ' Both the agent and the amount are required. Text that does not convert to Double
             ' throws in the conversion below and ends in the Catch.
@@ -44,8 +45,10 @@ Public Class dxwNuevaLiqAgObj
                     ''''Incrementamos el mumero de la numeracion de remesas
                     Dim numeracion As enumeraciones = (From x As enumeraciones In bd.enumeraciones Where x.Codigo = "CONT.NUMGEN").First
                     numeracion.ValorNumerico1 += 1
-                    ' The counter is committed on its own before anything else. Any later failure
-                    ' leaves this generation number used with no settlement.
+                    ' The counter is saved before anything else, in the transaction that the
+                    ' settlement's saves share. Any later failure undoes them all.
+                    If bd.Connection.State <> System.Data.ConnectionState.Open Then bd.Connection.Open()
+                    transaccion = bd.Connection.BeginTransaction()
                     bd.SaveChanges()
 
                     'Obtenemos el email del usuario que esta registrado
@@ -251,6 +254,9 @@ Public Class dxwNuevaLiqAgObj
                     nuevaliquidacion.IdCorreo = bdGestionSeltefen.correos.GeneraRegistroCorreo(bd, asunto, cuerpo, servidorcorreos, destinatario, "", "contabilidad@empresa.example", ficheroadjunto.idFichero, False, "", emailusuario)
 
                     bd.SaveChanges()
+                    transaccion.Commit()
+                    transaccion = Nothing
+                    bd.Connection.Close()
 
                     DXSplashScreen.Close()
 
@@ -265,8 +271,12 @@ Public Class dxwNuevaLiqAgObj
                 DXMessageBox.Show("Son Obligatorios el Agente y la base imponible", "Atención")
             End If
         Catch ex As Exception
-            ' Closes the splash so the error box is not hidden behind it. Rows already committed
-            ' by earlier SaveChanges calls stay in place.
+            ' Closes the splash so the error box is not hidden behind it. The saves of the
+            ' attempt are rolled back.
+            If transaccion IsNot Nothing Then
+                transaccion.Rollback()
+                bd.Connection.Close()
+            End If
             If DXSplashScreen.IsActive Then DXSplashScreen.Close()
             ' Uncommitted changes of the failed attempt are discarded with the old context.
             bd = gestionseltefenEntities.NuevoContexto(False, False, True, Nothing, True, Nothing)
