@@ -188,6 +188,16 @@ Partial Public Class gestionseltefenEntities
         End Try
     End Function
 
+    ' Rolls back a screen's run, begun on this context's connection, and drops the tracked rows from the context, so a
+    ' retry reads them as stored.
+    Public Sub DeshaceTransaccion(transaccion As DbTransaction)
+        transaccion.Rollback()
+        Connection.Close()
+        For Each entrada In ObjectStateManager.GetObjectStateEntries(EntityState.Added Or EntityState.Modified Or EntityState.Unchanged).Where(Function(x) Not x.IsRelationship).ToList
+            Detach(entrada.Entity)
+        Next
+    End Sub
+
     ' What the rows carry computed from others, set on each save: a receipt's IBAN check, and an insurer payment's
     ' settlements total and amount to pay (of the payments changed and those whose settlements changed; the settlements
     ' just linked to a payment are in its collection once the changes are detected).

@@ -390,12 +390,8 @@ reintento:
             If DXSplashScreen.IsActive Then DXSplashScreen.Close()
         Catch ex As Exception
             If transaccion IsNot Nothing Then
-                transaccion.Rollback()
-                bd.Connection.Close()
                 ' The rolled-back rows are dropped from the context, so a retry reads them as stored.
-                For Each entrada In bd.ObjectStateManager.GetObjectStateEntries(System.Data.Entity.EntityState.Added Or System.Data.Entity.EntityState.Modified Or System.Data.Entity.EntityState.Unchanged).Where(Function(x) Not x.IsRelationship).ToList
-                    bd.Detach(entrada.Entity)
-                Next
+                bd.DeshaceTransaccion(transaccion)
             End If
             If DXSplashScreen.IsActive Then DXSplashScreen.Close()
             FuncionesDinamicas.ErrorNoControladoAp(Me, ex)

@@ -523,13 +523,9 @@ Public Class ucRemesaRecibosAgentes
         Catch ex As Exception
 
             If transaccion IsNot Nothing Then
-                transaccion.Rollback()
-                transaccion = Nothing
-                Me.bd.Connection.Close()
                 ' The rolled-back rows are dropped from the context, so a retry reads them as stored.
-                For Each entrada In Me.bd.ObjectStateManager.GetObjectStateEntries(System.Data.Entity.EntityState.Added Or System.Data.Entity.EntityState.Modified Or System.Data.Entity.EntityState.Unchanged).Where(Function(x) Not x.IsRelationship).ToList
-                    Me.bd.Detach(entrada.Entity)
-                Next
+                Me.bd.DeshaceTransaccion(transaccion)
+                transaccion = Nothing
             End If
 
             If DXSplashScreen.IsActive Then
