@@ -92,7 +92,8 @@ Partial Public Class ProcesosYListados
     End Sub
 
     ''' <summary>
-    ''' Exports one row per CiaNumeroPoliza, taken from its highest supplement number.
+    ''' Exports one row per CiaNumeroPoliza whose highest supplement number was cancelled by
+    ''' supplement (CABA.SUPL), taken from that supplement.
     ''' </summary>
     Public Shared Sub GeneraExcelPolizasBajaSupl()
         Try
@@ -106,7 +107,7 @@ Partial Public Class ProcesosYListados
             Dim lBajas = gc.vf_polizasextendidas.ToList.GroupBy(Function(x) x.CiaNumeroPoliza).Where(Function(x)
                              ' The group's highest supplement is taken first: EF cannot put the group itself into its query.
                              Dim maxSupl = x.Max(Function(z) z.NumeroSuplemento)
-                             Return x.Key = x.First(Function(y) y.NumeroSuplemento = maxSupl).CiaNumeroPoliza
+                             Return x.First(Function(y) y.NumeroSuplemento = maxSupl).idCausaBaja.GetValueOrDefault = ePendRecibo
                          End Function).Select(Function(x) x.OrderByDescending(Function(y) y.NumeroSuplemento).First).ToList
 
             If lBajas.Count > 0 Then
