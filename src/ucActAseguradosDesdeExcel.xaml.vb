@@ -224,10 +224,12 @@ Public Class ucActAseguradosDesdeExcel
 
                                     Else
                                         NvoEntidad.MensajeError = "ASEGURADO YA INCLUIDO EN LISTADO"
+                                        lista.Add(NvoEntidad)
                                     End If
                                 Else
                                     NvoEntidad.RazonSocial = ""
                                     NvoEntidad.MensajeError = "ASEGURADO NO ENCONTRADO"
+                                    lista.Add(NvoEntidad)
                                 End If
 
                                 fila += 1
@@ -237,8 +239,8 @@ Public Class ucActAseguradosDesdeExcel
 
                         Next
 
-                        ' The grid shows only rows whose CIF matched a client the first time it
-                        ' appeared.
+                        ' The grid shows every row read; a row that changed no client carries
+                        ' the reason in its message.
                         gc.ItemsSource = lista
 
                         DXSplashScreen.Close()
