@@ -95,7 +95,7 @@ Public Class ucVentaCruzada
             If dialogo.ShowDialog = True Then
                 Dim p = ListaPlantillas.First(Function(x) x.idPlantilla = dialogo.idPlantilla)
                 idPlantillaElegida = p.idPlantilla
-                If p.Codigo.NothingAVacio = "" Then
+                If p.Codigo.NothingAVacio <> "" Then
                     CodigoPlantilla = p.Codigo
                 Else
                     CodigoPlantilla = p.idPlantilla.ToString
