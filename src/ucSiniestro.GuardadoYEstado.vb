@@ -39,9 +39,9 @@ Partial Public Class ucSiniestro
 
                 Dim rec = CType(gcRecibos.ItemsSource, List(Of recibos))
                 ' A receipt covers the accident when it starts on or before that date and ends on
-                ' or after it, or has no end date. This only warns and never cancels, and closed
-                ' claims skip it.
-                If Not rec.Any(Function(x) x.FechaInicio <= siniestro.FechaAccidente And (siniestro.FechaAccidente <= x.FechaFin Or x.FechaFin Is Nothing)) And Not siniestro.FechaCierre.HasValue Then
+                ' or after it, or has no end date, and was not cancelled for one of the causes
+                ' above. This only warns and never cancels, and closed claims skip it.
+                If Not rec.Any(Function(x) x.FechaInicio <= siniestro.FechaAccidente And (siniestro.FechaAccidente <= x.FechaFin Or x.FechaFin Is Nothing) And (x.idCausaBaja Is Nothing OrElse Not idsEstadosBaja.Contains(x.idCausaBaja.Value))) And Not siniestro.FechaCierre.HasValue Then
                     DXMessageBox.Show("Atención. No existen recibos vigentes para la fecha del accidente.", "Atención")
                 End If
 
