@@ -226,10 +226,11 @@ Partial Public Class ucSiniestro
             If Not gessin Is Nothing Then
 
                 Dim Ahora As DateTime = bdGestionSeltefen.Utilidades.AhoraMysql(bd).Date
-                If gessin.FechaIntroduccion = Ahora Then
+                If gessin.FechaIntroduccion.Date = Ahora AndAlso gessin.idTipo IsNot Nothing Then
                     ' An action addressed to the agent is flagged when the policy's agent has a
-                    ' FechaBaja.
-                    If gessin.tiposgestionsiniestros.enumeraciones.Codigo = "TGS-DEST.AGENTE" AndAlso Not sin.polizassg.agentes.FechaBaja Is Nothing Then
+                    ' FechaBaja. The type is read by its id, as a row just typed in has no type
+                    ' object until the save.
+                    If ListaGestiones.First(Function(t) t.idTipoGestionSiniestro = gessin.idTipo.Value).enumeraciones.Codigo = "TGS-DEST.AGENTE" AndAlso Not sin.polizassg.agentes.FechaBaja Is Nothing Then
                         n.Add("AgenteDeBaja", "El agente está dado de baja")
                     End If
                 End If
