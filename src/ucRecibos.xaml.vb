@@ -1,4 +1,4 @@
-﻿Imports tsWPF
+Imports tsWPF
 Imports System.Data.Objects.SqlClient
 Imports DevExpress.Xpf.Editors
 Imports System.Windows.Controls
